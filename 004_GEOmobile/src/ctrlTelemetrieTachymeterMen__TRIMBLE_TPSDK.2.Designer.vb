@@ -1,0 +1,73 @@
+Partial Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents DetailView1 As DetailView_MideVo
+    Friend WithEvents lbTitel As System.Windows.Forms.Label
+    Friend WithEvents Item1 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderLockstatus2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdSchließen As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdLockStatus As ItemLink_MideVo
+    Friend WithEvents Item2 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderPowersearch As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdPrismensuche As ItemLink_MideVo
+    Friend WithEvents Item4 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdJoystick_Stop As ItemLink_MideVo
+    Friend WithEvents cmdJoystick_Prisma As ItemLink_MideVo
+    Friend WithEvents lbStatus As System.Windows.Forms.Label
+    Friend WithEvents cmdJoystick_Oben As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdJoystick_Links As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdJoystick_Rechts As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdJoystick_Unten As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents Item9 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderLockstatus1 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderTracklight1 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderTracklight2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdTracklight As ItemLink_MideVo
+    Friend WithEvents Item3 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderATR1 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item5 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderATR2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdATR As ItemLink_MideVo
+    Friend WithEvents HeaderLaserpointer1 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item7 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderLaserpointer2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdLaserpointer As ItemLink_MideVo
+    Friend WithEvents ItemPageBreak_MideVo1 As ItemPageBreak_MideVo
+    Friend WithEvents ItemPageBreak_MideVo3 As ItemPageBreak_MideVo
+    Friend WithEvents ItemPageBreak_MideVo2 As ItemPageBreak_MideVo
+    Friend WithEvents CtrlLibelle1 As GEO_mobile.ctrlLibelle_mit_Werten
+    Friend WithEvents Item6 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAutoLock1 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAutoLock2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdAutoLock As ItemLink_MideVo
+    Friend WithEvents pbBatterie As Resco.Controls.ProgressBar.ProgressBar
+    Friend WithEvents Item8 As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemRichtung As Resco.Controls.DetailView.Item
+    Friend WithEvents Item10 As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemZenit As Resco.Controls.DetailView.Item
+    Friend WithEvents tmrWinkel As System.Windows.Forms.Timer
+    Friend WithEvents cmbPrisma As ItemCombobox_MideVo
+    Friend WithEvents Item11 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtTemperatur As ItemNumeric_MideVo
+    Friend WithEvents txtLuftdruck As ItemNumeric_MideVo
+    Friend WithEvents Item12 As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPPM As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPrismaADD As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPPM2 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item13 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item14 As Resco.Controls.DetailView.Item
+    Friend WithEvents lbTrenner1 As System.Windows.Forms.Label
+    Friend WithEvents lbTrenner2 As System.Windows.Forms.Label
+    Friend WithEvents ItemPrismaID As Resco.Controls.DetailView.Item
+    Friend WithEvents Item15 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtSuchsektor_H As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents txtSuchsektor_V As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents Item16 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item17 As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemRichtungTrenner As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemRichtungH As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemRichtungV As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemMessungTesten As Resco.Controls.DetailView.Item
+
+
+End Class

@@ -1,0 +1,63 @@
+Partial Class frmGPS_Messung
+    Inherits MideVo_Controls.Form
+
+    Friend WithEvents HeaderAchsabsteckungDQ As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAchsabsteckungDLPic As GEO_mobile.ItemPicture_MideVo
+    Friend WithEvents HeaderAchsabsteckungDL As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAchsabsteckungDZ As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPicture_MideVo1 As GEO_mobile.ItemPicture_MideVo
+    Friend WithEvents Item34 As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPicture_MideVo2 As GEO_mobile.ItemPicture_MideVo
+    Friend WithEvents HeaderAchsabsteckungDZPic As GEO_mobile.ItemPicture_MideVo
+    Friend WithEvents Item36 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item37 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item38 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item39 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item40 As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAPkt_Y As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdSG_Abbrechen As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdSG_Übernehmen As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdMessung_StartStop_SG As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdSG_Punkt_N As GEO_mobile.ItemLink_MideVo
+    Friend WithEvents Item32 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtSG_Punkt_N As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents ItemLink_MideVo1 As GEO_mobile.ItemLink_MideVo
+    Friend WithEvents txtKQ_2D_3D_Achsabsteckung As Resco.Controls.DetailView.Item
+    Friend WithEvents txtDOP_Achsabsteckung As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemPic_Fix_Achsabsteckung As GEO_mobile.ItemPicture_MideVo
+    Friend WithEvents Item41 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmbPunktcode_Dummy As GEO_mobile.ItemCombobox_MideVo
+    Friend WithEvents txtAbsteckung_Antennenhöhe As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents txtAbsteckung_RH As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents Item14 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item22 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item42 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item44 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAbsteckung_SY As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents txtAbsteckung_Bemerkung As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents HeaderAbstPkt_Y As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderAbstPkt_X As Resco.Controls.DetailView.Item
+    Friend WithEvents Item48 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAchsabsteckung_Antennenhöhe As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents Item45 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAchsabsteckung_SY As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents txtAchsabsteckung_Bemerkung As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents Item12 As Resco.Controls.DetailView.Item
+
+    Friend WithEvents ImageList_Absteckmodi As System.Windows.Forms.ImageList
+    Friend WithEvents Item16 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdAbsteckmodus As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents Item30 As Resco.Controls.DetailView.Item
+    Friend WithEvents ImageList_Pfeil_Nord As System.Windows.Forms.ImageList
+    Friend WithEvents txtKQ_2D_3D_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents txtDOP_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemAbst_XY As Resco.Controls.DetailView.Item
+    Friend WithEvents txtKQ_2D_3D_Absteckung_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents txtDOP_Absteckung_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents HeaderSG_Länge_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents Item33 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtKQ_2D_3D_Achsabsteckung_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents txtDOP_Achsabsteckung_Hochformat As Resco.Controls.DetailView.Item
+    Friend WithEvents Item49 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmbTransformationssatz As GEO_mobile.ItemCombobox_MideVo
+End Class

@@ -1,0 +1,54 @@
+Partial Class frmPolarpunktberechnung
+    Inherits MideVo_Controls.Form
+
+    Friend WithEvents txtAbsteckung_LEH As ItemNumeric_MideVo
+    Friend WithEvents txtAbsteckung_SE As ItemNumeric_MideVo
+    Friend WithEvents Item35 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item37 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAbsteckung_SY As ItemTextBox_MideVo
+    Friend WithEvents txtAbsteckung_Bemerkung As ItemTextBox_MideVo
+    Friend WithEvents ItemPicture_Dummy As ItemPicture_MideVo
+    Friend WithEvents ItemPicture_Dummy2 As ItemPicture_MideVo
+    Friend WithEvents Item39 As Resco.Controls.DetailView.Item
+    Friend WithEvents ImageList_Messbutton_Spezialfunktionen As System.Windows.Forms.ImageList
+    Friend WithEvents Item41 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAchsabsteckung_LEH As ItemNumeric_MideVo
+    Friend WithEvents Item42 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item45 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtAchsabsteckung_SE As ItemNumeric_MideVo
+    Friend WithEvents Item1_XY As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemAbst_XY As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemSGA_XY As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemSGE_XY As Resco.Controls.DetailView.Item
+    Friend WithEvents txtSE_Hochformat As ItemNumeric_MideVo
+    Friend WithEvents txtLEH_Hochformat As ItemNumeric_MideVo
+    Friend WithEvents Item54 As Resco.Controls.DetailView.Item
+    Friend WithEvents txtSG_Sollwert_Z As ItemNumeric_MideVo
+    Friend WithEvents Header_pnl_SG_Z As Resco.Controls.DetailView.Item
+    Friend WithEvents Header_pnl_SG_dZ_Pic As ItemPicture_MideVo
+    Friend WithEvents Header_pnl_SG_dZ As Resco.Controls.DetailView.Item
+    Friend WithEvents Header_pnl_SG_X_Pic_Dummy As ItemPicture_MideVo
+    Friend WithEvents Header_pnl_SG_Z_Pic_Dummy As ItemPicture_MideVo
+    Friend WithEvents Header_pnl_SG_Verbesserung As Resco.Controls.DetailView.Item
+    Friend WithEvents Header_pnl_SG_VerbesserungPic As ItemPicture_MideVo
+    Friend WithEvents Header_pnl_SG_Verbesserung2 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdAbsteckung_T As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAchsabsteckung_T As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAchsabsteckung_I As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAchsabsteckung_O As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmbAchse As ItemCombobox_MideVo
+    Friend WithEvents Item55 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item56 As Resco.Controls.DetailView.Item
+    Friend WithEvents Item57 As Resco.Controls.DetailView.Item
+    Friend WithEvents cmdAchse_Hinzu As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAchse_Löschen As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAchse_Maße As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAGBogenfunktion As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAGLinienfunktion As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAGLinienarten As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdAGDialog As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents ItemAGLinienartOben As Resco.Controls.DetailView.Item
+    Friend WithEvents ItemAGLinienartUnten As Resco.Controls.DetailView.Item
+    Friend WithEvents ItmAGLinienart As ItemTextBox_MideVo
+    Friend WithEvents cmbTopografieModus As ItemCombobox_MideVo
+End Class

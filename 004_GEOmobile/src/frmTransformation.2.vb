@@ -1,0 +1,3 @@
+Partial Public Class frmTransformation
+    Inherits MideVo_Controls.Form
+End Class
