@@ -174,12 +174,20 @@ namespace WebClassLib
                 if (temp.Contains("SOURCETABLE 200 OK") && temp.Contains("ENDSOURCETABLE"))
                 {
                     this.gpsNtripInfo.MountPointArray = AnalyzeMountPoint(temp);
-                    this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.GETMOUNTPOINT_END);
+                    // A caster answers a login to a mount point it does not serve with its source table.
+                    string point = gpsNtripInfo.SelectedPoint;
+                    bool unknown = !string.IsNullOrEmpty(point) && !Array.Exists(gpsNtripInfo.MountPointArray, p => p.SourcePoint == point);
+                    this.OnGpsNtripStateChanged(unknown ? GPS_NTRIP_STATE.MOUNTPOINT_ERR : GPS_NTRIP_STATE.GETMOUNTPOINT_END);
                     this.temp = "";
                 }
                 else if (temp.Contains("ICY 200 OK"))
                 {
                     this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.LOGIN);
+                    this.temp = "";
+                }
+                else if (temp.Contains("401 Unauthorized"))
+                {
+                    this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.GpsNtripServerLoginError);
                     this.temp = "";
                 }
                 else if (!string.IsNullOrEmpty(temp))
