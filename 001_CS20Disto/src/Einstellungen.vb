@@ -79,7 +79,7 @@ Public Class Einstellungen
     ''' </summary>
     Public Shared Sub Speichern()
         'Speichern
-        RegWrite_LocalMachine("CS20Disto_Offset", Referenz)
+        RegWrite_LocalMachine("CS20Disto_Offset", CInt(Referenz))
         RegWrite_LocalMachine("CS20Disto_NKS", Nachkommastellen)
     End Sub
 

@@ -287,7 +287,7 @@ Ende_Disto_Sub:
         Get
             If _ProgrammPfad_CACHE IsNot Nothing Then Return _ProgrammPfad_CACHE
 
-            Dim pfad As String = Path.GetDirectoryName(GetExecutingAssembly.GetName.CodeBase)
+            Dim pfad As String = Path.GetDirectoryName(GetExecutingAssembly.Location)
             _ProgrammPfad_CACHE = pfad
             Return pfad
         End Get

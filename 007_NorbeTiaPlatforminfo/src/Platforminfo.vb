@@ -28,6 +28,36 @@ Public Class Platforminfo
         SELVATRO_FC_500 = 19
         Alrinor_TS_16 = 20
         South_X6 = 21
+        IpaqWM2003_Mobile = 22
+        PocketPcWM2003_Mobile = 23
+        TC35_mit_Funkwiderstand_USBClient = 24
+        TC1000_mit_gebrückter_RS232_Schnittstelle = 25
+        GETAC_PS_336 = Getac_PS336
+        Trimble_Ranger3 = Spectra_Precision_Ranger3
+        GEOscan = 26
+        GEOscan_Color = 27
+        Motorola_MC70 = 28
+        Juniper_SLATE = 29
+        GEOmax_Zipp30 = 30
+        Trimble_Ranger3_Slim = 31
+        ALRINOR_GS15_Lattepulse = 32
+        GEOmax_Zenith20SAP = 33
+        EVT_Scan_GPS = 34
+        GPS_iPaq = 35
+        Trimble_Slate = 36
+        MWTD_Side_View = 37
+        NorbeTia_Ranger_I = 38
+        NorbeTia_Ranger_II_HSPA = 39
+        NorbeTia_Ranger_II_Alrinor = 40
+        NorbeTia_Explorer_II = 41
+        NorbeTia_Explorer_Alrinor = 42
+        NorbeTia_Controller_I = 43
+        NorbeTia_Controller_II = 44
+        NorbeTia_250 = 45
+        NorbeTia_480_Black = 46
+        NorbeTia_480_Sand = 47
+        GNSSA20 = 48
+        NorbeTia_Windows_X86 = X86
     End Enum
 
 

@@ -16,6 +16,16 @@ Public Class Lizenz
         keine_Lizenz
         Demoversion
         Vollversion
+        ' Names the callers (004, 010) give the same states: none, demo.
+        Nicht_freigeschaltet = keine_Lizenz
+        Nicht_lizenziert = keine_Lizenz
+        Nicht_lizensiert = keine_Lizenz
+        Nicht_vorhanden = keine_Lizenz
+        Nicht_vorhanden_oder_abgelaufen = keine_Lizenz
+        nicht_im_Lizenzumfang = keine_Lizenz
+        Gesperrt = keine_Lizenz
+        im_Demozugang = Demoversion
+        Demo = Demoversion
     End Enum
 
     <Serializable()> _

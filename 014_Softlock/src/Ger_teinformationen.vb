@@ -180,7 +180,7 @@ Public Class Geräteinformationen
 
     Public Shared Function GetMD5(ByVal stringToHash As String) As String
         Dim tmp As String = String.Empty
-        Using MyMD5 As System.Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
+        Using MyMD5 As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
             ' ASCII encoding maps non-ASCII characters to "?" before hashing.
             Dim sArr1() As Byte = System.Text.Encoding.ASCII.GetBytes(stringToHash)
             Dim sArr2() As Byte = MyMD5.ComputeHash(sArr1)
