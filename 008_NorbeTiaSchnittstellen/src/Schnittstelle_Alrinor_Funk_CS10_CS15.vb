@@ -21,6 +21,7 @@ Public NotInheritable Class Schnittstelle_Alrinor_Funk_CS10_CS15
         Public Enum RadioTransceiverModeT
             RADIO2450_REMOTE = 0
             RADIO2450_BASE
+            WithoutHandshakingCS
         End Enum
 
         <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SwitchOnRadio2450@@YA?AW4Radio2450ResultT@@I@Z")> _
@@ -111,7 +112,7 @@ Public NotInheritable Class Schnittstelle_Alrinor_Funk_CS10_CS15
                 Fehlermeldung_Rückgabewert("Fehler beim Öffnen der Schnittstelle (SetChannelRadio2450: " & Kanal & ")", result)
                 Return False
             End If
-            _Serielle_Schnittstelle.Öffnen(COM_Port, 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.RequestToSendXOnXOff, True)
+            _Serielle_Schnittstelle.Öffnen(COM_Port, 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, If(RadioTransceiverMode = NativeMethods.RadioTransceiverModeT.WithoutHandshakingCS, IO.Ports.Handshake.None, IO.Ports.Handshake.RequestToSendXOnXOff), True)
             _Schnittstelle_Geöffnet = True
         Catch ex As Exception
             If TypeOf ex Is Threading.ThreadAbortException Then

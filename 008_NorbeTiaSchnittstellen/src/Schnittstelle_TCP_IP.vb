@@ -159,7 +159,7 @@ Public NotInheritable Class Schnittstelle_TCP_IP
     Private Sub Thread_Empfange_Daten()
         Try
             Dim _Daten(255) As Byte 'Bei Alrinor TPS1200 wird der Wert auf 252 gesetzt, also nehme ich mal für die Sicherheit 256
-            _Schnittstelle.GetStream.Read(_Daten, 0, 256)
+            ReDim Preserve _Daten(_Schnittstelle.GetStream.Read(_Daten, 0, 256) - 1)
             _Thread_Daten = Funktionen.ByteArrayToString(_Daten)
             _Thread_erfolgreich_beendet = True
         Catch ex As Exception
