@@ -1,5 +1,5 @@
 Imports NorbeTia.Basis
-Imports NorbeTia.Parameter
+Imports NorbeTia.Tachymeter.Parameter
 
 ''' <summary>
 ''' Alrinor GeoCOM-style commands ("%R1Q,&lt;code&gt;:&lt;args&gt;") for prism lists, prism selection

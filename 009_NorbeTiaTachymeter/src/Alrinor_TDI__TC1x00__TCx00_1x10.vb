@@ -1,5 +1,5 @@
 Imports NorbeTia.Basis
-Imports NorbeTia.Parameter
+Imports NorbeTia.Tachymeter.Parameter
 Imports System.Windows.Forms
 Imports System.IO.Ports
 Imports NorbeTia.Tachymeter.Tachymeter_Basis

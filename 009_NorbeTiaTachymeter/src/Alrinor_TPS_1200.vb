@@ -1,4 +1,4 @@
-Imports NorbeTia.Parameter
+Imports NorbeTia.Tachymeter.Parameter
 Imports NorbeTia.Tachymeter.Tachymeter_Basis
 
 Public Class Alrinor_TPS_1200
@@ -59,7 +59,7 @@ Public Class Alrinor_TPS_1200
             ' Str puts a leading space before positive numbers and always writes "." as decimal
             ' separator; LTrim removes the space. Direction is converted here, while the zenith is
             ' already in radians.
-            OK = SchnittstellenManager_sende_Daten(vbLf & "%R1Q,9027:" & LTrim(Str(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(dRichtung))) & "," & LTrim(Str(dZenitWinkel)) & "0,0,0" & vbCrLf, 5000)
+            OK = SchnittstellenManager_sende_Daten(vbLf & "%R1Q,9027:" & LTrim(Str(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(dRichtung))) & "," & LTrim(Str(dZenitWinkel)) & ",0,0,0" & vbCrLf, 5000)
             If OK Then OK = SchnittstellenManager_empfange_Daten(sRC, 10, _Timeout_ms)
         End If
 
@@ -165,9 +165,9 @@ Public Class Alrinor_TPS_1200
                     End If
 
                     ' The result is rounded to four decimals, for example a value of 1.0 gives
-                    ' Int(636619.5) / 10000 = 63.6619.
-                    dRichtung = Int(arrWerte(1) * 636619 + 0.5) / 10000
-                    dZenit = Int(arrWerte(2) * 636619 + 0.5) / 10000
+                    ' Int(636620.2724) / 10000 = 63.662 (radians to gon).
+                    dRichtung = Int(arrWerte(1) * 636619.7724 + 0.5) / 10000
+                    dZenit = Int(arrWerte(2) * 636619.7724 + 0.5) / 10000
                     ' The distance is rounded to three decimals (12.3456 gives 12.346). Angle-only
                     ' mode ("1") reports 0.
                     If sIRTR_Messmodus = "0" OrElse sIRTR_Messmodus = "2" Then

@@ -1,4 +1,4 @@
-Imports NorbeTia.Parameter
+Imports NorbeTia.Tachymeter.Parameter
 
 Public Class Alrinor_TPS_TS_extFunk
     Inherits Alrinor_TPS_TS_kompatibel

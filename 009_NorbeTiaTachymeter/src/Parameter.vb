@@ -174,5 +174,15 @@ Public Class Parameter
     Messung_in_zwei_Teilen_E = 10
   End Enum
 
+  ''' <summary>
+  ''' Instrument numbers of the Selvatro drivers that set Tachynummer from this list.
+  ''' </summary>
+  Public Enum eTachymeterNummern
+    Num_SELVATRO_CTS = 501
+    Num_SELVATRO_GTS = 502
+    Num_SELVATRO_GTS_3B = 503
+    Num_SELVATRO_GPT9000 = 504
+  End Enum
+
 
 End Class

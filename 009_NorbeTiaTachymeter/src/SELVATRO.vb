@@ -3,7 +3,7 @@ Public NotInheritable Class SELVATRO
 
   Public Shared Function Generiere_Befehl(ByVal Befehl As String) As String
 
-    Return Befehl & Generiere_BCC(Befehl) & ControlChars.Etx & ControlChars.CrLf
+    Return Befehl & Generiere_BCC(Befehl) & Chr(3) & ControlChars.CrLf
 
   End Function
 

@@ -125,9 +125,9 @@ Public Class Sokkia_DX
             If Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkel_W Then
                 ' Chr(0) reads only angles, while Chr(17) also measures the distance. Chr(17) is
                 ' also the polling command of the tracking thread.
-                MessBefehl = Chr$(0)
+                MessBefehl = Chr(0)
             Else
-                MessBefehl = Chr$(17) '&H11
+                MessBefehl = Chr(17) '&H11
             End If
 
             If bLesen = True Then
@@ -182,7 +182,7 @@ Public Class Sokkia_DX
             If Check = 0 Then
                 ' Chr(18) is sent before the dialog. An empty reply gets the short message,
                 ' otherwise the first 30 characters of the reply are shown.
-                bLesen = SchnittstellenManager_sende_Daten(Chr$(18) & vbCrLf, 5000)
+                bLesen = SchnittstellenManager_sende_Daten(Chr(18) & vbCrLf, 5000)
                 If Datenstring.Trim = String.Empty Then
                     Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Fehler bei der Ermittlung der Messwerte!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button3)
                 Else
@@ -676,7 +676,7 @@ Public Class Sokkia_DX
         Do While _Trackingmodus_aktiv = True
             Dim sDaten As String = String.Empty
             Try
-                If SchnittstellenManager_sende_Daten(Chr$(17) & vbCrLf, 5000) = True Then
+                If SchnittstellenManager_sende_Daten(Chr(17) & vbCrLf, 5000) = True Then
                     ' The flag is checked again after sending, so that a stop requested in between
                     ' skips the receive wait of up to 30 s.
                     If _Trackingmodus_aktiv = True Then

@@ -628,7 +628,7 @@ Public Class Zeiss_CS : Inherits Tachymeter_Basis
 
         Ausgabe = String.Empty : Antwort = String.Empty
 
-        Hinweis_mit_Timeout_anzeigen("Bitte Messung auslösen!", 0, eHinweisMitTimeout_Icon.Information, False, True)
+        Hinweis_mit_Timeout_anzeigen("Bitte Messung auslösen!", 0, eHinweisMitTimeout_Icon.Info, False, True)
 
         Try
             ' The first receive waits for the instrument's own output after the user triggers

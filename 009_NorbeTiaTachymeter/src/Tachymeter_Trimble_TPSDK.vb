@@ -1125,7 +1125,7 @@ Public Class Tachymeter_Trimble_TPSDK
             Treiber.Prismensuche_läuft_TPSDK = True
             ' The abort request is cleared before the search starts, so a stale request does not
             ' end the new search at once.
-            NorbeTia.Basis.Globale_Objekte.Tachymeter_Prismensuche_abbrechen = False
+            Globale_Objekte.Tachymeter_Prismensuche_abbrechen = False
 
             If (asynchrone_Funktionen_nutzen = True) Then
                 Me._Prismensuche_abgeschlossen = False
