@@ -42,5 +42,17 @@ namespace OpenNETCF.Windows.Forms
                 return percent < 5 ? BatteryChargeStatus.Critical : (percent < 33 ? BatteryChargeStatus.Low : BatteryChargeStatus.High);
             }
         }
+
+        /// <summary>Charge of the first battery in percent; 255 where there is none or it cannot be read.</summary>
+        public int BatteryLifePercent
+        {
+            get
+            {
+                string[] batteries = Supplies("Battery");
+                int percent;
+                if (batteries.Length == 0 || !int.TryParse(Read(batteries[0], "capacity"), out percent)) return 255;
+                return percent;
+            }
+        }
     }
 }
