@@ -58,6 +58,65 @@ Public Class Platforminfo
         NorbeTia_480_Sand = 47
         GNSSA20 = 48
         NorbeTia_Windows_X86 = X86
+        ' Devices 004 names that the detection above does not tell apart.
+        Android_mind_1_5 = 49
+        Aufsteckbarer_Scanner = 50
+        BoulderNT_Juniper_MESA_Tactical_extended = 51
+        Datalogic_Memor_1 = 52
+        Dioptra = 53
+        Dioptra_compact = 54
+        Dolphin = 55
+        EP30_QVGA = 56
+        EP30_VGA = 57
+        FC_8502_INTERMEC = 58
+        FC_8520_HONEYWELL = 59
+        Fujitsu_Siemens_Point_4600 = 60
+        Gamin420 = 61
+        Gigaset_SL740 = 62
+        Gigaset_SL810 = 63
+        Intermec_CK_3 = 64
+        Intermec_CK_32 = 65
+        JuniperSP20_am_iPAQ214_Android = 66
+        JuniperSP25_am_iPAQ214_Android = 67
+        Juniper_Archer = 68
+        Juniper_MESA_am_Samsung_S5836_Folio100_Android = 69
+        Juniper_SP25_am_Samsung_A201_XP = 70
+        Juniper_SP25_am_iPAQ_214_Android = 71
+        Juno = 72
+        Nautiz_X5 = 73
+        Netbook = 74
+        OMNIA7 = 75
+        PDA_XScale_PXA270_ARM_Mobile6 = 76
+        PPC_DT50 = 77
+        PPC_HTCHD2 = 78
+        PPC_ICONIA_A500 = 79
+        PPC_ICONP222 = 80
+        PPC_IPAQ198 = 81
+        PPC_MC50 = 82
+        PPC_NOKIA810 = 83
+        PPC_POCKETLOOX600 = 84
+        PPC_TSTAR2 = 85
+        PPC_WinEMBEDDED_WDC250 = 86
+        PPC_WinEmbedded_CX50 = 87
+        PPC_WinEmbedded_WBScanner = 88
+        PPC_WinEmbedded_WT90 = 89
+        Phone = 90
+        SelvatroGMS2 = 91
+        Symbol_MC35 = 92
+        Symbol_MC55 = 93
+        Symbol_MC_9000 = 94
+        Thales_MobileMapper = 95
+        Trimble_Nomad_2 = 96
+        Trimble_Ranger_3eX_2004 = 97
+        Trimble_Yuma = 98
+        Trimble_Zeug_10 = 99
+        komfortables_PDA = 100
+        kompaktes_Handheld = 101
+        ' Names 004 uses for devices listed above.
+        Trimble_Ranger_3 = Spectra_Precision_Ranger3
+        Trimble_TSC_2 = Trimble_TSC2
+        Symbol_MC_70__MC_75__MC_75A_ = Motorola_MC70
+        PPC_TRIMBLE_YUMA = Trimble_Yuma
     End Enum
 
 

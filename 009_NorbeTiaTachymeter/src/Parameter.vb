@@ -25,6 +25,23 @@ Public Class Parameter
     PPM_Luftdruck
     TRIMBLE_CheckIDModus
     Statusmeldungen_ausgeben
+    ALRINOR_Prisma = GSI_StandardPrisma
+    TPS1100_RTS = Tachymeter_COM_RTS
+    SOKKIADX_Prisma = SOKKIA_DX_Standardprisma
+    SchnittstellenLog = Tachymeter_SchnittstellenLog
+    Sollwertabsteckung_Interpretiert = Sollwertabsteckung
+    TPSDK_Funk_COM_Port = TRIMBLE_Funk_COM_Port
+    Prismensuche_Horizontal = Prismensuche_Sektor_H
+    Suchsektor_H = Prismensuche_Sektor_H
+    Prismensuche_Vertikal = Prismensuche_Sektor_V
+    Suchsektor_V = Prismensuche_Sektor_V
+    Absteckgeschwindigkeit = Joystick_Geschwindigkeit_SOKKIA
+    Joystick_Geschwindigkeit = Joystick_Geschwindigkeit_TRIMBLE
+    Tachymeter_automatisch_einloggen = automatisch_Einloggen
+    Vermessungsprisma = gewähltes_Prisma
+    Temperatur = PPM_Temperatur
+    Luftdruck = PPM_Luftdruck
+    DataIDMode = TRIMBLE_CheckIDModus
   End Enum
 
   Public Enum eSollwertabsteckung
@@ -142,6 +159,10 @@ Public Class Parameter
       USB
       Funk
       ALRINOR_LongRangeBT
+      Nicht_festgelegt
+      Com = seriell
+      ALRINOR_LongRange_Bluetooth = ALRINOR_LongRangeBT
+      Trimble_TPSDK_USB = USB
     End Enum
 
   End Class
@@ -172,6 +193,41 @@ Public Class Parameter
     IR_Standard_I = 5       '5 IR-Mittelwertmessung ohne Reflektor
     RL_Standard_R = 6       '6 Rotes Laserlot
     Messung_in_zwei_Teilen_E = 10
+    ' Names 004 uses for the same modes: W = angles only, I = IR with prism, R/O = without prism,
+    ' E = the two-part measurement (angle only after a distance), tracking = fast IR.
+    WinkelUndStrecke = aktueller_Modus
+    Anzeige = aktueller_Modus
+    Einzelmessung = IR_Standard_F
+    F_GR = IR_Standard_F
+    Trackingmessung = IR_Fast_G
+    TM_permanent_und_DeltaS = IR_Fast_G
+    W = Winkel_W
+    Winkelmessung_Satz = Winkel_W
+    Winkelmessung_Schwingung_messen = Winkel_W
+    TM_kleinste_Winkelaenderung = Winkel_W
+    Projektionsmessung = Winkel_W
+    Polarer_Punkt = manuelle_Eingabe
+    Winkelmessung = IR_Standard_I
+    I = IR_Standard_I
+    IR = IR_Standard_I
+    Mit_REFLEKTOR = IR_Standard_I
+    Prismensuche = IR_Standard_I
+    Achsabsteckung_I_T = IR_Standard_I
+    messen_BS_RS = IR_Standard_I
+    R = RL_Standard_R
+    O = RL_Standard_R
+    Ohne_REFLEKTOR = RL_Standard_R
+    Reflektorlos = RL_Standard_R
+    F_NonPrism = RL_Standard_R
+    Richtung = RL_Standard_R
+    Richtungsmessung = RL_Standard_R
+    Achsabsteckung_O = RL_Standard_R
+    senkrechte_Tachymeter = RL_Standard_R
+    messen_RS = RL_Standard_R
+    Telemetriemessung = Messung_in_zwei_Teilen_E
+    Distanzmessung = Messung_in_zwei_Teilen_E
+    Höhenwinkelmessung = Messung_in_zwei_Teilen_E
+    MittlereVorlage = Messung_in_zwei_Teilen_E
   End Enum
 
   ''' <summary>

@@ -159,6 +159,9 @@ Public MustInherit Class Trimble_TPSDK_Tachymeter : Inherits Tachymeter_Basis
         Standard = 0
         Schnell = 1
         [Tracking] = 2
+        Messmodus_unbekannt = 3
+        Messmodus_praezise_messen = Standard
+        Messmodus_standard_messen = Schnell
     End Enum
     Private _Messmodus_Genauigkeit As Messmodus_Genauigkeit_mögliche_Werte = Messmodus_Genauigkeit_mögliche_Werte.Standard
     Protected unterstützt_Messmodus_Genauigkeit_lokal As Boolean = False

@@ -768,6 +768,27 @@ Public MustInherit Class Tachymeter_Basis
         Zeiss_CS_Serie = 30
         Zeiss_ELTA = 31
         Zeiss_RecELTA = 32
+        ' Instruments 004 names that have no driver here.
+        Masterfile = 33
+        NDS_Nivel210 = 34
+        NDS_Virtuell = 35
+        Selvatro_Virtuell = 36
+        ' Names 004 uses for the types above.
+        Alrinor_TCA = Alrinor_TPS_1100_Serie
+        Alrinor_TCR = Alrinor_TPS_1100_Serie
+        Alrinor_TPS_1200 = Alrinor_TPS_1200_Serie
+        Alrinor_TPS_seriell = Alrinor_TPS_1200_Serie
+        Sokkia_DX = Sokkia_DX_IX
+        Sokkia_seriell = Sokkia_DX_IX
+        Selvatro_ES_Serie = SELVATRO_GTS
+        Selvatro_GTS102N = SELVATRO_GTS
+        Selvatro_GTS7xx = SELVATRO_GTS
+        Selvatro_GPT_9000_mit_RC = SELVATRO_GPT9000_mit_RC
+        Trimble_5500 = TRIMBLE_5600
+        Trimble_S6 = TRIMBLE_SSeries
+        Trimble_VX = TRIMBLE_SSeries
+        Trimble_geschlossenes_Protokoll = TRIMBLE_SSeries
+        Trimble_Virtuell = TRIMBLE_Mock
     End Enum
     ''' <summary>
     ''' A driver that does not set its type stays at manuelle_Eingabe, which disables the Alrinor ATR

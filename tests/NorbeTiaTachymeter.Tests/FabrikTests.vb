@@ -11,7 +11,8 @@ Public Class FabrikTests
     Public Sub Jeder_gelistete_Name_gibt_seinen_Treiber()
         For Each Typ As Tachymeter_Basis.eTachymetertypen In [Enum].GetValues(GetType(Tachymeter_Basis.eTachymetertypen))
             Dim Treiber As Tachymeter_Basis = Tachymeter_Basis.getTachymetertreiber(Tachymeter_Basis.getTachymetername(Typ))
-            If Typ = Tachymeter_Basis.eTachymetertypen.manuelle_Eingabe Then
+            ' manuelle_Eingabe and the instruments without a driver here (no name) give none.
+            If Typ = Tachymeter_Basis.eTachymetertypen.manuelle_Eingabe OrElse Tachymeter_Basis.getTachymetername(Typ) = "" Then
                 Assert.Null(Treiber)
             Else
                 Assert.Equal(Typ, Treiber.Tachymetertyp)

@@ -43,6 +43,26 @@ Public Class GSITests
         End Using
     End Sub
 
+    ' 004 calls modes by its own names; their number decides: modes before Winkel_W take the
+    ' distance, the others only the angles.
+    <Fact>
+    Public Sub Namen_aus_GEOmobile_messen_wie_ihr_Modus()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.GSI) With {.Hz = 12.5, .V = 99.5, .Strecke = 23.4567}
+            Gerät.StartTcp()
+            Dim Treiber As New Alrinor_TPS_1100
+            Dim Hz, S, V As Double
+            Assert.True(Treiber.Messen(Parameter.Messmodus.WinkelUndStrecke, Hz, S, V))
+            Assert.Equal(23.4567, S, 4)
+            S = 0
+            Assert.True(Treiber.Messen(Parameter.Messmodus.Winkelmessung_Satz, Hz, S, V))
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal(0.0, S)
+            Assert.Equal(12.5, Hz, 5)
+            Assert.Contains(Gerät.Anfragen, Function(a) a.StartsWith("GET//WI21/WI22"))
+        End Using
+    End Sub
+
     ' A GSI error ("@W427") in the reply: no values, the message shows the reply.
     <Fact>
     Public Sub Fehlercode_in_der_Antwort()
