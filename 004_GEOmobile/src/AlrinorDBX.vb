@@ -51,14 +51,14 @@ Public NotInheritable Class AlrinorDBX
         Dim tmp As String = System.IO.Path.GetTempFileName
         ' The native call writes the points into the temporary file. The version check picks which
         ' of the two DLL builds gets the call.
-        If ist_aktuelle_SmartworX_Version_installiert() Then
+        If Global.NorbeTia.Basis.Funktionen.ist_aktuelle_SmartworX_Version_installiert() Then
             NativeMethods.getPunkteFuerGeointMobileWINCE(Datenverzeichnis, Projekt, tmp)
         Else
             NativeMethods.getPunkteFuerGeointMobileWINCE_alt(Datenverzeichnis, Projekt, tmp)
         End If
 
         If IO.File.Exists(tmp) Then
-            Dim lines As List(Of String) = ReadAllLines(tmp)
+            Dim lines As List(Of String) = Global.NorbeTia.Basis.Funktionen.ReadAllLines(tmp)
             Dim tmp_punkt As Punkte
 
             For Each line As String In lines
@@ -152,7 +152,7 @@ Public NotInheritable Class AlrinorDBX
         ' An existing file is left alone and reported as False. True only means the native call
         ' was made, not that the job was created.
         If System.IO.File.Exists(ProjektDatei) = False Then
-            If ist_aktuelle_SmartworX_Version_installiert() Then
+            If Global.NorbeTia.Basis.Funktionen.ist_aktuelle_SmartworX_Version_installiert() Then
                 NativeMethods.ErstelleProjektFuerGeointMobileWINCE(Datenverzeichnis, Projekt, Projektname)
             Else
                 NativeMethods.ErstelleProjektFuerGeointMobileWINCE_alt(Datenverzeichnis, Projekt, Projektname)
@@ -175,7 +175,7 @@ Public NotInheritable Class AlrinorDBX
 
         Dim Datenverzeichnis As String = System.IO.Path.GetDirectoryName(Projekt)
         Projekt = System.IO.Path.GetFileNameWithoutExtension(Projekt)
-        If ist_aktuelle_SmartworX_Version_installiert() Then
+        If Global.NorbeTia.Basis.Funktionen.ist_aktuelle_SmartworX_Version_installiert() Then
             NativeMethods.setPunkteFuerGeointMobileWINCE(Datenverzeichnis, Projekt, tmp)
         Else
             NativeMethods.setPunkteFuerGeointMobileWINCE_alt(Datenverzeichnis, Projekt, tmp)
@@ -246,13 +246,13 @@ Public NotInheritable Class AlrinorDBX
             ' here. Empty or non-numeric fields keep the -1 or 0 defaults.
             If alle_Messdaten_einlesen Then
                 If tmp(7) <> String.Empty Then
-                    If IsNumeric(tmp(7)) Then punkt.PDOP = Runden(Convert.ToDouble(tmp(7).Replace(".", ",")), 1)
+                    If IsNumeric(tmp(7)) Then punkt.PDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(7).Replace(".", ",")), 1)
                 End If
                 If tmp(8) <> String.Empty Then
-                    If IsNumeric(tmp(8)) Then punkt.HDOP = Runden(Convert.ToDouble(tmp(8).Replace(".", ",")), 1)
+                    If IsNumeric(tmp(8)) Then punkt.HDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(8).Replace(".", ",")), 1)
                 End If
                 If tmp(9) <> String.Empty Then
-                    If IsNumeric(tmp(9)) Then punkt.Antennenhöhe = Runden(Convert.ToDouble(tmp(9).Replace(".", ",")), 2)
+                    If IsNumeric(tmp(9)) Then punkt.Antennenhöhe = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(9).Replace(".", ",")), 2)
                 End If
                 If tmp(10) <> String.Empty Then
                     If IsNumeric(tmp(10)) Then punkt.Satelliten_Gesamt = CInt(tmp(10).Replace(".", ","))
@@ -261,10 +261,10 @@ Public NotInheritable Class AlrinorDBX
                     If IsNumeric(tmp(11)) Then punkt.Satelliten_GPS = CInt(tmp(11).Replace(".", ","))
                 End If
                 If tmp(12) <> String.Empty Then
-                    If IsNumeric(tmp(12)) Then punkt.KQ_2D = Runden(Convert.ToDouble(tmp(12).Replace(".", ",")), 3)
+                    If IsNumeric(tmp(12)) Then punkt.KQ_2D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(12).Replace(".", ",")), 3)
                 End If
                 If tmp(13) <> String.Empty Then
-                    If IsNumeric(tmp(13)) Then punkt.KQ_3D = Runden(Convert.ToDouble(tmp(13).Replace(".", ",")), 3)
+                    If IsNumeric(tmp(13)) Then punkt.KQ_3D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(13).Replace(".", ",")), 3)
                 End If
                 If tmp(14) <> String.Empty Then
                     If IsNumeric(tmp(14)) Then punkt.GPS_Zeit_seit_Wochenbeginn_in_ms = CULng(tmp(14).Replace(".", ","))
@@ -311,7 +311,7 @@ Public NotInheritable Class AlrinorDBX
                 ' Without both a GPS week and a time of week this returns the default Date. The
                 ' time is rounded to whole seconds, e.g. 123456789 ms becomes 123457 s.
                 If Me.GPS_Woche > 0 AndAlso Me.GPS_Zeit_seit_Wochenbeginn_in_ms > 0 Then
-                    Return GPS.Funktionen.Get_Date_from_GPS(Me.GPS_Woche, CInt(Me.GPS_Zeit_seit_Wochenbeginn_in_ms / 1000))
+                    Return Global.NorbeTia.GPS.Funktionen.Get_Date_from_GPS(Me.GPS_Woche, CInt(Me.GPS_Zeit_seit_Wochenbeginn_in_ms / 1000))
                 End If
                 Return Nothing
             End Get

@@ -166,7 +166,7 @@ einen_Punkt_einlesen:
 
             ' The licence is checked before the device here, so a missing licence is reported even
             ' on a device without DBX support.
-            If Lizenz.Modul_GPS_Punktaustausch = Modulstatus.Nicht_vorhanden_oder_abgelaufen Then
+            If Globale_Objekte.Lizenz.Modul_GPS_Punktaustausch = Modulstatus.Nicht_vorhanden_oder_abgelaufen Then
                 Messagebox_mit_Standardbuttons_anzeigen("Für das Modul 'GPS-Datenaustausch' liegt keine Lizenz vor!" & Environment.NewLine & Environment.NewLine & "Bitte wenden Sie sich an Nordlicht Vermessungstechnik, um eine (Demo-) Lizenz zu erhalten.")
                 Return False
             End If
@@ -278,7 +278,7 @@ Fehler: '''Projektfehler
                 Messagebox_mit_Standardbuttons_anzeigen("Diese Funktion wird von ihrem Gerät leider nicht unterstützt!")
                 Return False
             End If
-            If Lizenz.Modul_GPS_Punktaustausch = Modulstatus.Nicht_vorhanden_oder_abgelaufen Then
+            If Globale_Objekte.Lizenz.Modul_GPS_Punktaustausch = Modulstatus.Nicht_vorhanden_oder_abgelaufen Then
                 Messagebox_mit_Standardbuttons_anzeigen("Für das Modul 'GPS-Datenaustausch' liegt keine Lizenz vor!" & Environment.NewLine & Environment.NewLine & "Bitte wenden Sie sich an Nordlicht Vermessungstechnik, um eine (Demo-) Lizenz zu erhalten.")
                 Return False
             End If
@@ -311,17 +311,17 @@ Fehler: '''Projektfehler
                 End If
                 ' From here on, every exit must end the transaction. Returns commit it, and
                 ' exceptions fall through to the rollback after the Catch.
-                SQL_Datenbankzugriff.Transaction_Begin()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
                 Dim gps_Berechnung As Berechnung = Nothing
                 Dim berechnungen As List(Of Berechnung)
                 Dim berechnungsschritte As New List(Of Berechnungsschritt)
-                berechnungen = SQL_Datenbankzugriff.getBerechnungen(MeßstapelIndex)
+                berechnungen = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(MeßstapelIndex)
                 ' Only the first calculation of type GPS_erfassen in the stack is used.
                 For iGehe_Berechnungen As Integer = 0 To berechnungen.Count - 1
                     If berechnungen(iGehe_Berechnungen).Typ = Berechnung.Typdefinitionen.GPS_erfassen Then
                         gps_Berechnung = berechnungen(iGehe_Berechnungen)
-                        berechnungsschritte = SQL_Datenbankzugriff.getBerechnungsschritte(gps_Berechnung.ID)
+                        berechnungsschritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(gps_Berechnung.ID)
                         Exit For
                     End If
                 Next
@@ -335,7 +335,7 @@ Fehler: '''Projektfehler
                         If res = MsgBoxResult.Cancel Then
                             ' Nothing has been written yet, so committing here ends the
                             ' transaction without changes.
-                            SQL_Datenbankzugriff.Transaction_Commit()
+                            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                             Return False
                         End If
                     End If
@@ -442,7 +442,7 @@ Fehler: '''Projektfehler
                     If ctrlProgress IsNot Nothing Then ctrlProgress.PerformStep(1)
 nächste_Messung:
                 Next
-                SQL_Datenbankzugriff.Transaction_Commit()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
                 Messagebox_mit_Standardbuttons_anzeigen(Anzahl_importierte_Messungen & " Messungen wurden importiert." & If(Anzahl_bereits_vorhandene_Messungen <= 0, "", Environment.NewLine & Environment.NewLine & "(" & Anzahl_bereits_vorhandene_Messungen & " waren bereits vorhanden)"))
                 Return True
@@ -452,7 +452,7 @@ nächste_Messung:
             End Try
             ' This is reached only after an exception. The check avoids a rollback when the
             ' exception came before Transaction_Begin.
-            If SQL_Datenbankzugriff.Transaction_Aktiv Then SQL_Datenbankzugriff.Transaction_Rollback()
+            If Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Rollback()
             Return False
         End Function
 

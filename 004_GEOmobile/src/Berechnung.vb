@@ -61,7 +61,7 @@ Public NotInheritable Class Berechnung
             ' Empty names, names ending in "m00" in any case, and "0" are refused without a
             ' dialog.
             If Datei = "" OrElse Datei.ToLower.EndsWith("m00") OrElse Datei = "0" Then Return False
-            ID = SQL_Datenbankzugriff.setBerechnung(Me)
+            ID = Globale_Objekte.SQL_Datenbankzugriff.setBerechnung(Me)
             ' ID already holds the failed result here; throwing routes it to the dialog and a
             ' False return.
             If ID <= -1 Then Throw New System.IndexOutOfRangeException("ID < 0")
@@ -76,7 +76,7 @@ Public NotInheritable Class Berechnung
             ' A record with ID -1 was never saved, so nothing is deleted and True is still
             ' returned.
             If ID <= -1 Then Exit Try
-            SQL_Datenbankzugriff.deleteBerechnung(Me.ID)
+            Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnung(Me.ID)
         Catch ex As Exception
             Fehlerdialog(ex, "Berechnung konnte nicht gelöscht werden!") : Return False
         End Try

@@ -681,7 +681,7 @@ Public NotInheritable Class Berechnungsschritt
             ' type's combobox index. Otherwise counter 0 is used.
             If INI_Wert_lesen(INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) Then
               Dim OA As String = hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-              ComboboxIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(OA)
+              ComboboxIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(OA)
             End If
             ' The counter only rises. For example, PNR1 "1005" against a stored "1003" stores
             ' "1005", while "1001" leaves "1003" in place.

@@ -57,7 +57,7 @@ Partial Public NotInheritable Class Datenaustausch
 
                             Try
                                 'Deserialisierung 'Projekt_vollständig_XML', um die eingebettete XML-Datei mit den Punktdaten zu lesen
-                                Dim VorlageProjekt As Projekt_vollständig_XML = NorbeTia.Basis.Funktionen.DeSerialisiereObjekt_XML(GetType(Projekt_vollständig_XML), Dateiname, True, Nothing)
+                                Dim VorlageProjekt As Projekt_vollständig_XML = Global.NorbeTia.Basis.Funktionen.DeSerialisiereObjekt_XML(GetType(Projekt_vollständig_XML), Dateiname, True, Nothing)
                                 ' The point data embedded in the project replaces the loaded
                                 ' document, so the node loop below reads only that data.
                                 Using xmlms As New MemoryStream(VorlageProjekt.Punktdaten_XML)
@@ -413,7 +413,7 @@ Partial Public NotInheritable Class Datenaustausch
                                                                 Case "höhenstatus", "hst"
                                                                     Höhe.Höhenstatus = EinzelAttribut.InnerText.Trim
                                                                 Case "höhe", "z"
-                                                                    Höhe.Höhe = CDbl(EinzelAttribut.InnerText.Trim.Replace(".", ","))
+                                                                    Höhe.ci = CDbl(EinzelAttribut.InnerText.Trim.Replace(".", ","))
                                                                 Case "ist_alt_höhe", "alt"
                                                                     Höhe.ist_Alt_Höhe = CBool(EinzelAttribut.InnerText.Trim)
                                                             End Select
@@ -522,7 +522,7 @@ Partial Public NotInheritable Class Datenaustausch
                                                 ' height leave HST and Z unset.
                                                 If Höhen.Count > i Then
                                                     ImportDaten_neuerSatz.HST = Höhen(i).Höhenstatus
-                                                    ImportDaten_neuerSatz.Z = Höhen(i).Höhe
+                                                    ImportDaten_neuerSatz.Z = Höhen(i).ci
                                                 End If
                                                 Import_Daten.Add(ImportDaten_neuerSatz)
                                                 If ctrlProgress IsNot Nothing Then

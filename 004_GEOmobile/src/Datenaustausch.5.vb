@@ -426,15 +426,15 @@ Partial Public NotInheritable Class Datenaustausch
 
                         ' Each record starts with STX. The point number must be numeric and is
                         ' written 17 wide with one decimal.
-                        neueZeile = Chr(2) & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(CType(ptnr1, Double), 1, 17)
+                        neueZeile = Chr(2) & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(CType(ptnr1, Double), 1, 17)
 
                         ' Distance is written 9 wide with 3 decimals; direction and zenith 9 wide
                         ' with 4 decimals.
-                        neueZeile = neueZeile & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(SR, 3, 9) & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(HZ, 4, 9) & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Zenit, 4, 9)
+                        neueZeile = neueZeile & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(SR, 3, 9) & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(HZ, 4, 9) & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Zenit, 4, 9)
                         ' The symbol code is right-aligned in 8 characters, so it must not be
                         ' longer than 8, because Space throws on a negative count.
                         neueZeile = neueZeile & Space(8 - SY.Length) & SY
-                        neueZeile = neueZeile & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Quali, 0, 2)
+                        neueZeile = neueZeile & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Quali, 0, 2)
 
 
                         ' The remark always takes exactly 25 characters, right-aligned, followed
@@ -456,7 +456,7 @@ Partial Public NotInheritable Class Datenaustausch
                                 neueZeile = neueZeile & Space(88 - Start_Datum)
                             End If
 
-                            Mid$(neueZeile, 82, 7) = NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(SR, 3, 7)
+                            Mid$(neueZeile, 82, 7) = Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(SR, 3, 7)
                             neueZeile = neueZeile & " " & Tmp_Datum
                         Else
 
@@ -476,13 +476,13 @@ Partial Public NotInheritable Class Datenaustausch
                             Dim Pkt_As_Number As Double = If(IsNumeric(Pkt_As_String), CType(Pkt_As_String, Double), 0)
 
                             ' The reflector height must be numeric, otherwise the export aborts.
-                            neueZeile = neueZeile & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(CType(alleBerechnungsschritte(bs).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Reflektorhöhe), Double), 3, 7)
+                            neueZeile = neueZeile & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(CType(alleBerechnungsschritte(bs).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Reflektorhöhe), Double), 3, 7)
 
                             ' The flag is 0 when a positive lateral offset exists, otherwise 1.
                             neueZeile = neueZeile & " " & CType(If(Pkt_As_Number > 0, 0, 1), String)
 
 
-                            neueZeile = neueZeile & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Line_As_Number, 3, 7) & NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Pkt_As_Number, 3, 7)
+                            neueZeile = neueZeile & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Line_As_Number, 3, 7) & Global.NorbeTia.Basis.Funktionen.FormatNumber_Fixed_Rechtsbündig(Pkt_As_Number, 3, 7)
                         End If
 
                         alleZeilen.Add(neueZeile & EZ)

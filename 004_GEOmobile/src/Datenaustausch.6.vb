@@ -18,7 +18,7 @@ Imports GEO_mobile.NorbeTia.Globale_Objekte
 Imports GEO_mobile.NorbeTia.Basis.Funktionen
 
 Imports funk = NorbeTia.Basis.Funktionen
-Imports Berechnung_Typen = GEO_mobile.NorbeTia.Berechnung.Typdefinitionen
+Imports Berechnung_Typen = GEO_mobile.Berechnung.Typdefinitionen
 
 Partial Public NotInheritable Class Datenaustausch
 
@@ -42,20 +42,20 @@ Partial Public NotInheritable Class Datenaustausch
 
                 ' The open project is read from the lists already in memory. Any other project is
                 ' read from its own database file in DatenPfad.
-                If Projektname = NorbeTia.Basis.Globale_Objekte.Projektname Then
+                If Projektname = Globale_Objekte.Projektname Then
                     '-------------------------------------------------------------------------------------------------------
                     '--Aktuelles Projekt ermitteln-----------------------------------------------------------------------
                     '-------------------------------------------------------------------------------------------------------
-                    For x = 0 To NorbeTia.Basis.Globale_Objekte.Punkte.Count - 1
-                        Liste.Add(New PL(NorbeTia.Basis.Globale_Objekte.Punkte(x), Nothing))
+                    For x = 0 To Globale_Objekte.Punkte.Count - 1
+                        Liste.Add(New PL(Globale_Objekte.Punkte(x), Nothing))
                     Next
                     ' Collecting large point lists can take a while on the device, so DoEvents
                     ' keeps the UI responsive between the steps.
                     System.Windows.Forms.Application.DoEvents()
-                    For x = 0 To NorbeTia.Basis.Globale_Objekte.Linien_aus_DB.Count - 1
+                    For x = 0 To Globale_Objekte.Linien_aus_DB.Count - 1
                         ' From the in-memory lines, only the manually created ones are exported.
-                        If NorbeTia.Basis.Globale_Objekte.Linien_aus_DB(x).manuell_angelegt = True Then
-                            Liste.Add(New PL(Nothing, NorbeTia.Basis.Globale_Objekte.Linien_aus_DB(x)))
+                        If Globale_Objekte.Linien_aus_DB(x).manuell_angelegt = True Then
+                            Liste.Add(New PL(Nothing, Globale_Objekte.Linien_aus_DB(x)))
                         End If
                     Next
                     System.Windows.Forms.Application.DoEvents()
@@ -63,14 +63,14 @@ Partial Public NotInheritable Class Datenaustausch
                     '-------------------------------------------------------------------------------------------------------
                     '--anderes Projekt ermitteln------------------------------------------------------------------------
                     '-------------------------------------------------------------------------------------------------------
-                    Dim Pfad_Temp As String = System.IO.Path.Combine(NorbeTia.Basis.Globale_Objekte.DatenPfad, Projektname & ".db")
-                    Dim DB_Temp As New NorbeTia.SQL_Datenbank
-                    Dim DB_Access_Temp As New NorbeTia.SQL_Datenbankzugriff(DB_Temp)
+                    Dim Pfad_Temp As String = System.IO.Path.Combine(Globale_Objekte.DatenPfad, Projektname & ".db")
+                    Dim DB_Temp As New SQL_Datenbank
+                    Dim DB_Access_Temp As New SQL_Datenbankzugriff(DB_Temp)
                     ' This opens a second, separate connection to the other project's database.
                     ' The open project's connection in Globale_Objekte is not touched.
                     DB_Temp.Init_Datenbank(Pfad_Temp, Nothing, DB_Access_Temp, True)
 
-                    Dim Punkte As List(Of NorbeTia.Punkt) = DB_Access_Temp.getPunkte(Nothing, Nothing)
+                    Dim Punkte As List(Of Punkt) = DB_Access_Temp.getPunkte(Nothing, Nothing)
 
                     For x = 0 To Punkte.Count - 1
                         Liste.Add(New PL(Punkte(x), Nothing))
@@ -99,7 +99,7 @@ Partial Public NotInheritable Class Datenaustausch
                 Dim Dateiname As String
                 ' An empty directory means the configured ExportPfad is used.
                 If Verzeichnis_manuell = "" Then
-                    Dateiname = Path.Combine(NorbeTia.Basis.Globale_Objekte.ExportPfad, Projektname & "_PRJ.xml")
+                    Dateiname = Path.Combine(Globale_Objekte.ExportPfad, Projektname & "_PRJ.xml")
                 Else
                     Dateiname = Path.Combine(Verzeichnis_manuell, Projektname & "_PRJ.xml")
                 End If
@@ -107,7 +107,7 @@ Partial Public NotInheritable Class Datenaustausch
                     Datei = Dateiname
                 End If
             Catch ex As Exception
-                NorbeTia.Basis.Funktionen.Fehlerdialog(ex, "Datenaustausch (GEO8 Projekt-XML)")
+                Global.NorbeTia.Basis.Funktionen.Fehlerdialog(ex, "Datenaustausch (GEO8 Projekt-XML)")
             End Try
 
             ' The caller must treat "" as a failed export.
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class Datenaustausch
 
                 ' Points and stacks always come from the open project in Globale_Objekte. The
                 ' Projektname parameter only names the output file.
-                Dim Punktdatei As String = Export_Projekt_Punktdaten_über_XML(NorbeTia.Basis.Globale_Objekte.Projektname, Verzeichnis_manuell)
+                Dim Punktdatei As String = Export_Projekt_Punktdaten_über_XML(Globale_Objekte.Projektname, Verzeichnis_manuell)
                 Dim Daten_Punkte As Byte() = Funktionen.ReadAllBytes(Punktdatei)
                 ' The intermediate XML file is removed straight away. Only its bytes in
                 ' Ausgabefile remain.
@@ -165,7 +165,7 @@ Partial Public NotInheritable Class Datenaustausch
                     ' "first" is passed as Linien_exportieren, so only the first stack carries the
                     ' line data and lines are not repeated in later stacks. The transfer date is
                     ' not recorded for a full export.
-                    Dim Berechnungsdatei As String = Export_Meßstapel_über_XML(NorbeTia.Basis.Globale_Objekte.Projektname, Meßstapel, Verzeichnis_manuell, first, False)
+                    Dim Berechnungsdatei As String = Export_Meßstapel_über_XML(Globale_Objekte.Projektname, Meßstapel, Verzeichnis_manuell, first, False)
                     Dim Daten_Berechnungen As Byte() = Funktionen.ReadAllBytes(Berechnungsdatei)
                     File.Delete(Berechnungsdatei) 'löschen der XML-Datei
                     Ausgabefile.Meßstapel.Add(Daten_Berechnungen)
@@ -224,25 +224,25 @@ Partial Public NotInheritable Class Datenaustausch
 
                 Dim Berechnungen As List(Of Berechnung)
 
-                If Projektname = NorbeTia.Basis.Globale_Objekte.Projektname Then
+                If Projektname = Globale_Objekte.Projektname Then
                     '-------------------------------------------------------------------------------------------------------
                     '--Aktuelles Projekt ermitteln-----------------------------------------------------------------------
                     '-------------------------------------------------------------------------------------------------------
-                    Berechnungen = NorbeTia.Basis.Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(Meßstapel)
+                    Berechnungen = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(Meßstapel)
                     ' The transfer date is stamped before any conversion or file writing. It
                     ' therefore stays set even if a later step fails.
                     If Übertragungsdatum_vermerken = True Then
-                        NorbeTia.Basis.Globale_Objekte.SQL_Datenbankzugriff.setBerechnungsdatei_Übertragungsdatum(Meßstapel, Now)
+                        Globale_Objekte.SQL_Datenbankzugriff.setBerechnungsdatei_Übertragungsdatum(Meßstapel, Now)
                     End If
                 Else
                     '-------------------------------------------------------------------------------------------------------
                     '--anderes Projekt ermitteln------------------------------------------------------------------------
                     '-------------------------------------------------------------------------------------------------------
-                    Dim Pfad_Temp As String = System.IO.Path.Combine(NorbeTia.Basis.Globale_Objekte.DatenPfad, Projektname & ".db")
+                    Dim Pfad_Temp As String = System.IO.Path.Combine(Globale_Objekte.DatenPfad, Projektname & ".db")
                     ' DB_Temp is declared outside the Try so the connection can be closed after
                     ' the Catch as well.
-                    DB_Temp = New NorbeTia.SQL_Datenbank
-                    DB_Access_Temp = New NorbeTia.SQL_Datenbankzugriff(DB_Temp)
+                    DB_Temp = New SQL_Datenbank
+                    DB_Access_Temp = New SQL_Datenbankzugriff(DB_Temp)
                     DB_Temp.Init_Datenbank(Pfad_Temp, Nothing, DB_Access_Temp, True)
 
                     Berechnungen = DB_Access_Temp.getBerechnungen(Meßstapel)
@@ -285,7 +285,7 @@ Partial Public NotInheritable Class Datenaustausch
                                         ' skipped by the check above, and a non-numeric code is
                                         ' skipped here, so the CType to the enum does not throw.
                                         If IsNumeric(Typ) = False Then Continue For
-                                        Dim mögl As Berechnungsschritt.mögliche_Punktcodes = CType(Typ, Global.GEO_mobile.NorbeTia.Berechnungsschritt.mögliche_Punktcodes)
+                                        Dim mögl As Berechnungsschritt.mögliche_Punktcodes = CType(Typ, Global.GEO_mobile.Berechnungsschritt.mögliche_Punktcodes)
                                         ' Only steps coded as Neubestimmung can be turned into a
                                         ' control point.
                                         If mögl = Berechnungsschritt.mögliche_Punktcodes.Neubestimmung Then

@@ -196,7 +196,7 @@ Partial Public NotInheritable Class Datenaustausch
                     End If
 
                     If Not aktHöhe_B Is Nothing Then
-                        aktHöhe = aktHöhe_B.H
+                        aktHöhe = aktHöhe_B.ci
                     End If
 
                     ' Points with neither position nor height are not sent. Both of their progress

@@ -130,7 +130,7 @@ Partial Public NotInheritable Class Datenaustausch
                         End If
 
                         If Höhe IsNot Nothing Then
-                            h = Höhe.H
+                            h = Höhe.ci
                             ' falls bei der Punkttabelle eine Undulation angegeben ist, muss diese vor dem Export angebracht werden
                             If Undulation_anbringen Then
                                 h += Geoid_Höhen_SQLite.Geoid_Höhe(Y, X, False)

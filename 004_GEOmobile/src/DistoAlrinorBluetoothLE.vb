@@ -23,7 +23,7 @@ Public Class DistoAlrinorBluetoothLE
 
     Private Sub StreckeAktualisiert(ByVal Strecke As Single)
         ' Goes through Messwert, so Messwert_erhalten fires for each update.
-        Me.Messwert = NorbeTia.Basis.Funktionen.Runden(Strecke, 3)
+        Me.Messwert = Global.NorbeTia.Basis.Funktionen.Runden(Strecke, 3)
     End Sub
 
 End Class

@@ -49,7 +49,7 @@ Public MustInherit Class DistoBasis
     Public ReadOnly MustOverride Property DistoName As String
 
     ' Bluetooth Connection
-    Public ReadOnly Property Schnittstelle_Bluetooth As New NorbeTia.Schnittstellen.Schnittstelle_Bluetooth
+    Public ReadOnly Property Schnittstelle_Bluetooth As New Global.NorbeTia.Schnittstellen.Schnittstelle_Bluetooth
 
     ''' <summary>
     ''' The form is created on first use and reused on later calls.

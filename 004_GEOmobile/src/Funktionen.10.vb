@@ -252,7 +252,7 @@ Partial Public NotInheritable Class Funktionen
       ' id 1, so the ids don't collide. Its sets pass 0 as their third value to refer to it.
       _Geo8_Export_TreeDataset.Tables("PROJEKTE").Rows.Add(True, 0, Globale_Objekte.Projektname)
 
-      Dim Berechnungsdatei_Indizes As List(Of Integer) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiIndizes()
+      Dim Berechnungsdatei_Indizes As List(Of String) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiIndizes()
       For i As Integer = 0 To Berechnungsdatei_Indizes.Count - 1
         ' Files without calculations are not offered.
         If Globale_Objekte.SQL_Datenbankzugriff.getBerechnungenAnzahl(Berechnungsdatei_Indizes(i)) <> 0 Then

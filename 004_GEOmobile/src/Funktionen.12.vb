@@ -284,7 +284,7 @@ Partial Public NotInheritable Class Funktionen
             If _frm_Bildschirmtastatur.ShowDialog() = DialogResult.OK Then
 
                 'Ok gedrückt
-                Ausgang = _frm_Bildschirmtastatur.Eingabe
+                Ausgang = _frm_Bildschirmtastatur.get_Eingabe()
 
                 'Ist PNR-Feld und +/- wurde gedrückt
                 PNR_Feld_PLUS_gedrückt = _frm_Bildschirmtastatur.PNR_PLUS_gedrückt
@@ -326,11 +326,11 @@ Partial Public NotInheritable Class Funktionen
     ''' Returns the nearest NorbeTia_OverlayForm among the ancestors of Ctrl, or Nothing. Ctrl
     ''' itself is not tested and must not be Nothing.
     ''' </summary>
-    Public Shared Function Parent_Overlayform(ByVal Ctrl As Control) As GeoInt_Controls.NorbeTia_OverlayForm
+    Public Shared Function Parent_Overlayform(ByVal Ctrl As Control) As MideVo_Controls.NorbeTia_OverlayForm
 
         Dim Ausgang As Control = Ctrl.Parent
         While Ausgang IsNot Nothing
-            If TypeOf Ausgang Is GeoInt_Controls.NorbeTia_OverlayForm Then
+            If TypeOf Ausgang Is MideVo_Controls.NorbeTia_OverlayForm Then
                 Return Ausgang
             End If
 
@@ -340,20 +340,20 @@ Partial Public NotInheritable Class Funktionen
         Return Nothing
     End Function
     ''' <summary>
-    ''' Finds the DetailView_GeoInt holding Ctrl. It is either an ancestor or a DetailView on a form
+    ''' Finds the DetailView_MideVo holding Ctrl. It is either an ancestor or a DetailView on a form
     ''' or user control along the way whose bounds contain those of Ctrl.
     ''' </summary>
-    Public Shared Function Parent_Detailview(ByVal Ctrl As Control) As DetailView_GeoInt
+    Public Shared Function Parent_Detailview(ByVal Ctrl As Control) As DetailView_MideVo
         Dim Ausgang As Control = Ctrl.Parent
         While Ausgang IsNot Nothing
 
-            If TypeOf Ausgang Is DetailView_GeoInt Then
+            If TypeOf Ausgang Is DetailView_MideVo Then
                 Return Ausgang
 
             ElseIf TypeOf Ausgang Is Form OrElse TypeOf Ausgang Is UserControl Then
 
                 For n As Integer = 0 To Ausgang.Controls.Count - 1
-                    If TypeOf Ausgang.Controls(n) Is DetailView_GeoInt Then
+                    If TypeOf Ausgang.Controls(n) Is DetailView_MideVo Then
 
                         ' Bounds are in parent coordinates, so this comparison holds only when
                         ' Ctrl and the view share Ausgang as parent.
@@ -467,8 +467,8 @@ Partial Public NotInheritable Class Funktionen
 
         ' QStr is forced to 1 for the arc computation. Errors are caught per area, so the restore
         ' at the end is always reached.
-        Dim QStr_sichern As Double = QStr
-        QStr = 1
+        Dim QStr_sichern As Double = Rechenparameter.QStr
+        Rechenparameter.QStr = 1
         For n As Integer = 0 To Flächen_aus_DB.Count - 1
 Fläche_neu_beginnen:
             With Flächen_aus_DB(n)
@@ -577,7 +577,7 @@ Fläche_neu_beginnen:
             End With
         Next
 
-        QStr = QStr_sichern
+        Rechenparameter.QStr = QStr_sichern
 
     End Sub
 
@@ -589,7 +589,7 @@ Fläche_neu_beginnen:
     ''' Adds or removes the optional control codes in a point-code combobox and reloads it only if
     ''' the list changed.
     ''' </summary>
-    Public Shared Sub Combobox_optionale_Punktcodes_ergänzen(ByVal cmb As ItemCombobox_GeoInt, _
+    Public Shared Sub Combobox_optionale_Punktcodes_ergänzen(ByVal cmb As ItemCombobox_MideVo, _
                                                              ByVal Berechnungsart As Berechnungsschritt.Typdefinitionen_BS, _
                                                                    Optional ByVal Position_Kontrollpunkt As Integer = 1)
         Dim Kontrolle_enthalten As Boolean = False
@@ -770,7 +770,7 @@ Fläche_neu_beginnen:
 
                 ' Horizontal distance only, scaled by QStr: ΔY 0.030 and ΔX 0.040 give 0.050 /
                 ' QStr.
-                Dim Strecke_ALT As Double = Math.Sqrt((Diff_Y_ALT * Diff_Y_ALT) + (Diff_X_ALT * Diff_X_ALT)) / QStr
+                Dim Strecke_ALT As Double = Math.Sqrt((Diff_Y_ALT * Diff_Y_ALT) + (Diff_X_ALT * Diff_X_ALT)) / Rechenparameter.QStr
 
                 Nachricht &= "Altpunkt:" & Environment.NewLine & _
                             "ΔY: " & fns(Diff_Y_ALT).ToString("0.000") & Environment.NewLine & _
@@ -802,7 +802,7 @@ Fläche_neu_beginnen:
 
                 Diff_Z_NEU *= -1
 
-                Dim Strecke_NEU As Double = Math.Sqrt((Diff_Y_NEU * Diff_Y_NEU) + (Diff_X_NEU * Diff_X_NEU)) / QStr
+                Dim Strecke_NEU As Double = Math.Sqrt((Diff_Y_NEU * Diff_Y_NEU) + (Diff_X_NEU * Diff_X_NEU)) / Rechenparameter.QStr
 
                 Nachricht &= "Neupunkt:" & Environment.NewLine & _
                             "ΔY: " & fns(Diff_Y_NEU).ToString("0.000") & Environment.NewLine & _
@@ -839,7 +839,7 @@ Fläche_neu_beginnen:
 
     End Sub
 
-    Public Shared Sub Transformationssätze_auflisten(ByRef cmb As ItemCombobox_GeoInt)
+    Public Shared Sub Transformationssätze_auflisten(ByRef cmb As ItemCombobox_MideVo)
         ' In portrait the text for no set is replaced by the short "ohne", and the Shared field
         ' keeps it for later calls.
         If Funktionen.ist_Hochformat_Bildschirm() = True Then

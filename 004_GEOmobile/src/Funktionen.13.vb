@@ -13,7 +13,7 @@ Imports OpenNETCF.Windows.Forms
 Imports System.Media
 
 Imports Datenbank
-Imports GeoInt_Controls
+Imports MideVo_Controls
 Imports System.Xml
 
 Imports Resco.MessageBox
@@ -78,18 +78,18 @@ Partial Public NotInheritable Class Funktionen
         ' A latitude or longitude of exactly zero means no position. The sub then returns without
         ' touching Y and X, so the caller keeps whatever values they held before.
         If latitude = 0 OrElse longitude = 0 Then Exit Sub
-        Dim Zone As Integer = UTMZoneErmittelnAusBreite(longitude)
+        Dim Zone As Integer = AlrinorDBX.UTMZoneErmittelnAusBreite(longitude)
         Dim Koordinate As AlrinorDBX.Koordinate
         Koordinate = New AlrinorDBX.Koordinate
         Koordinate.Y = latitude
         Koordinate.X = longitude
-        TransformGEOgrafToUTM(Zone, {Koordinate})
+        AlrinorDBX.TransformGEOgrafToUTM(Zone, {Koordinate})
         If runden Then
-            X = Koordinate.X.fns
+            X = Global.NorbeTia.Basis.Funktionen.fns(Koordinate.X)
             ' The zone is added in the millions place, so the result carries its zone. For
             ' example, zone 32 and 512345.6 give 32512345.6. The reverse transformation reads the
             ' zone back from the first two digits.
-            Y = (Koordinate.Y + Zone * 1000000).fns
+            Y = Global.NorbeTia.Basis.Funktionen.fns(Koordinate.Y + Zone * 1000000)
         Else
             X = Koordinate.X
             Y = Koordinate.Y + Zone * 1000000
@@ -116,7 +116,7 @@ Partial Public NotInheritable Class Funktionen
         Koordinate = New AlrinorDBX.Koordinate
         Koordinate.Y = Y
         Koordinate.X = X
-        TransformUTMToGEOgraf(Zone, {Koordinate})
+        AlrinorDBX.TransformUTMToGEOgraf(Zone, {Koordinate})
         latitude = Koordinate.Y
         longitude = Koordinate.X
     End Sub
@@ -202,7 +202,7 @@ Partial Public NotInheritable Class Funktionen
     ''' <param name="Werte"></param>
     ''' <param name="Überschrift"></param>
     ''' <returns>Auswahl</returns>
-    Public Shared Function Auswahlhilfe_anzeigen(ByVal Werte As List(Of String), ByVal Überschrift As String, Optional ByVal Vorwahl As String = Nothing, Optional ByRef OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm = Nothing) As String
+    Public Shared Function Auswahlhilfe_anzeigen(ByVal Werte As List(Of String), ByVal Überschrift As String, Optional ByVal Vorwahl As String = Nothing, Optional ByRef OverlayForm As MideVo_Controls.NorbeTia_OverlayForm = Nothing) As String
         ' This is reset so that a cancelled or failed dialog returns an empty string rather than
         ' the previous selection.
         _myAuswahlhilfe_getroffene_Auswahl = String.Empty
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class Funktionen
         _myAuswahlhilfe = New ctrlAuswahlhilfe
 
         If OverlayForm Is Nothing Then
-            _myAuswahlhilfe_OverlayForm = New NorbeTia_OverlayForm
+            _myAuswahlhilfe_OverlayForm = New MideVo_Controls.NorbeTia_OverlayForm
         Else
             ' A form passed in by the caller is closed and disposed below just like a new one, so
             ' the caller cannot reuse it after this call.
@@ -284,7 +284,7 @@ Partial Public NotInheritable Class Funktionen
     ''' <returns>Name der gewählten Linienart</returns>
     ''' <remarks>Angezeigt werden die sichtbaren Einträge aus Linienarten_G8L.
     ''' </remarks>
-    Public Shared Function Linienart_auswählen(Optional ByVal Überschrift As String = "Linienart auswählen", Optional ByVal Vorwahl As String = Nothing, Optional ByRef OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm = Nothing) As String
+    Public Shared Function Linienart_auswählen(Optional ByVal Überschrift As String = "Linienart auswählen", Optional ByVal Vorwahl As String = Nothing, Optional ByRef OverlayForm As MideVo_Controls.NorbeTia_OverlayForm = Nothing) As String
         Dim Auswahl As String = String.Empty
         Try
             Dim liste As New List(Of String)
@@ -311,7 +311,7 @@ Partial Public NotInheritable Class Funktionen
         Cursor_Waitcursor()
         Application.DoEvents()
         _myFotodialog = New ctrlFotos
-        _myFotodialog_OverlayForm = New GeoInt_Controls.NorbeTia_OverlayForm
+        _myFotodialog_OverlayForm = New MideVo_Controls.NorbeTia_OverlayForm
         _myFotodialog_OverlayForm.KeyPreview = True
         _myFotodialog_OverlayForm_abgebrochen = False
 
@@ -423,7 +423,7 @@ Partial Public NotInheritable Class Funktionen
     Public Shared Function Bemerkungen_im_Projekt_ermitteln() As List(Of String)
         Dim Bemerkungen As New List(Of String)
         Try
-            Bemerkungen = SQL_Datenbankzugriff.getBemerkungen(10)
+            Bemerkungen = Globale_Objekte.SQL_Datenbankzugriff.getBemerkungen(10)
         Catch ex As Exception
             ' Diese Fehlermeldungen nicht in einem Meldungsfenster zeigen. Das passiert sonst bei jedem vorgang mit der auswahlhilfe und kann sehr störend sein als Benutzer, z.B. wenn hier einmal die Projektdatei gelockt ist.
             If Debugger.IsAttached Then Debugger.Break()

@@ -12,11 +12,9 @@ Imports Resco.Controls.MessageBox
 
 Partial Public NotInheritable Class Funktionen
 
-    Public Const UserControls_Update_Intervall_ms As Integer = 20
 
 #Region "Bildverarbeitung"
 
-    Private Shared _Bitmap_erzeuge_Transparenz_Effekt_RGB() As Byte
 
     ''' <summary>
     ''' Halves every byte from index 2 to the end of the locked buffer, which darkens the image.
@@ -136,7 +134,7 @@ Partial Public NotInheritable Class Funktionen
                 ' Each found variable becomes a label with "@" removed and ":" appended. The
                 ' answers are applied by position, so the dialog must return one entry per label
                 ' or none.
-                Dim _Reihenfolge_Variablen As Generic.List(Of String) = NorbeTia.Basis.Funktionen.ermittle_Variablen_im_Text(Text)
+                Dim _Reihenfolge_Variablen As Generic.List(Of String) = Global.NorbeTia.Basis.Funktionen.ermittle_Variablen_im_Text(Text)
                 If _Reihenfolge_Variablen.Count > 0 Then
                     Dim _Variablen As New Generic.List(Of String)
                     For i As Integer = 0 To _Reihenfolge_Variablen.Count - 1
@@ -155,7 +153,6 @@ Partial Public NotInheritable Class Funktionen
 
     End Sub
 
-    Private Shared _Inputbox_wird_angezeigt As Boolean
     ''' <summary>
     ''' Never returns Nothing. On cancel or on an error inside the wait loop the result is an empty
     ''' list.
@@ -205,7 +202,7 @@ Partial Public NotInheritable Class Funktionen
             Dim ReturnItems() As String = Nothing
 
             ' With the INI switch set to "1", COM1 to COM32 are listed whether or not they exist.
-            If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.COM_alle_Ports_auflisten) <> "1" Then
+            If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.COM_alle_Ports_auflisten) <> "1" Then
                 ListeCOMs = IO.Ports.SerialPort.GetPortNames
                 If Not ListeCOMs Is Nothing AndAlso ListeCOMs.Length > 0 Then
                     ' This is a string sort, so "COM10" comes before "COM2".
@@ -245,7 +242,7 @@ Partial Public NotInheritable Class Funktionen
         ' Tag is False while the items are rebuilt and True again before the final fallback
         ' selection.
         cmb.Tag = False
-        If Achsen Is Nothing Then Achsen = SQL_Datenbankzugriff.getAchsen_für_Achsabsteckung(CStr(MeßstapelIndex))
+        If Achsen Is Nothing Then Achsen = Globale_Objekte.SQL_Datenbankzugriff.getAchsen_für_Achsabsteckung(CStr(MeßstapelIndex))
         Dim SelectedIndex As Integer = cmb.SelectedIndex
         cmb.Clear()
         For i As Integer = 0 To Achsen.Count - 1
@@ -288,8 +285,6 @@ Partial Public NotInheritable Class Funktionen
     ''' Shared WithEvents fields, so the KeyDown and KeyPress handlers below attach when the fields
     ''' are assigned. Only one of these dialogs can be open at a time.
     ''' </summary>
-    Private Shared WithEvents _Achsabsteckung_Maße_Control As ctrlAchsabsteckung_Maße
-    Private Shared WithEvents _Achsabsteckung_Maße_Overlayform As MideVo_Controls.NorbeTia_OverlayForm
 
     ''' <returns>true wenn ok, false wenn abgebrochen</returns>
     Public Shared Function Achsabsteckung_Maße_abfragen(ByRef Achsabsteckung_Achse_Maß_A As Double, ByRef Achsabsteckung_Achse_Maß_E As Double, ByVal Strecke_gerechnet As Double) As Boolean
@@ -443,15 +438,13 @@ Partial Public NotInheritable Class Funktionen
 
 #Region "BACKUP"
 
-    <CLSCompliant(False)> Public Shared _Sicherung_ZeitStempel As Long
-    <CLSCompliant(False)> Public Shared _Sicherung_Aktiv As String
 
     ''' <summary>
     ''' Any exception from Directory.Exists counts as a missing folder, and the user is told to
     ''' insert the storage medium.
     ''' </summary>
     Private Shared Function BACKUP_Zugriff_auf_Sicherungsordner_prüfen() As Boolean
-        Dim Sicherungslaufwerk As String = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Verzeichnis)
+        Dim Sicherungslaufwerk As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Verzeichnis)
         Dim Zugriff As Boolean = False
         Try
             Zugriff = System.IO.Directory.Exists(Sicherungslaufwerk)
@@ -466,7 +459,7 @@ Partial Public NotInheritable Class Funktionen
     Public Shared Sub BACKUP_Projekt_sichern(Optional ByVal Projektname As String = "", Optional ByVal erzwingen As Boolean = False, Optional ByVal DB As SQL_Datenbank = Nothing)
         ' The INI setting is read once and then cached. Later INI changes take effect only after
         ' _Sicherung_Aktiv is reset to Nothing.
-        If _Sicherung_Aktiv Is Nothing Then _Sicherung_Aktiv = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Aktiv)
+        If _Sicherung_Aktiv Is Nothing Then _Sicherung_Aktiv = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Aktiv)
         If _Sicherung_Aktiv <> "1" Then
             ' Die automatische Sicherungsfunktionalität ist ausgestellt.
             Exit Sub
@@ -478,7 +471,7 @@ Partial Public NotInheritable Class Funktionen
             'wenn seit letztem Sichern noch nicht als Sicherungsintervall eingestellte nZeit vergangen ist, dann raus.
             If _Sicherung_ZeitStempel = 0 Then _Sicherung_ZeitStempel = Now.Ticks : Exit Sub
             Dim _TimeSpan As New TimeSpan(Now.Ticks - _Sicherung_ZeitStempel)
-            If Not (_TimeSpan.TotalMinutes >= Convert.ToDouble(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Intervall))) Then Exit Sub
+            If Not (_TimeSpan.TotalMinutes >= Convert.ToDouble(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Intervall))) Then Exit Sub
         End If
 
         If Not DB Is Nothing Then
@@ -531,7 +524,7 @@ Partial Public NotInheritable Class Funktionen
     End Sub
 
     Public Shared Sub BACKUP_Projekt_löschen(ByVal Projektname As String)
-        If _Sicherung_Aktiv Is Nothing Then _Sicherung_Aktiv = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Aktiv)
+        If _Sicherung_Aktiv Is Nothing Then _Sicherung_Aktiv = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Aktiv)
         If _Sicherung_Aktiv <> "1" Then
             ' Die automatische Sicherungsfunktionalität ist ausgestellt.
             Exit Sub

@@ -38,7 +38,7 @@ Partial Public NotInheritable Class Funktionen
 
         'Bei Zenitwert > 180° (Pi) => "Zweite Messlage" => Zenit + 200 gon umrechnen, sowie Richtung - 200 gon
         If Zenit > Math.PI AndAlso Zenit <> Math.PI * 2 Then
-            Richtung = NorbeTia.Formeln.Helfer.WinkelOk(Richtung + Math.PI)
+            Richtung = Global.NorbeTia.Formeln.Helfer.WinkelOk(Richtung + Math.PI)
             Zenit = Math.PI * 2 - Zenit
         Else
             'bleibt alles, wie es ist
@@ -257,13 +257,13 @@ Partial Public NotInheritable Class Funktionen
                                 ' Attribute names are matched case-sensitively. If an attribute is
                                 ' missing, reading .Value throws, which ends the whole read after
                                 ' the dialog; entries added before that stay in the list.
-                                LST.LST = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.Item("LST").Value
-                                LST.Wert = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.Item("Wert").Value
+                                LST.LST = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.ItemOf("LST").Value
+                                LST.Wert = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.ItemOf("Wert").Value
                                 ' The 'Abbildung' attribute must hold the numeric value of the
                                 ' enum, because the string is converted to the enum's underlying
                                 ' integer.
-                                LST.Abbildungsvorschrift = CType(myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.Item("Abbildung").Value, Lagestatus.Abbildungsvorschriften)
-                                LST.Fehlergrenze = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.Item("Fehlergrenze").Value
+                                LST.Abbildungsvorschrift = CType(myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.ItemOf("Abbildung").Value, Lagestatus.Abbildungsvorschriften)
+                                LST.Fehlergrenze = myXMLDoc.ChildNodes(ZS).ChildNodes(LS).Attributes.ItemOf("Fehlergrenze").Value
                                 If Not LST.LST = String.Empty Then
                                     Lagestaten_XML_einlesen.Add(LST)
                                 End If
@@ -282,14 +282,14 @@ Partial Public NotInheritable Class Funktionen
 
     End Function
 
-    Public Shared Function DetailView_Eingabefeld_selektiert(ByVal DV As DetailView_GeoInt) As Boolean
+    Public Shared Function DetailView_Eingabefeld_selektiert(ByVal DV As DetailView_MideVo) As Boolean
 
         If Not DV Is Nothing AndAlso
                 Not DV.SelectedItem Is Nothing Then
             ' True for text and numeric input items, both the GeoInt types and the library's own
             ' DetailView types.
-            If TypeOf DV.SelectedItem Is ItemTextBox_GeoInt OrElse
-                            TypeOf DV.SelectedItem Is ItemNumeric_GeoInt Then
+            If TypeOf DV.SelectedItem Is ItemTextBox_MideVo OrElse
+                            TypeOf DV.SelectedItem Is ItemNumeric_MideVo Then
                 Return True
             ElseIf TypeOf DV.SelectedItem Is Resco.Controls.DetailView.ItemTextBox OrElse
                             TypeOf DV.SelectedItem Is Resco.Controls.DetailView.ItemNumeric Then
@@ -328,10 +328,10 @@ Partial Public NotInheritable Class Funktionen
         Get
             ' Photo file names are stored as one project parameter joined with "*", which cannot
             ' occur in Windows file names.
-            Return NorbeTia.Basis.Funktionen.String_zu_Generic_List(Globale_Objekte.SQL_Datenbankzugriff.getParameter("Projektfotos", String.Empty), "*")
+            Return Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(Globale_Objekte.SQL_Datenbankzugriff.getParameter("Projektfotos", String.Empty), "*")
         End Get
         Set(value As List(Of String))
-            Globale_Objekte.SQL_Datenbankzugriff.setParameter("Projektfotos", NorbeTia.Basis.Funktionen.Generic_List_zu_String(value, "*"))
+            Globale_Objekte.SQL_Datenbankzugriff.setParameter("Projektfotos", Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(value, "*"))
         End Set
     End Property
 
@@ -542,7 +542,7 @@ Partial Public NotInheritable Class Funktionen
             ' Only entries whose zustaendigestelle matches exactly and whose Bezeichner equals
             ' Boolean.TrueString ("True", case-sensitive) are used. The first one whose value
             ' converts wins; if none do, the result is NaN.
-            RH_Info = CType(NorbeTia.Basis.Funktionen.DeSerialisiereObjekt_XML(GetType(List(Of Reflektorhoehe)), _Pfad, True, Nothing), List(Of Reflektorhoehe))
+            RH_Info = CType(Global.NorbeTia.Basis.Funktionen.DeSerialisiereObjekt_XML(GetType(List(Of Reflektorhoehe)), _Pfad, True, Nothing), List(Of Reflektorhoehe))
             For Each r As Reflektorhoehe In RH_Info
                 If r.zustaendigestelle = ZustaendigeStelle AndAlso
                             Not String.IsNullOrEmpty(r.Bezeichner) AndAlso
@@ -717,7 +717,7 @@ Partial Public NotInheritable Class Funktionen
 
     End Function
 
-    Public Shared Function RegRead_GEOINT(ByVal Pfad As String,
+    Public Shared Function RegRead_MIDEVO(ByVal Pfad As String,
                                           ByVal Feldname As String,
                                           Optional ByVal DefaultWert As String = "") As String
 
@@ -725,7 +725,7 @@ Partial Public NotInheritable Class Funktionen
 
     End Function
 
-    Public Shared Sub RegWrite_GEOINT(ByVal Pfad As String,
+    Public Shared Sub RegWrite_MIDEVO(ByVal Pfad As String,
                                       ByVal Feldname As String,
                                       ByVal Wert As Object)
         RegWrite_CurrentUser(GetRegPfad_GEOINT(Pfad), Feldname, Wert)

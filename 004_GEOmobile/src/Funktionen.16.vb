@@ -417,7 +417,7 @@ Partial Public NotInheritable Class Funktionen
          Dim KQ_Wert As Double
          Dim aktueller_LLQ_Satz As GPS_Datensatz = Nothing
 
-         aktueller_GGA_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GGA)
+         aktueller_GGA_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten)
 
          ' During an antenna test or with a simulated antenna, timestamps are not compared.
          ' Daten_Alter_prüfen is ByVal, so only the local copy changes.
@@ -446,10 +446,10 @@ Partial Public NotInheritable Class Funktionen
             End If
          End If
 
-         aktueller_GSA_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GSA)
+         aktueller_GSA_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GSA_GNSS_DOP_und_aktive_Satelliten)
          ' This fetch does not depend on use_GST, so any GST record returned here is also stored
          ' with the measurement when GGQ is in use.
-         aktueller_GST_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GST)
+         aktueller_GST_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GST_GNSS_Pseudorange_Error_STatistics)
          ' -1 means "no value"; the running maxima below are updated only when a value was
          ' actually read.
          KQ_Wert = -1
@@ -464,7 +464,7 @@ Partial Public NotInheritable Class Funktionen
 
          If use_GGQ Then
 
-            aktueller_GGQ_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GGQ)
+            aktueller_GGQ_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GGQ_Echtzeitposition_mit_Koordinatenqualität)
             If Not aktueller_GGQ_Satz Is Nothing Then
                Select Case GPS_KQ_prüfen_DB
                   Case Projekt_Parameter.enum_GPS_KQ_prüfen_interpretiert.nur_Pos
@@ -474,7 +474,7 @@ Partial Public NotInheritable Class Funktionen
                End Select
 
                ' Only records with a position fix can count as new data.
-               If aktueller_GGQ_Satz.Daten_GGQ.Positionsqualität > GPS_Datensatz.GGQ.Position_Quality.Keine_Lösung_kein_Fix Then
+               If aktueller_GGQ_Satz.Daten_GGQ.Positionsqualität > GPS_Datensatz.GGQ.mögliche_Positionsqualitäten.keine_Echtzeitposition_Navigationslösung Then
                   Dim Satz_geaendert_GGQ As Boolean = False
                   If Not Messung_letzter_GGQ_Satz Is Nothing Then
                      ' A record counts as changed when any field differs, when the field count
@@ -507,7 +507,7 @@ Partial Public NotInheritable Class Funktionen
          End If
 
          If use_LLQ Then
-            aktueller_LLQ_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.LLQ)
+            aktueller_LLQ_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.LLQ_Alrinor_lokale_Position_und_Qualität)
             If Not aktueller_LLQ_Satz Is Nothing Then
                ' When GST is in use, the quality value is taken from GST instead of LLQ.
                If Not use_GST Then
@@ -519,7 +519,7 @@ Partial Public NotInheritable Class Funktionen
                   End Select
                End If
 
-               If aktueller_LLQ_Satz.Daten_LLQ.Positionsqualität > GPS_Datensatz.GGQ.Position_Quality.Keine_Lösung_kein_Fix Then
+               If aktueller_LLQ_Satz.Daten_LLQ.Positionsqualität > GPS_Datensatz.GGQ.mögliche_Positionsqualitäten.keine_Echtzeitposition_Navigationslösung Then
                   Dim Satz_geaendert_LLQ As Boolean = False
                   If Not Messung_letzter_LLQ_Satz Is Nothing Then
                      If aktueller_LLQ_Satz.Datensatz_Felder.Length = Messung_letzter_LLQ_Satz.Datensatz_Felder.Length Then
@@ -546,7 +546,7 @@ Partial Public NotInheritable Class Funktionen
          End If
 
          If use_GST Then
-            aktueller_GST_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GST)
+            aktueller_GST_Satz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GST_GNSS_Pseudorange_Error_STatistics)
             If Not aktueller_GST_Satz Is Nothing Then
                Select Case GPS_KQ_prüfen_DB
                   Case Projekt_Parameter.enum_GPS_KQ_prüfen_interpretiert.nur_Pos

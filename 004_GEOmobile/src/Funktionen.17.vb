@@ -535,7 +535,7 @@ Partial Public NotInheritable Class Funktionen
             Get
                 ' Coordinate logging is also on during an antenna test. The INI is read again on
                 ' every access.
-                If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_Logdatei_Koordinaten) = "1" OrElse MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Antennentest) = "1" Then
+                If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_Logdatei_Koordinaten) = "1" OrElse GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Antennentest) = "1" Then
                     Return True
                 End If
                 Return False

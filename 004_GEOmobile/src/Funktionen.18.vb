@@ -32,7 +32,7 @@ Partial Public NotInheritable Class Funktionen
             Cursor_Waitcursor()
             Application.DoEvents()
             Funktionen.GPS._ctrl_BS = New ctrlGPS_Bogenschnitt(GPS_Form, GPS_Punkt1)
-            _GPSBogenschnitt_OverlayForm = New NorbeTia_OverlayForm
+            _GPSBogenschnitt_OverlayForm = New MideVo_Controls.NorbeTia_OverlayForm
 
             'PRinzip: Zum Overlay-Formular, dort dann ein neues Control einbetten
             _GPSBogenschnitt_OverlayForm.KeyPreview = True
@@ -194,8 +194,8 @@ Partial Public NotInheritable Class Funktionen
             End If
 
             ' Any other object type still gets the wait but sees no change on screen.
-            If TypeOf cmdMessung Is ImageButton_MideVo Then
-                With DirectCast(cmdMessung, ImageButton_MideVo)
+            If TypeOf cmdMessung Is MideVo_Controls.ImageButton_MideVo Then
+                With DirectCast(cmdMessung, MideVo_Controls.ImageButton_MideVo)
                     .Enabled = False 'dient nur dem Disablen des OnClick-Handlers!
                     .Text = String.Empty
                 End With
@@ -213,8 +213,8 @@ Partial Public NotInheritable Class Funktionen
                 ' One ". " is added about every 500 ms, so a delay of 2 seconds shows about four
                 ' dots.
                 Do Until (sw.ElapsedMilliseconds >= Verzögerung * 1000.0#)
-                    If TypeOf cmdMessung Is ImageButton_MideVo Then
-                        With DirectCast(cmdMessung, ImageButton_MideVo)
+                    If TypeOf cmdMessung Is MideVo_Controls.ImageButton_MideVo Then
+                        With DirectCast(cmdMessung, MideVo_Controls.ImageButton_MideVo)
                             .Text = .Text & ". "
                         End With
                     ElseIf TypeOf cmdMessung Is ItemLink_MideVo Then
@@ -231,8 +231,8 @@ Partial Public NotInheritable Class Funktionen
             End Try
 
             ' The button is re-enabled even if the wait loop threw.
-            If TypeOf cmdMessung Is ImageButton_MideVo Then
-                With DirectCast(cmdMessung, ImageButton_MideVo)
+            If TypeOf cmdMessung Is MideVo_Controls.ImageButton_MideVo Then
+                With DirectCast(cmdMessung, MideVo_Controls.ImageButton_MideVo)
                     .Enabled = True
                 End With
             ElseIf TypeOf cmdMessung Is ItemLink_MideVo Then
@@ -253,10 +253,10 @@ Partial Public NotInheritable Class Funktionen
         End Class
         Public Shared Property Punktverschub_Punktnummernliste As String
             Get
-                Return SQL_Datenbankzugriff.getParameter("GPS_Punktverschub_PNR", "")
+                Return Globale_Objekte.SQL_Datenbankzugriff.getParameter("GPS_Punktverschub_PNR", "")
             End Get
             Set(value As String)
-                SQL_Datenbankzugriff.setParameter("GPS_Punktverschub_PNR", value)
+                Globale_Objekte.SQL_Datenbankzugriff.setParameter("GPS_Punktverschub_PNR", value)
             End Set
         End Property
         Public Shared Sub Punktverschub(ByVal Punktnummernliste As String, ByRef dX As Double, ByRef dY As Double, ByRef Strecke As Double, ByRef Richtung As Double, Optional ByRef Einzelergebnisse As List(Of Punktverschub_Einzelergebnis) = Nothing)
@@ -268,7 +268,7 @@ Partial Public NotInheritable Class Funktionen
             Richtung = 0
 
             Try
-                Dim Liste_PNR As List(Of String) = NorbeTia.Basis.Funktionen.String_zu_Generic_List(Punktnummernliste, ",")
+                Dim Liste_PNR As List(Of String) = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(Punktnummernliste, ",")
 
                 If Liste_PNR.Count > 0 Then
                     For i As Integer = 0 To Liste_PNR.Count - 1
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class Funktionen
                                     Einzelerg.dX = dX_Lage
                                     Einzelerg.dY = dY_Lage
                                     Einzelerg.Strecke = bStr
-                                    Einzelerg.Richtung = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Winkel)
+                                    Einzelerg.Richtung = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Winkel)
                                     Einzelergebnisse.Add(Einzelerg)
                                 End If
                             End If
@@ -404,7 +404,7 @@ Partial Public NotInheritable Class Funktionen
         ''' </summary>
         Public Shared Sub Init_Verbindungstest_GPS()
             _Verbindungstest_RTF_Anzeige_GPS = New ctrlRTF_Anzeige
-            _Verbindungstest_RTF_OverlayForm_GPS = New NorbeTia_OverlayForm
+            _Verbindungstest_RTF_OverlayForm_GPS = New MideVo_Controls.NorbeTia_OverlayForm
             _Verbindungstest_RTF_OverlayForm_GPS.KeyPreview = True
             _Verbindungstest_RTF_OverlayForm_GPS_abgebrochen = False
 
@@ -433,7 +433,7 @@ Partial Public NotInheritable Class Funktionen
             Dim Logdateiname As String = System.IO.Path.Combine(ProgrammPfad, "GPS_Verbindungstest.txt")
             ' The entries go to the text file before the view waits for the user.
             Logdatei_Ausgabe(Logdateiname, "")
-            Logdatei_Ausgabe(Logdateiname, "---START (" & Bezeichnung_zu_Antennentyp(GPS_Antenne.Antennentyp) & ")")
+            Logdatei_Ausgabe(Logdateiname, "---START (" & Global.NorbeTia.GPS.GPS_Antenne_Basis.Bezeichnung_zu_Antennentyp(GPS_Antenne.Antennentyp) & ")")
             Logdatei_Ausgabe(Logdateiname, GPS_Antenne.Log_Verbindung.Logeinträge)
             Logdatei_Ausgabe(Logdateiname, "---ENDE")
             Cursor_Default()

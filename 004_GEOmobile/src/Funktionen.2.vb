@@ -40,7 +40,7 @@ Partial Public NotInheritable Class Funktionen
         ' --> Standard-Lage ermitteln
         If LST_suchen Then
             If zu_suchender_LST = String.Empty Then
-                Standard_Lagen = Ausgangspunkt.Lagen_zu_LST(Parameter.LST)
+                Standard_Lagen = Ausgangspunkt.Lagen_zu_LST(Globale_Objekte.Parameter.LST)
             Else
                 Standard_Lagen = Ausgangspunkt.Lagen_zu_LST(zu_suchender_LST)
             End If
@@ -49,7 +49,7 @@ Partial Public NotInheritable Class Funktionen
                 ' records is taken. If none does, Standard_Lagen stays Nothing.
                 If ggf_alternativ_LST_suchen Then
                     ' wenn keine passende Lage vorhanden, so optionale LSTs durchgehen
-                    Dim optionale_LSTs As List(Of String) = Parameter.optionale_LSTs_als_Liste
+                    Dim optionale_LSTs As List(Of String) = Globale_Objekte.Parameter.optionale_LSTs_als_Liste
                     For i = 0 To optionale_LSTs.Count - 1
                         Standard_Lagen = Ausgangspunkt.Lagen_zu_LST(optionale_LSTs(i))
                         If Standard_Lagen IsNot Nothing Then
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class Funktionen
         ' --> Standard-Höhe ermitteln
         If HST_suchen Then
             If zu_suchender_HST = String.Empty Then
-                Standard_Höhen = Ausgangspunkt.Höhen_zu_HST(Parameter.HST)
+                Standard_Höhen = Ausgangspunkt.Höhen_zu_HST(Globale_Objekte.Parameter.HST)
             Else
                 Standard_Höhen = Ausgangspunkt.Höhen_zu_HST(zu_suchender_HST)
             End If
@@ -384,7 +384,7 @@ Partial Public NotInheritable Class Funktionen
                         'keine passende Lage: Platzhalter eintragen
                         IdentPkt_YKoord.Add("-")
                         IdentPkt_XKoord.Add("-")
-                        Lagestatus_temp.Add(Parameter.LST)
+                        Lagestatus_temp.Add(Globale_Objekte.Parameter.LST)
                         IdentLagen.Add(Nothing)
                         IdentPlage.Add(Nothing)
                         StatusAkzeptanz.Add(String.Empty)
@@ -457,7 +457,7 @@ Partial Public NotInheritable Class Funktionen
                         'keine passende Lage: Platzhalter eintragen
                         IdentPkt_YKoord.Add("-")
                         IdentPkt_XKoord.Add("-")
-                        Lagestatus_temp.Add(Parameter.LST)
+                        Lagestatus_temp.Add(Globale_Objekte.Parameter.LST)
                         IdentLagen.Add(Nothing)
                         IdentPlage.Add(Nothing)
                         StatusAkzeptanz.Add(String.Empty)
@@ -517,8 +517,8 @@ Partial Public NotInheritable Class Funktionen
                 If ist_Hochformat_Bildschirm() Then
                     zeilenumbruchText = False
                 End If
-                Select Case Gerätetyp
-                    Case mögliche_Gerätetypen.Gamin420, mögliche_Gerätetypen.Phone
+                Select Case Platforminfo.Gerätetyp
+                    Case Platforminfo.mögliche_Gerätetypen.Gamin420, Platforminfo.mögliche_Gerätetypen.Phone
                         zeilenumbruchText = False
                 End Select
                 If zeilenumbruchText Then
@@ -658,9 +658,9 @@ Partial Public NotInheritable Class Funktionen
         End If
         ' When only the distance is computed, R is left unchanged.
         If nur_Strecke_berechnen Then
-            S = NorbeTia.Basis.Funktionen.Strecke(Y1, X1, Y2, X2, Reduktionsfaktor)
+            S = Global.NorbeTia.Basis.Funktionen.Strecke(Y1, X1, Y2, X2, Reduktionsfaktor)
         Else
-            NorbeTia.Basis.Funktionen.Richtungswinkel(S, R, Y1, X1, Y2, X2, Reduktionsfaktor)
+            Global.NorbeTia.Basis.Funktionen.Richtungswinkel(S, R, Y1, X1, Y2, X2, Reduktionsfaktor)
         End If
 
     End Sub
@@ -707,7 +707,7 @@ Partial Public NotInheritable Class Funktionen
     ''' </summary>
     Public Shared Function Meßstapelindex_aktuellen_Dateinamen_ermitteln(Optional ByVal Index As Integer = -1, Optional ByVal mit_Projektnamen As Boolean = True) As String
         If Index = -1 Then Index = MeßstapelIndex
-        Dim MeßstapelDateiname As String = SQL_Datenbankzugriff.getBerechnungsdateiname(CStr(Index))
+        Dim MeßstapelDateiname As String = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiname(CStr(Index))
         Return If(mit_Projektnamen, Projektname, String.Empty) & ".M" & Index.ToString("00") & If(MeßstapelDateiname = String.Empty, String.Empty, " """ & MeßstapelDateiname & """")
     End Function
     ''' <summary>

@@ -376,9 +376,9 @@ Partial Public NotInheritable Class Funktionen
         ' Child controls are then handled recursively in every case.
         Dim found As Boolean
 
-        If TypeOf ctrl Is ImageButton_MideVo Then
+        If TypeOf ctrl Is MideVo_Controls.ImageButton_MideVo Then
             found = True
-            With DirectCast(ctrl, ImageButton_MideVo)
+            With DirectCast(ctrl, MideVo_Controls.ImageButton_MideVo)
                 ' The button style changes from GradientContent to Gradient. A second run
                 ' therefore leaves a button that has already been restyled as it is.
                 If .ButtonStyle = Resco.Controls.OutlookControls.ImageButton.ButtonType.GradientContent Then
@@ -466,9 +466,9 @@ Partial Public NotInheritable Class Funktionen
             End With
         End If
 
-        If found = False AndAlso TypeOf ctrl Is ProgressBar_MideVo Then
+        If found = False AndAlso TypeOf ctrl Is MideVo_Controls.ProgressBar_MideVo Then
             found = True
-            With DirectCast(ctrl, ProgressBar_MideVo)
+            With DirectCast(ctrl, MideVo_Controls.ProgressBar_MideVo)
                 .BarGradientColor.StartColor = Color.FromArgb(206, 226, 252)
                 .BarGradientColor.EndColor = Color.DarkBlue
                 .BarGradientColor.MiddleColor1 = Color.Transparent

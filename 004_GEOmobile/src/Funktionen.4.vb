@@ -70,26 +70,26 @@ Partial Public NotInheritable Class Funktionen
             If Not (TypeOf ctrl Is Form) Then
 
                 'Am PPC ImageButtons austauschen
-                If TypeOf ctrl Is ImageButton_MideVo Then
+                If TypeOf ctrl Is MideVo_Controls.ImageButton_MideVo Then
                     ' This runs before the factor-1 exit, so the image swap happens at every
                     ' factor. At factor 1 the VGA image is released and cleared. At any other
                     ' factor, a button without a VGA image takes its default image as the VGA
                     ' image. Only on EP30_VGA is the VGA image then shown as the default image.
                     If ctrl.Enabled = True Then
                         If Faktor_X = 1 AndAlso Faktor_Y = 1 Then
-                            If Not (CType(ctrl, ImageButton_MideVo).ImageVgaDefault Is Nothing) Then
-                                CType(ctrl, ImageButton_MideVo).ImageVgaDefault.Dispose()
-                                CType(ctrl, ImageButton_MideVo).ImageVgaDefault = Nothing
+                            If Not (CType(ctrl, MideVo_Controls.ImageButton_MideVo).ImageVgaDefault Is Nothing) Then
+                                CType(ctrl, MideVo_Controls.ImageButton_MideVo).ImageVgaDefault.Dispose()
+                                CType(ctrl, MideVo_Controls.ImageButton_MideVo).ImageVgaDefault = Nothing
                             End If
                         Else
-                            With CType(ctrl, ImageButton_MideVo)
+                            With CType(ctrl, MideVo_Controls.ImageButton_MideVo)
                                 If .ImageVgaDefault Is Nothing Then .ImageVgaDefault = .ImageDefault
                             End With
                         End If
                     End If
                     Select Case Gerätetyp
                     Case mögliche_Gerätetypen.EP30_VGA
-                        With CType(ctrl, ImageButton_MideVo)
+                        With CType(ctrl, MideVo_Controls.ImageButton_MideVo)
                             If Not .ImageVgaDefault Is Nothing Then .ImageDefault = .ImageVgaDefault
                         End With
                     End Select
@@ -110,11 +110,11 @@ Partial Public NotInheritable Class Funktionen
                             If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                                 ' New size = design size x Faktor_Y x DPI factor. With Faktor_Y 2
                                 ' and a DPI factor of 1, an 8 pt font becomes 16 pt.
-                                ctrl.Font = New Font(ctrl.Font.Name, ctrl.Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), ctrl.Font.Style)
+                                ctrl.Font = New Font(ctrl.Font.Name, CSng(ctrl.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), ctrl.Font.Style)
                             End If
                         Else
                             If Font_Scaling = True Then
-                                ctrl.Font = New Font(Font_x86, ctrl.Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), ctrl.Font.Style)
+                                ctrl.Font = New Font(Font_x86, CSng(ctrl.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), ctrl.Font.Style)
                             End If
                         End If
                     Catch ex As System.NotSupportedException
@@ -167,9 +167,9 @@ Partial Public NotInheritable Class Funktionen
                                     If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                                         With CType(tZeile.CellTemplates(j), Resco.Controls.AdvancedList.TextCell)
                                             If Font_x86 = String.Empty Then
-                                                .TextFont = New Font(.TextFont.Name, .TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .TextFont.Style)
+                                                .TextFont = New Font(.TextFont.Name, CSng(.TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .TextFont.Style)
                                             Else
-                                                .TextFont = New Font(Font_x86, .TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .TextFont.Style)
+                                                .TextFont = New Font(Font_x86, CSng(.TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .TextFont.Style)
                                             End If
                                         End With
                                     End If
@@ -188,9 +188,9 @@ Partial Public NotInheritable Class Funktionen
                 ' MaxStretchImageSize is treated as unset. On EP30_VGA only an existing limit is
                 ' scaled. Elsewhere a missing limit is derived from the image and stretching is
                 ' switched on: a 32x32 image with factor 2 gets a 64x64 limit.
-                If Not Title_skaliert AndAlso TypeOf ctrl Is ImageButton_MideVo Then
+                If Not Title_skaliert AndAlso TypeOf ctrl Is MideVo_Controls.ImageButton_MideVo Then
                     Title_skaliert = True
-                    With CType(ctrl, ImageButton_MideVo)
+                    With CType(ctrl, MideVo_Controls.ImageButton_MideVo)
                         Select Case .ButtonStyle
                         Case Resco.Controls.OutlookControls.ImageButton.ButtonType.TextOnly
                             .StretchImage = True
@@ -252,9 +252,9 @@ Partial Public NotInheritable Class Funktionen
                         .ColumnHeaderHeight = .ColumnHeaderHeight * Faktor_Y
                         If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                             If Font_x86 = String.Empty Then
-                                .HeaderFont = New Font(.HeaderFont.Name, .HeaderFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .HeaderFont.Style)
+                                .HeaderFont = New Font(.HeaderFont.Name, CSng(.HeaderFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .HeaderFont.Style)
                             Else
-                                .HeaderFont = New Font(Font_x86, .HeaderFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .HeaderFont.Style)
+                                .HeaderFont = New Font(Font_x86, CSng(.HeaderFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .HeaderFont.Style)
                             End If
                         End If
                         .RowHeaderWidth = .RowHeaderWidth * Faktor_X
@@ -276,9 +276,9 @@ Partial Public NotInheritable Class Funktionen
                             For i As Integer = 0 To .Styles.Count - 1
                                 With .Styles.Item(i)
                                     If Font_x86 = String.Empty Then
-                                        .Font = New Font(.Font.Name, .Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), .Font.Style)
+                                        .Font = New Font(.Font.Name, CSng(.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), .Font.Style)
                                     Else
-                                        .Font = New Font(Font_x86, .Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), .Font.Style)
+                                        .Font = New Font(Font_x86, CSng(.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), .Font.Style)
                                     End If
                                     'Die Rows werden von der Grid-Font bestimmt!
                                 End With
@@ -310,14 +310,14 @@ Partial Public NotInheritable Class Funktionen
                             With .Items.Item(i)
                                 If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                                     If Font_x86 = String.Empty Then
-                                        .LabelFont = New Font(.LabelFont.Name, .LabelFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .LabelFont.Style)
-                                        .TextFont = New Font(.TextFont.Name, .TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .TextFont.Style)
+                                        .LabelFont = New Font(.LabelFont.Name, CSng(.LabelFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .LabelFont.Style)
+                                        .TextFont = New Font(.TextFont.Name, CSng(.TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .TextFont.Style)
                                     Else
                                         ' With Font_x86 set, item fonts come out 2 points smaller.
                                         ' An 8 pt font with Faktor_Y 2 and a DPI factor of 1 gives
                                         ' 14 pt instead of 16.
-                                        .LabelFont = New Font(Font_x86, .LabelFont.Size * Faktor_Y * Skalierung_DPI_Faktor() - 2, .LabelFont.Style)
-                                        .TextFont = New Font(Font_x86, .TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor() - 2, .TextFont.Style)
+                                        .LabelFont = New Font(Font_x86, CSng(.LabelFont.Size * Faktor_Y * Skalierung_DPI_Faktor() - 2), .LabelFont.Style)
+                                        .TextFont = New Font(Font_x86, CSng(.TextFont.Size * Faktor_Y * Skalierung_DPI_Faktor() - 2), .TextFont.Style)
                                     End If
                                 End If
                             End With
@@ -354,9 +354,9 @@ Partial Public NotInheritable Class Funktionen
                             With .Items.Item(i)
                                 If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                                     If Font_x86 = String.Empty Then
-                                        .Font = New Font(.Font.Name, .Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), .Font.Style)
+                                        .Font = New Font(.Font.Name, CSng(.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), .Font.Style)
                                     Else
-                                        .Font = New Font(Font_x86, .Font.Size * Faktor_Y * Skalierung_DPI_Faktor(), .Font.Style)
+                                        .Font = New Font(Font_x86, CSng(.Font.Size * Faktor_Y * Skalierung_DPI_Faktor()), .Font.Style)
                                     End If
                                 End If
                                 ' CustomSize is scaled whether or not fonts are scaled.
@@ -392,13 +392,13 @@ Partial Public NotInheritable Class Funktionen
                     Title_skaliert = True
                     If Font_Scaling = True Then  'Aufpassen, dass die Schriften nicht zu gross werden, sonst auf Zeilen-Darstellung in der Ribbon - Toolbar achten!
                         For i As Integer = 0 To ctrl.Controls.Count - 1
-                            If TypeOf ctrl.Controls(i) Is Textbox_MideVo Then
+                            If TypeOf ctrl.Controls(i) Is MideVo_Controls.Textbox_MideVo Then
                                 ' The parent font was already multiplied by Faktor_Y and the DPI
                                 ' factor above, and dividing by Faktor_Y cancels the screen
                                 ' factor. Example with Faktor_Y 2 and a DPI factor of 1: the
                                 ' parent goes from 8 pt to 16 pt, and the inner textbox is set to
                                 ' 8 pt.
-                                ctrl.Controls(i).Font = New Font(ctrl.Font.Name, (ctrl.Font.Size / Faktor_Y) * Skalierung_DPI_Faktor(), ctrl.Font.Style)
+                                ctrl.Controls(i).Font = New Font(ctrl.Font.Name, CSng((ctrl.Font.Size / Faktor_Y) * Skalierung_DPI_Faktor()), ctrl.Font.Style)
                             End If
                         Next
                     End If
@@ -434,9 +434,9 @@ Partial Public NotInheritable Class Funktionen
                         If Not (.Thumb Is Nothing) Then .Thumb.GradientColor = GradiantColor : .Thumb.GripColor = System.Drawing.Color.DimGray
                     End With
                 End If
-                If Not Title_skaliert AndAlso TypeOf ctrl Is ProgressBar_MideVo Then
+                If Not Title_skaliert AndAlso TypeOf ctrl Is MideVo_Controls.ProgressBar_MideVo Then
                     Title_skaliert = True
-                    With CType(ctrl, ProgressBar_MideVo)
+                    With CType(ctrl, MideVo_Controls.ProgressBar_MideVo)
                         .MarqueeWidth = .MarqueeWidth * Faktor_X
                     End With
                 End If
@@ -478,7 +478,7 @@ Partial Public NotInheritable Class Funktionen
                         Dim tn As Resco.Controls.CommonControls.TabControl = CType(ctrl, Resco.Controls.CommonControls.TabControl)
                         For i As Integer = 0 To tn.TabPages.Count - 1
                             With tn.TabPages(i).TabItem
-                                .FocusedFont = New Font(.FocusedFont.Name, .FocusedFont.Size * Faktor_Y * Skalierung_DPI_Faktor(), .FocusedFont.Style)
+                                .FocusedFont = New Font(.FocusedFont.Name, CSng(.FocusedFont.Size * Faktor_Y * Skalierung_DPI_Faktor()), .FocusedFont.Style)
                             End With
                         Next
                     End If

@@ -209,7 +209,7 @@ Partial Public NotInheritable Class Funktionen
             ' The info type is read from the INI once and then cached in the shared field for
             ' later calls.
             If _PNR_Eingabefeld_PunktInfo_Typ = "" Then
-                _PNR_Eingabefeld_PunktInfo_Typ = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.PNR_Eingabefeld_Infotyp)
+                _PNR_Eingabefeld_PunktInfo_Typ = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.PNR_Eingabefeld_Infotyp)
             End If
             muster.initialisiere_Punkt(P, L, H, _PNR_Eingabefeld_PunktInfo_Typ)
 
@@ -236,7 +236,7 @@ Partial Public NotInheritable Class Funktionen
             ' A changed info type is written to the INI and to the cache, and the caller is told
             ' to refresh the point infos.
             If _PNR_Eingabefeld_PunktInfo_Typ <> CStr(muster.Punktinfotyp()) Then
-                MIDEVO_INI.INI_Wert_schreiben(MIDEVO_INI.INIWert.PNR_Eingabefeld_Infotyp, muster.Punktinfotyp())
+                GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.PNR_Eingabefeld_Infotyp, muster.Punktinfotyp())
                 _PNR_Eingabefeld_PunktInfo_Typ = muster.Punktinfotyp()
                 PunktInfos_aktualisieren = True
             End If
@@ -268,7 +268,7 @@ Partial Public NotInheritable Class Funktionen
             _Punktdetails_OverlayForm_abgebrochen = False
 
             If _PNR_Eingabefeld_PunktInfo_Typ = "" Then
-                _PNR_Eingabefeld_PunktInfo_Typ = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.PNR_Eingabefeld_Infotyp)
+                _PNR_Eingabefeld_PunktInfo_Typ = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.PNR_Eingabefeld_Infotyp)
             End If
             muster.initialisiere_Punkte(PNR1, OA1, GST1, DES1, Y1, X1, PNR2, OA2, GST2, DES2, Y2, X2, PNR1_ist_alt, PNR2_ist_alt)
 
@@ -519,12 +519,12 @@ Partial Public NotInheritable Class Funktionen
         '    Aktion: fügt eine LST zum Projekt hinzu, sofern sie noch nicht vorhanden ist
         '    In: LST als String, ggf. Leerstring für den lokalen LST
         Try
-            If LST = "" Then LST = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Lokaler_LST)
+            If LST = "" Then LST = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Lokaler_LST)
             If LST = "" Then LST = "-00"
             Dim LST_bereits_vorhanden As Boolean = False
-            If Parameter.Lagestati.Count > 0 Then
-                For i As Integer = 0 To Parameter.Lagestati.Count - 1 'Ist die Lagestatusbezeichnung bereits vorhanden?
-                    If Parameter.Lagestati(i).LST.Trim = LST.Trim Then
+            If Globale_Objekte.Parameter.Lagestati.Count > 0 Then
+                For i As Integer = 0 To Globale_Objekte.Parameter.Lagestati.Count - 1 'Ist die Lagestatusbezeichnung bereits vorhanden?
+                    If Globale_Objekte.Parameter.Lagestati(i).LST.Trim = LST.Trim Then
                         LST_bereits_vorhanden = True
                         Exit For
                     End If
@@ -567,7 +567,7 @@ Partial Public NotInheritable Class Funktionen
                                 GoTo Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden
                         End Select
                         .mittlerer_Rechtswert = Mittlerer_Rechtswert_zu_LST(LST, "", 0, Nothing, 0)
-                        .mittlere_Gelände_Höhe = Mittlere_Geländehöhe_zu_HST(Parameter.HST, 0, Nothing)
+                        .mittlere_Gelände_Höhe = Mittlere_Geländehöhe_zu_HST(Globale_Objekte.Parameter.HST, 0, Nothing)
                     End If
 Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
                     ' Given MRW and MGH replace the computed means, only for GK and UTM and only
@@ -584,9 +584,9 @@ Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
                 End With
                 ' Saving and then reloading leaves Parameter.Lagestati holding the stored state
                 ' rather than the object added here.
-                Parameter.Lagestati.Add(neuer_Lagestatus)
-                Parameter.Lagestati_Speichern()
-                Parameter.Lagestati_Laden()
+                Globale_Objekte.Parameter.Lagestati.Add(neuer_Lagestatus)
+                Globale_Objekte.Parameter.Lagestati_Speichern()
+                Globale_Objekte.Parameter.Lagestati_Laden()
             End If
 
         Catch ex As Exception
@@ -608,9 +608,9 @@ Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
         '               Seitenexzentrizität
         dExz_Seit = PP.Messdaten.Exz_Seit
         '               Exzentrizität bei EDM schräg anbringen?
-        If dExz_Lin <> 0 Then NorbeTia.Basis.Funktionen.ExzAusLin(dExz_Lin, dStrecke, dZenit, Parameter.LinExzArt_ist_schräg)
+        If dExz_Lin <> 0 Then Global.NorbeTia.Basis.Funktionen.ExzAusLin(dExz_Lin, dStrecke, dZenit, Globale_Objekte.Parameter.LinExzArt_ist_schräg)
         '   Beachte:Für die ZGP wird die Schrägstrecke korrigiert
-        If dExz_Seit <> 0 Then NorbeTia.Basis.Funktionen.ExzAusSeit(dExz_Seit, dStrecke, dRichtung, dZenit)
+        If dExz_Seit <> 0 Then Global.NorbeTia.Basis.Funktionen.ExzAusSeit(dExz_Seit, dStrecke, dRichtung, dZenit)
     End Sub
 
     ''' <summary>
@@ -636,7 +636,7 @@ Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
         ' A failure to split the optional LST list is ignored, so the search falls back to LST
         ' alone.
         Try
-            LST_Liste.AddRange(NorbeTia.Basis.Funktionen.String_zu_Generic_List(Parameter.optionale_LSTs, ","))
+            LST_Liste.AddRange(Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(Globale_Objekte.Parameter.optionale_LSTs, ","))
         Catch ex As Exception
             'ignorieren
         End Try
@@ -648,7 +648,7 @@ Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
                 For n As Integer = 0 To LST_Liste.Count - 1
                     aktuelle_LST = PL(i).Lage_zu_LST_nur_aktuell(LST_Liste(n)) 'ohne fiktive_Rücktransformation
                     If aktuelle_LST IsNot Nothing Then
-                        MRW_km = NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(aktuelle_LST.Y)
+                        MRW_km = Global.NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(aktuelle_LST.Y)
                         If MRW_km > MRW_km_max Then
                             MRW_km_max = MRW_km
                         End If
@@ -664,7 +664,7 @@ Lagestatus_an_Hand_falsch_übergebener_Abbildungsvorschrift_bereits_vorhanden:
         Anzahl_passender_Lagen_gefunden = Anz_Punkte
         If Anz_Punkte > 0 Then
             MRW = MRW / Anz_Punkte
-            m = NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(MRW)
+            m = Global.NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(MRW)
             ' This is the spread of the per-position kilometre values; for example, values 412 and
             ' 415 give 3.
             größte_Abweichung_KM_Wert = MRW_km_max - MRW_km_min

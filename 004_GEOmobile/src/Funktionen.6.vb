@@ -9,7 +9,7 @@ Partial Public NotInheritable Class Funktionen
     ''' <param name="HST">Höhenstatus 4, 5 oder 6.</param>
     ''' <param name="Anzahl_Höhen_gefunden">Gibt die Anzahl der verwendeten Punkthöhen mit dem angegebenen HST zurück.</param>
     ''' <param name="Punkteliste">Punkteliste, die verwendet werden soll. Wird keine Liste angegeben, so wird die Globale Punkteliste verwendet.</param>
-    Public Shared Function Mittlere_Geländehöhe_zu_HST(ByVal HST As String, Optional ByRef Anzahl_Höhen_gefunden As Integer = 0, Optional ByVal Punkteliste As List(Of NorbeTia.Basis.Punkt) = Nothing) As Double
+    Public Shared Function Mittlere_Geländehöhe_zu_HST(ByVal HST As String, Optional ByRef Anzahl_Höhen_gefunden As Integer = 0, Optional ByVal Punkteliste As List(Of Punkt) = Nothing) As Double
         Dim Anzahl_gefunden As Integer
         Dim höhensumme As Decimal
         If Punkteliste Is Nothing Then Punkteliste = Globale_Objekte.Punkte
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class Funktionen
             If Feldname = String.Empty Then
                 Return New List(Of String)
             Else
-                Return NorbeTia.Basis.Funktionen.String_zu_Generic_List(RegRead_GEOINT("Auswahlhilfe_Recent", Feldname, ""), ",")
+                Return Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(RegRead_MIDEVO("Auswahlhilfe_Recent", Feldname, ""), ",")
             End If
         End If
     End Function
@@ -313,7 +313,7 @@ Partial Public NotInheritable Class Funktionen
         Next
 
         'Speichern
-        RegWrite_GEOINT("Auswahlhilfe_Recent", Feldname, NorbeTia.Basis.Funktionen.Generic_List_zu_String(neue_gewählte_Werte, ", "))
+        RegWrite_MIDEVO("Auswahlhilfe_Recent", Feldname, Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(neue_gewählte_Werte, ", "))
     End Sub
 
     ''' <summary>
@@ -418,9 +418,9 @@ Partial Public NotInheritable Class Funktionen
                                 Messagebox_mit_Standardbuttons_anzeigen("Demoversion abgelaufen - Programm kann nicht gestartet werden!" & Environment.NewLine & Environment.NewLine & "Bitte kontaktieren Sie bei Bedarf den IXRITRA-Support unter" & Environment.NewLine & "0 12 34 - 5 67 89.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Asterisk, CType(-1, MessageBoxDefaultButton))
                                 Lizenz_Prüfung_positiv = False
                                 'Ablaufdatum der Demo merken
-                                RegWrite_GEOINT("Datenaustausch", "DA", Lizenz.Modul_GEOINT_Demo_bis.Date)
+                                RegWrite_MIDEVO("Datenaustausch", "DA", Lizenz.Modul_GEOINT_Demo_bis.Date)
                             Else
-                                Dim letzteÜbertragung As String = RegRead_GEOINT("Datenaustausch", "DA", "")
+                                Dim letzteÜbertragung As String = RegRead_MIDEVO("Datenaustausch", "DA", "")
                                 If letzteÜbertragung <> "" AndAlso IsDate(letzteÜbertragung) Then
                                     Dim DA_an_diesem_Tag As DateTime = Convert.ToDateTime(letzteÜbertragung)
                                     If DA_an_diesem_Tag.Date = Lizenz.Modul_GEOINT_Demo_bis.Date Then

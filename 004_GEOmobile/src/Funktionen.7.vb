@@ -86,16 +86,16 @@ Partial Public NotInheritable Class Funktionen
 
                 Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
 
-                    Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                    Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
                         Hauptcontrol = New ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
 
                     Case Tachymeter_Basis.eTachymetertypen.Selvatro_PS
                         Hauptcontrol = New ctrlTelemetrieTachymeterMenü_SELVATRO_PS
 
-                    Case Tachymeter_Basis.eTachymetertypen.Selvatro_GPT_9000_mit_RC
+                    Case Tachymeter_Basis.eTachymetertypen.SELVATRO_GPT9000_mit_RC
                         Hauptcontrol = New ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC
 
-                    Case Tachymeter_Basis.eTachymetertypen.Sokkia_DX, Tachymeter_Basis.eTachymetertypen.Sokkia_IX_Robotik
+                    Case Tachymeter_Basis.eTachymetertypen.Sokkia_DX_IX, Tachymeter_Basis.eTachymetertypen.Sokkia_IX_Robotik
                         Hauptcontrol = New ctrlTelemetrieTachymeterMenü_SOKKIA
 
                     Case Else
@@ -147,7 +147,7 @@ Partial Public NotInheritable Class Funktionen
 
                     Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
 
-                        Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                        Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
                             Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)
 
                             If Fokus_auf_Aktivseite_gesetzt = False Then
@@ -197,7 +197,7 @@ Partial Public NotInheritable Class Funktionen
 
                             If myTelemetrieMenü.ist_Abgebrochen Then wurde_abgebrochen = True
 
-                        Case Tachymeter_Basis.eTachymetertypen.Selvatro_GPT_9000_mit_RC
+                        Case Tachymeter_Basis.eTachymetertypen.SELVATRO_GPT9000_mit_RC
                             Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC)
 
                             If Fokus_auf_Aktivseite_gesetzt = False Then
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class Funktionen
 
                             If myTelemetrieMenü.ist_Abgebrochen Then wurde_abgebrochen = True
 
-                        Case Tachymeter_Basis.eTachymetertypen.Sokkia_DX, Tachymeter_Basis.eTachymetertypen.Sokkia_IX_Robotik
+                        Case Tachymeter_Basis.eTachymetertypen.Sokkia_DX_IX, Tachymeter_Basis.eTachymetertypen.Sokkia_IX_Robotik
                             Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_SOKKIA = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_SOKKIA)
 
                             If Fokus_auf_Aktivseite_gesetzt = False Then
@@ -284,7 +284,7 @@ Partial Public NotInheritable Class Funktionen
             Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
                 ' Only the Alrinor controls carry the ATR option. It is taken over whether the menu
                 ' was cancelled or closed after a found prism.
-                Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
                     Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)
                     Globale_Objekte.Tachymetertreiber.ATR_automatisch_einschalten = myTelemetrieMenü.ATR_automatisch_Status
             End Select

@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic
 Imports GEO_mobile.Globale_Objekte
-Imports GEO_mobile.MIDEVO_INI
+Imports GEO_mobile.GEOINT_INI
 Imports System.Threading
 Imports NorbeTia.Basis
 Imports NorbeTia.Formeln
@@ -25,7 +25,7 @@ Partial Public NotInheritable Class Funktionen
         For i_NEU = 0 To Punkte.Count - 1
             Punkt_Standard_Lage_und_Höhe_ermitteln_nur_aktuell(Punkte(i_NEU), NEU_Lage, NEU_Höhe, LST, "", False, True, False)
             If NEU_Lage IsNot Nothing Then
-                Dim aktuelle_Vorkommastellen As Integer = NorbeTia.Basis.Funktionen.Runden(NEU_Lage.Y, 0).ToString.Length
+                Dim aktuelle_Vorkommastellen As Integer = Global.NorbeTia.Basis.Funktionen.Runden(NEU_Lage.Y, 0).ToString.Length
                 ' The comparison is strict, so on equal length the first point's Y is kept.
                 If aktuelle_Vorkommastellen > Max_Vorkommastellen_Y Then
                     Max_Vorkommastellen_Y = aktuelle_Vorkommastellen
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class Funktionen
     ''' Returns True only when a ".n" shortcut was applied. The field text is never Nothing
     ''' afterwards.
     ''' </summary>
-    Public Shared Function PNR_Eingabefeld_Inkrement_und_OA_Automatik(ByRef Eingabefeld As Globale_Objekte.ItemTextBox_MideVo, ByRef Combo_OA As Globale_Objekte.ItemCombobox_MideVo, ByVal Ausgangs_PNR_für_Inkrement As String) As Boolean
+    Public Shared Function PNR_Eingabefeld_Inkrement_und_OA_Automatik(ByRef Eingabefeld As ItemTextBox_MideVo, ByRef Combo_OA As ItemCombobox_MideVo, ByVal Ausgangs_PNR_für_Inkrement As String) As Boolean
         Dim Index_für_Inkrement As Integer
         If Eingabefeld.Text Is Nothing Then
             Eingabefeld.Text = "0"
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class Funktionen
 
         'Objektart
         Try
-            CType(OA, ItemCombobox_MideVo).SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(myP.ALKIS_Objektart)
+            CType(OA, ItemCombobox_MideVo).SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(myP.ALKIS_Objektart)
         Catch ex As Exception
         End Try
 

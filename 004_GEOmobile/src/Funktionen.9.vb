@@ -1,5 +1,5 @@
 Imports System.IO
-Imports GEO_mobile.MIDEVO_INI.INIWert
+Imports GEO_mobile.GEOINT_INI.INIWert
 Imports System.Runtime.InteropServices
 
 Partial Public NotInheritable Class Funktionen
@@ -210,7 +210,7 @@ Partial Public NotInheritable Class Funktionen
         If DX <> 0 OrElse DY <> 0 OrElse (DZ <> 0 AndAlso DZ_anzeigen) Then
             ' S is the horizontal distance divided by QStr. For example, DY 3 and DX 4 give 5 /
             ' QStr.
-            Dim Dt As Double = (Math.Sqrt(DY * DY + DX * DX)) / NorbeTia.Formeln.Rechenparameter.QStr
+            Dim Dt As Double = (Math.Sqrt(DY * DY + DX * DX)) / Global.NorbeTia.Formeln.Rechenparameter.QStr
             Messagebox_mit_Standardbuttons_anzeigen("Differenzen zu PNR " & PNR & Environment.NewLine & Environment.NewLine & "ΔY: " & DY.ToString("0.000") & Environment.NewLine & "ΔX: " & DX.ToString("0.000") & Environment.NewLine & (If(DZ_anzeigen, "ΔZ: " & DZ.ToString("0.000") & Environment.NewLine, "")) & Environment.NewLine & " S: " & Dt.ToString("0.000"), MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
         End If
     End Sub
@@ -354,7 +354,7 @@ Partial Public NotInheritable Class Funktionen
         Try
             ' A fixed offset that is not empty takes priority over the INI value. An offset of "0"
             ' or an empty offset leaves the number unchanged.
-            If Zuschlag = "" Then Zuschlag = MIDEVO_INI.INI_Wert_lesen(Absteckung_PNR_Zuschlag).Trim
+            If Zuschlag = "" Then Zuschlag = GEOINT_INI.INI_Wert_lesen(Absteckung_PNR_Zuschlag).Trim
             If Zuschlag = "0" OrElse Zuschlag = "" Then Return PNR
             Dim PNR_Dec As Decimal = Convert.ToDecimal(PNR.Replace(".", ","))
             Dim Zuschlag_Dec As Decimal = Convert.ToDecimal(Zuschlag.Replace(".", ","))
@@ -444,8 +444,8 @@ Partial Public NotInheritable Class Funktionen
                     myfrmMittelung.Initialisiere_Werte(PNR, myLagen, myHöhen)
                     ' If the old position has step ID 0 and the rounded new values already equal
                     ' the mean, no dialog is shown and the ByRef values stay unchanged.
-                    If ALT_Lage.entstanden_bei_BerechnungsschrittID = 0 AndAlso NorbeTia.Basis.Funktionen.fns(Neu_Y) = myfrmMittelung.Mittel_Y AndAlso
-                            NorbeTia.Basis.Funktionen.fns(Neu_X) = myfrmMittelung.Mittel_X AndAlso NorbeTia.Basis.Funktionen.fns(Neu_Z) = myfrmMittelung.Mittel_Z Then
+                    If ALT_Lage.entstanden_bei_BerechnungsschrittID = 0 AndAlso Global.NorbeTia.Basis.Funktionen.fns(Neu_Y) = myfrmMittelung.Mittel_Y AndAlso
+                            Global.NorbeTia.Basis.Funktionen.fns(Neu_X) = myfrmMittelung.Mittel_X AndAlso Global.NorbeTia.Basis.Funktionen.fns(Neu_Z) = myfrmMittelung.Mittel_Z Then
                     Else
                         If Mittelungsdialog_ggf_anzeigen Then myfrmMittelung.ShowDialog()
                         Neu_X = myfrmMittelung.Mittel_X

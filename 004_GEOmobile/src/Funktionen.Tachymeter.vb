@@ -18,52 +18,52 @@ Partial Public NotInheritable Class Funktionen
                 ''' <summary>
                 ''' Bildet aus GEOWin.ini-Einstellungen die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.ALRINOR_Prisma) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GSI_StandardPrisma)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.GSI_StandardPrisma) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GSI_StandardPrisma)
 
                 ''' <summary>
                 ''' Bildet aus GEOWin.ini-Einstellungen die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TPS1100_BR) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.TPS1100_BR)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TPS1100_BR) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TPS1100_BR)
 
                 ''' <summary>
                 ''' Bildet aus GEOWin.ini-Einstellungen die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TPS1100_RTS) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Tachymeter_COM_RTS)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Tachymeter_COM_RTS) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Tachymeter_COM_RTS)
 
                 ''' <summary>
                 ''' Wird für SOKKIA-Einstellung benötigt.
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.SOKKIADX_Prisma) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.SOKKIA_DX_Standardprisma)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.SOKKIA_DX_Standardprisma) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.SOKKIA_DX_Standardprisma)
 
                 ''' <summary>
                 ''' Wird für ALRINOR_ATR_Einstellung benötigt.
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.ALRINOR_ATR_Modus) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.ALRINOR_ATR_Modus)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.ALRINOR_ATR_Modus) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.ALRINOR_ATR_Modus)
 
                 ''' <summary>
                 ''' Bildet aus GEOWin.ini-Einstellungen die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.SchnittstellenLog) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Tachymeter_SchnittstellenLog)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Tachymeter_SchnittstellenLog) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Tachymeter_SchnittstellenLog)
 
                 ''' <summary>
                 ''' Bildet aus GEOWin.ini-Einstellungen die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TPSDK_Funk_COM_Port) = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.TPSDK_Funk_COM_Port)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TRIMBLE_Funk_COM_Port) = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TPSDK_Funk_COM_Port)
 
                 ''' <summary>
                 ''' Automatisches Einloggen (CheckIDModeSetting) TCRA1101 an/aus
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Tachymeter_automatisch_einloggen) = If(Globale_Objekte.Parameter.Tachymeter_automatisch_Einloggen, "1", "0")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.automatisch_Einloggen) = If(Globale_Objekte.Parameter.Tachymeter_automatisch_Einloggen, "1", "0")
 
                 ''' <summary>
                 ''' Bildet aus der Registry-Einstellung die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Prismensuche_Horizontal) = RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_H) = RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
 
                 ''' <summary>
                 ''' Bildet aus der Registry-Einstellung die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Prismensuche_Vertikal) = RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_V) = RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
 
                 ''' <summary>
                 ''' Bildet aus der Registry-Einstellung die Tachymetereinstellungen ab
@@ -73,32 +73,32 @@ Partial Public NotInheritable Class Funktionen
                 ''' <summary>
                 ''' Bildet aus der Registry-Einstellung die Tachymetereinstellungen ab
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Joystick_Geschwindigkeit) = RegRead_MIDEVO("Tachymeter", "Joystick_Geschwindigkeit", "25")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Joystick_Geschwindigkeit_TRIMBLE) = RegRead_MIDEVO("Tachymeter", "Joystick_Geschwindigkeit", "25")
 
                 ''' <summary>
                 ''' Zuletzt verwendetes Prisma für Vermessung
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Vermessungsprisma) = RegRead_MIDEVO("Tachymeter", "Prisma", "").Trim
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.gewähltes_Prisma) = RegRead_MIDEVO("Tachymeter", "Prisma", "").Trim
 
                 ''' <summary>
                 ''' Temperatur für Schrägstreckenkorrektur
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Temperatur) = RegRead_MIDEVO("PPM", "Temperatur", "20")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.PPM_Temperatur) = RegRead_MIDEVO("PPM", "Temperatur", "20")
 
                 ''' <summary>
                 ''' Luftdruck für Schrägstreckenkorrektur
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Luftdruck) = RegRead_MIDEVO("PPM", "Luftdruck", "1000")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.PPM_Luftdruck) = RegRead_MIDEVO("PPM", "Luftdruck", "1000")
 
                 ''' <summary>
                 ''' Format für Datenübertragung
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.DataIDMode) = RegRead_MIDEVO("Tachymeter", "CheckIDMode", "0")
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.TRIMBLE_CheckIDModus) = RegRead_MIDEVO("Tachymeter", "CheckIDMode", "0")
 
                 ''' <summary>
                 ''' 0=falsche Buchstaben interpretieren;1=Abbruch
                 ''' </summary>
-                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Sollwertabsteckung_Interpretiert) = CStr(Globale_Objekte.Parameter.Sollwertabsteckung_Interpretiert)
+                Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Sollwertabsteckung) = CStr(Globale_Objekte.Parameter.Sollwertabsteckung_Interpretiert)
 
 
                 ' The list is rebuilt on every call. XML_Liste_zu_Typ returns the cached prism
@@ -146,9 +146,9 @@ Partial Public NotInheritable Class Funktionen
                 ' channel and network ID with the external Trimble radio settings from the
                 ' INI. It only does so for Bluetooth with the INI flag "1", and the link
                 ' number is kept.
-                If Parameter.Verbindung.Verbindungsart = Parameter.Verbindung.eVerbindungsart.Bluetooth AndAlso MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.TRIMBLE_Funk_extern) = "1" Then
-                    Parameter.Verbindung.Funk_Kanal = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.TRIMBLE_Funk_extern_Kanal)
-                    Parameter.Verbindung.Funk_NetzwerkID = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.TRIMBLE_Funk_extern_NetzwerkID)
+                If Parameter.Verbindung.Verbindungsart = Parameter.Verbindung.eVerbindungsart.Bluetooth AndAlso GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TRIMBLE_Funk_extern) = "1" Then
+                    Parameter.Verbindung.Funk_Kanal = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TRIMBLE_Funk_extern_Kanal)
+                    Parameter.Verbindung.Funk_NetzwerkID = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TRIMBLE_Funk_extern_NetzwerkID)
                     ' The values are overwritten even when one of them is "0", but the
                     ' external receiver is only flagged when both are nonzero. This code never
                     ' sets the flag back to False.

@@ -22,29 +22,29 @@ Partial Public NotInheritable Class Funktionen
 
 
     Friend Shared WithEvents _Hinweis_mit_Timeout As ctrlHinweis_mit_Timeout
-    Friend Shared WithEvents _Hinweis_mit_Timeout_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _Hinweis_mit_Timeout_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 
-    Friend Shared WithEvents _Punktdetails_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _Punktdetails_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 
-    Friend Shared WithEvents _RTF_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _RTF_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
     Private Shared _Bildschirm_Size As Size
 
 
 
 
 
-    Friend Shared WithEvents _TelemetrieTachymeter_Menü_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _TelemetrieTachymeter_Menü_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 
-    Friend Shared WithEvents _Tachymeter_Spezialmenü_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _Tachymeter_Spezialmenü_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 
-    Friend Shared WithEvents _OpenSave_FileDialog_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _OpenSave_FileDialog_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 
-    Friend Shared WithEvents _FolderBrowseDialog_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _FolderBrowseDialog_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 #End Region
 
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class Funktionen
 
 #Region "Punktnavigation"
 
-    Friend Shared WithEvents _OverlayForm_Punktnavigation As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _OverlayForm_Punktnavigation As MideVo_Controls.NorbeTia_OverlayForm
     Private Shared _myPunktnavigation As ctrlPunktnavigation
 
 #End Region
@@ -102,7 +102,7 @@ Partial Public NotInheritable Class Funktionen
 
     Friend Shared WithEvents _myAuswahlhilfe As ctrlAuswahlhilfe
 
-    Friend Shared WithEvents _myAuswahlhilfe_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _myAuswahlhilfe_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
     Private Shared _myAuswahlhilfe_wird_angezeigt As Boolean
 
 #End Region
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class Funktionen
 #Region "Fotodialog"
 
     Friend Shared WithEvents _myFotodialog As ctrlFotos
-    Friend Shared WithEvents _myFotodialog_OverlayForm As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _myFotodialog_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
     Private Shared _myFotodialog_wird_angezeigt As Boolean
 
 #End Region
@@ -129,7 +129,7 @@ Partial Public NotInheritable Class Funktionen
 
 #Region "Achsabsteckung aus Maßen"
     Friend Shared WithEvents _Achsabsteckung_Maße_Control As ctrlAchsabsteckung_Maße
-    Friend Shared WithEvents _Achsabsteckung_Maße_Overlayform As GeoInt_Controls.NorbeTia_OverlayForm
+    Friend Shared WithEvents _Achsabsteckung_Maße_Overlayform As MideVo_Controls.NorbeTia_OverlayForm
 #End Region
 
 #Region "Registry"
@@ -167,7 +167,7 @@ Partial Public NotInheritable Class Funktionen
         Return Nothing
     End Function
 
-    Public Shared Sub Detailview_Enabled(ByRef Detailview As DetailView_GeoInt, ByVal Enabled As Boolean)
+    Public Shared Sub Detailview_Enabled(ByRef Detailview As DetailView_MideVo, ByVal Enabled As Boolean)
         For i As Integer = 0 To Detailview.Items.Count - 1
             With Detailview.Items.Item(i)
                 ' Only items with a transparent label and text background are recoloured. Items
@@ -183,21 +183,21 @@ Partial Public NotInheritable Class Funktionen
     End Sub
 
 
-    Public Shared Sub Detailview_ReadOnly(ByRef Detailview As DetailView_GeoInt, ByVal Read_Only As Boolean)
+    Public Shared Sub Detailview_ReadOnly(ByRef Detailview As DetailView_MideVo, ByVal Read_Only As Boolean)
         For i As Integer = 0 To Detailview.Items.Count - 1
-            If TypeOf (Detailview.Items.Item(i)) Is ItemTextBox_GeoInt Then
-                DirectCast(Detailview.Items.Item(i), ItemTextBox_GeoInt).ReadOnly = Read_Only
-            ElseIf TypeOf (Detailview.Items.Item(i)) Is ItemNumeric_GeoInt Then
-                DirectCast(Detailview.Items.Item(i), ItemNumeric_GeoInt).ReadOnly = Read_Only
-            ElseIf TypeOf (Detailview.Items.Item(i)) Is ItemLink_GeoInt Then
-                ' ItemLink_GeoInt is cast to the Resco ItemTextBox so its ReadOnly can be set. All
+            If TypeOf (Detailview.Items.Item(i)) Is ItemTextBox_MideVo Then
+                DirectCast(Detailview.Items.Item(i), ItemTextBox_MideVo).ReadOnly = Read_Only
+            ElseIf TypeOf (Detailview.Items.Item(i)) Is ItemNumeric_MideVo Then
+                DirectCast(Detailview.Items.Item(i), ItemNumeric_MideVo).ReadOnly = Read_Only
+            ElseIf TypeOf (Detailview.Items.Item(i)) Is ItemLink_MideVo Then
+                ' ItemLink_MideVo is cast to the Resco ItemTextBox so its ReadOnly can be set. All
                 ' other item types are left unchanged.
-                DirectCast(DirectCast(Detailview.Items.Item(i), ItemLink_GeoInt), Resco.Controls.DetailView.ItemTextBox).ReadOnly = Read_Only
+                DirectCast(DirectCast(Detailview.Items.Item(i), ItemLink_MideVo), Resco.Controls.DetailView.ItemTextBox).ReadOnly = Read_Only
             End If
         Next i
     End Sub
 
-    Public Shared Function Detailview_Focus_NächstesControl(ByRef Detailview1 As DetailView_GeoInt, Optional ByVal Rückwärts As Boolean = False, Optional ByVal nur_auf_aktuellem_Reiter As Boolean = False, Optional ByVal Readonly_überspringen As Boolean = False) As Boolean
+    Public Shared Function Detailview_Focus_NächstesControl(ByRef Detailview1 As DetailView_MideVo, Optional ByVal Rückwärts As Boolean = False, Optional ByVal nur_auf_aktuellem_Reiter As Boolean = False, Optional ByVal Readonly_überspringen As Boolean = False) As Boolean
         Try
             Dim Index_akt As Integer
             If Detailview1.SelectedItem IsNot Nothing Then Index_akt = Detailview1.SelectedItem.Index
@@ -236,10 +236,10 @@ Partial Public NotInheritable Class Funktionen
                         ' items are not skipped, even when Detailview_ReadOnly has made them
                         ' read-only.
                         If Readonly_überspringen Then
-                            If TypeOf (Detailview1.Items.Item(Loopzähler)) Is ItemNumeric_GeoInt Then
-                                If DirectCast(Detailview1.Items.Item(Loopzähler), ItemNumeric_GeoInt).ReadOnly = True Then Continue For
-                            ElseIf TypeOf (Detailview1.Items.Item(Loopzähler)) Is ItemTextBox_GeoInt Then
-                                If DirectCast(Detailview1.Items.Item(Loopzähler), ItemTextBox_GeoInt).ReadOnly = True Then Continue For
+                            If TypeOf (Detailview1.Items.Item(Loopzähler)) Is ItemNumeric_MideVo Then
+                                If DirectCast(Detailview1.Items.Item(Loopzähler), ItemNumeric_MideVo).ReadOnly = True Then Continue For
+                            ElseIf TypeOf (Detailview1.Items.Item(Loopzähler)) Is ItemTextBox_MideVo Then
+                                If DirectCast(Detailview1.Items.Item(Loopzähler), ItemTextBox_MideVo).ReadOnly = True Then Continue For
                             End If
                         End If
                         Detailview1.SelectedItem = Detailview1.Items.Item(Loopzähler)
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class Funktionen
     End Function
 
 
-    Public Shared Sub Detailview_Reiter_per_F_Taste_wechseln(ByRef DV As DetailView_GeoInt, ByVal zur_nächsten_Reiterkarte As Boolean)
+    Public Shared Sub Detailview_Reiter_per_F_Taste_wechseln(ByRef DV As DetailView_MideVo, ByVal zur_nächsten_Reiterkarte As Boolean)
         ' This steps one page in the chosen direction and skips pages whose tab is disabled or
         ' hidden. Past the first or last page the method exits with no change, so there is no
         ' wrap-around.
@@ -274,7 +274,7 @@ Partial Public NotInheritable Class Funktionen
     End Sub
 
     Private Shared Detailview_Selektiere_erstes_oder_letztes_Item_auf_aktuellem_Reiter_Suche_läuft As Boolean = False
-    Public Shared Sub Detailview_Selektiere_erstes_oder_letztes_Item_auf_aktuellem_Reiter(ByRef Detailview1 As DetailView_GeoInt, Optional ByVal Nur_falls_noch_kein_Item_auf_aktuellem_Reiter_gewählt As Boolean = False, Optional ByVal letztes_Item As Boolean = False, Optional ByVal PageIndex As Integer = -1)
+    Public Shared Sub Detailview_Selektiere_erstes_oder_letztes_Item_auf_aktuellem_Reiter(ByRef Detailview1 As DetailView_MideVo, Optional ByVal Nur_falls_noch_kein_Item_auf_aktuellem_Reiter_gewählt As Boolean = False, Optional ByVal letztes_Item As Boolean = False, Optional ByVal PageIndex As Integer = -1)
         ' This guard stops re-entry while the search runs, because the focus changes made inside
         ' the loop can call this method again. Every exit path must reset it to False, including
         ' the early exits at the null page and the already-selected cases; the Catch does not
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class Funktionen
     End Sub
 
 
-    Public Shared Function Detailview_Reiter_per_Tastendruck_wechseln(ByVal Detailview As DetailView_GeoInt, ByVal Key As String) As Boolean
+    Public Shared Function Detailview_Reiter_per_Tastendruck_wechseln(ByVal Detailview As DetailView_MideVo, ByVal Key As String) As Boolean
         Dim Reiter_Buchstabe_eindeutig As Boolean
         ' A view with a single page cannot switch tabs, so the method returns False.
         If Detailview.Pages.Count > 1 Then
@@ -527,7 +527,7 @@ Partial Public NotInheritable Class Funktionen
         End If
     End Sub
 
-    Public Shared Sub Combobox_Liste_OA_Füllen(ByRef Combobox As ItemCombobox_GeoInt)
+    Public Shared Sub Combobox_Liste_OA_Füllen(ByRef Combobox As ItemCombobox_MideVo)
         Dim Objektarten As List(Of String) = Global.NorbeTia.Basis.Funktionen.Combobox_Liste_OA_Objektarten()
         ' Existing entries are cleared first, so repeated calls do not add duplicates. The order
         ' of the list is kept.

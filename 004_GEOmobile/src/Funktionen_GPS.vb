@@ -1,5 +1,5 @@
 Imports System.Text
-Imports GEO_mobile.GeoInt_Controls
+Imports GEO_mobile.MideVo_Controls
 Imports System.Threading
 
 Partial Public NotInheritable Class Funktionen
@@ -10,7 +10,7 @@ Partial Public NotInheritable Class Funktionen
         ''' Ermittelt für einen GPS-Neupunkt die Punkteigenschaften
         ''' sobald die Messung abgeschlossen wurde.
         ''' </summary>
-        Public Shared Sub GPS_Messdaten_zu_Punkteigenschaften(ByRef Punkt As GPS_Punkt, ByVal Messdaten_GGQ As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GGA As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GSA As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_LLQ As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GST As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messung_SV As String, ByVal Antennenhöhe As Double, ByVal letzte_Höhendifferenz As Double)
+        Public Shared Sub GPS_Messdaten_zu_Punkteigenschaften(ByRef Punkt As GPS_Punkt, ByVal Messdaten_GGQ As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GGA As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GSA As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_LLQ As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GST As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messung_SV As String, ByVal Antennenhöhe As Double, ByVal letzte_Höhendifferenz As Double)
             ' Runs once a measurement is finished. Without GGA records the point gets zero
             ' coordinates and the current time, while DOP and precision are still taken from the
             ' other lists. Any exception goes to the error dialog and is not rethrown, so Punkt
@@ -26,7 +26,7 @@ Partial Public NotInheritable Class Funktionen
                 If Messdaten_GGA.Count > 0 Then
 
                     If GPS_Koordinaten_Log Then
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "PNR " & Punkt.PNR, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Zeit)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "PNR " & Punkt.PNR, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
                     End If
 
                     Funktionen.GPS.Koordinaten_aus_Messdaten(Messdaten_GGA, Hochwert_WGS84, Rechtswert_WGS84, Höhe_aus_Messung,
@@ -68,45 +68,45 @@ Partial Public NotInheritable Class Funktionen
                     ' Anzahl der Epochen
                     Punkt.Anzahl_der_Epochen = Messdaten_GGA.Count
                     ' DatumZeit ermitteln
-                    Punkt.Datum = NorbeTia.GPS.Funktionen.GGA_Uhrzeit(Messdaten_GGA(Messdaten_GGA.Count - 1).Daten_GGA.UTC_Zeit)
+                    Punkt.Datum = Global.NorbeTia.GPS.Funktionen.GGA_Uhrzeit(Messdaten_GGA(Messdaten_GGA.Count - 1).Daten_GGA.UTC_Zeit)
                     ' PDOP auslesen
-                    Punkt.PDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)
+                    Punkt.PDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)
                     ' HDOP auslesen
-                    Punkt.HDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)
+                    Punkt.HDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)
                     ' VDOP auslesen
-                    Punkt.VDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)
+                    Punkt.VDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)
                     ' Genauigkeit_Höhe auslesen
-                    Punkt.Genauigkeit_Höhe = NorbeTia.GPS.Funktionen.Genauigkeit_Höhe(Messdaten_GST)
+                    Punkt.Genauigkeit_Höhe = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Höhe(Messdaten_GST)
                     ' Sat
                     Punkt.SV = Messung_SV
                     ' KQ2D
                     If Messdaten_GGQ.Count > 0 Then
                         ' Position precision comes from GGQ if present, otherwise from GST,
                         ' otherwise from LLQ, even when LLQ is empty too.
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
                         ' KQ3D
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     ElseIf Messdaten_GST.Count > 0 Then
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     Else
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     End If
                     ' Dem Punkt das verwendete Referenzsystem zuweisen
-                    Punkt.VRS = NorbeTia.GPS.Funktionen.VRS(Messdaten_GGA)
+                    Punkt.VRS = Global.NorbeTia.GPS.Funktionen.VRS(Messdaten_GGA)
 
                     If GPS_Koordinaten_Log Then
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "PDOP: " & Punkt.PDOP, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "HDOP: " & Punkt.HDOP, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "VDOP: " & Punkt.VDOP, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "KQ2D: " & Punkt.KQ2D, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "KQ3D: " & Punkt.KQ3D, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Sat : " & Punkt.SV, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Ref : " & Punkt.VRS, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("*", 50), NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
-                        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne_Datum_und_Zeit)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "PDOP: " & Punkt.PDOP, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "HDOP: " & Punkt.HDOP, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "VDOP: " & Punkt.VDOP, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "KQ2D: " & Punkt.KQ2D, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "KQ3D: " & Punkt.KQ3D, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Sat : " & Punkt.SV, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Ref : " & Punkt.VRS, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("*", 50), Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
+                        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
                     End If
 
                 Else
@@ -128,29 +128,29 @@ Partial Public NotInheritable Class Funktionen
                     ' DatumZeit ermitteln
                     Punkt.Datum = Now()
                     ' PDOP auslesen
-                    Punkt.PDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)
+                    Punkt.PDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)
                     ' HDOP auslesen
-                    Punkt.HDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)
+                    Punkt.HDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)
                     ' VDOP auslesen
-                    Punkt.VDOP = NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)
+                    Punkt.VDOP = Global.NorbeTia.GPS.Funktionen.DOP(Messdaten_GSA, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)
                     ' Genauigkeit_Höhe auslesen
-                    Punkt.Genauigkeit_Höhe = NorbeTia.GPS.Funktionen.Genauigkeit_Höhe(Messdaten_GST)
+                    Punkt.Genauigkeit_Höhe = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Höhe(Messdaten_GST)
                     ' Sat
                     Punkt.SV = 0
                     ' KQ2D
                     If Messdaten_GGQ.Count > 0 Then
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
                         ' KQ3D
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GGQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     ElseIf Messdaten_GST.Count > 0 Then
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_GST, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     Else
-                        Punkt.KQ2D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_2D)
-                        Punkt.KQ3D = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.Genauigkeit_3D)
+                        Punkt.KQ2D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)
+                        Punkt.KQ3D = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(Messdaten_LLQ, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)
                     End If
                     ' Dem Punkt das verwendete Referenzsystem zuweisen
-                    Punkt.VRS = NorbeTia.GPS.Funktionen.VRS(Messdaten_GGA)
+                    Punkt.VRS = Global.NorbeTia.GPS.Funktionen.VRS(Messdaten_GGA)
                 End If
 
             Catch ex As Exception
@@ -237,18 +237,18 @@ Partial Public NotInheritable Class Funktionen
                 ' is always written, also when it is zero or negative.
                 If NeuPunkt.Höhen.Count = 0 Then NeuPunkt.Höhen.Add(New Höhe)
                 If NeuPunkt.Höhen.Count > 0 Then
-                    NeuPunkt.Höhen(0).Höhe = If(Z = -1, NP.Z_Koordinate, Z)
+                    NeuPunkt.Höhen(0).ci = If(Z = -1, NP.Z_Koordinate, Z)
                     NeuPunkt.Höhen(0).Höhenstatus = Parameter.HST
                     NeuPunkt.Höhen(0).entstanden_bei_BerechnungsschrittID = NP.BerechnungsschrittID
                 End If
             End If
 
-            NeuPunkt.ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
+            NeuPunkt.ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
 
             ' The result of looking up NP.PNR is handed over with the new point, its position
             ' status and Parameter.HST. NeuPunkt is returned after this call, so anything the
             ' helper changes on it is included.
-            Neupunkt_zu_GEOINT_Punkt_Lagen_und_Höhen_Beibehalten(Funktionen.Ermittle_Punkt_zu_PNR(NP.PNR, -1), NeuPunkt, Lagestatus, Parameter.HST)
+            Neupunkt_zu_MIDEVO_Punkt_Lagen_und_Höhen_Beibehalten(Funktionen.Ermittle_Punkt_zu_PNR(NP.PNR, -1), NeuPunkt, Lagestatus, Parameter.HST)
             Return NeuPunkt
 
         End Function
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class Funktionen
 
             ' Only the first GPS_erfassen calculation in the order returned for the current stack
             ' is used. Further ones are never returned.
-            Berechnungsliste = SQL_Datenbankzugriff.getBerechnungen(MeßstapelIndex)
+            Berechnungsliste = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(MeßstapelIndex)
             For i As Integer = 0 To Berechnungsliste.Count - 1
                 If Berechnungsliste(i).Typ = Berechnung.Typdefinitionen.GPS_erfassen Then Return Berechnungsliste(i)
             Next
@@ -350,12 +350,12 @@ Partial Public NotInheritable Class Funktionen
             Return Berechnungsschritt_GPS_Daten.ToString
 
         End Function
-        Public Shared Function Messdaten_als_Berechnungsschritt_Eigenschaften(ByVal MD As String) As List(Of NorbeTia.GPS.GPS_Datensatz)
+        Public Shared Function Messdaten_als_Berechnungsschritt_Eigenschaften(ByVal MD As String) As List(Of Global.NorbeTia.GPS.GPS_Datensatz)
 
-            Dim Berechnungsschritt_GPS_Daten As List(Of NorbeTia.GPS.GPS_Datensatz)
+            Dim Berechnungsschritt_GPS_Daten As List(Of Global.NorbeTia.GPS.GPS_Datensatz)
             Dim temp() As String
 
-            Berechnungsschritt_GPS_Daten = New List(Of NorbeTia.GPS.GPS_Datensatz)
+            Berechnungsschritt_GPS_Daten = New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
 
             Try
                 ' Must use the same separator as Messdaten_als_String_für_Berechnungsschritt.
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class Funktionen
                 ' element.
                 temp = Split(MD, "|||")
                 For i As Integer = 0 To temp.Length - 1
-                    Berechnungsschritt_GPS_Daten.Add(New NorbeTia.GPS.GPS_Datensatz(temp(i), False))
+                    Berechnungsschritt_GPS_Daten.Add(New Global.NorbeTia.GPS.GPS_Datensatz(temp(i), False))
                 Next
             Catch ex As Exception
                 ' On error the records parsed so far are returned.

@@ -110,6 +110,7 @@ Public NotInheritable Class GEOINT_INI
         GPS_Logdatei_Koordinaten
         GPS_Nachmessen_max_Durchläufe
         GSI_StandardPrisma
+        letztes_Prisma
         Tachymeter_SchnittstellenLog
         Tastenton_ausgeben
         TPSDK_Funk_COM_Port
@@ -778,6 +779,9 @@ Public NotInheritable Class GEOINT_INI
                 Bez = "GSI_StdPrisma"
                 Def = "-1"
                 IsNumeric_Prüfen = True
+            Case GEOINT_INI.INIWert.letztes_Prisma
+                Bez = "letztes_Prisma"
+                Def = ""
             Case GEOINT_INI.INIWert.Tachymeter_SchnittstellenLog
                 Bez = "Tachymeter_Logdatei"
                 Def = "0"

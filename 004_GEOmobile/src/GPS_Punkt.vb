@@ -86,7 +86,7 @@ Public NotInheritable Class GPS_Punkt
         Return False
     End Function
 
-    Public Sub New(ByVal Antennenhöhe_Vorschlag As Double)
+    Public Sub New(Optional ByVal Antennenhöhe_Vorschlag As Double = 0)
         Me.Antennenhöhe = Antennenhöhe_Vorschlag
 
         ' A non-numeric INI default leaves GST empty.

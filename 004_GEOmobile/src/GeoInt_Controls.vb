@@ -10,16 +10,16 @@ Imports Resco.Input
 Imports System.ComponentModel
 Imports Resco.Controls.CommonControls
 
-Public NotInheritable Class GeoInt_Controls
+Public NotInheritable Class MideVo_Controls
 
-    Public Class ImageButton_GeoInt
+    Public Class ImageButton_MideVo
         Inherits Resco.Controls.OutlookControls.ImageButton
 
         ''' <summary>
         ''' The hold time in milliseconds after which a press counts as Rechtsklick.
         ''' </summary>
         Public Const Rechtsklick_Klickdauer As Integer = 750
-        Public Event Rechtsklick(ByVal sender As ImageButton_GeoInt)
+        Public Event Rechtsklick(ByVal sender As ImageButton_MideVo)
 
         Public Enum Image_Enum As Byte
             nicht_festgelegt = 0
@@ -168,12 +168,12 @@ Public NotInheritable Class GeoInt_Controls
 
     End Class
 
-    Public NotInheritable Class ProgressBar_GeoInt
+    Public NotInheritable Class ProgressBar_MideVo
         Inherits Resco.Controls.ProgressBar.ProgressBar
 
     End Class
 
-    Public NotInheritable Class AdvancedList_GeoInt
+    Public NotInheritable Class AdvancedList_MideVo
         Inherits Resco.Controls.AdvancedList.AdvancedList
 
         ''' <summary>
@@ -202,7 +202,7 @@ Public NotInheritable Class GeoInt_Controls
 
     End Class
 
-    Public NotInheritable Class BatteryLife_Prozent_GeoInt
+    Public NotInheritable Class BatteryLife_Prozent_MideVo
         Inherits OpenNETCF.Windows.Forms.BatteryLife
 
         Private _BackColor As Color = Color.WhiteSmoke
@@ -227,7 +227,7 @@ Public NotInheritable Class GeoInt_Controls
 
     End Class
 
-    Public NotInheritable Class BatteryLife_Dual_GeoInt
+    Public NotInheritable Class BatteryLife_Dual_MideVo
         Inherits Control
 
 
@@ -284,7 +284,7 @@ Public NotInheritable Class GeoInt_Controls
                             Beschriftung1 = GPS_Antenne.AkkuBeschriftung1
                             Beschriftung2 = GPS_Antenne.AkkuBeschriftung2
                         End If
-                        Using font As New Font("Tahoma", If(Font_Scaling, 7 * Skalierungsfaktor_Y * Skalierung_DPI_Faktor, 7), FontStyle.Regular)
+                        Using font As New Font("Tahoma", CSng(If(Font_Scaling, 7 * Skalierungsfaktor_Y * Skalierung_DPI_Faktor, 7)), FontStyle.Regular)
 
                             Dim gr_Beschriftung1 As SizeF
                             Dim gr_Beschriftung2 As SizeF
@@ -335,7 +335,7 @@ Public NotInheritable Class GeoInt_Controls
                             b.Color = Color.Black
                             ' The terminal is half the body height and centred vertically on the
                             ' right edge.
-                            g.FillRectangle(b, r.X + r.Width - Kopfdicke, r.Y + r.Height / 2 - r.Height / 4, Kopfdicke, r.Height / 2)
+                            g.FillRectangle(b, CSng(r.X + r.Width - Kopfdicke), CSng(r.Y + r.Height / 2 - r.Height / 4), CSng(Kopfdicke), CSng(r.Height / 2))
                             'Füllung
                             '1. Batterie
                             b.Color = Color.White
@@ -343,7 +343,7 @@ Public NotInheritable Class GeoInt_Controls
                             '1. Trennung
                             If _beide_Füllstände_anzeigen Then
                                 Using p2 As New Pen(Color.Black, 1)
-                                    g.DrawLine(p2, r.X, r.Y + r.Height / 2, r.Width + r.X, r.Y + r.Height / 2)
+                                    g.DrawLine(p2, CSng(r.X), CSng(r.Y + r.Height / 2), CSng(r.Width + r.X), CSng(r.Y + r.Height / 2))
                                 End Using
                             End If
                             Dim Anzahl_der_Füllstände As Integer = If(_beide_Füllstände_anzeigen, 2, 1)
@@ -436,7 +436,7 @@ Public NotInheritable Class GeoInt_Controls
     End Class
 
     'Jede Textbox, die ich genauer definiert habe, um die Felder von den Feldbeschreibungen unterscheiden zu können.
-    <CLSCompliant(False)> Public NotInheritable Class Textbox_GeoInt
+    <CLSCompliant(False)> Public NotInheritable Class Textbox_MideVo
         Inherits TouchTextBox
 
         Private _Beschreibung_OnScreen_Tastatur As String = ""
@@ -560,7 +560,7 @@ Public NotInheritable Class GeoInt_Controls
                         e.Handled = True
                         ' The comma is swallowed and a dot is sent instead. That dot comes back
                         ' through this handler, so the one-dot rule still applies.
-                        SendKeys(".")
+                        Funktionen.SendKeys(".")
                     Case "-"
                         ' A minus is accepted when the box is empty, when all of the text is
                         ' selected, or when the caret is at position 0 and there is no minus yet.
@@ -585,7 +585,7 @@ Public NotInheritable Class GeoInt_Controls
 
     End Class
 
-    Public NotInheritable Class CheckBox_GeoInt
+    Public NotInheritable Class CheckBox_MideVo
         Inherits CheckBox
 
         Private _Paint_NorbeTia As Boolean = True
@@ -643,7 +643,7 @@ Public NotInheritable Class GeoInt_Controls
                     If _Taste1_gedrückt AndAlso _Taste2_gedrückt Then
                         _Taste1_gedrückt = False
                         _Taste2_gedrückt = False
-                        SendKeys("{ESC}")
+                        Funktionen.SendKeys("{ESC}")
                     End If
                 Case Else
             End Select

@@ -421,7 +421,7 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                             If _Gitterabstand_Y = 0 Then
                                 _Gitterabstand_Y = Gitterpunkt_Breite
                             Else
-                                _Gitterabstand_Y = NorbeTia.Basis.Funktionen.Runden(Math.Abs(_Gitterabstand_Y - Gitterpunkt_Breite), 8)
+                                _Gitterabstand_Y = Global.NorbeTia.Basis.Funktionen.Runden(Math.Abs(_Gitterabstand_Y - Gitterpunkt_Breite), 8)
                             End If
                         Loop
                         SqlReader.Close()
@@ -439,7 +439,7 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                             If _Gitterabstand_X = 0 Then
                                 _Gitterabstand_X = Gitterpunkt_Länge
                             Else
-                                _Gitterabstand_X = NorbeTia.Basis.Funktionen.Runden(Math.Abs(_Gitterabstand_X - Gitterpunkt_Länge), 8)
+                                _Gitterabstand_X = Global.NorbeTia.Basis.Funktionen.Runden(Math.Abs(_Gitterabstand_X - Gitterpunkt_Länge), 8)
                             End If
                         Loop
                         SqlReader.Close()
@@ -619,9 +619,9 @@ Public NotInheritable Class Geoid_Höhen_SQLite
 
 
                         Try
-                            Dim KPB As NorbeTia.Formeln.Formeln.Kleinpunktberechnung
-                            Dim m_KPB_db As NorbeTia.Formeln.Formeln.Kleinpunktberechnung
-                            Dim m_KPB_dl As NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                            Dim KPB As Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                            Dim m_KPB_db As Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                            Dim m_KPB_dl As Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
 
                             Dim Y_P1 As Double, X_P1 As Double
                             Dim Y_P2 As Double, X_P2 As Double
@@ -630,21 +630,21 @@ Public NotInheritable Class Geoid_Höhen_SQLite
 
 
                             ' Kleinpunktberechnung von Y mit Höhen und Länge von P1 und P2 ==================================
-                            KPB = New NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                            KPB = New Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
                             With _nächste_Punkte(P1)
                                 Funktionen.Koordinatentransformation_Geografisch_UTM(.Breite, .Länge, Y_P1, X_P1, False)
-                                KPB.PA = New NorbeTia.Formeln.Ortho(Y_P1, X_P1, .Höhe)
+                                KPB.PA = New Global.NorbeTia.Formeln.Ortho(Y_P1, X_P1, .Höhe)
                             End With
 
                             With _nächste_Punkte(P2)
                                 Funktionen.Koordinatentransformation_Geografisch_UTM(.Breite, .Länge, Y_P2, X_P2, False)
-                                KPB.PE = New NorbeTia.Formeln.Ortho(Y_P2, X_P2, .Höhe)
+                                KPB.PE = New Global.NorbeTia.Formeln.Ortho(Y_P2, X_P2, .Höhe)
                             End With
                             KPB.Höhen = True
                             KPB.Init()
                             KPB.Rechnen()
 
-                            KPB.Altpunkt = New NorbeTia.Formeln.Ortho(Y, X, 0)
+                            KPB.Altpunkt = New Global.NorbeTia.Formeln.Ortho(Y, X, 0)
                             KPB.Abstecken()
 
                             KPB.Y = 0
@@ -655,21 +655,21 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                             m_KPB_db = KPB
 
                             ' Kleinpunktberechnung von Y mit Höhen und Länge von P3 und P4 ==================================
-                            KPB = New NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                            KPB = New Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
                             With _nächste_Punkte(P3)
                                 Funktionen.Koordinatentransformation_Geografisch_UTM(.Breite, .Länge, Y_P3, X_P3, False)
-                                KPB.PA = New NorbeTia.Formeln.Ortho(Y_P3, X_P3, .Höhe)
+                                KPB.PA = New Global.NorbeTia.Formeln.Ortho(Y_P3, X_P3, .Höhe)
                             End With
 
                             With _nächste_Punkte(P4)
                                 Funktionen.Koordinatentransformation_Geografisch_UTM(.Breite, .Länge, Y_P4, X_P4, False)
-                                KPB.PE = New NorbeTia.Formeln.Ortho(Y_P4, X_P4, .Höhe)
+                                KPB.PE = New Global.NorbeTia.Formeln.Ortho(Y_P4, X_P4, .Höhe)
                             End With
                             KPB.Höhen = True
                             KPB.Init()
                             KPB.Rechnen()
 
-                            KPB.Altpunkt = New NorbeTia.Formeln.Ortho(Y, X, 0)
+                            KPB.Altpunkt = New Global.NorbeTia.Formeln.Ortho(Y, X, 0)
                             KPB.Abstecken()
 
                             KPB.Y = 0
@@ -681,31 +681,31 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                             ' Kleinpunktberechnung von X mit Höhen und Breite von m_KPB_db und m_KPB_dl =================================
 
                             If m_KPB_db.m_Werte IsNot Nothing AndAlso m_KPB_dl.m_Werte IsNot Nothing Then
-                                KPB = New NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                                KPB = New Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
                                 With m_KPB_db.m_Werte
-                                    KPB.PA = New NorbeTia.Formeln.Ortho(.Y, .X, .Z)
+                                    KPB.PA = New Global.NorbeTia.Formeln.Ortho(.Y, .X, .Z)
                                 End With
 
                                 With m_KPB_dl.m_Werte
-                                    KPB.PE = New NorbeTia.Formeln.Ortho(.Y, .X, .Z)
+                                    KPB.PE = New Global.NorbeTia.Formeln.Ortho(.Y, .X, .Z)
                                 End With
                                 KPB.Höhen = True
                                 KPB.Init()
                                 KPB.Rechnen()
 
-                                KPB.Altpunkt = New NorbeTia.Formeln.Ortho(Y, X, 0)
+                                KPB.Altpunkt = New Global.NorbeTia.Formeln.Ortho(Y, X, 0)
                                 KPB.Abstecken()
 
                                 KPB.Altpunkt = Nothing
                                 KPB.Init()
                                 KPB.Rechnen()
 
-                                Höhe = NorbeTia.Basis.Funktionen.Runden(KPB.m_Werte.Z, 3)
+                                Höhe = Global.NorbeTia.Basis.Funktionen.Runden(KPB.m_Werte.Z, 3)
                                 mit_Kleinpunktberechnung_interpoliert = True
 
                             End If
                         Catch ex As Exception
-                            Fehler_Log_Datei_schreiben(ex, "Fehler bei der Ermittlung der Undulation! (Y: " & NorbeTia.Basis.Funktionen.Runden(Y, 3) & " / X: " & NorbeTia.Basis.Funktionen.Runden(X, 3) & ")", False)
+                            Fehler_Log_Datei_schreiben(ex, "Fehler bei der Ermittlung der Undulation! (Y: " & Global.NorbeTia.Basis.Funktionen.Runden(Y, 3) & " / X: " & Global.NorbeTia.Basis.Funktionen.Runden(X, 3) & ")", False)
                         End Try
 
 
@@ -724,11 +724,11 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                         End With
                     Next
 
-                    Höhe = NorbeTia.Basis.Funktionen.Runden((Summe_Höhe / Summe_Gewicht), 3)
+                    Höhe = Global.NorbeTia.Basis.Funktionen.Runden((Summe_Höhe / Summe_Gewicht), 3)
                 End If
 
             ElseIf _nächste_Punkte.Count = 1 Then
-                Höhe = NorbeTia.Basis.Funktionen.Runden(_nächste_Punkte(0).Höhe, 3)
+                Höhe = Global.NorbeTia.Basis.Funktionen.Runden(_nächste_Punkte(0).Höhe, 3)
             End If
         End If
         Return Höhe

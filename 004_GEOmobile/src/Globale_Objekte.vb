@@ -129,28 +129,28 @@ Public NotInheritable Class Globale_Objekte
     End Property
 
     ' GPS_Messung 
-    Public Shared Property GPS_Antenne() As GPS.GPS_Antenne_Basis
+    Public Shared Property GPS_Antenne() As Global.NorbeTia.GPS.GPS_Antenne_Basis
         Get
-            Return GPS.Globale_Objekte.GPS_Antenne
+            Return Global.NorbeTia.GPS.Globale_Objekte.GPS_Antenne
         End Get
-        Set(value As GPS.GPS_Antenne_Basis)
-            GPS.Globale_Objekte.GPS_Antenne = value
+        Set(value As Global.NorbeTia.GPS.GPS_Antenne_Basis)
+            Global.NorbeTia.GPS.Globale_Objekte.GPS_Antenne = value
         End Set
     End Property
-    Public Shared Property GPS_Internetprofil() As GPS.Internetprofil
+    Public Shared Property GPS_Internetprofil() As Global.NorbeTia.GPS.Internetprofil
         Get
-            Return GPS.Globale_Objekte.GPS_Internetprofil
+            Return Global.NorbeTia.GPS.Globale_Objekte.GPS_Internetprofil
         End Get
-        Set(value As GPS.Internetprofil)
-            GPS.Globale_Objekte.GPS_Internetprofil = value
+        Set(value As Global.NorbeTia.GPS.Internetprofil)
+            Global.NorbeTia.GPS.Globale_Objekte.GPS_Internetprofil = value
         End Set
     End Property
-    Public Shared Property GPS_RTK_Profil() As GPS.RTK_Profil
+    Public Shared Property GPS_RTK_Profil() As Global.NorbeTia.GPS.RTK_Profil
         Get
-            Return GPS.Globale_Objekte.GPS_RTK_Profil
+            Return Global.NorbeTia.GPS.Globale_Objekte.GPS_RTK_Profil
         End Get
-        Set(value As GPS.RTK_Profil)
-            GPS.Globale_Objekte.GPS_RTK_Profil = value
+        Set(value As Global.NorbeTia.GPS.RTK_Profil)
+            Global.NorbeTia.GPS.Globale_Objekte.GPS_RTK_Profil = value
         End Set
     End Property
 
@@ -245,6 +245,7 @@ Public NotInheritable Class Globale_Objekte
     Public Shared myfrmOrthogonaleKleinpunkte As frmOrthogonale_Kleinpunkte
 
     Public Shared myfrmAuswahlhilfe As frmAuswahlhilfe
+    Public Shared myfrmAlrinorParameter As System.Windows.Forms.Form
     Public Shared myfrmGeradenParallelenSchnitt As frmGeraden_Parallelen_Schnitt
     Public Shared myfrmKreisParallelenschnitt As frmKreis_Geraden_Schnitt
     Public Shared myfrmBogenschnitt As frmBogenschnitt
@@ -390,12 +391,12 @@ Public NotInheritable Class Globale_Objekte
     ''' </summary>
     Public Shared Property Linienerfassung_Standard_Linienarten() As List(Of String)
         Get
-            Dim tstr As String = Funktionen.RegRead_GEOINT("Linienerfassung_Einstellungen_Default", "Linienarten", "")
+            Dim tstr As String = Funktionen.RegRead_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", "")
             Return Basis.Funktionen.String_zu_Generic_List(tstr, "|-|")
         End Get
         Set(value As List(Of String))
             Dim tstr As String = Basis.Funktionen.Generic_List_zu_String(value, "|-|")
-            Funktionen.RegWrite_GEOINT("Linienerfassung_Einstellungen_Default", "Linienarten", tstr)
+            Funktionen.RegWrite_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", tstr)
         End Set
     End Property
 
@@ -604,15 +605,15 @@ Public NotInheritable Class Globale_Objekte
             With Lagestatus_aktuell
                 Select Case .Abbildungsvorschrift
                     Case Lagestatus.Abbildungsvorschriften.GK
-                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.Gauß_Krüger
+                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.GaußKrüger
                     Case Lagestatus.Abbildungsvorschriften.lokal
-                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.lokale_Abbildung
+                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.lokal
                     Case Lagestatus.Abbildungsvorschriften.UTM
-                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.UTM_Abbildung
+                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.UTM
                     ' An unknown Abbildungsvorschrift falls back to the local projection, the same
                     ' as "lokal".
                     Case Else
-                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.lokale_Abbildung
+                        Formeln.Rechenparameter.Abbildung = Formeln.Rechenparameter.Abbildungen.lokal
                 End Select
 
                 Formeln.Rechenparameter.Erdradius = .Erdradius
@@ -877,12 +878,12 @@ Public NotInheritable Class Globale_Objekte
             Get
                 ' The device-wide value from the GEOINT store wins. The project database is only a
                 ' fallback when it is empty, and the setter writes only the GEOINT store.
-                Dim LastUsedConn As String = Funktionen.RegRead_GEOINT("Verbindungen", "CTR16_DeviceName", "")
+                Dim LastUsedConn As String = Funktionen.RegRead_MIDEVO("Verbindungen", "CTR16_DeviceName", "")
                 If LastUsedConn = String.Empty Then LastUsedConn = SQL_Datenbankzugriff.getParameter("TachymeterCTR16_Device", "")
                 Return LastUsedConn
             End Get
             Set(value As String)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "CTR16_DeviceName", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "CTR16_DeviceName", value)
             End Set
         End Property
 
@@ -1034,12 +1035,12 @@ Public NotInheritable Class Globale_Objekte
         End Property
         Public Property Bluetooth_DeviceAddress_Tachymeter() As Long
             Set(value As Long)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceAddress", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress", value)
             End Set
             Get
                 ' Stored in the GEOINT store, so it applies to the device, not the project. Empty
                 ' or non-numeric text yields 0.
-                Dim tempStr As String = Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceAddress", 0)
+                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress", 0)
                 If IsNumeric(tempStr) Then
                     Return CLng(tempStr)
                 Else
@@ -1049,19 +1050,19 @@ Public NotInheritable Class Globale_Objekte
         End Property
         Public Property Bluetooth_DeviceName_Tachymeter() As String
             Set(value As String)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceName", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceName", value)
             End Set
             Get
-                Return Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceName", String.Empty)
+                Return Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceName", String.Empty)
             End Get
         End Property
 
         Public Property Bluetooth_DeviceAddress_GPS() As Long
             Set(value As Long)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceAddress_GPS", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_GPS", value)
             End Set
             Get
-                Dim tempStr As String = Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceAddress_GPS", 0)
+                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_GPS", 0)
                 If IsNumeric(tempStr) Then
                     Return CLng(tempStr)
                 Else
@@ -1071,20 +1072,20 @@ Public NotInheritable Class Globale_Objekte
         End Property
         Public Property Bluetooth_DeviceName_GPS() As String
             Set(value As String)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceName_GPS", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceName_GPS", value)
             End Set
             Get
-                Return Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceName_GPS", String.Empty)
+                Return Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceName_GPS", String.Empty)
             End Get
         End Property
         <CLSCompliant(False)> Public Property Bluetooth_DeviceAddress_Disto() As ULong
             Set(value As ULong)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceAddress_Disto", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_Disto", value)
             End Set
             Get
                 ' IsNumeric also accepts negative values, and CULng throws OverflowException on
                 ' them.
-                Dim tempStr As String = Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceAddress_Disto", 0)
+                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_Disto", 0)
                 If IsNumeric(tempStr) Then
                     Return CULng(tempStr)
                 Else
@@ -1094,10 +1095,10 @@ Public NotInheritable Class Globale_Objekte
         End Property
         Public Property Bluetooth_DeviceName_Disto() As String
             Set(value As String)
-                Funktionen.RegWrite_GEOINT("Verbindungen", "Bluetooth_DeviceName_Disto", value)
+                Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceName_Disto", value)
             End Set
             Get
-                Return Funktionen.RegRead_GEOINT("Verbindungen", "Bluetooth_DeviceName_Disto", String.Empty)
+                Return Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceName_Disto", String.Empty)
             End Get
         End Property
         Public Property GPS_KQ_prüfen() As String
@@ -1185,6 +1186,8 @@ Public NotInheritable Class Globale_Objekte
             End Set
         End Property
         Private _GPS_KQ_max As String = Nothing
+        Private _GPS_KQ_prüfen_CACHE As String = Nothing
+        Private _GPS_DOP_prüfen_CACHE As String = Nothing
 
         Public Property GPS_DOP_max() As String
             Get
@@ -1393,10 +1396,10 @@ Public NotInheritable Class Globale_Objekte
         Public Property Tachymeter_automatisch_Einloggen() As Boolean
             Get
                 ' Device-wide setting with default "1", so it is on until switched off.
-                Return Funktionen.RegRead_GEOINT("Tachymeter", "automatisch_Einloggen", "1") = "1"
+                Return Funktionen.RegRead_MIDEVO("Tachymeter", "automatisch_Einloggen", "1") = "1"
             End Get
             Set(value As Boolean)
-                Funktionen.RegWrite_GEOINT("Tachymeter", "automatisch_Einloggen", If(value = True, "1", "0"))
+                Funktionen.RegWrite_MIDEVO("Tachymeter", "automatisch_Einloggen", If(value = True, "1", "0"))
                 ' The value is pushed into the shared Tachymeter_Basis setting only while a
                 ' Tachymetertreiber exists.
                 If Globale_Objekte.Tachymetertreiber IsNot Nothing Then Tachymeter.Tachymeter_Basis.automatisch_Einloggen = value
@@ -1415,7 +1418,7 @@ Public NotInheritable Class Globale_Objekte
                     If _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index) Is Nothing Then
                         Dim tempstr As String = SQL_Datenbankzugriff.getParameter("NEU_PNR_" & OA_Index, String.Empty)
                         If tempstr = String.Empty Then
-                            tempstr = Funktionen.RegRead_GEOINT("Grundeinstellungen_Default", "nächste_PNR_" & OA_Index, String.Empty)
+                            tempstr = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_" & OA_Index, String.Empty)
 
                             If tempstr <> String.Empty Then
                                 ' Assigning through the property writes the seed into the project
@@ -1436,7 +1439,7 @@ Public NotInheritable Class Globale_Objekte
                     If _höchste_Neupunkt_PNR_bisher Is Nothing Then
                         _höchste_Neupunkt_PNR_bisher = SQL_Datenbankzugriff.getParameter("NEU_PNR", String.Empty)
                         If _höchste_Neupunkt_PNR_bisher = String.Empty Then
-                            Dim tempstr As String = Funktionen.RegRead_GEOINT("Grundeinstellungen_Default", "nächste_PNR_0", String.Empty)
+                            Dim tempstr As String = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_0", String.Empty)
                             If tempstr <> String.Empty Then
                                 ' In single-range mode the setter ignores the index, so writing
                                 ' index 0 stores the seed under "NEU_PNR".

@@ -43,7 +43,7 @@ Public NotInheritable Class Import_neues_Projekt
             Projektname = IO.Path.Combine(DatenPfad, IPFile.Name.Substring(0, IPFile.Name.Length - IPFile.Extension.Length) & ".db")
             If IO.File.Exists(Projektname) Then
                 Try
-                    NorbeTia.Basis.Funktionen.RemoveWriteProtection(Projektname)
+                    Global.NorbeTia.Basis.Funktionen.RemoveWriteProtection(Projektname)
                     IO.File.Delete(Projektname)
                 Catch ex As Exception
                     Fehlerdialog(ex, "Das vorhandene Projekt '" & Projektname & "' konnte nicht gelöscht werden!" & System.Environment.NewLine &
@@ -100,7 +100,7 @@ Public NotInheritable Class Import_neues_Projekt
                 Application.DoEvents()
                 Threading.Thread.Sleep(1000)
                 Application.DoEvents()
-                NorbeTia.Basis.Funktionen.RemoveWriteProtection(Projektname)
+                Global.NorbeTia.Basis.Funktionen.RemoveWriteProtection(Projektname)
                 IO.File.Delete(Projektname)
             Catch ex As Exception
             End Try
@@ -348,7 +348,7 @@ Abschluss:
                             Punktnummer_des_HP = Linien(i).PNR2
                         End If
 
-                        If NorbeTia.Basis.Funktionen.String_Zeichenhäufigkeit(Punktnummer_des_HP, "."c) = 3 Then
+                        If Global.NorbeTia.Basis.Funktionen.String_Zeichenhäufigkeit(Punktnummer_des_HP, "."c) = 3 Then
 
                             '   HP_Liniennummer bei GEOcad-Liniendatei handelt es sich um eine eingemessene Y-Koordinate
                             '   in diesem Fall wird ein Punkt erzeugt und in DB geschrieben

@@ -6,7 +6,7 @@ Imports Resco.Drawing
 ''' Link item drawn as a gradient button. Shortcuts can be colored separately in the label and in
 ''' the text.
 ''' </summary>
-Public NotInheritable Class ItemLink_GeoInt
+Public NotInheritable Class ItemLink_MideVo
     Inherits ItemLink
 
 #Region " Variablen "
@@ -26,8 +26,8 @@ Public NotInheritable Class ItemLink_GeoInt
 
     Private _ItemTextAreaBounds As Rectangle = Nothing
 
-    Private _GradientColor_Normal As GradientColor = New GradientColor()
-    Private _GradientColor_Focused As GradientColor = New GradientColor()
+    Private _GradientColor_Normal As Resco.Drawing.GradientColor = New Resco.Drawing.GradientColor()
+    Private _GradientColor_Focused As Resco.Drawing.GradientColor = New Resco.Drawing.GradientColor()
     Private _Clicked As Boolean
 
 #End Region
@@ -136,11 +136,11 @@ Public NotInheritable Class ItemLink_GeoInt
     ''' </summary>
     ''' <value>GradientColor</value>
     ''' <remarks>Kann bei Bedarf definiert werden.</remarks>
-    Public Property GradientColor_Normal() As GradientColor
+    Public Property GradientColor_Normal() As Resco.Drawing.GradientColor
         Get
             Return _GradientColor_Normal
         End Get
-        Set(ByVal Value As GradientColor)
+        Set(ByVal Value As Resco.Drawing.GradientColor)
             _GradientColor_Normal = Value
         End Set
     End Property
@@ -150,11 +150,11 @@ Public NotInheritable Class ItemLink_GeoInt
     ''' </summary>
     ''' <value>GradientColor</value>
     ''' <remarks>Kann bei Bedarf definiert werden.</remarks>
-    Public Property GradientColor_Focused() As GradientColor
+    Public Property GradientColor_Focused() As Resco.Drawing.GradientColor
         Get
             Return _GradientColor_Focused
         End Get
-        Set(ByVal Value As GradientColor)
+        Set(ByVal Value As Resco.Drawing.GradientColor)
             _GradientColor_Focused = Value
         End Set
     End Property
@@ -256,7 +256,7 @@ Public NotInheritable Class ItemLink_GeoInt
                     If Me.Text.Length > 0 Then
                         If Not wideList Is Nothing Then
                             Dim und As Boolean = False
-                            Using undeBrush As New Font(Me.TextFont.Name, Me.TextFont.Size, Me.TextFont.Style + FontStyle.Underline)
+                            Using undeBrush As New Font(Me.TextFont.Name, CSng(Me.TextFont.Size), CType(Me.TextFont.Style + FontStyle.Underline, FontStyle))
 
                                 Dim uoffs As Double = 0
                                 Dim ofii As Integer = 0
@@ -266,7 +266,7 @@ Public NotInheritable Class ItemLink_GeoInt
                                             ' The highlight spans from the top of textBounds. It
                                             ' uses the item height, or LabelHeight when the item
                                             ' height is not positive.
-                                            gr.FillRectangle(backBrush, textBounds.X + offs + uoffs - 1, textBounds.Y, wideList(ofii) + 1, If(Me.Height <= 0, Me.LabelHeight, Me.Height))
+                                            gr.FillRectangle(backBrush, CSng(textBounds.X + offs + uoffs - 1), CSng(textBounds.Y), CSng(wideList(ofii) + 1), CSng(If(Me.Height <= 0, Me.LabelHeight, Me.Height)))
                                         End If
                                         If Not sforeBrush.Color = Color.Transparent Then
                                             If und Then
@@ -311,7 +311,7 @@ Public NotInheritable Class ItemLink_GeoInt
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, Me.LabelFont.Style + FontStyle.Underline)
+                        Using undeBrush As New Font(Me.LabelFont.Name, CSng(Me.LabelFont.Size), CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             If backBrush.Color <> Color.Transparent Then
                                 gr.FillRectangle(backBrush, labelBounds)

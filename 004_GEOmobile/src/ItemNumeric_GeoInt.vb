@@ -2,9 +2,9 @@ Imports Resco.Controls.DetailView
 
 ''' <summary>
 ''' Numeric item with the same label shortcut drawing and select-on-focus behaviour as
-''' ItemTextBox_GeoInt.
+''' ItemTextBox_MideVo.
 ''' </summary>
-Public NotInheritable Class ItemNumeric_GeoInt
+Public NotInheritable Class ItemNumeric_MideVo
     Inherits ItemNumeric
 
 #Region " Variablen "
@@ -101,7 +101,7 @@ Public NotInheritable Class ItemNumeric_GeoInt
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, Me.LabelFont.Style + FontStyle.Underline)
+                        Using undeBrush As New Font(Me.LabelFont.Name, CSng(Me.LabelFont.Size), CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             ' No background is filled while the item is disabled or read-only, or
                             ' while its parent is disabled.
@@ -135,7 +135,7 @@ Public NotInheritable Class ItemNumeric_GeoInt
                                             ' The highlight is one pixel wider than the advance
                                             ' and shifted one pixel left. It uses the item height
                                             ' when LabelHeight is not positive.
-                                            gr.FillRectangle(bkBrush, labelBounds.X + offs - 1, labelBounds.Y, wue + 1, If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight))
+                                            gr.FillRectangle(bkBrush, CSng(labelBounds.X + offs - 1), CSng(labelBounds.Y), CSng(wue + 1), CSng(If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight)))
                                         End If
 
                                         If sforeBrush.Color <> Color.Transparent Then

@@ -5,7 +5,7 @@ Imports System.Drawing.Imaging
 ''' Picture item that can scale its image, make one color transparent, or draw into a freely chosen
 ''' rectangle.
 ''' </summary>
-Public NotInheritable Class ItemPicture_GeoInt
+Public NotInheritable Class ItemPicture_MideVo
     Inherits Item
 
 #Region " Variablen "
@@ -22,10 +22,15 @@ Public NotInheritable Class ItemPicture_GeoInt
 
 #Region " Eigenschaften "
 
-    Public ReadOnly Property Image() As Bitmap
+    Public Property Image() As Bitmap
         Get
             Return _Image
         End Get
+        Set(ByVal Value As Bitmap)
+            _Image = Value
+            ' A new image gets its own color key at the next draw.
+            _AutoTransparent_prüfen = True
+        End Set
     End Property
     ''' <summary>
     ''' Das Bild automatische der Item-Größe anpassen 

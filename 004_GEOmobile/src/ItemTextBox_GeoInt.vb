@@ -4,7 +4,7 @@ Imports Resco.Controls.DetailView
 ''' Text box item that selects its content on focus and can draw the label's '&amp;' shortcuts
 ''' underlined, in LabelShortcutForeColor over LabelShortcutBackColor.
 ''' </summary>
-Public NotInheritable Class ItemTextBox_GeoInt
+Public NotInheritable Class ItemTextBox_MideVo
     Inherits ItemTextBox
 #Region " Variablen "
     Private _Beschreibung_OnScreen_Tastatur As String = ""
@@ -130,7 +130,7 @@ Public NotInheritable Class ItemTextBox_GeoInt
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, Me.LabelFont.Style + FontStyle.Underline)
+                        Using undeBrush As New Font(Me.LabelFont.Name, CSng(Me.LabelFont.Size), CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             ' The label background is only filled while item and parent are
                             ' enabled and the item is not read-only.
@@ -164,7 +164,7 @@ Public NotInheritable Class ItemTextBox_GeoInt
                                             ' The highlight starts one pixel to the left and is
                                             ' one pixel wider. Its height is LabelHeight, or the
                                             ' item height when LabelHeight is zero or less.
-                                            gr.FillRectangle(bkBrush, labelBounds.X + offs - 1, labelBounds.Y, wue + 1, If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight))
+                                            gr.FillRectangle(bkBrush, CSng(labelBounds.X + offs - 1), CSng(labelBounds.Y), CSng(wue + 1), CSng(If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight)))
                                         End If
 
                                         If sforeBrush.Color <> Color.Transparent Then

@@ -169,7 +169,7 @@ Public NotInheritable Class Linienerfassung
 
                                                 lParallelmaß = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, InsI)
                                                 Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
-                                                    Linienerfassung_Basis.eObjektTyp.Zweipunkt_Spline, _
+                                                    Linienerfassung_Basis.eObjektTyp.Spline, _
                                                      .Liniendaten.Linienart, _
                                                      .BerechnungID, _
                                                      lParallelmaß, _
@@ -232,8 +232,8 @@ Public NotInheritable Class Linienerfassung
                                                     BasispunkteCount += 1
                                                 Next
                                                 lParallelmaß = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, InsI)
-                                                Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                    eObjektTyp.Spline, _
+                                                Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                    Linienerfassung_Basis.eObjektTyp.Spline, _
                                                      .Liniendaten.Linienart, _
                                                      .BerechnungID, _
                                                      lParallelmaß, _
@@ -273,8 +273,8 @@ Public NotInheritable Class Linienerfassung
                                                 Linienerfassungen(IndexBogenanfang).verarbeitet = True
 
                                                 lParallelmaß = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, InsI)
-                                                Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                    eObjektTyp.Dreipunkt_Spline, _
+                                                Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                    Linienerfassung_Basis.eObjektTyp.Spline, _
                                                      .Liniendaten.Linienart, _
                                                      .BerechnungID, _
                                                      lParallelmaß, _
@@ -307,8 +307,8 @@ Public NotInheritable Class Linienerfassung
                                                             For I As Integer = InsII To InsII + 1 : Linienerfassungen(I).verarbeitet = True : Next
                                                             ' Chained arcs reuse the offset, Linienart and
                                                             ' BerechnungID of the record at InsI.
-                                                            Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                                eObjektTyp.Dreipunkt_Spline, _
+                                                            Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                                Linienerfassung_Basis.eObjektTyp.Spline, _
                                                                  .Liniendaten.Linienart, _
                                                                  .BerechnungID, _
                                                                  lParallelmaß, _
@@ -334,8 +334,8 @@ Public NotInheritable Class Linienerfassung
                                                     ' segments in pass 2.
                                                     For I As Integer = IndexBogenmitte To IndexBogenende : Linienerfassungen(I).verarbeitet = True : Next
                                                     lParallelmaß = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, InsI)
-                                                    Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                        eObjektTyp.Zweipunkt_Spline, _
+                                                    Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                        Linienerfassung_Basis.eObjektTyp.Spline, _
                                                          .Liniendaten.Linienart, _
                                                          .BerechnungID, _
                                                          lParallelmaß, _
@@ -372,8 +372,8 @@ Public NotInheritable Class Linienerfassung
                                         Case eBogenfunktion.Bogenanfang
                                             'Fall 3: Bogenanfang vor Linienschluss
                                             If InsI - 1 > IndexLinienanfang + 1 Then 'eine Linie mit fünf Punkten und einem Zweipunktbogen
-                                                    Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                    eObjektTyp.Zweipunkt_Spline, _
+                                                    Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                    Linienerfassung_Basis.eObjektTyp.Spline, _
                                                      .Liniendaten.Linienart, _
                                                      .BerechnungID, _
                                                      lParallelmaß, _
@@ -392,8 +392,8 @@ Public NotInheritable Class Linienerfassung
                                         Linienerfassungen(InsI - 1).Liniendaten.Linienfunktion = eLinienfunktion.Linienpunkt AndAlso _
                                         Linienerfassungen(InsI - 1).Liniendaten.Bogenfunktion = eBogenfunktion.Bogenanfang Then
                                         'Fall 2: Bogenanfang unmittelbar vor dem Linienschluss
-                                        Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                            eObjektTyp.Dreipunkt_Spline, _
+                                        Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                            Linienerfassung_Basis.eObjektTyp.Spline, _
                                              .Liniendaten.Linienart, _
                                              .BerechnungID, _
                                              lParallelmaß, _
@@ -408,8 +408,8 @@ Public NotInheritable Class Linienerfassung
                                     End If
                                     If NeueLinie Then
                                         'Fall 1: nur Linienschluss
-                                        Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                            eObjektTyp.Polylinie, _
+                                        Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                            Linienerfassung_Basis.eObjektTyp.Linie, _
                                              .Liniendaten.Linienart, _
                                              .BerechnungID, _
                                              lParallelmaß, _
@@ -435,8 +435,8 @@ Public NotInheritable Class Linienerfassung
                                             ' here.
                                             If .Liniendaten.Bogenfunktion = eBogenfunktion.Bogenanfang AndAlso Linienerfassungen(II).Liniendaten.Linienfunktion = eLinienfunktion.Linienschluss Then Exit For
                                             lParallelmaß = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, InsI)
-                                            Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                                      eObjektTyp.Polylinie, _
+                                            Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                                      Linienerfassung_Basis.eObjektTyp.Linie, _
                                                        .Liniendaten.Linienart, _
                                                        .BerechnungID, _
                                                        lParallelmaß, _
@@ -454,8 +454,8 @@ Public NotInheritable Class Linienerfassung
                                 ' function or verarbeitet flag. Connection lines carry no offset.
                                 If .Liniendaten.PNR_Anschluss <> String.Empty Then
                                     'eine horizontalen Geraden-Linie erzeugen
-                                    Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                       eObjektTyp.Polylinie, _
+                                    Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                       Linienerfassung_Basis.eObjektTyp.Linie, _
                                         .Liniendaten.Linienart, _
                                         .BerechnungID, _
                                         0, _
@@ -468,8 +468,8 @@ Public NotInheritable Class Linienerfassung
                                 End If
                                 If .Liniendaten.PNR_Abschluss <> String.Empty Then
                                     'eine horizontalen Geraden-Linie erzeugen
-                                    Linien_aus_Rohdaten.Add(New LinienObjekt( _
-                                       eObjektTyp.Polylinie, _
+                                    Linien_aus_Rohdaten.Add(New Linienerfassung_Basis.LinienObjekt( _
+                                       Linienerfassung_Basis.eObjektTyp.Linie, _
                                         .Liniendaten.Linienart, _
                                         .BerechnungID, _
                                         0, _

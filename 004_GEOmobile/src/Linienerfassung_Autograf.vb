@@ -295,7 +295,7 @@ Public NotInheritable Class Auswertung
                                         ' so it can serve as the start of the next chained arc
                                         ' below.
                                         Parallelmass = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, i)
-                                        LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Arc, _
+                                        LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Bogen, _
                                                                                                              .Linienart, _
                                                                                                              .BerechnungID, _
                                                                                                              Parallelmass, _
@@ -334,7 +334,7 @@ Public NotInheritable Class Auswertung
                                                     Linienerfassungen(ii).verarbeitet = True
                                                 Next ii
 
-                                                LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Arc, _
+                                                LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Bogen, _
                                                                                                              .Linienart, _
                                                                                                              .BerechnungID, _
                                                                                                              Parallelmass, _

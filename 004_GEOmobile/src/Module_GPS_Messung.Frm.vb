@@ -33,7 +33,7 @@ Partial Public Class frmGPS_Messung
         ' The cache is read only while data transfer is active. Otherwise the screen shows zero
         ' satellites and status 3.
         If _GPS_Daten_Übertragung_aktiv Then
-            GPS_Datensatz_aktuell = NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
+            GPS_Datensatz_aktuell = Global.NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
         End If
 
         ' An epoch whose first GSA sentence is more than 15 seconds older than the device clock is
@@ -47,7 +47,7 @@ Partial Public Class frmGPS_Messung
             If GPS_Datensatz_aktuell.GSA.Count > 0 Then
                 ' GPS satellites count toward both the total and the used tally. GLONASS, Galileo
                 ' and BeiDou raise only the total. Example: 8 GPS and 5 GLONASS give 13 and 8.
-                Dim verwendeteSatelliten As Dictionary(Of GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten, List(Of GPS_Datensatz.GSA.verwendeter_Satellit)) = NorbeTia.GPS.Funktionen.getVerwendeteSatelliten(GPS_Datensatz_aktuell.GSA)
+                Dim verwendeteSatelliten As Dictionary(Of GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten, List(Of GPS_Datensatz.GSA.verwendeter_Satellit)) = Global.NorbeTia.GPS.Funktionen.getVerwendeteSatelliten(GPS_Datensatz_aktuell.GSA)
                 For Each verwendeteSatellitenArt As KeyValuePair(Of GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten, List(Of GPS_Datensatz.GSA.verwendeter_Satellit)) In verwendeteSatelliten
                     Select Case verwendeteSatellitenArt.Key
                         Case GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS
@@ -270,7 +270,7 @@ Partial Public Class frmGPS_Messung
             If GPS_Datensatz_aktuell IsNot Nothing Then
                 ' The plot combines the GSV sentences of the last 5 cached epochs with the current
                 ' GSA sentences.
-                Dim epochenCache As List(Of GPS_Epoche) = NorbeTia.GPS.Funktionen.Hole_aktuellste_Epochen_aus_Cache(_GPS_Daten, 5)
+                Dim epochenCache As List(Of GPS_Epoche) = Global.NorbeTia.GPS.Funktionen.Hole_aktuellste_Epochen_aus_Cache(_GPS_Daten, 5)
                 For Each epoche As GPS_Epoche In epochenCache
                     plottGSV.AddRange(epoche.GSV) 'aktuellen Satellitenstand plotten
                 Next
@@ -598,7 +598,7 @@ Partial Public Class frmGPS_Messung
 
         End If
 
-        NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
+        Global.NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
 
         If Messung_starten Then
 

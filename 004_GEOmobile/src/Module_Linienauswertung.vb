@@ -392,7 +392,7 @@ Public NotInheritable Class Auswertung
 
                                 ' If Init reports anything but OK, the point is offset across the
                                 ' outgoing segment at E instead of being intersected.
-                                If _Geradenschnitt.InitStatus = Formeln.Formeln.Geradenschnitt.InitCodes.OK Then
+                                If _Geradenschnitt.InitStatus = Formeln.Formeln.Geradenschnitt.InitCodes.Normal Then
                                     _Geradenschnitt.Rechnen()
                                     ParallelPunkt.Y = _Geradenschnitt.Werte.Y
                                     ParallelPunkt.X = _Geradenschnitt.Werte.X

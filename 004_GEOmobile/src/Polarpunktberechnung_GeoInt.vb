@@ -5,7 +5,7 @@ Option Infer On
 Imports GEO_mobile.Globale_Objekte
 Imports NorbeTia.Basis.Funktionen
 
-Public NotInheritable Class Polarpunktberechnung_GeoInt
+Public NotInheritable Class Polarpunktberechnung_MideVo
 
     Public Const PPMax As Integer = 50
     Public Const FSTATY As Integer = 1000
@@ -242,8 +242,8 @@ Public NotInheritable Class Polarpunktberechnung_GeoInt
         If Trafo.AnzPP = 2 Then
             ' With two points there are no residuals. RestY(0) and RestY(1) are overwritten with
             ' the rZZ and rzym values from Richtungswinkel for the line from np1 to np2.
-            Richtungswinkel(rZZ, rxX, Trafo.ASys(np1).y, Trafo.ASys(np1).x, Trafo.ASys(np2).y, Trafo.ASys(np2).x, True, Double.MaxValue)
-            Richtungswinkel(rzym, rxX, Trafo.NSys(np1).y, Trafo.NSys(np1).x, Trafo.NSys(np2).y, Trafo.NSys(np2).x, True, Double.MaxValue)
+            Funktionen.Richtungswinkel(rZZ, rxX, Trafo.ASys(np1).y, Trafo.ASys(np1).x, Trafo.ASys(np2).y, Trafo.ASys(np2).x, True, Double.MaxValue)
+            Funktionen.Richtungswinkel(rzym, rxX, Trafo.NSys(np1).y, Trafo.NSys(np1).x, Trafo.NSys(np2).y, Trafo.NSys(np2).x, True, Double.MaxValue)
             Trafo.RestY(0) = rZZ : Trafo.RestY(1) = rzym
         End If
     End Sub

@@ -2537,11 +2537,11 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_X_Koordinate, CStr(lon))
 									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_Z_Koordinate, CStr(alt))
 
-									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_PDOP, CStr(NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)))
-									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_HDOP, CStr(NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)))
-									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_VDOP, CStr(NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)))
-									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_KQ_2D, CStr(NorbeTia.GPS.Funktionen.Genauigkeit_Lage(l_GPS_Datensätze, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.KQ_2D)))
-									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_KQ_3D, CStr(NorbeTia.GPS.Funktionen.Genauigkeit_Lage(l_GPS_Datensätze, NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.KQ_3D)))
+									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_PDOP, CStr(Global.NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.PDOP)))
+									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_HDOP, CStr(Global.NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.HDOP)))
+									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_VDOP, CStr(Global.NorbeTia.GPS.Funktionen.DOP(l_GPS_Datensätze, Global.NorbeTia.GPS.Funktionen.unterstützte_DOP_Werte.VDOP)))
+									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_KQ_2D, CStr(Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(l_GPS_Datensätze, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.zweiDimensional)))
+									l_Berechnungsschritte(i_Schritt).setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GPS_KQ_3D, CStr(Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(l_GPS_Datensätze, Global.NorbeTia.GPS.Funktionen.unterstützte_KQ_Werte.dreiDimensional)))
 
 									l_Berechnungsschritte(i_Schritt).Speichern(Me)
 								End If

@@ -160,11 +160,11 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
                 '**** Wenn schon eine neue Winkelmessung läuft, dann nicht alte starten!!
                 If _Winkelmessung_läuft Then
 
-                    ItemRichtung.Text = CStr(fnr(Hz))
-                    ItemZenit.Text = CStr(fns(Z))
+                    ItemRichtung.Text = CStr(Global.NorbeTia.Basis.Funktionen.fnr(Hz))
+                    ItemZenit.Text = CStr(Global.NorbeTia.Basis.Funktionen.fns(Z))
                     ' Page 0 keeps the instrument name in the title, so Hz/V are shown there only
                     ' on the other pages.
-                    If DetailView1.CurrentPageIndex > 0 Then lbTitel.Text = "Hz: " & fnr(Hz).ToString("0.0000") & " / V: " & fnr(Z).ToString("0.0000")
+                    If DetailView1.CurrentPageIndex > 0 Then lbTitel.Text = "Hz: " & Global.NorbeTia.Basis.Funktionen.fnr(Hz).ToString("0.0000") & " / V: " & Global.NorbeTia.Basis.Funktionen.fnr(Z).ToString("0.0000")
 
                 Else
 
@@ -261,9 +261,9 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
         Ctrl_Enabled(True, "Bereit")
 
         If e_Ok Then
-            Messagebox_mit_Standardbuttons_anzeigen("Strecke: " & CStr(fns(V)) & Environment.NewLine & Environment.NewLine & _
-                                    "Richtung: " & CStr(fnr(Hz)) & Environment.NewLine & Environment.NewLine & _
-                                    "Zenit: " & CStr(fnr(Squ)), MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            Messagebox_mit_Standardbuttons_anzeigen("Strecke: " & CStr(Global.NorbeTia.Basis.Funktionen.fns(V)) & Environment.NewLine & Environment.NewLine & _
+                                    "Richtung: " & CStr(Global.NorbeTia.Basis.Funktionen.fnr(Hz)) & Environment.NewLine & Environment.NewLine & _
+                                    "Zenit: " & CStr(Global.NorbeTia.Basis.Funktionen.fnr(Squ)), MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
         End If
 
         'Timer (wenn wieder zum Winkel zurückkehrt, bestimmen, ansonsten anhalten)
@@ -278,7 +278,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
     Private Sub HScrollBar_Joystick_Geschwindigkeit_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles HScrollBar_Joystick_Geschwindigkeit.MouseUp
 
         RegWrite_MIDEVO("Tachymeter", "Joystick_Geschwindigkeit", HScrollBar_Joystick_Geschwindigkeit.Value)
-        Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Joystick_Geschwindigkeit) = CStr(HScrollBar_Joystick_Geschwindigkeit.Value)
+        Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Joystick_Geschwindigkeit_TRIMBLE) = CStr(HScrollBar_Joystick_Geschwindigkeit.Value)
 
         ' Assigning HzSpeed to itself runs its setter again while steering; this is skipped when
         ' both speeds are zero.

@@ -183,8 +183,8 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
 		Ctrl_Enabled(False, "Prisma wird gesucht...")
 		' The sector sizes are read from the registry on every search, with "100" as the default.
 		' Values entered with H and V on the joystick page therefore apply to the next search.
-		Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Suchsektor_H) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
-		Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Suchsektor_V) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
+		Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_H) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
+		Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_V) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
 		Deaktiviere_Joystick()
 		Lock_aufheben()
 		Speichere_aktuelle_Einstellungen()

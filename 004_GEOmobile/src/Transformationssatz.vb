@@ -116,7 +116,7 @@ Public NotInheritable Class Transformationssatz
         Try
             ' IniDocument needs an existing file to open.
             If Not System.IO.File.Exists(Dateipfad) Then System.IO.File.Create(Dateipfad).Close()
-            RemoveWriteProtection(Dateipfad)
+            Global.NorbeTia.Basis.Funktionen.RemoveWriteProtection(Dateipfad)
             Dim document As New Nini.Ini.IniDocument(Dateipfad)
             Dim INI_Info As Nini.Ini.IniSection = Nothing
             For i As Integer = 0 To document.Sections.Count - 1
@@ -203,8 +203,8 @@ Public NotInheritable Class Transformationssatz
         Z = Z + Hoehenverschub
         Y = Re
         X = Ho
-        Y = fns(Y)
-        X = fns(X)
-        Z = fns(Z)
+        Y = Global.NorbeTia.Basis.Funktionen.fns(Y)
+        X = Global.NorbeTia.Basis.Funktionen.fns(X)
+        Z = Global.NorbeTia.Basis.Funktionen.fns(Z)
     End Sub
 End Class

@@ -6,8 +6,6 @@ Imports NorbeTia.Platforminfo.Konstanten
 Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
     Inherits System.Windows.Forms.UserControl
 
-    Private Property HzSpeed As Double
-    Private Property VSpeed As Double
 
     Private Sub cmbPrisma_Changed(ByVal sender As System.Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmbPrisma.Changed
         ' The combo index is used directly as an index into _Prismen, so both must list the
@@ -81,7 +79,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
         Handles HScrollBar_Joystick_Geschwindigkeit.MouseUp
         ' Saving on MouseUp writes once per drag instead of on every value change.
         RegWrite_MIDEVO("Tachymeter", "Joystick_Geschwindigkeit_SOKKIA", HScrollBar_Joystick_Geschwindigkeit.Value)
-        Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Absteckgeschwindigkeit) = CStr(HScrollBar_Joystick_Geschwindigkeit.Value)
+        Parameter.Spezielle_Einstellung(Parameter.eSpezielle_Einstellung.Joystick_Geschwindigkeit_SOKKIA) = CStr(HScrollBar_Joystick_Geschwindigkeit.Value)
 
         If HzSpeed <> 0 Or VSpeed <> 0 Then
             HzSpeed = HzSpeed

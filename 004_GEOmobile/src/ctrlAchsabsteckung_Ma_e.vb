@@ -81,7 +81,7 @@ Public Class ctrlAchsabsteckung_Maße
     ' Keys mapped to TAB are sent again as a real TAB, keeping Shift.
     If e.KeyCode <> Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
       e.Handled = True
-      SendKeys(If(e.Shift, "+", "") & "{TAB}")  'Abfangen des Tab-Tasten Problems
+      Funktionen.SendKeys(If(e.Shift, "+", "") & "{TAB}")  'Abfangen des Tab-Tasten Problems
     ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F10 Then
       e.Handled = True
       ' F10 only confirms while OK is enabled.
@@ -128,7 +128,7 @@ Public Class ctrlAchsabsteckung_Maße
         e.Handled = True
         ' The comma is swallowed and a point is sent instead, which passes through this filter
         ' again.
-        SendKeys(".")
+        Funktionen.SendKeys(".")
       Case ChrW(Keys.Back)    'Rückschritt-Taste
         'ok
       Case Else

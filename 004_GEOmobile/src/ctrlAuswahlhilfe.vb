@@ -456,7 +456,7 @@ Public Class ctrlAuswahlhilfe
 #End Region
 
     Private Sub ctrlAuswahlhilfe_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown, SmartGrid1.KeyDown
-        If Bereinige_Keycode(e.KeyCode) = Taste_F10 Then
+        If Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F10 Then
             e.Handled = True
             OK()
         End If
@@ -464,9 +464,9 @@ Public Class ctrlAuswahlhilfe
         If _Auswahltyp = Typ.Symbolcode Then
             ' Left and Right switch between Kataster and Topografie through the button handlers,
             ' which reload the list.
-            If Bereinige_Keycode(e.KeyCode) = Keys.Left Then
+            If Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Keys.Left Then
                 chkSY_Kataster.Checked = True
-            ElseIf Bereinige_Keycode(e.KeyCode) = Keys.Right Then
+            ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Keys.Right Then
                 chkSY_Topografie.Checked = True
             End If
         End If

@@ -169,7 +169,7 @@ Public Class ctrlGNSS_Internetzugang
             ' A key mapped to TAB is sent again as a real Tab, keeping Shift; a real Tab is
             ' handled by the arrow logic below.
             e.Handled = True
-            SendKeys(If(e.Shift, "+", "") & "{TAB}")
+            Funktionen.SendKeys(If(e.Shift, "+", "") & "{TAB}")
             Exit Sub
         End If
 

@@ -1,7 +1,7 @@
 Public Class ctrlGNSS_RTK_Profil
 
 #Region "Dim"
-    Private _RTK_Profile As List(Of NorbeTia.GPS.RTK_Profil)
+    Private _RTK_Profile As List(Of Global.NorbeTia.GPS.RTK_Profil)
     Private _RTK_Profil_Bearbeiten_Index As Integer = -1 ' -1 heißt neues Profil
 
     ''' <summary>
@@ -35,7 +35,7 @@ Public Class ctrlGNSS_RTK_Profil
     ''' The list is kept by reference. Bearbeiten_Index is the list position of the profile being
     ''' edited, or -1 for a new one; only that position is excluded from the duplicate name check.
     ''' </summary>
-    Public Sub Init(ByVal RTK_Profile As List(Of NorbeTia.GPS.RTK_Profil), ByVal Bearbeiten_Index As Integer)
+    Public Sub Init(ByVal RTK_Profile As List(Of Global.NorbeTia.GPS.RTK_Profil), ByVal Bearbeiten_Index As Integer)
         _RTK_Profile = RTK_Profile
         _RTK_Profil_Bearbeiten_Index = Bearbeiten_Index
     End Sub
@@ -96,25 +96,25 @@ Public Class ctrlGNSS_RTK_Profil
         End Set
     End Property
 
-    Public Property Korrektursignal() As NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal
+    Public Property Korrektursignal() As Global.NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal
         Get
             ' The combobox position is cast straight to the enum, so the StringData order in the
             ' designer ("CMR", "CMR plus", "RTCM V2.3", "RTCM V3.x") must match the
             ' eKorrekturSignal values; reordering the list changes what gets stored.
-            Return CType(cmbKorrektursignal.SelectedIndex, NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal)
+            Return CType(cmbKorrektursignal.SelectedIndex, Global.NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal)
         End Get
-        Set(ByVal value As NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal)
+        Set(ByVal value As Global.NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal)
             cmbKorrektursignal.SelectedIndex = CInt(value)
         End Set
     End Property
 
-    Public Property Profilart() As NorbeTia.GPS.RTK_Profil.mögliche_Profilarten
+    Public Property Profilart() As Global.NorbeTia.GPS.RTK_Profil.mögliche_Profilarten
         Get
             ' Same rule as Korrektursignal: index 0 ("Benutzername:") and 1 ("Telefonnr.:") must
             ' line up with mögliche_Profilarten.
-            Return CType(cmbProfilart.SelectedIndex, NorbeTia.GPS.RTK_Profil.mögliche_Profilarten)
+            Return CType(cmbProfilart.SelectedIndex, Global.NorbeTia.GPS.RTK_Profil.mögliche_Profilarten)
         End Get
-        Set(ByVal value As NorbeTia.GPS.RTK_Profil.mögliche_Profilarten)
+        Set(ByVal value As Global.NorbeTia.GPS.RTK_Profil.mögliche_Profilarten)
             cmbProfilart.SelectedIndex = CInt(value)
         End Set
     End Property

@@ -169,7 +169,7 @@ Public Class ctrlGNSS_allgemeine_Einstellungen
         ' as a real {TAB}. A "+" prefix keeps Shift, so backward movement still works.
         If e.KeyCode <> Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
             e.Handled = True
-            SendKeys((If(e.Shift, "+", "")) & "{TAB}")
+            Funktionen.SendKeys((If(e.Shift, "+", "")) & "{TAB}")
 
         ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F10 Then
             e.Handled = True
@@ -206,7 +206,7 @@ Public Class ctrlGNSS_allgemeine_Einstellungen
         'Punkt gegen Beistrich ersetzen
         If e.KeyChar = "." AndAlso NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
             e.Handled = True
-            SendKeys(",")
+            Funktionen.SendKeys(",")
         End If
     End Sub
     Private Sub nächstes_Control()

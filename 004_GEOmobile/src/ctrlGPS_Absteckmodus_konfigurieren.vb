@@ -157,7 +157,7 @@ Public Class ctrlGPS_Absteckmodus_konfigurieren
 
     Private Sub cmd_Messen_P1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Messen_P1.Click
         Cursor_Waitcursor()
-        _P1 = _GPS_Form.ermittle_Koordinaten_zu_aktueller_Position()   'Keine Richtung und Entfernung bestimmen...
+        _P1 = _GPS_Form.ermittle_Koordinaten_zu_aktueller_Position(CDbl(_GPS_Form.txtAntennenhöhe.Value))   'Keine Richtung und Entfernung bestimmen...
         Cursor_Default()
         ' An X of exactly 0 counts as no fix. A failed measurement also discards any earlier start
         ' point.
@@ -176,7 +176,7 @@ Public Class ctrlGPS_Absteckmodus_konfigurieren
 
     Private Sub cmd_Messen_P2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Messen_P2.Click
         Cursor_Waitcursor()
-        _P2 = _GPS_Form.ermittle_Koordinaten_zu_aktueller_Position
+        _P2 = _GPS_Form.ermittle_Koordinaten_zu_aktueller_Position(CDbl(_GPS_Form.txtAntennenhöhe.Value))
         Cursor_Default()
         If _P2 Is Nothing OrElse _P2.X = 0 Then
             Messagebox_mit_Standardbuttons_anzeigen("Keine aktuelle Koordinate empfangen!" & Environment.NewLine &
@@ -206,7 +206,7 @@ Public Class ctrlGPS_Absteckmodus_konfigurieren
             ' The start point and end point are each passed as Y, then X.
             Richtungswinkel(Strecke, Richtung_in_Bogen, _P1.Y, _P1.X, _P2.Y, _P2.X)
 
-            _gewählte_Richtung = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Richtung_in_Bogen)
+            _gewählte_Richtung = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Richtung_in_Bogen)
             Update_Richtungsanzeige_beliebige_Achse(_gewählte_Richtung)
         Else
             If _P1 Is Nothing Then

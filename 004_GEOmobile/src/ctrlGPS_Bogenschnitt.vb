@@ -137,7 +137,7 @@ Public Class ctrlGPS_Bogenschnitt
         cmbHöhe.SelectedIndex = RegRead_MIDEVO("GPS_Bogenschnitt", "Höhenart", "0")
 
         'Referenzrichtung:
-        txtReferenzPNR.Text = SQL_Datenbankzugriff.getParameter("GPS_ID_Referenzpunkt", String.Empty)
+        txtReferenzPNR.Text = Globale_Objekte.SQL_Datenbankzugriff.getParameter("GPS_ID_Referenzpunkt", String.Empty)
         ' A stored PNR selects the point reference, which raises cmbReferenz.Changed and shows the
         ' PNR controls.
         If txtReferenzPNR.Text <> String.Empty Then
@@ -212,7 +212,7 @@ Public Class ctrlGPS_Bogenschnitt
         End If
 
         'Komma in Dezimaltrennzeichen punktgenau verwandeln:
-        If Microsoft.VisualBasic.CStr(e.KeyChar) = "." Then
+        If CStr(e.KeyChar) = "." Then
             ' With a comma decimal separator the "." key is swallowed and a comma is sent instead.
             If System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
                 e.Handled = True
@@ -492,9 +492,9 @@ Public Class ctrlGPS_Bogenschnitt
                 Dim fehlermeldung As String = ""
                 If Not Me._Berechnung Is Nothing Then
                     Select Case Me._Berechnung.Status
-                        Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.BogenmittelpunkteSindIdentisch
+                        Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.BogenpunkteGleich
                             fehlermeldung = "Bogenpunkte sind identisch!"
-                        Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittpunkt
+                        Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittMöglich
                             fehlermeldung = "Kein Schnittpunkt!"
                         Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.NurEinSchnittpunkt
                             fehlermeldung = "Es ergibt sich nur ein Schnittpunkt!"
@@ -534,11 +534,11 @@ Public Class ctrlGPS_Bogenschnitt
 
             If Me.cmbReferenz.SelectedIndex = 1 Then
                 'Referenz soll ermittelt werden:
-                SQL_Datenbankzugriff.setParameter("GPS_ID_Referenzpunkt", Me.txtReferenzPNR.Text)
+                Globale_Objekte.SQL_Datenbankzugriff.setParameter("GPS_ID_Referenzpunkt", Me.txtReferenzPNR.Text)
             Else
                 ' Storing an empty PNR makes the next opening start on the sun reference. The
                 ' constructor selects the point reference only for a stored PNR.
-                SQL_Datenbankzugriff.setParameter("GPS_ID_Referenzpunkt", String.Empty)
+                Globale_Objekte.SQL_Datenbankzugriff.setParameter("GPS_ID_Referenzpunkt", String.Empty)
             End If
         End If
 
@@ -1281,10 +1281,10 @@ Public Class ctrlGPS_Bogenschnitt
                         'OK!
                         Me.itmSchnittwinkel.Text = Global.NorbeTia.Basis.Funktionen.Runden(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Me._Berechnung.SchnittWinkel), 0) & " Gon"
                         Me.itmSchnittwinkel.TextBackColor = Me.Farbe_OK
-                    Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.BogenmittelpunkteSindIdentisch
+                    Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.BogenpunkteGleich
                         Me.itmSchnittwinkel.Text = "P1/P2 identisch!"
                         Me.itmSchnittwinkel.TextBackColor = Me.Farbe_Fehler
-                    Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittpunkt
+                    Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittMöglich
                         Me.itmSchnittwinkel.Text = "kein Schnitt möglich!"
                         Me.itmSchnittwinkel.TextBackColor = Me.Farbe_Fehler
                     Case Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.NurEinSchnittpunkt
@@ -1315,7 +1315,7 @@ Public Class ctrlGPS_Bogenschnitt
 
                 '+-----------------------------------------------------------------
                 '| GGA holen:
-                Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA)
+                Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten)
                 If Not GGA_ReferenzrichtungOLD Is Nothing Then
                     ' NMEA GGA gives latitude as ddmm.mmmm. Dividing by 100 only moves the point
                     ' and keeps the minutes packed in the fraction, e.g. 4807.038 becomes 48.07038
@@ -1472,7 +1472,7 @@ Public Class ctrlGPS_Bogenschnitt
 
                 '+-----------------------------------------------------------------
                 '| GGA holen:
-                Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA)
+                Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten)
                 If Not GGA_ReferenzrichtungOLD Is Nothing Then
                     Punkt_oder_Sonne.GGA_Breite = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Breite) / 100
                     Punkt_oder_Sonne.GGA_Länge = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Länge) / 100
@@ -1616,7 +1616,7 @@ Public Class ctrlGPS_Bogenschnitt
 
                 '+-----------------------------------------------------
                 '| Wenn LST ausgewählt wurde, dann nur Kleinpunkt wählen, der auch in der Liste der LST ist:
-                Dim Lage_iE_LST As String = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_LST)
+                Dim Lage_iE_LST As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_LST)
 
                 'Alle relevanten Höhen und Lagen suchen:
                 If Not Me.txtReferenzPNR.Tag Then

@@ -9,16 +9,16 @@ Public Class ctrlGPS_Einzelmessung
   Dim _DialogResult As System.Windows.Forms.DialogResult = Windows.Forms.DialogResult.None
 
   Dim _Messung_läuft As Boolean = False
-  Dim _Messung_GGQ As New List(Of NorbeTia.GPS.GPS_Datensatz)
-  Dim _Messung_LLQ As New List(Of NorbeTia.GPS.GPS_Datensatz)
-  Dim _Messung_GGA As New List(Of NorbeTia.GPS.GPS_Datensatz)
-  Dim _Messung_GSA As New List(Of NorbeTia.GPS.GPS_Datensatz)
-  Dim _Messung_GST As New List(Of NorbeTia.GPS.GPS_Datensatz)
-  Dim _Messung_letzter_GGQ_Satz As NorbeTia.GPS.GPS_Datensatz = Nothing
-  Dim _Messung_letzter_LLQ_Satz As NorbeTia.GPS.GPS_Datensatz = Nothing
-  Dim _Messung_letzter_GGA_Satz As NorbeTia.GPS.GPS_Datensatz = Nothing
-  Dim _Messung_letzter_GSA_Satz As NorbeTia.GPS.GPS_Datensatz = Nothing
-  Dim _Messung_letzter_GST_Satz As NorbeTia.GPS.GPS_Datensatz = Nothing
+  Dim _Messung_GGQ As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
+  Dim _Messung_LLQ As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
+  Dim _Messung_GGA As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
+  Dim _Messung_GSA As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
+  Dim _Messung_GST As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
+  Dim _Messung_letzter_GGQ_Satz As Global.NorbeTia.GPS.GPS_Datensatz = Nothing
+  Dim _Messung_letzter_LLQ_Satz As Global.NorbeTia.GPS.GPS_Datensatz = Nothing
+  Dim _Messung_letzter_GGA_Satz As Global.NorbeTia.GPS.GPS_Datensatz = Nothing
+  Dim _Messung_letzter_GSA_Satz As Global.NorbeTia.GPS.GPS_Datensatz = Nothing
+  Dim _Messung_letzter_GST_Satz As Global.NorbeTia.GPS.GPS_Datensatz = Nothing
   Dim _Messung_letzte_BasisStation As String = ""
   Dim _Messung_SV As Integer
   Dim _Messung_max_KQ, _Messung_max_DOP, _Messung_max_Abweichung_Epochen As Double
@@ -29,7 +29,7 @@ Public Class ctrlGPS_Einzelmessung
 
   Dim _GPS_Daten_Übertragung_aktiv As Boolean = False
   Dim _GPS_Daten_Übertragung_zuletzt As DateTime
-  Dim _GPS_Daten As New List(Of NorbeTia.GPS.GPS_Datensatz)
+  Dim _GPS_Daten As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
 
   Dim _letzte_Anzahl_Satelliten_Gesamt As Integer = -1
   Dim _letzte_Anzahl_Satelliten_GPS As Integer = -1
@@ -152,7 +152,7 @@ Public Class ctrlGPS_Einzelmessung
       Exit Sub
     End If
 
-    NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
+    Global.NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
 
     If Messung_Starten Then
       Funktionen.GPS.Messungsverzögerung(cmdMessung_StartStop)
@@ -186,7 +186,7 @@ Public Class ctrlGPS_Einzelmessung
         _Antennenhöhe = value
     End Set
   End Property
-  Private Sub GPS_Messdaten_auswerten(ByVal Messdaten_GGQ As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GGA As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GSA As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_LLQ As List(Of NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GST As List(Of NorbeTia.GPS.GPS_Datensatz))
+  Private Sub GPS_Messdaten_auswerten(ByVal Messdaten_GGQ As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GGA As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GSA As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_LLQ As List(Of Global.NorbeTia.GPS.GPS_Datensatz), ByVal Messdaten_GST As List(Of Global.NorbeTia.GPS.GPS_Datensatz))
     ' Cleared first, so after a discarded measurement Messdaten stays empty and
     ' cmdÜbernehmen_Click exits without setting OK.
     _GPS_Punktdaten.Messdaten.Clear()
@@ -278,7 +278,7 @@ Punktkoordinaten_anzeigen:
       ' cleanup.
       _Speicher_aufräumen.Reset()
       '.. GPS-Eporchen aus dem Cache holen
-      NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
+      Global.NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
       '.. Speicher bereinigen
       GC_Release(50, 50)
     End If
@@ -335,7 +335,7 @@ Ende:
     Dim GPS_Daten_empfangen As Boolean
     For i As Integer = 0 To Datensätze.Count - 1
       If Datensätze.Item(i).Trim <> "" Then
-        Dim M_GSD As New NorbeTia.GPS.GPS_Datensatz(Datensätze.Item(i), True)
+        Dim M_GSD As New Global.NorbeTia.GPS.GPS_Datensatz(Datensätze.Item(i), True)
         If M_GSD.Datensatz_ok Then
           GPS_Daten_empfangen = True
           _GPS_Daten.Add(M_GSD)
@@ -385,14 +385,14 @@ Ende:
   End Sub
   Private Sub GPS_Status_anzeigen()
     Dim Anzahl_Satelliten_Gesamt, Anzahl_Satelliten_GPS As Integer
-    Dim GPS_Epoche As NorbeTia.GPS.GPS_Epoche = Nothing
+    Dim GPS_Epoche As Global.NorbeTia.GPS.GPS_Epoche = Nothing
 
     '*************************************************************************************************
     'Anzahl Satelliten...
     '    Aktuellste Epoche holen, wenn eine Übertragung als aktiv erkannt wurde:
     '*************************************************************************************************
     If _GPS_Daten_Übertragung_aktiv Then
-      GPS_Epoche = NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
+      GPS_Epoche = Global.NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
     End If
     If Not GPS_Epoche Is Nothing AndAlso GPS_Epoche.GSA.Count > 0 Then
       ' The epoch is ignored when its first GSA sentence is more than 15 s old. Example: GSA at
@@ -417,9 +417,9 @@ Ende:
               If verwendeteSatelliten.Contains(.Satelliten_Nummer) Then
               Else
                 Select Case GPS_Epoche.GSA.Item(gsa).Daten_GSA.verwendete_Satelliten.Item(Satellit).Satelliten_Art
-                  Case NorbeTia.GPS.GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS_oder_GLONAS
+                  Case Global.NorbeTia.GPS.GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS_oder_GLONAS
                     Anzahl_Satelliten_Gesamt += 1
-                  Case NorbeTia.GPS.GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.nur_GPS
+                  Case Global.NorbeTia.GPS.GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS
                     Anzahl_Satelliten_Gesamt += 1
                     Anzahl_Satelliten_GPS += 1
                 End Select

@@ -7,7 +7,7 @@ Imports NorbeTia.Globale_Objekte
 ''' Every public update and every toggle redraws the whole bitmap.
 ''' </summary>
 Public Class ctrlGpsSkyPlot
-    Private _NMEA As New List(Of NorbeTia.GPS.GPS_Datensatz)
+    Private _NMEA As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
     ''' <summary>
     ''' Zeichne_Legende and Zeichne_Skyplot read the four system keys with Item, so both
     ''' dictionaries must hold all four keys, with empty lists where nothing was seen. A missing key
@@ -28,14 +28,14 @@ Public Class ctrlGpsSkyPlot
 
     Private _nur_verwendete_Satelliten_anzeigen As Boolean = False
 
-    Public Sub PlottGSV(ByVal GSV_und_GSA As List(Of NorbeTia.GPS.GPS_Datensatz), _
+    Public Sub PlottGSV(ByVal GSV_und_GSA As List(Of Global.NorbeTia.GPS.GPS_Datensatz), _
      ByVal KQ_Label As String, ByVal KQ As String, ByVal DOP_Label As String, ByVal DOP As String, ByVal Fix_Image As Drawing.Bitmap)
         ' TrimExcess after Clear also releases the list's capacity between updates.
         _NMEA.Clear()
         _NMEA.TrimExcess()
         ' Only records with Datensatz_ok are kept. GSV_und_GSA must not be Nothing, or the loop
         ' throws.
-        For Each dat As NorbeTia.GPS.GPS_Datensatz In GSV_und_GSA
+        For Each dat As Global.NorbeTia.GPS.GPS_Datensatz In GSV_und_GSA
             If dat.Datensatz_ok Then
                 _NMEA.Add(dat)
             End If
@@ -62,8 +62,8 @@ Public Class ctrlGpsSkyPlot
         End Try
     End Sub
     Private Sub doWork()
-        _vorhandene_Satelliten = getVorhandeneSatelliten(_NMEA)
-        _verwendete_Satelliten = getVerwendeteSatelliten(_NMEA)
+        _vorhandene_Satelliten = Global.NorbeTia.GPS.Funktionen.getVorhandeneSatelliten(_NMEA)
+        _verwendete_Satelliten = Global.NorbeTia.GPS.Funktionen.getVerwendeteSatelliten(_NMEA)
         ' The bitmap is created once, with the control's size at the first draw, and reused
         ' afterwards, so a later size change does not resize it. CenterImage replaces the
         ' designer's StretchImage so the picture is shown unscaled.
@@ -176,14 +176,14 @@ Public Class ctrlGpsSkyPlot
                     g.DrawString("vorh.", fontLegende, MyFontBrushBlack, CSng(x + 56 * Skalierungsfaktor_X), CSng(y + 0 * Skalierungsfaktor_Y))
                     g.DrawString("verw.", fontLegende, MyFontBrushBlack, CSng(x + 81 * Skalierungsfaktor_X), CSng(y + 0 * Skalierungsfaktor_Y))
                     Dim GrößeAnzahl As SizeF
-                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GPS).Count), fontLegende)
-                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GPS).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 12 * Skalierungsfaktor_Y))
-                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GLONASS).Count), fontLegende)
-                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GLONASS).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 24 * Skalierungsfaktor_Y))
-                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GALILEO).Count), fontLegende)
-                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GALILEO).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 36 * Skalierungsfaktor_Y))
-                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.BEIDOU).Count), fontLegende)
-                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.BEIDOU).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 48 * Skalierungsfaktor_Y))
+                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GP_GPS).Count), fontLegende)
+                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GP_GPS).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 12 * Skalierungsfaktor_Y))
+                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GL_GLONASS).Count), fontLegende)
+                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GL_GLONASS).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 24 * Skalierungsfaktor_Y))
+                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GA_GALILEO).Count), fontLegende)
+                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.GA_GALILEO).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 36 * Skalierungsfaktor_Y))
+                    GrößeAnzahl = g.MeasureString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.BD_BEIDOU).Count), fontLegende)
+                    g.DrawString(CStr(_vorhandene_Satelliten.Item(GPS_Datensatz.eTalkerID.BD_BEIDOU).Count), fontLegende, MyFontBrushBlack, CSng(x + 68.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 48 * Skalierungsfaktor_Y))
                     GrößeAnzahl = g.MeasureString(CStr(_verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS).Count), fontLegende_klein_fett)
                     g.DrawString(CStr(_verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS).Count), fontLegende_klein_fett, MyFontBrushBlack, CSng(x + 92.5 * Skalierungsfaktor_X - GrößeAnzahl.Width / 2), CSng(y + 12 * Skalierungsfaktor_Y))
                     GrößeAnzahl = g.MeasureString(CStr(_verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GLONASS).Count), fontLegende_klein_fett)
@@ -257,20 +257,20 @@ Public Class ctrlGpsSkyPlot
                                             ' Using radius - 4 keeps horizon satellites 4 pixels
                                             ' inside the outline. For example, radius 95, azimuth
                                             ' 90 and elevation 0 give x2 = x + 95 + 91.
-                                            Dim x2 As Integer = CInt(x + radius + CInt(NorbeTia.Basis.Funktionen.Runden(Math.Cos(AzimutRad) * (faktor * (radius - 4)), 0)))
+                                            Dim x2 As Integer = CInt(x + radius + CInt(Global.NorbeTia.Basis.Funktionen.Runden(Math.Cos(AzimutRad) * (faktor * (radius - 4)), 0)))
                                             ' Subtracted because screen y grows downward, so north
                                             ' ends up above the centre.
-                                            Dim y2 As Integer = CInt(y + radius - CInt(NorbeTia.Basis.Funktionen.Runden(Math.Sin(AzimutRad) * (faktor * (radius - 4)), 0)))
+                                            Dim y2 As Integer = CInt(y + radius - CInt(Global.NorbeTia.Basis.Funktionen.Runden(Math.Sin(AzimutRad) * (faktor * (radius - 4)), 0)))
                                             Dim wirdverwendet As Boolean = False
                                             Dim ld_sats As List(Of GPS_Datensatz.GSA.verwendeter_Satellit) = Nothing
                                             Select Case sat.System
-                                                Case GPS_Datensatz.eTalkerID.GPS
+                                                Case GPS_Datensatz.eTalkerID.GP_GPS
                                                     ld_sats = _verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GPS)
-                                                Case GPS_Datensatz.eTalkerID.GLONASS
+                                                Case GPS_Datensatz.eTalkerID.GL_GLONASS
                                                     ld_sats = _verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GLONASS)
-                                                Case GPS_Datensatz.eTalkerID.GALILEO
+                                                Case GPS_Datensatz.eTalkerID.GA_GALILEO
                                                     ld_sats = _verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.GALILEO)
-                                                Case GPS_Datensatz.eTalkerID.BEIDOU
+                                                Case GPS_Datensatz.eTalkerID.BD_BEIDOU
                                                     ld_sats = _verwendete_Satelliten.Item(GPS_Datensatz.GSA.verwendeter_Satellit.mögliche_Satelliten_Arten.BEIDOU)
                                                 ' Continue For moves on to the next satellite, so
                                                 ' systems other than these four are neither looked
@@ -293,11 +293,11 @@ Public Class ctrlGpsSkyPlot
                                                 Dim linkesEck As Integer = CInt(x2 - SatellitenBreiteHöhe / 2)
                                                 Dim oberesEck As Integer = CInt(y2 - SatellitenBreiteHöhe / 2)
                                                 Select Case sat.System
-                                                    Case GPS_Datensatz.eTalkerID.GLONASS
+                                                    Case GPS_Datensatz.eTalkerID.GL_GLONASS
                                                         fw.Color = _Satelliten_GLONASS_Farbe
-                                                    Case GPS_Datensatz.eTalkerID.GALILEO
+                                                    Case GPS_Datensatz.eTalkerID.GA_GALILEO
                                                         fw.Color = _Satelliten_GALILEO_Farbe
-                                                    Case GPS_Datensatz.eTalkerID.BEIDOU
+                                                    Case GPS_Datensatz.eTalkerID.BD_BEIDOU
                                                         fw.Color = _Satelliten_BEIDOU_Farbe
                                                     ' Only GPS reaches this branch, because the other
                                                     ' systems were skipped above.

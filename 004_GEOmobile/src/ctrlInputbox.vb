@@ -211,7 +211,7 @@ Public Class ctrlInputbox
                 TextBox2.Focus()
             End If
             Exit Sub
-        ElseIf _numerischeEingabe AndAlso Not NorbeTia.Basis.Funktionen.PNR_als_Decimal_möglich(Me.Text_eingegeben) Then
+        ElseIf _numerischeEingabe AndAlso Not Global.NorbeTia.Basis.Funktionen.PNR_als_Decimal_möglich(Me.Text_eingegeben) Then
             Microsoft.VisualBasic.Beep()
             Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Bitte einen numerischen Wert eintragen.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
             If TextBox1.Visible = True Then

@@ -78,7 +78,7 @@ Public Class ctrlLinienerfassung_NurParalleleÄndern
         If CStr(e.KeyChar) = "." AndAlso txtParallelmaß.Focused = False AndAlso System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
             ' bei ,-Dezimaltrennzeichen den Punkt auf der Tastatur als Komma senden
             e.Handled = True
-            SendKeys(",")
+            Funktionen.SendKeys(",")
         End If
 
         ' The sender is tested as well as focus, so keys raised by the field itself are filtered
@@ -102,7 +102,7 @@ Public Class ctrlLinienerfassung_NurParalleleÄndern
                         ' ever holds "." as its separator. The check above then rejects a second
                         ' point.
                         e.Handled = True
-                        SendKeys(".")
+                        Funktionen.SendKeys(".")
                     Case Else ' außer Ziffern nichts zulassen (auch Buchstaben nicht, weil Disto-Hotkey sonst nicht funktioniert)
                         e.Handled = True
                 End Select
@@ -136,7 +136,7 @@ Public Class ctrlLinienerfassung_NurParalleleÄndern
     Public Sub ctrl_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown, DetailView_MideVo1.KeyDown, cmdAbbrechen.KeyDown, cmdOK.KeyDown, txtParallelmaß.KeyDown
         If e.KeyCode <> Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then ' aus Internetrecherche funktioniert nicht so richtig
             e.Handled = True
-            SendKeys(If(e.Shift, "+", "") & "{TAB}")
+            Funktionen.SendKeys(If(e.Shift, "+", "") & "{TAB}")
         ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F10 Then
             e.Handled = True
             ' F10 acts as OK only while the button is enabled.
@@ -164,11 +164,11 @@ Public Class ctrlLinienerfassung_NurParalleleÄndern
     Private Sub txtParallelmaß_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtParallelmaß.GotFocus
         ' Selecting all means the first key replaces the old value. A minus is also only accepted
         ' anywhere when the whole text is selected.
-        DirectCast(sender, Global.MideVo_Controls.Textbox_MideVo).SelectAll()
+        DirectCast(sender, MideVo_Controls.Textbox_MideVo).SelectAll()
     End Sub
 
     Private Sub txtRichtung_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtParallelmaß.LostFocus
-        Dim txtbox As Global.MideVo_Controls.Textbox_MideVo = CType(sender, Global.MideVo_Controls.Textbox_MideVo)
+        Dim txtbox As MideVo_Controls.Textbox_MideVo = CType(sender, MideVo_Controls.Textbox_MideVo)
         If txtbox.Text.Trim <> "" Then
             ' Blank text stays blank. Anything else is redisplayed with three decimals and a
             ' point, e.g. "1,5" becomes 1.5 and then "1.500".

@@ -20,8 +20,8 @@ Partial Class ctrlLizenzübersicht
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ctrlLizenzübersicht))
-        Me.cmdOK = New GeoInt_Controls.ImageButton_GeoInt
-        Me.DetailView1 = New GEO_mobile.DetailView_GeoInt
+        Me.cmdOK = New MideVo_Controls.ImageButton_MideVo
+        Me.DetailView1 = New GEO_mobile.DetailView_MideVo
         Me.HeaderTitel = New Resco.Controls.DetailView.Item
         Me.Item1 = New Resco.Controls.DetailView.Item
         Me.ItemBüroname = New Resco.Controls.DetailView.Item
@@ -54,7 +54,7 @@ Partial Class ctrlLizenzübersicht
         Me.cmdOK.GradientColors = New Resco.Controls.OutlookControls.GradientColor(System.Drawing.Color.WhiteSmoke, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent, System.Drawing.Color.DimGray, 50, 50, Resco.Controls.OutlookControls.FillDirection.Diagonal2)
         Me.cmdOK.GradientColorsFocused = New Resco.Controls.OutlookControls.GradientColor(System.Drawing.Color.Transparent, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent, 50, 50, Resco.Controls.OutlookControls.FillDirection.Diagonal)
         Me.cmdOK.GradientColorsPressed = New Resco.Controls.OutlookControls.GradientColor(System.Drawing.Color.Gainsboro, System.Drawing.Color.Transparent, System.Drawing.Color.Transparent, System.Drawing.Color.Black, 50, 50, Resco.Controls.OutlookControls.FillDirection.Diagonal2)
-        Me.cmdOK.Image_aus_Enum = GeoInt_Controls.ImageButton_GeoInt.Image_Enum.Haken
+        Me.cmdOK.Image_aus_Enum = MideVo_Controls.ImageButton_MideVo.Image_Enum.Haken
         Me.cmdOK.ImageAlignment = Resco.Controls.OutlookControls.Alignment.BottomRight
         Me.cmdOK.ImageDefault = CType(resources.GetObject("cmdOK.ImageDefault"), System.Drawing.Image)
         Me.cmdOK.ImageVgaDefault = CType(resources.GetObject("cmdOK.ImageVgaDefault"), System.Drawing.Image)
@@ -264,8 +264,8 @@ Partial Class ctrlLizenzübersicht
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents cmdOK As GeoInt_Controls.ImageButton_GeoInt
-    Friend WithEvents DetailView1 As DetailView_GeoInt
+    Friend WithEvents cmdOK As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents DetailView1 As DetailView_MideVo
     Friend WithEvents HeaderTitel As Resco.Controls.DetailView.Item
     Friend WithEvents Item1 As Resco.Controls.DetailView.Item
     Friend WithEvents ItemBüroname As Resco.Controls.DetailView.Item

@@ -27,13 +27,13 @@ Public Class ctrlLizenzübersicht
         ItemGEOINT.Label = "NorbeTia (Basis):"
         ItemBüroname.Text = Büroname
         ItemGerätename.Text = Geräteinformationen.GetDevice_Name
-        ItemGEOINT.Text = Modul_Status_Text(Lizenz.Modul_GEOINT, Lizenz.Modul_GEOINT_Demo_bis)
+        ItemGEOINT.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_GEOINT, Globale_Objekte.Lizenz.Modul_GEOINT_Demo_bis)
 
-        ItemKANAL.Text = Modul_Status_Text(Lizenz.Modul_Kanalprisma, Lizenz.Modul_Kanalprisma_Demo_bis)
-        ItemGPS_AUSTAUSCH.Text = Modul_Status_Text(Lizenz.Modul_GPS_Punktaustausch, Lizenz.Modul_GPS_Punktaustausch_Demo_bis)
-        ItemGPS_ERFASSUNG.Text = Modul_Status_Text(Lizenz.Modul_GPS_Erfassung, Lizenz.Modul_GPS_Erfassung_Demo_bis)
-        ItemTELEMETRIE.Text = Modul_Status_Text(Lizenz.Modul_Telemetrietreiber, Lizenz.Modul_Telemetrietreiber_Demo_bis)
-        ItemGeoid.Text = Modul_Status_Text(Lizenz.Modul_Geoid, Lizenz.Modul_Geoid_Demo_bis)
+        ItemKANAL.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_Kanalprisma, Globale_Objekte.Lizenz.Modul_Kanalprisma_Demo_bis)
+        ItemGPS_AUSTAUSCH.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_GPS_Punktaustausch, Globale_Objekte.Lizenz.Modul_GPS_Punktaustausch_Demo_bis)
+        ItemGPS_ERFASSUNG.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_GPS_Erfassung, Globale_Objekte.Lizenz.Modul_GPS_Erfassung_Demo_bis)
+        ItemTELEMETRIE.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_Telemetrietreiber, Globale_Objekte.Lizenz.Modul_Telemetrietreiber_Demo_bis)
+        ItemGeoid.Text = Modul_Status_Text(Globale_Objekte.Lizenz.Modul_Geoid, Globale_Objekte.Lizenz.Modul_Geoid_Demo_bis)
         ' This compares against the literal returned by Modul_Status_Text's Case Else, so both
         ' strings must stay identical.
         If ItemGeoid.Text = "keine Lizenz" Then
@@ -42,7 +42,7 @@ Public Class ctrlLizenzübersicht
             End If
 
         Else
-            ItemGeoid.Text &= " [" & Lizenz.Modul_Geoid_Umfang & "]"
+            ItemGeoid.Text &= " [" & Globale_Objekte.Lizenz.Modul_Geoid_Umfang & "]"
 
             'Hinweis (Rest) auf Geoidumfang
             Dim Geoidumfangsschlüssel_In_Lizenz As Boolean = True
@@ -62,19 +62,19 @@ Public Class ctrlLizenzübersicht
                         ' Contains matches substrings, so one file name can hit several codes;
                         ' names matching none leave the flag unchanged.
                         If Geoidkürzel.ToLower.Contains("no") Then
-                            If Lizenz.Modul_Geoid_NO = False Then Geoidumfangsschlüssel_In_Lizenz = False
+                            If Globale_Objekte.Lizenz.Modul_Geoid_NO = False Then Geoidumfangsschlüssel_In_Lizenz = False
                         End If
                         If Geoidkürzel.ToLower.Contains("nw") Then
-                            If Lizenz.Modul_Geoid_NW = False Then Geoidumfangsschlüssel_In_Lizenz = False
+                            If Globale_Objekte.Lizenz.Modul_Geoid_NW = False Then Geoidumfangsschlüssel_In_Lizenz = False
                         End If
                         If Geoidkürzel.ToLower.Contains("su") Then
-                            If Lizenz.Modul_Geoid_SU = False Then Geoidumfangsschlüssel_In_Lizenz = False
+                            If Globale_Objekte.Lizenz.Modul_Geoid_SU = False Then Geoidumfangsschlüssel_In_Lizenz = False
                         End If
                         If Geoidkürzel.ToLower.Contains("we") Then
-                            If Lizenz.Modul_Geoid_WE = False Then Geoidumfangsschlüssel_In_Lizenz = False
+                            If Globale_Objekte.Lizenz.Modul_Geoid_WE = False Then Geoidumfangsschlüssel_In_Lizenz = False
                         End If
                         If Geoidkürzel.ToLower.Contains("ku") Then
-                            If Lizenz.Modul_Geoid_KU = False Then Geoidumfangsschlüssel_In_Lizenz = False
+                            If Globale_Objekte.Lizenz.Modul_Geoid_KU = False Then Geoidumfangsschlüssel_In_Lizenz = False
                         End If
                     End If
                 Next

@@ -33,9 +33,9 @@ Public Class ctrlMaßstab
             Else
                 boolRed = True
             End If
-            e.Graphics.DrawLine(p, x, Me.Height / 2, x, Me.Height)
+            e.Graphics.DrawLine(p, CSng(x), CSng(Me.Height / 2), CSng(x), CSng(Me.Height))
         Next
-        e.Graphics.DrawLine(p, 0, Me.Height / 2, Me.Width, Me.Height / 2)
+        e.Graphics.DrawLine(p, CSng(0), CSng(Me.Height / 2), CSng(Me.Width), CSng(Me.Height / 2))
         e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
         Dim st As SizeF = e.Graphics.MeasureString(Maßstab_Text, Me.Font)
         ' Centred horizontally at the top, above the segments in the lower half.

@@ -62,7 +62,7 @@ Public Class ctrlProgrammInfo
         Try
             MemStatus = New MemoryInfo.MEMORYSTATUS
             If MemoryInfo.GetMemoryStatus(MemStatus) Then
-                Me.itmSpeicher.Text = "virtueller Speicher: " & NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(MemStatus.dwAvailVirtual) & " frei"
+                Me.itmSpeicher.Text = "virtueller Speicher: " & Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(MemStatus.dwAvailVirtual) & " frei"
             Else
                 Me.itmSpeicher.Text = "virtueller Speicher: unbekannt"
             End If
@@ -107,7 +107,7 @@ Public Class ctrlProgrammInfo
         ' Trimble TPSDK one, or if the last receive status was False.
         If Not Tachymetertreiber Is Nothing Then
             ' prüfen, ob eine Verbindung herstellbar ist
-            If NorbeTia.Tachymeter.Tachymeter_Basis.Verbindungsart() = NorbeTia.Tachymeter.Parameter.Verbindung.eVerbindungsart.Nicht_festgelegt OrElse _
+            If Global.NorbeTia.Tachymeter.Tachymeter_Basis.Verbindungsart() = Global.NorbeTia.Tachymeter.Parameter.Verbindung.eVerbindungsart.Nicht_festgelegt OrElse _
                 Tachymetertreiber.ist_Trimble_TPSDK_Treiber = True OrElse _
                 Tachymetertreiber.SchnittstellenManager_empfange_Daten_letzter_Status = False Then
 

@@ -926,8 +926,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
 
     Private Sub ctrlPunktmatrix_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
 
-        Select Case NorbeTia.Platforminfo.Platforminfo.Gerätetyp
-            Case NorbeTia.Platforminfo.Platforminfo.mögliche_Gerätetypen.Dioptra, NorbeTia.Platforminfo.Platforminfo.mögliche_Gerätetypen.Dioptra_compact
+        Select Case Global.NorbeTia.Platforminfo.Platforminfo.Gerätetyp
+            Case Global.NorbeTia.Platforminfo.Platforminfo.mögliche_Gerätetypen.Dioptra, Global.NorbeTia.Platforminfo.Platforminfo.mögliche_Gerätetypen.Dioptra_compact
                 ' On these devices, moves with no button pressed are ignored.
                 If e.Button = Windows.Forms.MouseButtons.None Then Exit Sub
         End Select
@@ -1544,7 +1544,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
 
                                     ' 100 in the surveying unit gon is a quarter turn, so the
                                     ' second guide line is perpendicular to the first.
-                                    Winkel = (NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(100)) + Winkel
+                                    Winkel = (Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(100)) + Winkel
                                     Linie_zeichnen_Einfach(g, Pen, Math.Cos(Winkel) * -Entfernung + P1X, Math.Sin(Winkel) * -Entfernung + P1Y,
                                                            Math.Cos(Winkel) * Entfernung + P1X, Math.Sin(Winkel) * Entfernung + P1Y)
 
@@ -2012,12 +2012,12 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
             Dim cnt As Integer = 5
 
             Dim akt_X, akt_Y As Double
-            akt_X = NorbeTia.Basis.Funktionen.Runden(_Mittelpunkt_Koordinaten_X, 0)
-            akt_Y = NorbeTia.Basis.Funktionen.Runden(_Mittelpunkt_Koordinaten_Y, 0)
+            akt_X = Global.NorbeTia.Basis.Funktionen.Runden(_Mittelpunkt_Koordinaten_X, 0)
+            akt_Y = Global.NorbeTia.Basis.Funktionen.Runden(_Mittelpunkt_Koordinaten_Y, 0)
 
             Dim akt_KM_X, akt_KM_Y As Integer
-            akt_KM_X = NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(akt_X)
-            akt_KM_Y = NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(akt_Y)
+            akt_KM_X = Global.NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(akt_X)
+            akt_KM_Y = Global.NorbeTia.Basis.Funktionen.KM_Wert_aus_Koordinate(akt_Y)
 
             ' Snaps the centre to a whole kilometre by rebuilding it as text: the digits before
             ' the kilometre value, then the value, then "000".
@@ -2259,7 +2259,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                         Case 4 : erw = ".bmp"
                     End Select
 
-                    If NorbeTia.Basis.Funktionen.ist_gültiger_Dateiname(SY) = True Then
+                    If Global.NorbeTia.Basis.Funktionen.ist_gültiger_Dateiname(SY) = True Then
                         dn = Path.Combine(ParameterPfad, "Symbole\" & SY & erw)
 
                         If File.Exists(dn) = True Then
@@ -2905,10 +2905,10 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         Dim Topo_Rohdaten As New List(Of Linienerfassung.Auswertung.Rohdatensatz)
 
         Try
-            Dim Berechnungen As List(Of Berechnung) = SQL_Datenbankzugriff.getBerechnungen_für_AUTOGRAF_Auswertung("")
+            Dim Berechnungen As List(Of Berechnung) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen_für_AUTOGRAF_Auswertung("")
 
             For b = 0 To Berechnungen.Count - 1
-                Dim Schritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte_für_AUTOGRAF_Auswertung(Berechnungen(b).ID)
+                Dim Schritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte_für_AUTOGRAF_Auswertung(Berechnungen(b).ID)
 
                 For s = 0 To Schritte.Count - 1
                     With Schritte(s)
@@ -3348,14 +3348,14 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
 
         ' Uses its own transaction only when none is active, so a caller's transaction is joined
         ' and not committed here.
-        Dim eigene_Transaktion As Boolean = Not SQL_Datenbankzugriff.Transaction_Aktiv
+        Dim eigene_Transaktion As Boolean = Not Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
 
-        If eigene_Transaktion = True Then SQL_Datenbankzugriff.Transaction_Begin()
+        If eigene_Transaktion = True Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
         For i = 0 To _Linien_Löschen_Cache.Count - 1
             ' Deleted lines without a database ID were never stored and need no database call.
             If _Linien_Löschen_Cache(i).Datenbank_ID > 0 Then
-                SQL_Datenbankzugriff.deleteLinie(_Linien_Löschen_Cache(i).Datenbank_ID)
+                Globale_Objekte.SQL_Datenbankzugriff.deleteLinie(_Linien_Löschen_Cache(i).Datenbank_ID)
 
                 For n = 0 To Linien_aus_DB.Count - 1
                     If Linien_aus_DB(n).ID = _Linien_Löschen_Cache(i).Datenbank_ID Then
@@ -3377,14 +3377,14 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                         DB_Linie.Art = .Art
                         DB_Linie.manuell_angelegt = True
 
-                        SQL_Datenbankzugriff.setLinie(DB_Linie, True)
+                        Globale_Objekte.SQL_Datenbankzugriff.setLinie(DB_Linie, True)
                         Linien_aus_DB.Add(DB_Linie)
                     End If
                 End With
             End If
         Next
 
-        If eigene_Transaktion = True Then SQL_Datenbankzugriff.Transaction_Commit()
+        If eigene_Transaktion = True Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
     End Sub
 
     Public Sub Rückgängig_letzte_gelöschte_Linie()
@@ -3443,10 +3443,10 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                         ' The newest NMEA sentences are read first, and the first valid GGA
                         ' sentence is used.
                         For i = NMEA_Daten.Count - 1 To 0 Step -1
-                            Dim Datensatz As New NorbeTia.GPS.GPS_Datensatz(NMEA_Daten(i), True)
+                            Dim Datensatz As New Global.NorbeTia.GPS.GPS_Datensatz(NMEA_Daten(i), True)
 
-                            If Datensatz.Datensatz_ok AndAlso Datensatz.Art = NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA Then
-                                Dim Datensätze As New List(Of NorbeTia.GPS.GPS_Datensatz)
+                            If Datensatz.Datensatz_ok AndAlso Datensatz.Art = Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten Then
+                                Dim Datensätze As New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
                                 Datensätze.Add(Datensatz)
 
                                 Dim Koordinaten As frmGPS_Messung.PNR_gemittelte_Koordinaten = Funktionen.GPS.ermittle_Koordinaten_zu_aktueller_Position(0, 0, Datensätze)

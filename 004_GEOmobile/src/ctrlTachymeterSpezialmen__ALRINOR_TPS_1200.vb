@@ -100,7 +100,7 @@ Public Class ctrlTachymeterSpezialmenü_ALRINOR_TPS_1200
     Private Sub Zeige_ATR_Status(Status As Boolean)
         Dim unveraenderbar As Boolean = False
 
-        Dim Text As String = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.ALRINOR_ATR_Modus)
+        Dim Text As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.ALRINOR_ATR_Modus)
         ' Only "0" or "1" override the passed status and lock the button. Any other value shows
         ' the status as passed and leaves the button's enabled state untouched, so once locked it
         ' is not re-enabled here.

@@ -308,7 +308,7 @@ Public Class ctrlTachymeterSpezialmenü_SOKKIA_DX
         Try
             ' Only a Sokkia_DX driver has this query; the cast or call may throw, and swallowing
             ' it leaves the strings empty so the check below reports the failure.
-            aktueller_Reflektormodus = DirectCast(CObj(Tachymetertreiber), NorbeTia.Tachymeter.Sokkia_DX).aktuell_eingestellter_Reflektormodus(aktuelle_Additionskonstante, aktuelle_Blende)
+            aktueller_Reflektormodus = DirectCast(CObj(Tachymetertreiber), Global.NorbeTia.Tachymeter.Sokkia_DX).aktuell_eingestellter_Reflektormodus(aktuelle_Additionskonstante, aktuelle_Blende)
         Catch ex As Exception
 
         End Try
@@ -332,7 +332,7 @@ Public Class ctrlTachymeterSpezialmenü_SOKKIA_DX
 
         ' Stored as one comma-joined value in mode, constant, aperture order, e.g. mode "0",
         ' constant "-30", aperture "1" give "0,-30,1".
-        MIDEVO_INI.INI_Wert_schreiben(MIDEVO_INI.INIWert.letztes_Prisma, aktueller_Reflektormodus & "," & aktuelle_Additionskonstante & "," & aktuelle_Blende)
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.letztes_Prisma, aktueller_Reflektormodus & "," & aktuelle_Additionskonstante & "," & aktuelle_Blende)
 
     End Sub
 

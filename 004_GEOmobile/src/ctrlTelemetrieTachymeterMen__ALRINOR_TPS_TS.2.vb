@@ -438,7 +438,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
 
         'ATR fest?
         Dim fest As Boolean = False
-        ini_wert = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.ALRINOR_ATR_Modus)
+        ini_wert = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.ALRINOR_ATR_Modus)
 
         Select Case ini_wert
             Case "0"

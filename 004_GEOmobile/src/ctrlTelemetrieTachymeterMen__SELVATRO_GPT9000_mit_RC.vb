@@ -115,7 +115,7 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC
         'Add
         Tachymetertreiber.Add_Lesen(Meldung)
         ' nAdd is read only after Add_Lesen has run. Meldung is not looked at here.
-        txtADD.Value = NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.nAdd
+        txtADD.Value = Global.NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.nAdd
         'AutoLogin
         Zeige_AutoLogin_Status(Parameter.Tachymeter_automatisch_Einloggen)
         'Tracklight ausschalten
@@ -123,11 +123,11 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC
         'I-Lage
         Zeige_Lagenwechsel_Status(False)
         'Batterie
-        If NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt >= 0 AndAlso NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt <= 4 Then
+        If Global.NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt >= 0 AndAlso Global.NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt <= 4 Then
             ' The instrument reports the battery as a level from 0 to 4 that runs opposite to the
             ' bar, so it is inverted. For example, hBatt = 1 gives 4 - 1 = 3 of the 4 segments set
             ' in the designer. Values outside 0..4 hide the bar instead of showing a wrong level.
-            pbBatterie.Value = 4 - NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt
+            pbBatterie.Value = 4 - Global.NorbeTia.Tachymeter.Selvatro_GPT9000_mit_RC.SELVATRO_GTS_GPT_mit_RC.hBatt
             pbBatterie.Visible = True
         Else
             pbBatterie.Visible = False

@@ -14,7 +14,7 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_PS
     ''' <summary>
     ''' These are the prisms from the driver; index i here is combo index i + 1.
     ''' </summary>
-    Private _Prismen As List(Of NorbeTia.Tachymeter.Parameter.Prisma_aus_XML)
+    Private _Prismen As List(Of Global.NorbeTia.Tachymeter.Parameter.Prisma_aus_XML)
     Private _ist_abgebrochen As Boolean
     Private _Lockstatus_ein As Boolean
     Private _Tracklight_ein As Boolean
@@ -85,7 +85,7 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_PS
 
         ' Prismencombo in Einstellungen füllen
         ' ------------------------------------
-        Dim prism_aus_param As NorbeTia.Tachymeter.Parameter.Prisma_aus_XML
+        Dim prism_aus_param As Global.NorbeTia.Tachymeter.Parameter.Prisma_aus_XML
         Dim j As Integer
         cmbPrisma.Clear()
         ' Entry 0 stands for the instrument's own prism setting, so every later combo index is one
@@ -772,8 +772,8 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_PS
                 ' after its 2 s timeout. A reading that arrives after that is dropped instead of
                 ' overwriting the display.
                 If _Winkelmessung_läuft Then
-                    ItemRichtung.Text = NorbeTia.Basis.Funktionen.fnr(Richtungswinkel_Grad)
-                    ItemZenit.Text = NorbeTia.Basis.Funktionen.fns(Zenitwinkel_Grad)
+                    ItemRichtung.Text = Global.NorbeTia.Basis.Funktionen.fnr(Richtungswinkel_Grad)
+                    ItemZenit.Text = Global.NorbeTia.Basis.Funktionen.fns(Zenitwinkel_Grad)
                 End If
             End If
         Catch ex As Exception

@@ -413,7 +413,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
             ' gets locked. The user's setting is restored afterwards whatever the search returns.
             Dim zustand_einloggen_merker As Boolean = Globale_Objekte.Parameter.Tachymeter_automatisch_Einloggen
             If zustand_einloggen_merker = False Then Globale_Objekte.Parameter.Tachymeter_automatisch_Einloggen = True
-            ret = Globale_Objekte.Tachymetertreiber.Prismensuche()
+            ret = Globale_Objekte.Tachymetertreiber.Prismensuche(String.Empty)
             Globale_Objekte.Parameter.Tachymeter_automatisch_Einloggen = zustand_einloggen_merker
 
             If ret <> 0 Then

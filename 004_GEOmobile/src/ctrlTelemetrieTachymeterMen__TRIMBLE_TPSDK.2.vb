@@ -20,7 +20,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
                 Me.cmbPrisma.Add(_Prismen.Item(Prismaindex).Bezeichnung)
             Next
 
-            Dim ZuBenutzendesPrisma As Parameter.Prisma_aus_XML = Tachymetertreiber.gewähltes_Prisma
+            Dim ZuBenutzendesPrisma As Global.NorbeTia.Tachymeter.Parameter.Prisma_aus_XML = Tachymetertreiber.gewähltes_Prisma
             If ZuBenutzendesPrisma IsNot Nothing Then
                 For index = 0 To cmbPrisma.Items.Length - 1
                     ' Matching ignores case and surrounding spaces. If no entry matches, the
@@ -119,7 +119,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
 
         ' CType throws InvalidCastException unless the driver is a Trimble_TPSDK_Tachymeter, so
         ' this control needs that driver.
-        If CType(Tachymetertreiber, Tachymeter.Trimble_TPSDK_Tachymeter).unterstützt_Messmodus_Genauigkeit = False Then
+        If CType(Tachymetertreiber, Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).unterstützt_Messmodus_Genauigkeit = False Then
             Me.cmbMessmodus.Visible = False
         Else
             If Tachymetertreiber.unterstützt_Trackingmodus = True Then
@@ -127,7 +127,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
             End If
         End If
 
-        If Tachymetertreiber.Tachymetertyp = Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_geschlossenes_Protokoll Then
+        If Tachymetertreiber.Tachymetertyp = Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_geschlossenes_Protokoll Then
             ItemMessungTesten.Visible = True
             ItemMessungTesten.Height = CInt(30 * Skalierungsfaktor_Y)
             ' The item height is set first, because both buttons are placed from the item bounds.
@@ -140,10 +140,10 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
         ' The index mapping (1 = precise, 2 = standard, 0 = other) must match
         ' Speichere_aktuelle_Einstellungen. "Tracking" is appended after the designer items, and
         ' saving it falls to Messmodus_unbekannt.
-        Select Case CType(Tachymetertreiber, Tachymeter.Trimble_TPSDK_Tachymeter).Messmodus_Genauigkeit
-            Case Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_praezise_messen
+        Select Case CType(Tachymetertreiber, Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).Messmodus_Genauigkeit
+            Case Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_praezise_messen
                 cmbMessmodus.SelectedIndex = 1
-            Case Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_standard_messen
+            Case Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_standard_messen
                 cmbMessmodus.SelectedIndex = 2
             Case Else
                 cmbMessmodus.SelectedIndex = 0
@@ -428,18 +428,18 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
             End If
 
             ' Genauigkeit / Messmodus ändern
-            Dim neuer_Messmodus As Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte = Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_unbekannt
+            Dim neuer_Messmodus As Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte = Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_unbekannt
             Select Case Me.cmbMessmodus.SelectedIndex
                 Case 1
-                    neuer_Messmodus = Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_praezise_messen
+                    neuer_Messmodus = Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_praezise_messen
                 Case 2
-                    neuer_Messmodus = Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_standard_messen
+                    neuer_Messmodus = Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter.Messmodus_Genauigkeit_mögliche_Werte.Messmodus_standard_messen
                     ' Case 3 : " Tracking" : wird nicht in den Messmodus übernommen, da kein Genauigkeitsmodus, sondern eigenes Scannverfahren
                 Case Else
             End Select
 
             ' Index 0 and "Tracking" both pass Messmodus_unbekannt.
-            CType(Tachymetertreiber, Tachymeter.Trimble_TPSDK_Tachymeter).initialisiere_Messmodus_Genauigkeit(neuer_Messmodus)
+            CType(Tachymetertreiber, Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).initialisiere_Messmodus_Genauigkeit(neuer_Messmodus)
 
             RegWrite_MIDEVO("Tachymeter", "CheckIDMode", Me.cmbCheckIDModus.SelectedIndex)
 
@@ -587,7 +587,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
     Private Sub PPM_aktualisieren()
         ' Without a successful last receive the previous ppm text stays on screen.
         If Tachymetertreiber.SchnittstellenManager_empfange_Daten_letzter_Status Then
-            Me.ItemPPM2.Text = fnr(CType(Tachymetertreiber, Tachymeter.Trimble_TPSDK_Tachymeter).PPM_berechnen(Me.txtTemperatur.Text, Me.txtLuftdruck.Text))
+            Me.ItemPPM2.Text = Global.NorbeTia.Basis.Funktionen.fnr(CType(Tachymetertreiber, Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).PPM_berechnen(Me.txtTemperatur.Text, Me.txtLuftdruck.Text))
         End If
     End Sub
 

@@ -365,8 +365,8 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
         _Prismensuche_läuft = True
 
         ' Without a stored value both sectors default to 100.
-        NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_H) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
-        NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_V) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
+        Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_H) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_H", "100")
+        Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Prismensuche_Sektor_V) = Funktionen.RegRead_MIDEVO("Prismensuche", "Sektor_V", "100")
 
         Call Deaktiviere_Joystick()
         Call Lock_aufheben()
@@ -666,7 +666,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_TRIMBLE_TPSDK
             Case Char.ToLower(Chr(27))
                 'Abbrechen:
                 e.Handled = True
-                Me.ctrlLibelle_mit_Werten.Aktiv = False
+                Me.CtrlLibelle1.Aktiv = False
                 _ist_abgebrochen = True
 
             Case Else

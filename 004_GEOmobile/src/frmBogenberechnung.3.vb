@@ -30,7 +30,6 @@ Partial Public Class frmBogenberechnung
     ''' Speichert, ob gerade das Speichern der Berechnung aktiv ist.
     ''' </summary>
     ''' <remarks>Beim Schließen werden bereits gespeicherte Berechnungen wieder gelöscht, wenn diese Property auf False ist.</remarks>
-    Private Property Speichern_aktiv As Boolean
 
 #End Region
 
@@ -65,7 +64,7 @@ Partial Public Class frmBogenberechnung
                 DetailView1.Pages(0).Show()
                 Messagebox_mit_Standardbuttons_anzeigen("Punktnummer mehrfach angegeben - bitte überprüfen!", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
                 DetailView1.SelectedItem = txtPNR_1
-            ElseIf Not (_Berechnung Is Nothing) AndAlso _Berechnung.Status = ZwischenPunktberechnung.StatusCodes.Entfernung_außerhalb_Radientoleranz Then
+            ElseIf Not (_Berechnung Is Nothing) AndAlso _Berechnung.Status = ZwischenPunktberechnung.StatusCodes.RadiusTolleranzÜberschritten Then
                 DetailView1.Pages(0).Show()
                 Messagebox_mit_Standardbuttons_anzeigen("Radientoleranz überschritten - bitte die Ausgangspunkte überprüfen!", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
                 DetailView1.SelectedItem = txtPNR_1
@@ -251,7 +250,7 @@ Partial Public Class frmBogenberechnung
         If Not Speichern_aktiv Then
             If _Gespeicherte_Berechnungen_IDs.Count > 0 Then
                 For zaehler = 0 To _Gespeicherte_Berechnungen_IDs.Count - 1
-                    SQL_Datenbankzugriff.deleteBerechnung(_Gespeicherte_Berechnungen_IDs(zaehler))
+                    Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnung(_Gespeicherte_Berechnungen_IDs(zaehler))
                 Next
             End If
         End If

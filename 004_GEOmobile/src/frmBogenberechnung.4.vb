@@ -286,7 +286,7 @@ Nicht_überspringen:
     If Reset Then
       _Zuletzt_Selektiertes_Control = Nothing
       ' A reset also discards the previous calculation object.
-      _Berechnung = New NorbeTia.Formeln.Formeln.ZwischenPunktberechnung
+      _Berechnung = New Global.NorbeTia.Formeln.Formeln.ZwischenPunktberechnung
 
       DetailView1.CurrentPageIndex = 0
       DetailView1.SelectedItem = txtPNR_1 : txtPNR_1.SetFocus()
@@ -526,28 +526,28 @@ Nicht_überspringen:
     If _Punkt_Lagen(1) Is Nothing Then GoTo Exit_Berechnung_läuft
     If _Punkt_Lagen(2) Is Nothing Then GoTo Exit_Berechnung_läuft
 
-    _Berechnung = New NorbeTia.Formeln.Formeln.ZwischenPunktberechnung
+    _Berechnung = New Global.NorbeTia.Formeln.Formeln.ZwischenPunktberechnung
 
     ' A point without height enters the calculation with height 0.
     If _Punkt_Höhen(0) Is Nothing Then
-      _Berechnung.BA = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
+      _Berechnung.BA = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
     Else
-      _Berechnung.BA = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
+      _Berechnung.BA = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
     End If
 
     If _Punkt_Höhen(1) Is Nothing Then
-      _Berechnung.BM = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
+      _Berechnung.BM = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
     Else
-      _Berechnung.BM = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
+      _Berechnung.BM = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
     End If
 
     If _Punkt_Höhen(2) Is Nothing Then
-      _Berechnung.BE = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
+      _Berechnung.BE = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
     Else
-      _Berechnung.BE = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
+      _Berechnung.BE = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
     End If
 
-    _Berechnung.Typ = NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Kreisbogenberechnung
+    _Berechnung.Typ = Global.NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Kreisbogenberechnung
     _Berechnung.Init()
     _Berechnung.Berechnen()
 
@@ -561,10 +561,10 @@ Nicht_überspringen:
     ' length field still equals the last computed length. Only an edited length with an unchanged
     ' count switches to chord mode, which takes the entered length as input.
     If Not txtAnzahlBogenpunkte.Value = _Letzte_Anzahl OrElse txtBogenlänge.Value = _Letzte_Bogenlänge Then
-      _Berechnung.Typ = NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Kreisbogenberechnung
+      _Berechnung.Typ = Global.NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Kreisbogenberechnung
       _Berechnung.Zwischenpunktanzahl = CInt(txtAnzahlBogenpunkte.Value)
     Else
-      _Berechnung.Typ = NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Sehnenberechnung
+      _Berechnung.Typ = Global.NorbeTia.Formeln.Formeln.ZwischenPunktberechnung.Typen.Sehnenberechnung
       _Berechnung.Bogenlänge = CDbl(txtBogenlänge.Value)
     End If
     _Berechnung.Init()

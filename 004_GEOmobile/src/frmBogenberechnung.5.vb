@@ -4,7 +4,6 @@ Partial Public Class frmBogenberechnung
     '2023-10-12
     '1. Aktuelle Berechnung/Punktwerte aufzeichnen und speichern
 
-    Private Property Punktcode_in_Combobox() As Berechnungsschritt.mögliche_Punktcodes
 
 
     ''' <summary>
@@ -89,7 +88,7 @@ Partial Public Class frmBogenberechnung
 
         Funktionen.Cursor_Waitcursor()
 
-        SQL_Datenbankzugriff.Transaction_Begin()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
         _Berechnungschritt_Neupunkte = Nothing
 
@@ -158,7 +157,7 @@ Partial Public Class frmBogenberechnung
             Else
                 'Bearbeiten-Modus, die Berechnung steht sowieso zurückschreibbar in der Datenbank
 
-                SQL_Datenbankzugriff.deleteBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
+                Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
                 ' In edit mode the old steps are deleted and written again under the same
                 ' calculation ID.
                 mySQLBerechnung = _Berechnung_zum_Bearbeiten
@@ -361,7 +360,7 @@ Partial Public Class frmBogenberechnung
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Anzahl_Bogenpunkte, txtAnzahlBogenpunkte.Value)
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Bogenlänge, txtBogenlänge.Value)
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.ABM_Abmarkungsart, txtABM.Value)
-                    _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart, NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex))
+                    _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex))
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode, txtSY.Value)
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.DES_Description, txtDES.Value)
                     _Berechnungschritt_Neupunkte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.GST_Genauigkeit, txtGST.Value)
@@ -385,7 +384,7 @@ Partial Public Class frmBogenberechnung
                     PunktSQL.Punktnummer = aktPunktnummer
                     PunktSQL.Symbolcode = txtSY.Value
                     PunktSQL.ALKIS_Abmarkung = txtABM.Value
-                    PunktSQL.ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex)
+                    PunktSQL.ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex)
 
                     aktLage_Neu.Lagestatus = _Default_LST
                     aktLage_Neu.ALKIS_Genauigkeitsstufe = txtGST.Value
@@ -432,7 +431,7 @@ Partial Public Class frmBogenberechnung
 
         ' The commit comes after every point and step has been written, so a calculation is saved
         ' together with its points.
-        SQL_Datenbankzugriff.Transaction_Commit()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
         _myctrlBitteWarten.Stoppen()
 
@@ -493,7 +492,7 @@ Partial Public Class frmBogenberechnung
         _Default_LST = Default_LST
         _Default_HST = Default_HST
 
-        Dim myBerechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        Dim myBerechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
 
         Dim ausgewählten_Berechnungsschritt_ausgegeben As Boolean = False
         If myBerechnungsschritte.Count > 0 Then
@@ -545,7 +544,7 @@ Partial Public Class frmBogenberechnung
                     txtKST.Value = If(strStringwert_NP4 = "", Nothing, strStringwert_NP4)
                     txtSY.Value = If(strStringwert_NP5 = "", Nothing, strStringwert_NP5)
 
-                    cmbOA.SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(myBerechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart))
+                    cmbOA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(myBerechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart))
 
                     ausgewählten_Berechnungsschritt_ausgegeben = True
 

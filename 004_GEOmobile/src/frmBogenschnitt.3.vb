@@ -168,7 +168,7 @@ Partial Public Class frmBogenschnitt
             ' Decimal-Trennzeichen verarbeiten
             If ((e.KeyChar) = ".") AndAlso (System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = ",") Then
                 e.Handled = True
-                SendKeys(",")
+                Funktionen.SendKeys(",")
             End If
 
         End If
@@ -569,7 +569,6 @@ Langtext_anpassen:
 #Region "Auswahlhilfen"
 
 
-    Private WithEvents Auswahlhilfe As ctrlAuswahlhilfe
 
     Private Sub Auswahlhilfe_anzeigen()
 

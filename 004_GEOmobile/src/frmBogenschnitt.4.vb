@@ -49,7 +49,7 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
                 txtABM.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is cmbOA Then
                 ' The object type is picked by its name and mapped to a combobox index.
-                cmbOA.SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                cmbOA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
             ElseIf _Auswahlhilfe_Item Is txtSY Then
                 txtSY.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is txtGST Then
@@ -93,7 +93,7 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
         If Not _Bearbeiten_Modus Then
             ' The title is padded with a leading run built from Skalierungsfaktor_X, rounded away
             ' from zero. In portrait layout the padding is trimmed off again below.
-            HeaderTitel.Label = NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(NorbeTia.Basis.Funktionen.RoundAwayFromZero(Globale_Objekte.Skalierungsfaktor_X, 0))) & "       Schnitt, Kreis-Kreis"
+            HeaderTitel.Label = Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(Global.NorbeTia.Basis.Funktionen.RoundAwayFromZero(Globale_Objekte.Skalierungsfaktor_X, 0))) & "       Schnitt, Kreis-Kreis"
         Else
             HeaderTitel.Label = "Schnitt, Kreis-Kreis"
         End If
@@ -168,7 +168,7 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
 
         If Reset Then
             _Zuletzt_Selektiertes_Control = Nothing
-            _Berechnung = New NorbeTia.Formeln.Formeln.KreisBogenschnitt
+            _Berechnung = New Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt
 
             DetailView1.CurrentPageIndex = 0
             '*** aktuellen anzuzeigenden Punkt um einen weiterstellen
@@ -554,20 +554,20 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
 
         Me._Berechnung_Läuft = True
 
-        _Berechnung = New NorbeTia.Formeln.Formeln.KreisBogenschnitt
+        _Berechnung = New Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt
 
         '*** Werte zuweisen und rechnen
         If _Punkt_Höhen(0) Is Nothing Then
             ' A centre point without a height still takes part; its third coordinate is 0.
-            _Berechnung.MP1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
+            _Berechnung.MP1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
         Else
-            _Berechnung.MP1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
+            _Berechnung.MP1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
         End If
 
         If _Punkt_Höhen(1) Is Nothing Then
-            _Berechnung.MP2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
+            _Berechnung.MP2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
         Else
-            _Berechnung.MP2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
+            _Berechnung.MP2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
         End If
 
         '*** Neu 19.02.09: Verbindende des Kreismittelpunkte ermitteln über Ri und s12 und daraus Dx und Dy bestimmen
@@ -581,8 +581,8 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
         Funktionen.Richtungswinkel(s_12, Ri, _Berechnung.MP1, _Berechnung.MP2, False)
         ' The bearing Ri counts from the X axis, so its sine gives the Y difference and its cosine
         ' the X difference. For example, Ri = 0 gives dy = 0 and puts the whole distance into dx.
-        dy = System.Math.Sin(Ri) * s_12 / NorbeTia.Formeln.Rechenparameter.QStr
-        dx = System.Math.Cos(Ri) * s_12 / NorbeTia.Formeln.Rechenparameter.QStr
+        dy = System.Math.Sin(Ri) * s_12 / Global.NorbeTia.Formeln.Rechenparameter.QStr
+        dx = System.Math.Cos(Ri) * s_12 / Global.NorbeTia.Formeln.Rechenparameter.QStr
 
         '*** Rechenwerte übernehmen
         _Berechnung.R1 = txtRadius1.Value

@@ -25,7 +25,7 @@ Partial Public Class frmBogenschnitt
     Private _PNR_N_zuletzt_in_Vervollständigung As String = ""
     Private _PNR_wird_vervollständigt As Boolean = False
 
-    Private Auswahlhilfe As ctrlAuswahlhilfe = New ctrlAuswahlhilfe
+    Private WithEvents Auswahlhilfe As ctrlAuswahlhilfe = New ctrlAuswahlhilfe
     Private _Auswahlhilfe_angezeigt As Boolean = False
     Private _Auswahlhilfe_Item As Item = Nothing
 
@@ -266,7 +266,7 @@ Partial Public Class frmBogenschnitt
         End If
 
         ' The object type comes from the combobox index, not from the OA text.
-        neues_Objekt.ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
+        neues_Objekt.ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
 
         'Evtl. vorhandenen Altpunkt suchen und die angezeigte Lage/Höhe mit diesen Altpunktwerten vergleichen. Wenn nichts geändert, dann wurden die Neupunkt Lagen-/höhenwerte durch den AP ersetzt.
         Dim vorhandener_Altpunkt As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(NP.PNR, -1)
@@ -429,7 +429,7 @@ Partial Public Class frmBogenschnitt
                     Neupunkt.GST = Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.GST_Genauigkeit)
                     Neupunkt.KST = Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.KST_Koordinatenstatus)
                     Neupunkt.OA = Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-                    Neupunkt.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Neupunkt.OA)
+                    Neupunkt.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Neupunkt.OA)
                     Neupunkt.SY = Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
                     Neupunkt.Radius1 = CDbl(Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Radius1))
                     Neupunkt.Radius2 = CDbl(Schritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Radius2))

@@ -336,9 +336,7 @@ Partial Public Class frmBogenschnitt
 
 #Region "Steuervariablen und -methoden"
     ''' <summary>Zeigt an, welchen Punkt wir gerade anzeigen</summary>
-    Private Property Position_aktuell As Int32
     'Wird auf diese Weise steuern, ob die berechneten Werte gespeichert werden sollen.
-    Private Property Speichern_aktiv As Boolean
 
 #End Region
 

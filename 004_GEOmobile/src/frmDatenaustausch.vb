@@ -187,7 +187,7 @@ Public Class frmDatenaustausch
             PNR_Eingabefeld_verarbeite_Tastendruck(e.KeyChar, DetailView1.SelectedItem, e.Handled, True, False, False, 1)
         ElseIf e.KeyChar = "." AndAlso System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then      ' Ex: Komma statt Punkt für Dezimalwerte
             e.Handled = True
-            SendKeys(",")
+            Funktionen.SendKeys(",")
         End If
 
     End Sub
@@ -203,7 +203,7 @@ Public Class frmDatenaustausch
         ' Manuelle Korrektur der TAB-Reihenfolge:
         If Not e.KeyCode = Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
             e.Handled = True
-            SendKeys(If(e.Shift, "+", "") & "{TAB}")
+            Funktionen.SendKeys(If(e.Shift, "+", "") & "{TAB}")
             Exit Sub
         End If
 
@@ -463,8 +463,8 @@ Public Class frmDatenaustausch
         Cursor_Waitcursor()
 
         ' Einstellungen für den Datenaustausch setzen:
-        SQL_Datenbankzugriff.setParameter("Datenaustausch_COM_Port", cmbCOMPort.Text)
-        SQL_Datenbankzugriff.setParameter("Datenaustausch_COM_Baud", cmbCOMParameter.Text)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Datenaustausch_COM_Port", cmbCOMPort.Text)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Datenaustausch_COM_Baud", cmbCOMParameter.Text)
 
         _ctrlProgress.Starten(Me, 1, If(_Exportmodus, "exportiere Daten", "importiere Daten"), "Bitte warten...", False, False)
 

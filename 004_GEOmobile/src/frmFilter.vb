@@ -256,17 +256,17 @@ Public Class frmFilter
         _Auswahlhilfe_angezeigt = True
 
         If _Auswahlhilfe_Item Is txtABM Then
-            Auswahlhilfe.Init(Typ.Abmarkungsarten, txtABM, Me, -1, CStr(txtABM.Value), "Abmarkungsart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Abmarkungsarten, txtABM, Me, -1, CStr(txtABM.Value), "Abmarkungsart")
         ElseIf _Auswahlhilfe_Item Is txtOA Then
-            Auswahlhilfe.Init(Typ.UnterstuetzeAlkisPunktObjekte, txtOA, Me, -1, CStr(txtOA.Value), "Objektart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, txtOA, Me, -1, CStr(txtOA.Value), "Objektart")
         ElseIf _Auswahlhilfe_Item Is txtGST Then
-            Auswahlhilfe.Init(Typ.Genauigkeitsstufe, txtGST, Me, -1, CStr(txtGST.Value), "Genauigkeitsstufe")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Genauigkeitsstufe, txtGST, Me, -1, CStr(txtGST.Value), "Genauigkeitsstufe")
         ElseIf _Auswahlhilfe_Item Is txtKST Then
-            Auswahlhilfe.Init(Typ.Koordinatenstatus, txtKST, Me, -1, CStr(txtKST.Value), "Koordinatenstatus")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Koordinatenstatus, txtKST, Me, -1, CStr(txtKST.Value), "Koordinatenstatus")
         ElseIf _Auswahlhilfe_Item Is txtDES Then
-            Auswahlhilfe.Init(Typ.Herkunft, txtDES, Me, -1, CStr(txtDES.Value), "Herkunft")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Herkunft, txtDES, Me, -1, CStr(txtDES.Value), "Herkunft")
         ElseIf _Auswahlhilfe_Item Is txtSY Then
-            Auswahlhilfe.Init(Typ.Symbolcode, txtSY, Me, -1, CStr(txtSY.Value), "Symbolcode")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Symbolcode, txtSY, Me, -1, CStr(txtSY.Value), "Symbolcode")
         Else
             ' Items without a lookup list clear the flag again, otherwise all later keys would be
             ' ignored.
@@ -293,12 +293,12 @@ Public Class frmFilter
             ElseIf _Auswahlhilfe_Item Is txtOA Then
                 ' For OA the chosen description is mapped to an index. A result of 0 or less
                 ' empties the field.
-                Dim i As Integer = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                Dim i As Integer = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
                 If i > 0 Then
                     Try
-                        txtOA.Value = NorbeTia.Basis.Funktionen.Combobox_Liste_OA_Objektarten()(i)
+                        txtOA.Value = Global.NorbeTia.Basis.Funktionen.Combobox_Liste_OA_Objektarten()(i)
                     Catch ex As Exception   'bei Symbolliste verarbeiten (nicht OA)
-                        txtOA.Value = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(i)
+                        txtOA.Value = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(i)
                     End Try
                 Else
                     txtOA.Value = String.Empty
@@ -351,9 +351,9 @@ Public Class frmFilter
             ' A non-numeric OA text is replaced by its code when the mapping gives a value above
             ' 0. Empty, numeric or unmapped texts are kept as typed.
             If Filter.OA IsNot Nothing AndAlso Not Filter.OA = String.Empty AndAlso Not IsNumeric(Filter.OA) Then
-                Dim OA_Int As Integer = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Filter.OA)
+                Dim OA_Int As Integer = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Filter.OA)
                 If OA_Int > 0 Then
-                    Filter.OA = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(OA_Int)
+                    Filter.OA = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(OA_Int)
                 End If
             End If
 
@@ -361,7 +361,7 @@ Public Class frmFilter
                 If Not Filter Is Letzter_Ausgeführter_Filter Then
                     Cursor_Waitcursor()
                     Filter_Punkte = New List(Of Punkt)
-                    Filter_Punkte = SQL_Datenbankzugriff.getPunkte(Filter, Nothing)
+                    Filter_Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Filter, Nothing)
                     Cursor_Default()
                 End If
             Else

@@ -13,10 +13,6 @@ Imports GEO_mobile.Globale_Objekte
 Partial Public Class frmGPS_Messung
     Inherits MideVo_Controls.Form
 
-    Private Property Messung_läuft As Boolean
-
-    Private Property Position_aktuell As Integer
-
     Private Sub cmdAbsteckung_Abbrechen_Click(sender As Object, e As EventArgs) Handles cmdAbsteckung_Abbrechen.Click
 
         ' A running measurement is stopped through its own start/stop handler before the discard,
@@ -259,7 +255,7 @@ Partial Public Class frmGPS_Messung
                             ' CDbl reads the device culture, so a dot in the INI value is turned
                             ' into a comma first. A non-numeric entry makes CDbl throw and stops
                             ' the whole update.
-                            Dim Entf_ab_welcher_Antenne_richtungsgebend As Double = CDbl(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.ALRINOR_Antennenrichtung_ab_Entfernung).Replace(".", ","))
+                            Dim Entf_ab_welcher_Antenne_richtungsgebend As Double = CDbl(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.ALRINOR_Antennenrichtung_ab_Entfernung).Replace(".", ","))
                             ' The antenna heading replaces the sun angle only once the length to
                             ' the target reaches the configured distance. Below it, the sun angle
                             ' stays.
@@ -289,7 +285,7 @@ Partial Public Class frmGPS_Messung
                         ' The direction to the target is rotated into the reference direction.
                         ' Example: if the direction equals the reference, the angle is 0, so DQ =
                         ' 0 and DL = the full length Lot_Rechts.
-                        Dim Winkel_DQ As Double = Gradmaß_zu_Bogenmaß(Bogenmaß_zu_Gradmaß(Lot_Hoch) - (Sonnenwinkel_GPS + Sonnenwinkel_plus_180_Grad))
+                        Dim Winkel_DQ As Double = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Lot_Hoch) - (Sonnenwinkel_GPS + Sonnenwinkel_plus_180_Grad))
 
                         Delta_DQ = Math.Sin(Winkel_DQ) * Lot_Rechts
                         Delta_DL = Math.Cos(Winkel_DQ) * Lot_Rechts
@@ -305,7 +301,7 @@ Partial Public Class frmGPS_Messung
 
                         Richtungswinkel(Lot_Rechts, Lot_Hoch, Absteckung_Koordinaten.Y, Absteckung_Koordinaten.X, _Absteckpunkt_Lage.Y, _Absteckpunkt_Lage.X, False, Double.MaxValue)
 
-                        Dim Winkel_DQ As Double = Gradmaß_zu_Bogenmaß(Bogenmaß_zu_Gradmaß(Lot_Hoch) - _Absteckwerte_Bezugsrichtung)
+                        Dim Winkel_DQ As Double = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Lot_Hoch) - _Absteckwerte_Bezugsrichtung)
 
                         Delta_DQ = Math.Sin(Winkel_DQ) * Lot_Rechts
                         Delta_DL = Math.Cos(Winkel_DQ) * Lot_Rechts
@@ -352,7 +348,7 @@ Partial Public Class frmGPS_Messung
             If HeaderAbsteckungDelta Is HeaderAbsteckungDQ Then
                 If Not als_ungültig_anzeigen Then
                     If Wert <> Double.MinValue Then
-                        HeaderAbsteckungDQ.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                        HeaderAbsteckungDQ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                     Else
                         HeaderAbsteckungDQ.Text = ""
                         Wert = 0
@@ -374,7 +370,7 @@ Partial Public Class frmGPS_Messung
             ElseIf HeaderAbsteckungDelta Is HeaderAbsteckungDL Then
                 If Not als_ungültig_anzeigen Then
                     If Wert <> Double.MinValue Then
-                        HeaderAbsteckungDL.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                        HeaderAbsteckungDL.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                     Else
                         HeaderAbsteckungDL.Text = ""
                         Wert = 0
@@ -396,7 +392,7 @@ Partial Public Class frmGPS_Messung
 
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAbsteckungDZ.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAbsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                         Else
                             HeaderAbsteckungDZ.Text = ""
                             Wert = 0
@@ -418,7 +414,7 @@ Partial Public Class frmGPS_Messung
                     If Wert = 0 OrElse Wert = Double.MinValue Then
                         HeaderAbsteckungDZ.Text = ""
                     Else
-                        HeaderAbsteckungDZ.Value = CStr(fns(Wert).ToString("0.000"))
+                        HeaderAbsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000"))
                     End If
                     HeaderAbsteckungDZPic.Image = Nothing
                 End If
@@ -428,7 +424,7 @@ Partial Public Class frmGPS_Messung
                 If HeaderAbsteckungDelta Is HeaderAchsabsteckungDQ Then
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAchsabsteckungDQ.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAchsabsteckungDQ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                         Else
                             HeaderAchsabsteckungDQ.Text = ""
                             Wert = 0
@@ -450,7 +446,7 @@ Partial Public Class frmGPS_Messung
                 ElseIf HeaderAbsteckungDelta Is HeaderAchsabsteckungDL Then
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAchsabsteckungDL.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAchsabsteckungDL.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                         Else
                             HeaderAchsabsteckungDL.Text = ""
                             Wert = 0
@@ -472,7 +468,7 @@ Partial Public Class frmGPS_Messung
 
                         If Not als_ungültig_anzeigen Then
                             If Wert <> Double.MinValue Then
-                                HeaderAchsabsteckungDZ.Value = CStr(fns(Math.Abs(Wert)).ToString("0.000"))
+                                HeaderAchsabsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
                             Else
                                 HeaderAchsabsteckungDZ.Text = ""
                                 Wert = 0
@@ -493,7 +489,7 @@ Partial Public Class frmGPS_Messung
                         If Wert = 0 OrElse Wert = Double.MinValue Then
                             HeaderAchsabsteckungDZ.Text = ""
                         Else
-                            HeaderAchsabsteckungDZ.Value = CStr(fns(Wert).ToString("0.000"))
+                            HeaderAchsabsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000"))
                         End If
                         HeaderAchsabsteckungDZPic.Image = Nothing
                     End If

@@ -1,7 +1,7 @@
 Imports System.IO.Ports
 Imports System.Math
 Imports NorbeTia.Basis.Funktionen
-Imports NorbeTia.Basis.MIDEVO_INI
+Imports NorbeTia.Basis.GEOINT_INI
 Imports NorbeTia.GPS.Funktionen
 
 Imports NorbeTia.GPS

@@ -510,7 +510,7 @@ Partial Public Class frmGPS_Messung
         ' starts the next interval.
         If _Speicher_aufräumen.ElapsedMilliseconds >= 60000 Then
             _Speicher_aufräumen.Reset()
-            NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
+            Global.NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
             GC_Release(50, 50)
         End If
 
@@ -537,7 +537,7 @@ Partial Public Class frmGPS_Messung
     Private Function GPS_Dummymodus() As Boolean
         ' The INI value and the file are read only once and then kept for later ticks.
         If _GPS_Dummymodus Is Nothing Then
-            _GPS_Dummymodus = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_DummyModus)
+            _GPS_Dummymodus = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_DummyModus)
         End If
 
         If _GPS_Dummymodus = "1" Then
@@ -565,8 +565,8 @@ Partial Public Class frmGPS_Messung
                     Return False
                 Else
                     'die Antenne passt zur Dummydatei
-                    If GPS_Antenne Is Nothing OrElse GPS_Antenne.Antennentyp <> NorbeTia.GPS.GPS_Antenne_Basis.mögliche_Antennentypen.SOUTH_S82V Then
-                        GPS_Antenne = New NorbeTia.GPS.GPS_South_S82V     'Dummy
+                    If GPS_Antenne Is Nothing OrElse GPS_Antenne.Antennentyp <> Global.NorbeTia.GPS.GPS_Antenne_Basis.mögliche_Antennentypen.SOUTH_S82V Then
+                        GPS_Antenne = New Global.NorbeTia.GPS.GPS_South_S82V     'Dummy
                     End If
 
                     ' The hour is shifted back by 2 during daylight saving time and by 1
@@ -588,8 +588,8 @@ Partial Public Class frmGPS_Messung
                     Lagehöhengenauigkeit = "0.00" & zufallszahl.Next(5, 9)
                     'WGS84 ermitteln
                     Koordinatentransformation_UTM_Geografisch(rechts, hoch, B, L)
-                    Dim Breite = NorbeTia.GPS.Funktionen.Breite_FromDouble(B).Replace(",", ".")
-                    Dim Länge = NorbeTia.GPS.Funktionen.Länge_FromDouble(L).Replace(",", ".")
+                    Dim Breite = Global.NorbeTia.GPS.Funktionen.Breite_FromDouble(B).Replace(",", ".")
+                    Dim Länge = Global.NorbeTia.GPS.Funktionen.Länge_FromDouble(L).Replace(",", ".")
 
                     Dim GGA = "$GPGGA," & Zeit & "," & Breite & ",N," & Länge & ",E,4,13,0.8," & Höhe & ",M,0.000,M,2.0,0112*"
                     Dim GST = "$GNGST," & Zeit & ",0.001,0.009,0.006,20.4," & Lagehöhengenauigkeit & ",0.009,0.016*"
@@ -597,8 +597,8 @@ Partial Public Class frmGPS_Messung
                     Liste.Add("$GNGSA,A,3,68,76,69,84,85,83,,,,,,,1.6,0.8,1.4*2C") 'GLONASS
                     ' The GGA and GST sentences get their checksum appended here. The other
                     ' sentences are fixed text.
-                    Liste.Add(GGA & NorbeTia.GPS.Funktionen.GetNMEAChecksum(GGA))
-                    Liste.Add(GST & NorbeTia.GPS.Funktionen.GetNMEAChecksum(GST))
+                    Liste.Add(GGA & Global.NorbeTia.GPS.Funktionen.GetNMEAChecksum(GGA))
+                    Liste.Add(GST & Global.NorbeTia.GPS.Funktionen.GetNMEAChecksum(GST))
                     Liste.Add("$GPGSV,4,1,14,1,32,268,46,3,50,159,51,6,37,146,48,16,3,186,*7E")
                     Liste.Add("$GPGSV,4,2,14,19,81,192,52,22,53,072,50,32,20,205,42,11,48,276,50*78")
                     Liste.Add("$GLGSV,4,3,14,83,43,117,51,68,54,051,51,76,14,350,40,69,58,172,52*60")

@@ -208,7 +208,7 @@ Partial Public Class frmGPS_Messung
                     PunktSätze_zur_Koordinatenberechnung.Add(Korrigierte_NAH_Messung_GGA(j))
                     Funktionen.GPS.Koordinaten_aus_Messdaten(PunktSätze_zur_Koordinatenberechnung, NA_Messung_Y_Korr_Satz, NA_Messung_X_Korr_Satz, NA_Messung_Z_Korr_Satz, , , , , , , , , , , , , , Antennenhöhe_für_Koordinatenkorrektur)
 
-                    Funktionen.Richtungswinkel(Nachmessung_i_Punktabstand, , NA_Messung_Y_Korr, NA_Messung_X_Korr, NA_Messung_Y_Korr_Satz, NA_Messung_X_Korr_Satz, True)
+                    Funktionen.Richtungswinkel(Nachmessung_i_Punktabstand, Nothing, NA_Messung_Y_Korr, NA_Messung_X_Korr, NA_Messung_Y_Korr_Satz, NA_Messung_X_Korr_Satz, True)
                     If Nachmessung_i_Punktabstand > Abweichung_Epochen_max_halbiert Then
                         Anzahl_GGA_Sätze_ist_start += 1
 
@@ -244,10 +244,10 @@ Partial Public Class frmGPS_Messung
                         PunktSätze_zur_Koordinatenberechnung.AddRange(Korrigierte_NAH_Messung_GST)
                         PunktSätze_zur_Koordinatenberechnung.AddRange(Korrigierte_NAH_Messung_GGQ)
                         PunktSätze_zur_Koordinatenberechnung.AddRange(Korrigierte_NAH_Messung_LLQ)
-                        max_KQ = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(PunktSätze_zur_Koordinatenberechnung, _GPS_KQ_prüfen_DB)
+                        max_KQ = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(PunktSätze_zur_Koordinatenberechnung, _GPS_KQ_prüfen_DB)
                         PunktSätze_zur_Koordinatenberechnung.Clear()
                         PunktSätze_zur_Koordinatenberechnung.TrimExcess()
-                        max_DOP = NorbeTia.GPS.Funktionen.DOP(Korrigierte_NAH_Messung_GSA, _GPS_DOP_prüfen_DB)
+                        max_DOP = Global.NorbeTia.GPS.Funktionen.DOP(Korrigierte_NAH_Messung_GSA, _GPS_DOP_prüfen_DB)
 
                         'Statistik
                         '0

@@ -5,28 +5,9 @@ Imports NorbeTia.Basis
 Partial Public Class frmGPS_Messung
     Inherits MideVo_Controls.Form
 
-    Friend WithEvents txtBemerkungZielpunkt As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents txtSY As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents DetailView1 As MideVo_Controls.DetailView_MideVo
-    Friend WithEvents cmdGPS_Antenne_verbinden As MideVo_Controls.ItemLink_MideVo
-    Friend WithEvents cmdGPS_Korrekturdaten_verbinden As MideVo_Controls.ItemLink_MideVo
-    Friend WithEvents HeaderGPS_Antenne_Status As Resco.Controls.DetailView.Item
-    Friend WithEvents HeaderGPS_Korrekturdaten_Status As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdSeiteWechseln As MideVo_Controls.ItemLink_MideVo
-    Friend WithEvents txtPNR_N As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents CtrlGpsSkyPlot1 As GEO_mobile.ctrlGpsSkyPlot
-    Friend WithEvents Antenne_Batteriestatus As MideVo_Controls.BatteryLife_Dual_MideVo
-    Friend WithEvents txtAbsteckung_SY As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents txtAbsteckung_Bemerkung As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents txtAchsabsteckung_SY As MideVo_Controls.ItemTextBox_MideVo
-    Friend WithEvents txtAchsabsteckung_Bemerkung As MideVo_Controls.ItemTextBox_MideVo
 
 #Region " Eigenschaften "
 
-    ''' <summary>
-    ''' Passed to every code/remark sync call below. It is 0 until assigned.
-    ''' </summary>
-    Private Property Position_aktuell As Integer
 
 #End Region
 
@@ -189,7 +170,7 @@ Partial Public Class frmGPS_Messung
 
             ' Capacities are fractions. For example, 0.734 becomes 73.4 before Runden(…, 0).
             Me.Antenne_Batteriestatus.Initialisieren(Color.White,
-                                                     Runden(Restkapazität1 * 100, 0), Runden(Restkapazität2 * 100, 0), GPS_Antenne.Akkuabfrage_2_Akkus_vorhanden,
+                                                     Global.NorbeTia.Basis.Funktionen.Runden(Restkapazität1 * 100, 0), Global.NorbeTia.Basis.Funktionen.Runden(Restkapazität2 * 100, 0), GPS_Antenne.Akkuabfrage_2_Akkus_vorhanden,
                                                      "", AkkuCheckUhrzeit_anzeige, GPS_Antenne.AkkuAktiv1, GPS_Antenne.AkkuAktiv2)
             Me.Antenne_Batteriestatus.Visible = True
         Catch ex As Exception
@@ -322,7 +303,7 @@ Partial Public Class frmGPS_Messung
                     If GPS_Antenne.Netzbetreiber IsNot Nothing Then
                         ' A known network operator replaces the "verbunden"/"getrennt" text.
                         ' Without one, the signal line is appended to it.
-                        Me.HeaderGPS_Korrekturdaten_Status.Text = String_entferne_nicht_druckbare_Zeichen(GPS_Antenne.Netzbetreiber).ToUpper & Environment.NewLine & "SQ: " & CInt(GPS_Antenne.Signalstärke * 100) & "%" & Netzmodus
+                        Me.HeaderGPS_Korrekturdaten_Status.Text = Global.NorbeTia.Basis.Funktionen.String_entferne_nicht_druckbare_Zeichen(GPS_Antenne.Netzbetreiber).ToUpper & Environment.NewLine & "SQ: " & CInt(GPS_Antenne.Signalstärke * 100) & "%" & Netzmodus
                     Else
                         Me.HeaderGPS_Korrekturdaten_Status.Text &= Environment.NewLine & "SQ: " & CInt(GPS_Antenne.Signalstärke * 100) & "%" & Netzmodus
                     End If
@@ -350,26 +331,16 @@ Partial Public Class frmGPS_Messung
 
 #Region " Merker, ob die Inhalte der TextBoxes geändert wurden (sonst werden jedes Mal die Daten frisch aus der Datenbank geladen) "
 
-    Private _GPS_Punkte As List(Of GPS_Punkt)
     ''' <summary>
     ''' Assigning Nothing to this Integer sets it to 0.
     ''' </summary>
-    Private _VRS_für_Prüfung As Integer
-    Private _GPS_Daten_Übertragung_zuletzt As Date
-    Private _GPS_Daten As List(Of GPS_Datensatz)
 
     ''' <summary>
     ''' Each flag is cleared on GotFocus, set on Changed and read on LostFocus. A sync therefore
     ''' runs only if the field was edited during the current focus.
     ''' </summary>
-    Private _SY_Changed As Boolean
-    Private _BEM_Changed As Boolean
 
-    Private _Absteckung_SY_Changed As Boolean
-    Private _Absteckung_BEM_Changed As Boolean
 
-    Private _Achsabsteckung_SY_Changed As Boolean
-    Private _Achsabsteckung_BEM_Changed As Boolean
 
 #End Region
 

@@ -154,10 +154,10 @@ Partial Public Class frmGPS_Messung
             If GPS_Antenne IsNot Nothing Then
                 If GPS_Antenne.Antenne_verbunden Then
                     If GPS_Antenne.Unterstützt_Libelle AndAlso Not Double.IsNaN(GPS_Antenne.Libelle_Winkel_X) AndAlso Not Double.IsNaN(GPS_Antenne.Libelle_Winkel_Y) Then
-                        Text_Antenneninfo = "Libelle X / Y: " & Runden(GPS_Antenne.Libelle_Winkel_X, 4) & "° / " & Runden(GPS_Antenne.Libelle_Winkel_Y, 4) & "°" & Environment.NewLine
+                        Text_Antenneninfo = "Libelle X / Y: " & Global.NorbeTia.Basis.Funktionen.Runden(GPS_Antenne.Libelle_Winkel_X, 4) & "° / " & Global.NorbeTia.Basis.Funktionen.Runden(GPS_Antenne.Libelle_Winkel_Y, 4) & "°" & Environment.NewLine
                     End If
                     If GPS_Antenne.Unterstützt_Richtungswinkel AndAlso Not Double.IsNaN(GPS_Antenne.Richtungswinkel) Then
-                        Text_Antenneninfo = Text_Antenneninfo & "Richtung: " & Runden(GPS_Antenne.Richtungswinkel, 4) & "°" & Environment.NewLine
+                        Text_Antenneninfo = Text_Antenneninfo & "Richtung: " & Global.NorbeTia.Basis.Funktionen.Runden(GPS_Antenne.Richtungswinkel, 4) & "°" & Environment.NewLine
                     End If
 
                 End If
@@ -254,7 +254,7 @@ Partial Public Class frmGPS_Messung
         Next
         If List_mit_Höhendifferenzen.Count > 0 Then
             Höhendifferenz_gemittelt = Höhendifferenz_gesamt / List_mit_Höhendifferenzen.Count
-            Höhendifferenz_gemittelt = fns(Höhendifferenz_gemittelt)
+            Höhendifferenz_gemittelt = Global.NorbeTia.Basis.Funktionen.fns(Höhendifferenz_gemittelt)
         End If
 
         ' The comparison uses the value after fns, so only a change that survives fns triggers the
@@ -342,9 +342,9 @@ Partial Public Class frmGPS_Messung
         ' X = 100.000, 100.010, 100.020: the sum is 300.030 and the mean is 100.010.
         If Anzahl_Messungen > 1 Then
             Dim mitteln_Resultate As New PNR_gemittelte_Koordinaten
-            mitteln_Resultate.X = fns(Summe_X / Anzahl_Messungen)
-            mitteln_Resultate.Y = fns(Summe_Y / Anzahl_Messungen)
-            mitteln_Resultate.Z = fns(Summe_Z / Anzahl_Messungen)
+            mitteln_Resultate.X = Global.NorbeTia.Basis.Funktionen.fns(Summe_X / Anzahl_Messungen)
+            mitteln_Resultate.Y = Global.NorbeTia.Basis.Funktionen.fns(Summe_Y / Anzahl_Messungen)
+            mitteln_Resultate.Z = Global.NorbeTia.Basis.Funktionen.fns(Summe_Z / Anzahl_Messungen)
 
             Return mitteln_Resultate
         End If
@@ -415,8 +415,8 @@ Partial Public Class frmGPS_Messung
                     Dim _GPS_Punkte_nach_Mittelungsdialog As List(Of GPS_Punkt) = myfrmGPSMessung_Mittelung.GPS_Punkte_nach_Mittelungsdialog
                     ' A transaction is opened and committed here only if none was already active,
                     ' so that an outer caller keeps ownership of its own transaction.
-                    Dim Runde_1_von_Starteg As Boolean = Not SQL_Datenbankzugriff.Transaction_Aktiv
-                    If Runde_1_von_Starteg Then SQL_Datenbankzugriff.Transaction_Begin()
+                    Dim Runde_1_von_Starteg As Boolean = Not Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
+                    If Runde_1_von_Starteg Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                     For i = 0 To Doppelpunkte_Punktnummern.Count - 1
                         _GPS_Punkte(Doppelpunkte_Punktnummern(i)).Punktcode_SelectedIndex = _GPS_Punkte_nach_Mittelungsdialog(Doppelpunkte_Punktnummern(i)).Punktcode_SelectedIndex
                         ' The current point is changed only in memory here. Other points are
@@ -424,12 +424,12 @@ Partial Public Class frmGPS_Messung
                         ' BerechnungsschrittID greater than 0.
                         If Position_aktuell <> Doppelpunkte_Punktnummern(i) AndAlso
                                 _GPS_Punkte(Doppelpunkte_Punktnummern(i)).BerechnungsschrittID > 0 Then
-                            Dim bs As Berechnungsschritt = SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_GPS_Punkte(Doppelpunkte_Punktnummern(i)).BerechnungsschrittID)
+                            Dim bs As Berechnungsschritt = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_GPS_Punkte(Doppelpunkte_Punktnummern(i)).BerechnungsschrittID)
                             bs.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Punktcode_Index, _GPS_Punkte_nach_Mittelungsdialog(Doppelpunkte_Punktnummern(i)).Punktcode_SelectedIndex)
                             bs.Speichern(Nothing)
                         End If
                     Next
-                    If Runde_1_von_Starteg Then SQL_Datenbankzugriff.Transaction_Commit()
+                    If Runde_1_von_Starteg Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
                     pNR_Koord.Y = myfrmGPSMessung_Mittelung.Mittel_Y
                     pNR_Koord.X = myfrmGPSMessung_Mittelung.Mittel_X

@@ -22,7 +22,7 @@ Partial Public Class frmGPS_Messung
 #Region "Achsabsteckung"
 
 #Region "Formular"
-    Private Sub txtPNR_LostFocus(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtSG_Punkt_A.LostFocus, txtSG_Punkt_E.LostFocus
+    Private Overloads Sub txtPNR_LostFocus(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtSG_Punkt_A.LostFocus, txtSG_Punkt_E.LostFocus
         ' Index 0 of the axis arrays holds the start point, index 1 the end point.
         If sender Is txtSG_Punkt_A Then
             txtPNR_LostFocus(txtSG_Punkt_A, Nothing, Nothing, txtSG_Punkt_E, _Achsabsteckung_Punkt(0), _Achsabsteckung_Punkt_Lagen(0), _Achsabsteckung_Punkt_Höhen(0))

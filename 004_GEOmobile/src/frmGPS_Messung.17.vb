@@ -519,10 +519,10 @@ Partial Public Class frmGPS_Messung
         ' width of cmbOA.
         Funktionen.Combobox_Liste_OA_Füllen(cmbOA)
 
-        txtSY.Label = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Beschriftung_SY)
-        txtABM.Label = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Beschriftung_ABM)
-        txtDES.Label = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Beschriftung_DES)
-        txtGST.Label = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Beschriftung_GST)
+        txtSY.Label = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Beschriftung_SY)
+        txtABM.Label = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Beschriftung_ABM)
+        txtDES.Label = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Beschriftung_DES)
+        txtGST.Label = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Beschriftung_GST)
 
         ' Copies the caption that was just read from the INI into txtSY. These two lines must stay
         ' after that read, or they copy the designer caption instead.
@@ -535,7 +535,7 @@ Partial Public Class frmGPS_Messung
         Titelleiste_Images_zeichnen(ImageList_Sat_S64, ImageList_Verbindung32)
 
         'Antennentest nur dann verfügbar lassen, wenn er in der INI so geflaggt ist
-        If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Antennentest) = "1" Then
+        If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Antennentest) = "1" Then
             ItemPageBreak_Antennentest.Visible = True
         Else
             ItemPageBreak_Antennentest.Visible = False

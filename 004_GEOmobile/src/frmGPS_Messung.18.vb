@@ -91,7 +91,7 @@ Partial Public Class frmGPS_Messung
 
 
         ' F2 is sent and the UI given about a second to settle before the loop.
-        SendKeys("{F2}")
+        Funktionen.SendKeys("{F2}")
         Thread.Sleep(500)
         Application.DoEvents()
         Thread.Sleep(500)
@@ -124,7 +124,7 @@ Partial Public Class frmGPS_Messung
             System.Diagnostics.Debugger.Break()
         End Try
 
-        Messagebox_mit_Standardbuttons_anzeigen("Minimum: " & NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(dMemAvail_min), MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+        Messagebox_mit_Standardbuttons_anzeigen("Minimum: " & Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(dMemAvail_min), MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
     End Sub
 
 

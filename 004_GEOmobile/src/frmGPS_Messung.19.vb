@@ -151,24 +151,24 @@ Partial Public Class frmGPS_Messung
             If _Achsabsteckung_Punkt(0) IsNot Nothing AndAlso _Achsabsteckung_Punkt_Lagen(0) IsNot Nothing AndAlso _Achsabsteckung_Punkt(1) IsNot Nothing AndAlso _Achsabsteckung_Punkt_Lagen(1) IsNot Nothing Then
 
 
-                Dim PA As NorbeTia.Formeln.Ortho
-                Dim PE As NorbeTia.Formeln.Ortho
-                Dim Kleinpunkte As NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                Dim PA As Global.NorbeTia.Formeln.Ortho
+                Dim PE As Global.NorbeTia.Formeln.Ortho
+                Dim Kleinpunkte As Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
 
                 ' A point without height is calculated with height 0.
                 If _Achsabsteckung_Punkt_Höhen(0) Is Nothing Then
-                    PA = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
+                    PA = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
                 Else
-                    PA = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
+                    PA = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
                 End If
 
                 If _Achsabsteckung_Punkt_Höhen(1) Is Nothing Then
-                    PE = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
+                    PE = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
                 Else
-                    PE = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
+                    PE = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
                 End If
 
-                Kleinpunkte = New NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+                Kleinpunkte = New Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
                 Kleinpunkte.Höhen = True
                 Kleinpunkte.PA = PA
                 Kleinpunkte.PE = PE
@@ -210,7 +210,7 @@ Partial Public Class frmGPS_Messung
 
         ' The file entry is written without a date prefix; the screen line carries its own
         ' timestamp.
-        NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(System.IO.Path.Combine(Globale_Objekte.ProgrammPfad, "GPS_Koordinatenlog_Bildschirmausgabe.txt"), txt & Environment.NewLine, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Nein)
+        Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(System.IO.Path.Combine(Globale_Objekte.ProgrammPfad, "GPS_Koordinatenlog_Bildschirmausgabe.txt"), txt & Environment.NewLine, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.ohne)
     End Sub
 
     Private Sub cmdAntennentest_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdAntennentest.Clicked
@@ -227,14 +227,14 @@ Partial Public Class frmGPS_Messung
         Else
             ' Writes a separator block with project name and start time to the coordinate log
             ' before the first run.
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("=", 100), NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "Projekt: " & Globale_Objekte.Projektname, NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, Now.ToString("dd.MM.yyyy HH:mm:ss"), NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("=", 100), NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
-            NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Ja)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("=", 100), Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "Projekt: " & Globale_Objekte.Projektname, Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, Now.ToString("dd.MM.yyyy HH:mm:ss"), Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl("=", 100), Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
+            Global.NorbeTia.Basis.Funktionen.Logdatei_Ausgabe(Funktionen.GPS.GPS_Koordinaten_Log_Dateiname, "", Global.NorbeTia.Basis.Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
 
             Dim Zähler_Durchläufe As Integer = 0
             Dim Zähler_Durchgänge As Integer
@@ -315,7 +315,7 @@ Antennentest:
                     Aktualisiere_GPS_Verbindungsstatus()
 
                     'Warten auf Lösung
-                    Dim Epoche As NorbeTia.GPS.GPS_Epoche
+                    Dim Epoche As Global.NorbeTia.GPS.GPS_Epoche
                     Dim sWatch As Stopwatch
                     Dim Quality As Double
 
@@ -335,14 +335,14 @@ Antennentest:
                     sWatch.Start()
 
                     Quality = Double.MaxValue
-                    Dim MIN_KQ As Double = Convert.ToDouble(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Antennentest_MinKQ).Replace(".", ","))
+                    Dim MIN_KQ As Double = Convert.ToDouble(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Antennentest_MinKQ).Replace(".", ","))
 
                     ' Quality starts at Double.MaxValue, so the loop runs at least once. Values of
                     ' 0 or below count as no solution.
                     Do Until Quality < MIN_KQ
-                        Epoche = NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
+                        Epoche = Global.NorbeTia.GPS.Funktionen.Hole_aktuellste_Epoche_aus_Cache(_GPS_Daten)
 
-                        Quality = NorbeTia.GPS.Funktionen.Genauigkeit_Lage(_GPS_Daten)
+                        Quality = Global.NorbeTia.GPS.Funktionen.Genauigkeit_Lage(_GPS_Daten)
                         If Quality <= 0 Then Quality = Double.MaxValue
 
                         ' Polls about once per second. The return value is ignored because the
@@ -467,7 +467,7 @@ Antennentest:
 
                     ' A pause of 0 or less waits a fixed 5 s and skips the countdown. Otherwise
                     ' each countdown step waits _Speicher_aufräumen_Intervall milliseconds.
-                    Dim Wartezeit As Integer = CInt(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Antennentest_Pause))
+                    Dim Wartezeit As Integer = CInt(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Antennentest_Pause))
                     If Wartezeit <= 0 Then
                         System.Threading.Thread.Sleep(5000)
                     End If

@@ -1,6 +1,6 @@
 Imports MideVo_Controls
 Imports Resco.Controls
-Imports MideVo_Controls.DetailView_MideVo
+Imports DetailView_MideVo
 
 Imports VB = Microsoft.VisualBasic
 

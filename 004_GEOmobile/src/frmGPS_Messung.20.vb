@@ -18,12 +18,12 @@ Partial Public Class frmGPS_Messung
 
 #Region "Properties"
 
-    Private Enum eAbsteckungZ
+    Public Enum eAbsteckungZ
         DeltaZ = 0
         Z = 1
     End Enum
 
-    Private Enum eAchsabsteckungZ
+    Public Enum eAchsabsteckungZ
         DeltaZ = 0
         Z = 1
     End Enum
@@ -145,7 +145,7 @@ Partial Public Class frmGPS_Messung
                 Liste_der_Linienarten.Sort()
 
                 Dim Linienarten_als_String As String = String.Empty
-                For Each Linienart In Liste_der_Linienarten
+                For Each Linienart As Integer In Liste_der_Linienarten
                     If Linienarten_als_String <> String.Empty Then
                         Linienarten_als_String &= ", "
                     End If

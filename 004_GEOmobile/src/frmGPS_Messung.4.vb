@@ -66,7 +66,7 @@ Partial Public Class frmGPS_Messung
             If Auszuwertende_Messungen = True Then
                 ' All automatic evaluations share one transaction that is committed after the
                 ' loop.
-                SQL_Datenbankzugriff.Transaction_Begin()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
                 ' Automatic mode without info lets each point be shown and stored without user
                 ' prompts. The flags are cleared after the commit, so the steps below treat the
@@ -83,7 +83,7 @@ Partial Public Class frmGPS_Messung
                     End If
                 Next
 
-                SQL_Datenbankzugriff.Transaction_Commit()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                 _Bearbeiten_Modus = False
                 _Bearbeiten_Automatikmodus = False
                 _Bearbeiten_Automatik_mit_Info = False
@@ -95,7 +95,7 @@ Partial Public Class frmGPS_Messung
         If _GPS_Punkte.Count > 1 AndAlso _
                         _GPS_Punkte(_GPS_Punkte.Count - 1).BerechnungsschrittID > -1 AndAlso _
                         _GPS_Punkte(_GPS_Punkte.Count - 1).GPS_Koordinaten_vorhanden() = False Then
-            SQL_Datenbankzugriff.deleteBerechnungsschritt(_GPS_Punkte(_GPS_Punkte.Count - 1).BerechnungsschrittID)
+            Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritt(_GPS_Punkte(_GPS_Punkte.Count - 1).BerechnungsschrittID)
         End If
 
         If _Bearbeiten_Modus = False AndAlso Not _Berechnung_zum_Bearbeiten Is Nothing Then
@@ -128,14 +128,14 @@ Partial Public Class frmGPS_Messung
 
         RegWrite_MIDEVO("GPS", "letzte_Achse", cmbAchse.Text)
         ' The axes are stored before the list is released.
-        SQL_Datenbankzugriff.setAchsen_für_Achsabsteckung(_Achsabsteckung_Achsen, MeßstapelIndex)
+        Globale_Objekte.SQL_Datenbankzugriff.setAchsen_für_Achsabsteckung(_Achsabsteckung_Achsen, MeßstapelIndex)
         _Achsabsteckung_Achsen = Nothing
 
         ' Only these device types have a compass to close.
-        Select Case Gerätetyp
-            Case mögliche_Gerätetypen.Trimble_Ranger_3, mögliche_Gerätetypen.Trimble_TSC_2
+        Select Case Platforminfo.Gerätetyp
+            Case Platforminfo.mögliche_Gerätetypen.Trimble_Ranger3, Platforminfo.mögliche_Gerätetypen.Trimble_TSC2
                 Trimble_Ranger3.CompassClose()
-            Case mögliche_Gerätetypen.GETAC_PS_336
+            Case Platforminfo.mögliche_Gerätetypen.GETAC_PS_336
                 GETAC_PS_336.CompassClose()
         End Select
 

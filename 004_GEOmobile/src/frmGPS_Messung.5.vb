@@ -136,17 +136,17 @@ Partial Public Class frmGPS_Messung
                                 ' (Case 5) remains assigned and the start buttons are not enabled
                                 ' here.
                                 Case 0
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_Alrinor_GG02_03
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_Alrinor_GG02_03
                                 Case 1
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_Stonex_S9
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_Stonex_S9
                                 Case 2
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_Altus_APS3_V2
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_Altus_APS3_V2
                                 Case 3
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_Stonex_S9_III
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_Stonex_S9_III
                                 Case 4
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_GeoMax_Zenith25
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_GeoMax_Zenith25
                                 Case 5
-                                    Globale_Objekte.GPS_Antenne = New NorbeTia.GPS.GPS_Alrinor_GS14
+                                    Globale_Objekte.GPS_Antenne = New Global.NorbeTia.GPS.GPS_Alrinor_GS14
                             End Select
 
                             'Prüfen ob alle Telegrammarten von dieser Antenne unterstützt sind

@@ -459,7 +459,7 @@ Partial Public Class frmGPS_Messung
                         If Not Lage_2D_Neu Is Nothing Then
                             'Soll-Koordinaten vorhanden
 
-                            If Lage_2D_Neu.X <> NorbeTia.Basis.Funktionen.fns(tP.X_Koordinate) OrElse Lage_2D_Neu.Y <> NorbeTia.Basis.Funktionen.fns(tP.Y_Koordinate) Then
+                            If Lage_2D_Neu.X <> Global.NorbeTia.Basis.Funktionen.fns(tP.X_Koordinate) OrElse Lage_2D_Neu.Y <> Global.NorbeTia.Basis.Funktionen.fns(tP.Y_Koordinate) Then
                                 Kontrolle = True
                             End If
                         Else
@@ -468,7 +468,7 @@ Partial Public Class frmGPS_Messung
 
                         If Not Kontrolle AndAlso Not Höhe_Neu Is Nothing Then
 
-                            If NorbeTia.Basis.Funktionen.fns(Höhe_Neu.Z) <> NorbeTia.Basis.Funktionen.fns(tP.Z_Koordinate) Then
+                            If Global.NorbeTia.Basis.Funktionen.fns(Höhe_Neu.ci) <> Global.NorbeTia.Basis.Funktionen.fns(tP.Z_Koordinate) Then
                                 Kontrolle = True
                             End If
 
@@ -500,7 +500,7 @@ Partial Public Class frmGPS_Messung
                             '-----------------
                             DiffZ = tP.Z_Koordinate
                             If Not Höhe_Alt Is Nothing Then
-                                DiffZ -= Höhe_Alt.Z
+                                DiffZ -= Höhe_Alt.ci
                             End If
 
 
@@ -515,13 +515,13 @@ Partial Public Class frmGPS_Messung
                             ' shown.
                             If DiffY2 = 0 Then DiffY2 = 1.0E-17
                             ' Example: ΔY 0.030 and ΔX 0.040 give 0.050 before division by QStr.
-                            DiffStr = Math.Sqrt((DiffX * DiffX) + (DiffY2 * DiffY2)) / NorbeTia.Formeln.Rechenparameter.QStr
+                            DiffStr = Math.Sqrt((DiffX * DiffX) + (DiffY2 * DiffY2)) / Global.NorbeTia.Formeln.Rechenparameter.QStr
 
                             Message = "Differenzen zu PNR " & tP.PNR & Environment.NewLine & Environment.NewLine & _
-                                        "ΔY: " & NorbeTia.Basis.Funktionen.fns(DiffX).ToString("0.000") & Environment.NewLine & _
-                                        "ΔX: " & NorbeTia.Basis.Funktionen.fns(DiffY).ToString("0.000") & Environment.NewLine & _
-                                        "ΔZ: " & NorbeTia.Basis.Funktionen.fns(DiffZ).ToString("0.000") & Environment.NewLine & Environment.NewLine & _
-                                        " S: " & NorbeTia.Basis.Funktionen.fns(DiffStr).ToString("0.000")
+                                        "ΔY: " & Global.NorbeTia.Basis.Funktionen.fns(DiffX).ToString("0.000") & Environment.NewLine & _
+                                        "ΔX: " & Global.NorbeTia.Basis.Funktionen.fns(DiffY).ToString("0.000") & Environment.NewLine & _
+                                        "ΔZ: " & Global.NorbeTia.Basis.Funktionen.fns(DiffZ).ToString("0.000") & Environment.NewLine & Environment.NewLine & _
+                                        " S: " & Global.NorbeTia.Basis.Funktionen.fns(DiffStr).ToString("0.000")
 
                             ' In automatic mode with info, any choice other than the first button
                             ' switches off further messages for the rest of the run.

@@ -57,7 +57,7 @@ Partial Public Class frmGPS_Messung
         GP.Bemerkung_intern = Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Bemerkung_intern)
         GP.OA = Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
         ' Derived from OA, so OA must be set first.
-        GP.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(GP.OA)
+        GP.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(GP.OA)
         GP.SY = Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
         GP.X_Koordinate = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.X_Koordinate)
         GP.Y_Koordinate = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.Y_Koordinate)
@@ -129,7 +129,7 @@ Partial Public Class frmGPS_Messung
                             Y = K.Y : X = K.X : Z = K.Z
                         End If
                     End If
-                    PunktAusMessung = GPS.GPS_Neupunkt_zu_MideVoPunkt(NP, Y, X, Z)
+                    PunktAusMessung = Funktionen.GPS.GPS_Neupunkt_zu_GeoIntPunkt(NP, Y, X, Z)
                     Punkt_Global_aktualisieren(PunktAusMessung, False, False, -1)
                 End If
             End If
@@ -323,8 +323,8 @@ Partial Public Class frmGPS_Messung
                 Exit Sub
             End If
             Dim Neu As New Punkt
-            Neu.Punktnummer = txtPNR_Control.Text : Neu.Lagen(0).Lagestatus = Parameter.LST
-            If Neu.Höhen.Count > 0 Then Neu.Höhen(0).Höhenstatus = Parameter.HST
+            Neu.Punktnummer = txtPNR_Control.Text : Neu.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST
+            If Neu.Höhen.Count > 0 Then Neu.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
             _Verarbeite_Tastendruck = True
             myfrmPunktBearbeitung.ReInit(Neu, 0, Nothing, False, False)
             If myfrmPunktBearbeitung.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -348,8 +348,8 @@ Partial Public Class frmGPS_Messung
                 Exit Sub
             End If
             Dim Neu As New Punkt
-            Neu.Punktnummer = txtPNR_Control.Text : Neu.Lagen(0).Lagestatus = Parameter.LST
-            If Neu.Höhen.Count > 0 Then Neu.Höhen(0).Höhenstatus = Parameter.HST
+            Neu.Punktnummer = txtPNR_Control.Text : Neu.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST
+            If Neu.Höhen.Count > 0 Then Neu.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
             _Verarbeite_Tastendruck = True
             myfrmPunktBearbeitung.ReInit(Neu, 1, Nothing, False, False)
             If myfrmPunktBearbeitung.ShowDialog = Windows.Forms.DialogResult.OK Then

@@ -45,4 +45,469 @@ Partial Public Class frmGPS_Messung
 
     Private components As System.ComponentModel.IContainer
 
+
+    ''' <summary>
+    ''' Creates the controls declared for this form; the items go into the detail view in the
+    ''' order they are declared, the other controls onto the form.
+    ''' </summary>
+    Private Sub InitializeComponent()
+        Me.HeaderVerbindung2 = New Resco.Controls.DetailView.Item
+        Me.Item8 = New Resco.Controls.DetailView.Item
+        Me.ItemPic_Satelliten_Summe_Verbindung = New ItemPicture_MideVo
+        Me.ItemPic_Antennenstatus_Verbindung = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus_Verbindung = New ItemPicture_MideVo
+        Me.Item4 = New Resco.Controls.DetailView.Item
+        Me.cmdGPS_Antenne_verbinden = New ItemLink_MideVo
+        Me.cmdGPS_Korrekturdaten_verbinden = New ItemLink_MideVo
+        Me.itmAntennenverbindung = New Resco.Controls.DetailView.Item
+        Me.HeaderGPS_Antenne_Status = New Resco.Controls.DetailView.Item
+        Me.Item13 = New Resco.Controls.DetailView.Item
+        Me.HeaderGPS_Korrekturdaten_Status = New Resco.Controls.DetailView.Item
+        Me.Item10 = New Resco.Controls.DetailView.Item
+        Me.cmdSeiteWechseln = New ItemLink_MideVo
+        Me.txtPNR_N = New ItemTextBox_MideVo
+        Me.ItemPic_Fix_Absteckung = New ItemPicture_MideVo
+        Me.txtKQ_2D_3D_Absteckung = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Absteckung = New Resco.Controls.DetailView.Item
+        Me.cmdXYZ = New MideVo_Controls.ImageButton_MideVo
+        Me.ImageList_XYZ = New System.Windows.Forms.ImageList
+        Me.Item17 = New Resco.Controls.DetailView.Item
+        Me.lbTrenner1 = New System.Windows.Forms.Label
+        Me.lbTrenner2 = New System.Windows.Forms.Label
+        Me.ItemPageBreak_MideVo2 = New ItemPageBreak_MideVo
+        Me.CtrlGpsSkyPlot1 = New ctrlGpsSkyPlot
+        Me.HeaderSkyPlot = New Resco.Controls.DetailView.Item
+        Me.HeaderSkyPlot2 = New Resco.Controls.DetailView.Item
+        Me.ItemPic_Satelliten_Summe_SkyPlot = New ItemPicture_MideVo
+        Me.ItemPic_Antennenstatus_SkyPlot = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus_SkyPlot = New ItemPicture_MideVo
+        Me.txtSH = New ItemNumeric_MideVo
+        Me.txtPNR_Absteckung = New ItemTextBox_MideVo
+        Me.cmdPNR_Absteckung = New ItemLink_MideVo
+        Me.HeaderAbsteckung2 = New Resco.Controls.DetailView.Item
+        Me.itmUndulationstabelle = New Resco.Controls.DetailView.Item
+        Me.Antenne_Batteriestatus = New MideVo_Controls.BatteryLife_Dual_MideVo
+        Me.cmdNeupunktposition = New ItemLink_MideVo
+        Me.ItemPageBreak_Achsabsteckung = New ItemPageBreak_MideVo
+        Me.HeaderAchsabsteckung = New Resco.Controls.DetailView.Item
+        Me.HeaderAchsabsteckungPosition = New Resco.Controls.DetailView.Item
+        Me.Item9 = New Resco.Controls.DetailView.Item
+        Me.Item5 = New Resco.Controls.DetailView.Item
+        Me.cmdSG_Punkt_A = New ItemLink_MideVo
+        Me.txtSG_Punkt_A = New ItemTextBox_MideVo
+        Me.HeaderSG_Länge1 = New Resco.Controls.DetailView.Item
+        Me.HeaderSG_Länge2 = New Resco.Controls.DetailView.Item
+        Me.Item21 = New Resco.Controls.DetailView.Item
+        Me.cmdSG_Punkt_E = New ItemLink_MideVo
+        Me.txtSG_Punkt_E = New ItemTextBox_MideVo
+        Me.Item25 = New Resco.Controls.DetailView.Item
+        Me.ItemTextBox_MideVo1 = New ItemTextBox_MideVo
+        Me.Item20 = New Resco.Controls.DetailView.Item
+        Me.Item23 = New Resco.Controls.DetailView.Item
+        Me.Item27 = New Resco.Controls.DetailView.Item
+        Me.ItemNumeric_MideVo2 = New ItemNumeric_MideVo
+        Me.Item35 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_PNR = New Resco.Controls.DetailView.Item
+        Me.Item26 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_Y_Pic = New ItemPicture_MideVo
+        Me.Header_pnl_SG_Y = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_X = New Resco.Controls.DetailView.Item
+        Me.Item15 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dY_Pic = New ItemPicture_MideVo
+        Me.Header_pnl_SG_dY = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dX_Pic = New ItemPicture_MideVo
+        Me.Header_pnl_SG_dX = New Resco.Controls.DetailView.Item
+        Me.Item24 = New Resco.Controls.DetailView.Item
+        Me.ItemÜbernehmenFrage = New Resco.Controls.DetailView.Item
+        Me.ItemPic_Satelliten_Summe_Achsabsteckung = New ItemPicture_MideVo
+        Me.ItemPic_Antennenstatus_Achsabsteckung = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus_Achsabsteckung = New ItemPicture_MideVo
+        Me.Item28 = New Resco.Controls.DetailView.Item
+        Me.HeaderAchsabsteckungDQPic = New ItemPicture_MideVo
+        Me.HeaderAchsabsteckungDQ = New Resco.Controls.DetailView.Item
+        Me.HeaderAchsabsteckungDLPic = New GEO_mobile.ItemPicture_MideVo
+        Me.HeaderAchsabsteckungDL = New Resco.Controls.DetailView.Item
+        Me.HeaderAchsabsteckungDZ = New Resco.Controls.DetailView.Item
+        Me.ItemPicture_MideVo1 = New GEO_mobile.ItemPicture_MideVo
+        Me.Item34 = New Resco.Controls.DetailView.Item
+        Me.ItemPicture_MideVo2 = New GEO_mobile.ItemPicture_MideVo
+        Me.HeaderAchsabsteckungDZPic = New GEO_mobile.ItemPicture_MideVo
+        Me.Item36 = New Resco.Controls.DetailView.Item
+        Me.Item37 = New Resco.Controls.DetailView.Item
+        Me.Item38 = New Resco.Controls.DetailView.Item
+        Me.Item39 = New Resco.Controls.DetailView.Item
+        Me.Item40 = New Resco.Controls.DetailView.Item
+        Me.HeaderAPkt_Y = New Resco.Controls.DetailView.Item
+        Me.cmdSG_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdSG_Übernehmen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdMessung_StartStop_SG = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdSG_Punkt_N = New GEO_mobile.ItemLink_MideVo
+        Me.Item32 = New Resco.Controls.DetailView.Item
+        Me.txtSG_Punkt_N = New GEO_mobile.ItemTextBox_MideVo
+        Me.ItemLink_MideVo1 = New GEO_mobile.ItemLink_MideVo
+        Me.txtKQ_2D_3D_Achsabsteckung = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Achsabsteckung = New Resco.Controls.DetailView.Item
+        Me.ItemPic_Fix_Achsabsteckung = New GEO_mobile.ItemPicture_MideVo
+        Me.Item41 = New Resco.Controls.DetailView.Item
+        Me.cmbPunktcode_Dummy = New GEO_mobile.ItemCombobox_MideVo
+        Me.txtAbsteckung_Antennenhöhe = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtAbsteckung_RH = New GEO_mobile.ItemNumeric_MideVo
+        Me.Item14 = New Resco.Controls.DetailView.Item
+        Me.Item22 = New Resco.Controls.DetailView.Item
+        Me.Item42 = New Resco.Controls.DetailView.Item
+        Me.Item44 = New Resco.Controls.DetailView.Item
+        Me.txtAbsteckung_SY = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtAbsteckung_Bemerkung = New GEO_mobile.ItemTextBox_MideVo
+        Me.HeaderAbstPkt_Y = New Resco.Controls.DetailView.Item
+        Me.HeaderAbstPkt_X = New Resco.Controls.DetailView.Item
+        Me.Item48 = New Resco.Controls.DetailView.Item
+        Me.txtAchsabsteckung_Antennenhöhe = New GEO_mobile.ItemNumeric_MideVo
+        Me.Item45 = New Resco.Controls.DetailView.Item
+        Me.txtAchsabsteckung_SY = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtAchsabsteckung_Bemerkung = New GEO_mobile.ItemTextBox_MideVo
+        Me.Item12 = New Resco.Controls.DetailView.Item
+        Me.ImageList_Absteckmodi = New System.Windows.Forms.ImageList
+        Me.Item16 = New Resco.Controls.DetailView.Item
+        Me.cmdAbsteckmodus = New MideVo_Controls.ImageButton_MideVo
+        Me.Item30 = New Resco.Controls.DetailView.Item
+        Me.ImageList_Pfeil_Nord = New System.Windows.Forms.ImageList
+        Me.txtKQ_2D_3D_Hochformat = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Hochformat = New Resco.Controls.DetailView.Item
+        Me.ItemAbst_XY = New Resco.Controls.DetailView.Item
+        Me.txtKQ_2D_3D_Absteckung_Hochformat = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Absteckung_Hochformat = New Resco.Controls.DetailView.Item
+        Me.HeaderSG_Länge_Hochformat = New Resco.Controls.DetailView.Item
+        Me.Item33 = New Resco.Controls.DetailView.Item
+        Me.txtKQ_2D_3D_Achsabsteckung_Hochformat = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Achsabsteckung_Hochformat = New Resco.Controls.DetailView.Item
+        Me.Item49 = New Resco.Controls.DetailView.Item
+        Me.cmbTransformationssatz = New GEO_mobile.ItemCombobox_MideVo
+        Me.HeaderNeupunkte = New Resco.Controls.DetailView.Item
+        Me.Item6 = New Resco.Controls.DetailView.Item
+        Me.cmbPunktcode = New ItemCombobox_MideVo
+        Me.txtAntennenhöhe = New ItemNumeric_MideVo
+        Me.Item50 = New Resco.Controls.DetailView.Item
+        Me.cmdPNR_N = New ItemLink_MideVo
+        Me.Item43 = New Resco.Controls.DetailView.Item
+        Me.txtBemerkungZielpunkt = New ItemTextBox_MideVo
+        Me.Item7 = New Resco.Controls.DetailView.Item
+        Me.txtSY = New ItemTextBox_MideVo
+        Me.txtABM = New ItemNumeric_MideVo
+        Me.Item46 = New Resco.Controls.DetailView.Item
+        Me.txtGST = New ItemNumeric_MideVo
+        Me.txtDES = New ItemNumeric_MideVo
+        Me.Item47 = New Resco.Controls.DetailView.Item
+        Me.txtKST = New ItemNumeric_MideVo
+        Me.cmbOA = New ItemCombobox_MideVo
+        Me.Item11 = New Resco.Controls.DetailView.Item
+        Me.ItemPageBreak2 = New ItemPageBreak_MideVo
+        Me.HeaderAbsteckung = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungPosition = New Resco.Controls.DetailView.Item
+        Me.Item19 = New Resco.Controls.DetailView.Item
+        Me.Item18 = New Resco.Controls.DetailView.Item
+        Me.Item29 = New Resco.Controls.DetailView.Item
+        Me.Item31 = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDQPic = New ItemPicture_MideVo
+        Me.HeaderAbsteckungDQ = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDLPic = New ItemPicture_MideVo
+        Me.HeaderAbsteckungDL = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDZPic = New ItemPicture_MideVo
+        Me.HeaderAbsteckungDZ = New Resco.Controls.DetailView.Item
+        Me.ItemPageBreak4 = New ItemPageBreak_MideVo
+        Me.cmdLöschen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdHinzu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdRechtsNeu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdLinksNeu = New MideVo_Controls.ImageButton_MideVo
+        Me.ItemPic_Fix = New ItemPicture_MideVo
+        Me.Item1 = New Resco.Controls.DetailView.Item
+        Me.txtKQ_2D_3D = New Resco.Controls.DetailView.Item
+        Me.Item2 = New Resco.Controls.DetailView.Item
+        Me.txtDOP = New Resco.Controls.DetailView.Item
+        Me.Item3 = New Resco.Controls.DetailView.Item
+        Me.cmdMessung_StartStop = New MideVo_Controls.ImageButton_MideVo
+        Me.DetailView1 = New DetailView_MideVo
+        Me.tmr_GPS_Daten = New System.Windows.Forms.Timer
+        Me.ImageList_FixStatus = New System.Windows.Forms.ImageList
+        Me.ItemPic_Satelliten_Summe = New ItemPicture_MideVo
+        Me.ImageList_Sat_S = New System.Windows.Forms.ImageList
+        Me.ItemPic_Antennenstatus = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus = New ItemPicture_MideVo
+        Me.ImageList_Verbindung = New System.Windows.Forms.ImageList
+        Me.cmdMessung_StartStop_Absteckung = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_Übernehmen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.ImageList_Pfeile = New System.Windows.Forms.ImageList
+        Me.ItemPic_Satelliten_Summe_Absteckung = New ItemPicture_MideVo
+        Me.ItemPic_Antennenstatus_Absteckung = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus_Absteckung = New ItemPicture_MideVo
+        Me.ItemPageBreak_MideVo1 = New ItemPageBreak_MideVo
+        Me.HeaderVerbindung = New Resco.Controls.DetailView.Item
+        Me.cmdTransformationssatz_Info = New ItemLink_MideVo
+        Me.ImageList_FixStatus64 = New System.Windows.Forms.ImageList
+        Me.ImageList_Verbindung32 = New System.Windows.Forms.ImageList
+        Me.ImageList_Sat_S64 = New System.Windows.Forms.ImageList
+        Me.ItemAbsteckung_Ergebnis_dS = New Resco.Controls.DetailView.Item
+        Me.ItemAbsteckung_Ergebnis_dZ = New Resco.Controls.DetailView.Item
+        Me.ItemAbsteckung_Ergebnis_dS_Hochformat = New Resco.Controls.DetailView.Item
+        Me.ItemAbsteckung_Ergebnis_dZ_Hochformat = New Resco.Controls.DetailView.Item
+        Me.cmdBogenschnitt = New MideVo_Controls.ImageButton_MideVo
+        Me.cmbAchse = New ItemCombobox_MideVo
+        Me.Item51 = New Resco.Controls.DetailView.Item
+        Me.cmdAchse_Maße = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchse_Löschen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchse_Hinzu = New MideVo_Controls.ImageButton_MideVo
+        Me.ItemPageBreak_Antennentest = New ItemPageBreak_MideVo
+        Me.HeaderAntennentest = New Resco.Controls.DetailView.Item
+        Me.HeaderAntennentest2 = New Resco.Controls.DetailView.Item
+        Me.ItemPic_Satelliten_Summe_Antennentest = New ItemPicture_MideVo
+        Me.ItemPic_Antennenstatus_Antennentest = New ItemPicture_MideVo
+        Me.ItemPic_Datenstatus_Antennentest = New ItemPicture_MideVo
+        Me.ItemPic_Fix_Antennentest = New ItemPicture_MideVo
+        Me.txtKQ_2D_3D_Antennentest = New Resco.Controls.DetailView.Item
+        Me.txtDOP_Antennentest = New Resco.Controls.DetailView.Item
+        Me.Item52 = New Resco.Controls.DetailView.Item
+        Me.Item53 = New Resco.Controls.DetailView.Item
+        Me.cmdAntennentest = New ItemLink_MideVo
+        Me.itmEpochen_Antennentest = New Resco.Controls.DetailView.Item
+        Me.txtEpochen_Antennentest = New ItemNumeric_MideVo
+        Me.itmDurchläufe_Antennentest = New Resco.Controls.DetailView.Item
+        Me.ListBox_Antennentest = New System.Windows.Forms.ListBox
+        Me.cmdPunktverschub = New MideVo_Controls.ImageButton_MideVo
+        Me.ImageList_Punktverschub = New System.Windows.Forms.ImageList
+        Me.Item54 = New Resco.Controls.DetailView.Item
+        Me.ItemAGLinienartOben = New Resco.Controls.DetailView.Item
+        Me.ItemAGLinienartUnten = New Resco.Controls.DetailView.Item
+        Me.cmdAGDialog = New MideVo_Controls.ImageButton_MideVo
+        Me.itmAGLinienart = New ItemTextBox_MideVo
+        Me.cmdAGLinienarten = New frmGPS_Messung.AGLinienartenButton
+        Me.cmdAGLinienfunktion = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAGBogenfunktion = New MideVo_Controls.ImageButton_MideVo
+        Me.cmbTopografieModus = New ItemCombobox_MideVo
+        Me.itmAntennentyp = New Resco.Controls.DetailView.Item
+        Me.cmdFoto = New MideVo_Controls.ImageButton_MideVo
+        Me.DetailView1.Items.Add(Me.HeaderVerbindung2)
+        Me.DetailView1.Items.Add(Me.Item8)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Verbindung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Verbindung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Verbindung)
+        Me.DetailView1.Items.Add(Me.Item4)
+        Me.DetailView1.Items.Add(Me.cmdGPS_Antenne_verbinden)
+        Me.DetailView1.Items.Add(Me.cmdGPS_Korrekturdaten_verbinden)
+        Me.DetailView1.Items.Add(Me.itmAntennenverbindung)
+        Me.DetailView1.Items.Add(Me.HeaderGPS_Antenne_Status)
+        Me.DetailView1.Items.Add(Me.Item13)
+        Me.DetailView1.Items.Add(Me.HeaderGPS_Korrekturdaten_Status)
+        Me.DetailView1.Items.Add(Me.Item10)
+        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
+        Me.DetailView1.Items.Add(Me.txtPNR_N)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung)
+        Me.DetailView1.Items.Add(Me.Item17)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo2)
+        Me.DetailView1.Items.Add(Me.HeaderSkyPlot)
+        Me.DetailView1.Items.Add(Me.HeaderSkyPlot2)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_SkyPlot)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_SkyPlot)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_SkyPlot)
+        Me.DetailView1.Items.Add(Me.txtSH)
+        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckung2)
+        Me.DetailView1.Items.Add(Me.itmUndulationstabelle)
+        Me.DetailView1.Items.Add(Me.cmdNeupunktposition)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungPosition)
+        Me.DetailView1.Items.Add(Me.Item9)
+        Me.DetailView1.Items.Add(Me.Item5)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge1)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge2)
+        Me.DetailView1.Items.Add(Me.Item21)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.Item25)
+        Me.DetailView1.Items.Add(Me.ItemTextBox_MideVo1)
+        Me.DetailView1.Items.Add(Me.Item20)
+        Me.DetailView1.Items.Add(Me.Item23)
+        Me.DetailView1.Items.Add(Me.Item27)
+        Me.DetailView1.Items.Add(Me.ItemNumeric_MideVo2)
+        Me.DetailView1.Items.Add(Me.Item35)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_PNR)
+        Me.DetailView1.Items.Add(Me.Item26)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_Y_Pic)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_Y)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_X)
+        Me.DetailView1.Items.Add(Me.Item15)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dY_Pic)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dY)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dX_Pic)
+        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dX)
+        Me.DetailView1.Items.Add(Me.Item24)
+        Me.DetailView1.Items.Add(Me.ItemÜbernehmenFrage)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.Item28)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQPic)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQ)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDLPic)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDL)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZ)
+        Me.DetailView1.Items.Add(Me.ItemPicture_MideVo1)
+        Me.DetailView1.Items.Add(Me.Item34)
+        Me.DetailView1.Items.Add(Me.ItemPicture_MideVo2)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZPic)
+        Me.DetailView1.Items.Add(Me.Item36)
+        Me.DetailView1.Items.Add(Me.Item37)
+        Me.DetailView1.Items.Add(Me.Item38)
+        Me.DetailView1.Items.Add(Me.Item39)
+        Me.DetailView1.Items.Add(Me.Item40)
+        Me.DetailView1.Items.Add(Me.HeaderAPkt_Y)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_N)
+        Me.DetailView1.Items.Add(Me.Item32)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_N)
+        Me.DetailView1.Items.Add(Me.ItemLink_MideVo1)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.Item41)
+        Me.DetailView1.Items.Add(Me.cmbPunktcode_Dummy)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_Antennenhöhe)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
+        Me.DetailView1.Items.Add(Me.Item14)
+        Me.DetailView1.Items.Add(Me.Item22)
+        Me.DetailView1.Items.Add(Me.Item42)
+        Me.DetailView1.Items.Add(Me.Item44)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_X)
+        Me.DetailView1.Items.Add(Me.Item48)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Antennenhöhe)
+        Me.DetailView1.Items.Add(Me.Item45)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_SY)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Bemerkung)
+        Me.DetailView1.Items.Add(Me.Item12)
+        Me.DetailView1.Items.Add(Me.Item16)
+        Me.DetailView1.Items.Add(Me.Item30)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtDOP_Hochformat)
+        Me.DetailView1.Items.Add(Me.ItemAbst_XY)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item33)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item49)
+        Me.DetailView1.Items.Add(Me.cmbTransformationssatz)
+        Me.DetailView1.Items.Add(Me.HeaderNeupunkte)
+        Me.DetailView1.Items.Add(Me.Item6)
+        Me.DetailView1.Items.Add(Me.cmbPunktcode)
+        Me.DetailView1.Items.Add(Me.txtAntennenhöhe)
+        Me.DetailView1.Items.Add(Me.Item50)
+        Me.DetailView1.Items.Add(Me.cmdPNR_N)
+        Me.DetailView1.Items.Add(Me.Item43)
+        Me.DetailView1.Items.Add(Me.txtBemerkungZielpunkt)
+        Me.DetailView1.Items.Add(Me.Item7)
+        Me.DetailView1.Items.Add(Me.txtSY)
+        Me.DetailView1.Items.Add(Me.txtABM)
+        Me.DetailView1.Items.Add(Me.Item46)
+        Me.DetailView1.Items.Add(Me.txtGST)
+        Me.DetailView1.Items.Add(Me.txtDES)
+        Me.DetailView1.Items.Add(Me.Item47)
+        Me.DetailView1.Items.Add(Me.txtKST)
+        Me.DetailView1.Items.Add(Me.cmbOA)
+        Me.DetailView1.Items.Add(Me.Item11)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungPosition)
+        Me.DetailView1.Items.Add(Me.Item19)
+        Me.DetailView1.Items.Add(Me.Item18)
+        Me.DetailView1.Items.Add(Me.Item29)
+        Me.DetailView1.Items.Add(Me.Item31)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQ)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDLPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDL)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZ)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix)
+        Me.DetailView1.Items.Add(Me.Item1)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D)
+        Me.DetailView1.Items.Add(Me.Item2)
+        Me.DetailView1.Items.Add(Me.txtDOP)
+        Me.DetailView1.Items.Add(Me.Item3)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
+        Me.DetailView1.Items.Add(Me.HeaderVerbindung)
+        Me.DetailView1.Items.Add(Me.cmdTransformationssatz_Info)
+        Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dS)
+        Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dZ)
+        Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dS_Hochformat)
+        Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dZ_Hochformat)
+        Me.DetailView1.Items.Add(Me.cmbAchse)
+        Me.DetailView1.Items.Add(Me.Item51)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_Antennentest)
+        Me.DetailView1.Items.Add(Me.HeaderAntennentest)
+        Me.DetailView1.Items.Add(Me.HeaderAntennentest2)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Antennentest)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Antennentest)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Antennentest)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Antennentest)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Antennentest)
+        Me.DetailView1.Items.Add(Me.txtDOP_Antennentest)
+        Me.DetailView1.Items.Add(Me.Item52)
+        Me.DetailView1.Items.Add(Me.Item53)
+        Me.DetailView1.Items.Add(Me.cmdAntennentest)
+        Me.DetailView1.Items.Add(Me.itmEpochen_Antennentest)
+        Me.DetailView1.Items.Add(Me.txtEpochen_Antennentest)
+        Me.DetailView1.Items.Add(Me.itmDurchläufe_Antennentest)
+        Me.DetailView1.Items.Add(Me.Item54)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
+        Me.DetailView1.Items.Add(Me.itmAGLinienart)
+        Me.DetailView1.Items.Add(Me.cmbTopografieModus)
+        Me.DetailView1.Items.Add(Me.itmAntennentyp)
+        Me.Controls.Add(Me.cmdXYZ)
+        Me.Controls.Add(Me.lbTrenner1)
+        Me.Controls.Add(Me.lbTrenner2)
+        Me.Controls.Add(Me.CtrlGpsSkyPlot1)
+        Me.Controls.Add(Me.Antenne_Batteriestatus)
+        Me.Controls.Add(Me.cmdSG_Abbrechen)
+        Me.Controls.Add(Me.cmdSG_Übernehmen)
+        Me.Controls.Add(Me.cmdMessung_StartStop_SG)
+        Me.Controls.Add(Me.cmdAbsteckmodus)
+        Me.Controls.Add(Me.cmdLöschen)
+        Me.Controls.Add(Me.cmdHinzu)
+        Me.Controls.Add(Me.cmdRechtsNeu)
+        Me.Controls.Add(Me.cmdLinksNeu)
+        Me.Controls.Add(Me.cmdMessung_StartStop)
+        Me.Controls.Add(Me.DetailView1)
+        Me.Controls.Add(Me.cmdMessung_StartStop_Absteckung)
+        Me.Controls.Add(Me.cmdAbsteckung_Übernehmen)
+        Me.Controls.Add(Me.cmdAbsteckung_Abbrechen)
+        Me.Controls.Add(Me.cmdBogenschnitt)
+        Me.Controls.Add(Me.cmdAchse_Maße)
+        Me.Controls.Add(Me.cmdAchse_Löschen)
+        Me.Controls.Add(Me.cmdAchse_Hinzu)
+        Me.Controls.Add(Me.ListBox_Antennentest)
+        Me.Controls.Add(Me.cmdPunktverschub)
+        Me.Controls.Add(Me.cmdAGDialog)
+        Me.Controls.Add(Me.cmdAGLinienarten)
+        Me.Controls.Add(Me.cmdAGLinienfunktion)
+        Me.Controls.Add(Me.cmdAGBogenfunktion)
+        Me.Controls.Add(Me.cmdFoto)
+    End Sub
 End Class

@@ -51,7 +51,7 @@ Partial Public Class frmGPS_Messung
             End If
 
             If Not DS Is Nothing AndAlso
-               DS.Art = GPS_Datensatz.mögliche_Arten.GPGGA AndAlso
+               DS.Art = GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten AndAlso
                DS.Daten_GGA.Differentielle_Basisstation = String.Empty AndAlso
                Not Globale_Objekte.GPS_Antenne Is Nothing Then
 
@@ -257,14 +257,14 @@ Partial Public Class frmGPS_Messung
                 ' Only records that parse and have a known type are queued and count as new data
                 ' for the six-second rule.
                 If DS.Datensatz_ok = True Then
-                    If DS.Art <> GPS_Datensatz.mögliche_Arten.Unbekannt Then
+                    If DS.Art <> GPS_Datensatz.mögliche_Arten.nicht_definiert Then
                         neue_Daten_übernommen = True
                         Me._GPS_Daten.Add(DS)
 
                         'bei NTRIP muss die aktuellste GGA-Zeile gespeichert werden
                         If Not Globale_Objekte.GPS_Antenne Is Nothing AndAlso
                            Globale_Objekte.GPS_Antenne.ControllerNTRIPVerwenden = True AndAlso
-                           DS.Art = GPS_Datensatz.mögliche_Arten.GPGGA Then
+                           DS.Art = GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten Then
                             ' The raw sentence of the newest GGA is handed over for NTRIP.
                             Globale_Objekte.GPS_Antenne.MostRecentGGA = DS.Datensatz
                         End If
@@ -535,7 +535,7 @@ Partial Public Class frmGPS_Messung
 
             ' Read from the INI on every check. Zero or less turns re-measurement off, and a
             ' non-numeric value ends up in the catch and is logged.
-            _Nachmessung_max_Anzahl_Durchläufe = CInt(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_Nachmessen_max_Durchläufe))
+            _Nachmessung_max_Anzahl_Durchläufe = CInt(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_Nachmessen_max_Durchläufe))
             If _Nachmessung_max_Anzahl_Durchläufe <= 0 Then Exit Sub
 
 

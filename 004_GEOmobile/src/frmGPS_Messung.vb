@@ -57,24 +57,24 @@ Partial Public Class frmGPS_Messung
     Friend WithEvents txtDOP As Resco.Controls.DetailView.Item
     Friend WithEvents Item3 As Resco.Controls.DetailView.Item
     Friend WithEvents cmdMessung_StartStop As MideVo_Controls.ImageButton_MideVo
-    Friend WithEvents DetailView1 As MideVo_Controls.DetailView_MideVo
+    Friend WithEvents DetailView1 As DetailView_MideVo
     Friend WithEvents tmr_GPS_Daten As System.Windows.Forms.Timer
     Friend WithEvents ImageList_FixStatus As System.Windows.Forms.ImageList
-    Friend WithEvents ItemPic_Satelliten_Summe As MideVo_Controls.ItemPicture_MideVo
+    Friend WithEvents ItemPic_Satelliten_Summe As ItemPicture_MideVo
     Friend WithEvents ImageList_Sat_S As System.Windows.Forms.ImageList
-    Friend WithEvents ItemPic_Antennenstatus As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Datenstatus As MideVo_Controls.ItemPicture_MideVo
+    Friend WithEvents ItemPic_Antennenstatus As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Datenstatus As ItemPicture_MideVo
     Friend WithEvents ImageList_Verbindung As System.Windows.Forms.ImageList
     Friend WithEvents cmdMessung_StartStop_Absteckung As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents cmdAbsteckung_Übernehmen As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents cmdAbsteckung_Abbrechen As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents ImageList_Pfeile As System.Windows.Forms.ImageList
-    Friend WithEvents ItemPic_Satelliten_Summe_Absteckung As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Antennenstatus_Absteckung As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Datenstatus_Absteckung As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPageBreak_MideVo1 As MideVo_Controls.ItemPageBreak_MideVo
+    Friend WithEvents ItemPic_Satelliten_Summe_Absteckung As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Antennenstatus_Absteckung As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Datenstatus_Absteckung As ItemPicture_MideVo
+    Friend WithEvents ItemPageBreak_MideVo1 As ItemPageBreak_MideVo
     Friend WithEvents HeaderVerbindung As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdTransformationssatz_Info As MideVo_Controls.ItemLink_MideVo
+    Friend WithEvents cmdTransformationssatz_Info As ItemLink_MideVo
     Friend WithEvents ImageList_FixStatus64 As System.Windows.Forms.ImageList
     Friend WithEvents ImageList_Verbindung32 As System.Windows.Forms.ImageList
     Friend WithEvents ImageList_Sat_S64 As System.Windows.Forms.ImageList
@@ -83,25 +83,25 @@ Partial Public Class frmGPS_Messung
     Friend WithEvents ItemAbsteckung_Ergebnis_dS_Hochformat As Resco.Controls.DetailView.Item
     Friend WithEvents ItemAbsteckung_Ergebnis_dZ_Hochformat As Resco.Controls.DetailView.Item
     Friend WithEvents cmdBogenschnitt As MideVo_Controls.ImageButton_MideVo
-    Friend WithEvents cmbAchse As MideVo_Controls.ItemCombobox_MideVo
+    Friend WithEvents cmbAchse As ItemCombobox_MideVo
     Friend WithEvents Item51 As Resco.Controls.DetailView.Item
     Friend WithEvents cmdAchse_Maße As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents cmdAchse_Löschen As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents cmdAchse_Hinzu As MideVo_Controls.ImageButton_MideVo
-    Friend WithEvents ItemPageBreak_Antennentest As MideVo_Controls.ItemPageBreak_MideVo
+    Friend WithEvents ItemPageBreak_Antennentest As ItemPageBreak_MideVo
     Friend WithEvents HeaderAntennentest As Resco.Controls.DetailView.Item
     Friend WithEvents HeaderAntennentest2 As Resco.Controls.DetailView.Item
-    Friend WithEvents ItemPic_Satelliten_Summe_Antennentest As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Antennenstatus_Antennentest As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Datenstatus_Antennentest As MideVo_Controls.ItemPicture_MideVo
-    Friend WithEvents ItemPic_Fix_Antennentest As MideVo_Controls.ItemPicture_MideVo
+    Friend WithEvents ItemPic_Satelliten_Summe_Antennentest As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Antennenstatus_Antennentest As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Datenstatus_Antennentest As ItemPicture_MideVo
+    Friend WithEvents ItemPic_Fix_Antennentest As ItemPicture_MideVo
     Friend WithEvents txtKQ_2D_3D_Antennentest As Resco.Controls.DetailView.Item
     Friend WithEvents txtDOP_Antennentest As Resco.Controls.DetailView.Item
     Friend WithEvents Item52 As Resco.Controls.DetailView.Item
     Friend WithEvents Item53 As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdAntennentest As MideVo_Controls.ItemLink_MideVo
+    Friend WithEvents cmdAntennentest As ItemLink_MideVo
     Friend WithEvents itmEpochen_Antennentest As Resco.Controls.DetailView.Item
-    Friend WithEvents txtEpochen_Antennentest As MideVo_Controls.ItemNumeric_MideVo
+    Friend WithEvents txtEpochen_Antennentest As ItemNumeric_MideVo
     Friend WithEvents itmDurchläufe_Antennentest As Resco.Controls.DetailView.Item
     Friend WithEvents ListBox_Antennentest As System.Windows.Forms.ListBox
     Friend WithEvents cmdPunktverschub As MideVo_Controls.ImageButton_MideVo
@@ -110,7 +110,7 @@ Partial Public Class frmGPS_Messung
     Friend WithEvents ItemAGLinienartOben As Resco.Controls.DetailView.Item
     Friend WithEvents ItemAGLinienartUnten As Resco.Controls.DetailView.Item
     Friend WithEvents cmdAGDialog As MideVo_Controls.ImageButton_MideVo
-    Friend WithEvents itmAGLinienart As MideVo_Controls.ItemTextBox_MideVo
+    Friend WithEvents itmAGLinienart As ItemTextBox_MideVo
     ''' <summary>
     ''' This field is typed as a class nested in this form. The designer declaration and that nested
     ''' class must agree on its name.
@@ -118,7 +118,7 @@ Partial Public Class frmGPS_Messung
     Friend WithEvents cmdAGLinienarten As frmGPS_Messung.AGLinienartenButton
     Friend WithEvents cmdAGLinienfunktion As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents cmdAGBogenfunktion As MideVo_Controls.ImageButton_MideVo
-    Friend WithEvents cmbTopografieModus As MideVo_Controls.ItemCombobox_MideVo
+    Friend WithEvents cmbTopografieModus As ItemCombobox_MideVo
     Friend WithEvents itmAntennentyp As Resco.Controls.DetailView.Item
     Friend WithEvents cmdFoto As MideVo_Controls.ImageButton_MideVo
 

@@ -76,7 +76,7 @@ Public Class frmGPS_Messung_Mittelung
         If Not e.KeyCode = Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
             ' Tab-Taste => Next-Control/PREV-Control
             e.Handled = True
-            SendKeys((IIf(e.Shift, "+", "") & "{TAB}"))
+            Funktionen.SendKeys((IIf(e.Shift, "+", "") & "{TAB}"))
         ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F6 Then
             e.Handled = True
             Zeige_TelemetrieTachymeter_Menü(Me, False, False)  ' Telemetrie-Tachymeter-Menü aufrufen / Zweitbedienstation
@@ -283,18 +283,18 @@ Public Class frmGPS_Messung_Mittelung
 
             ' Plain arithmetic mean of the selected measurements. Example: Y of 100.010, 100.020
             ' and 100.030 gives 100.020, with differences of -0.010, 0.000 and +0.010.
-            _Mittel_Y /= Gewählt.Count : _Mittel_Y = fns(_Mittel_Y)
-            _Mittel_X /= Gewählt.Count : _Mittel_X = fns(_Mittel_X)
-            _Mittel_Z /= Gewählt.Count : _Mittel_Z = fns(_Mittel_Z)
+            _Mittel_Y /= Gewählt.Count : _Mittel_Y = Global.NorbeTia.Basis.Funktionen.fns(_Mittel_Y)
+            _Mittel_X /= Gewählt.Count : _Mittel_X = Global.NorbeTia.Basis.Funktionen.fns(_Mittel_X)
+            _Mittel_Z /= Gewählt.Count : _Mittel_Z = Global.NorbeTia.Basis.Funktionen.fns(_Mittel_Z)
         End If ' Gewählt.Count > 0
 
 
         For Index = 0 To _GPS_Punkte.Count - 1
             If Gewählt.Contains(Index) Then
                 Differenzen = New Differenzen
-                Differenzen.dY = fns(_GPS_Punkte(Index).Y_Koordinate - _Mittel_Y)
-                Differenzen.dX = fns(_GPS_Punkte(Index).X_Koordinate - _Mittel_X)
-                Differenzen.dZ = fns(_GPS_Punkte(Index).Z_Koordinate - _Mittel_Z)
+                Differenzen.dY = Global.NorbeTia.Basis.Funktionen.fns(_GPS_Punkte(Index).Y_Koordinate - _Mittel_Y)
+                Differenzen.dX = Global.NorbeTia.Basis.Funktionen.fns(_GPS_Punkte(Index).X_Koordinate - _Mittel_X)
+                Differenzen.dZ = Global.NorbeTia.Basis.Funktionen.fns(_GPS_Punkte(Index).Z_Koordinate - _Mittel_Z)
                 _Mittelungsdifferenzen.Add(Differenzen)
             End If ' Gewählt.Contains(Index)
         Next ' Index
@@ -497,19 +497,19 @@ Public Class frmGPS_Messung_Mittelung
                 If Not Index_Min = Index_Max Then
                     Dim Warnungen As New List(Of String)
 
-                    If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_Mittelung_Zeit_prüfen) = "1" Then
+                    If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_Mittelung_Zeit_prüfen) = "1" Then
                         Dim time_min As New TimeSpan(Datum_Zeit_Min.Ticks)
                         Dim time_max As New TimeSpan(Datum_Zeit_Max.Ticks)
 
                         ' Example: measurements at 10:00 and 10:12 with an INI value of 15 give 12
                         ' < 15 and add "Zeitunterschreitung". A non-numeric INI value throws here
                         ' and lands in the Catch, which only logs, so no warning is shown.
-                        If time_max.Subtract(time_min).TotalMinutes < CInt(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_Mittelung_Zeit_prüfen_Minuten)) Then
+                        If time_max.Subtract(time_min).TotalMinutes < CInt(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_Mittelung_Zeit_prüfen_Minuten)) Then
                             Warnungen.Add("Zeitunterschreitung")
                         End If
                     End If
 
-                    If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.GPS_Mittelung_VRS_prüfen) = "1" Then
+                    If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_Mittelung_VRS_prüfen) = "1" Then
                         If VRS_Min = VRS_Max Then
                             Warnungen.Add("gleiche VRS")
                         End If

@@ -305,7 +305,7 @@ keine_Änderung:
             _Auswahlhilfe_angezeigt = True
             ' The object type is converted from combobox index to value here, and back in the
             ' close handler.
-            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
             'SY, OA, Symbolcodes
         ElseIf _Auswahlhilfe_Item Is txtSY Then
             _Auswahlhilfe_angezeigt = True
@@ -334,7 +334,7 @@ keine_Änderung:
             If _Auswahlhilfe_Item Is txtABM Then
                 txtABM.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is cmbOA Then
-                cmbOA.SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                cmbOA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
             ElseIf _Auswahlhilfe_Item Is txtSY Then
                 txtSY.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is txtGST Then
@@ -373,7 +373,7 @@ keine_Änderung:
         ' Outside edit mode the title is indented by the scale factor plus seven spaces; for
         ' example, a factor of 2 gives 2 + 7 = 9 leading spaces. In portrait mode the padding is
         ' trimmed away.
-        HeaderTitel.Label = If(_Bearbeiten_Modus = False, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0))) + "       Schnitt, Geraden", "Schnitt, Geraden")
+        HeaderTitel.Label = If(_Bearbeiten_Modus = False, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(Global.NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0))) + "       Schnitt, Geraden", "Schnitt, Geraden")
         If ist_Hochformat_Bildschirm() Then HeaderTitel.Label = HeaderTitel.Label.Trim
         HeaderNeupunkte.Label = HeaderTitel.Label
         ' In edit mode the fields are not cleared, so a loaded calculation keeps its values.
@@ -471,7 +471,7 @@ keine_Änderung:
         'vorbereiten
         If Reset Then
             _Zuletzt_Selektiertes_Control = Nothing
-            _Berechnung = New NorbeTia.Formeln.Formeln.Geradenschnitt
+            _Berechnung = New Global.NorbeTia.Formeln.Formeln.Geradenschnitt
             DetailView1.CurrentPageIndex = 0
             _Neupunkte.Clear()
             _Neupunkte.Add(New Neupunkt)

@@ -461,30 +461,30 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
 
             _Berechnung_Läuft = True
 
-            _Berechnung = New NorbeTia.Formeln.Formeln.Geradenschnitt
+            _Berechnung = New Global.NorbeTia.Formeln.Formeln.Geradenschnitt
 
             ' A point without height enters with Z = 0. Ortho takes Y first, then X, then the
             ' height.
             If _Punkt_Höhen(0) Is Nothing Then
-                _Berechnung.PA1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
+                _Berechnung.PA1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
             Else
-                _Berechnung.PA1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
+                _Berechnung.PA1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
             End If
             If _Punkt_Höhen(1) Is Nothing Then
-                _Berechnung.PE1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
+                _Berechnung.PE1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
             Else
-                _Berechnung.PE1 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
+                _Berechnung.PE1 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
             End If
 
             If _Punkt_Höhen(2) Is Nothing Then
-                _Berechnung.PA2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
+                _Berechnung.PA2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
             Else
-                _Berechnung.PA2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
+                _Berechnung.PA2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
             End If
             If _Punkt_Höhen(3) Is Nothing Then
-                _Berechnung.PE2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(3).Y, _Punkt_Lagen(3).X, 0)
+                _Berechnung.PE2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(3).Y, _Punkt_Lagen(3).X, 0)
             Else
-                _Berechnung.PE2 = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(3).Y, _Punkt_Lagen(3).X, _Punkt_Höhen(3).ci)
+                _Berechnung.PE2 = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(3).Y, _Punkt_Lagen(3).X, _Punkt_Höhen(3).ci)
             End If
 
 
@@ -511,13 +511,13 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
             ' points 1 and 2 give Schneidend even if point 3 or 4 also has one. Heights only on
             ' points 3 and 4 give LotHöhe, and anything else gives Keine.
             If _Punkt_Höhen(0) IsNot Nothing AndAlso _Punkt_Höhen(1) IsNot Nothing AndAlso _Punkt_Höhen(2) IsNot Nothing AndAlso _Punkt_Höhen(3) IsNot Nothing Then
-                _Berechnung.m_HöhenOption = NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.PunkteVorgegeben
+                _Berechnung.m_HöhenOption = Global.NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.PunkteVorgegeben
             ElseIf _Punkt_Höhen(0) IsNot Nothing AndAlso _Punkt_Höhen(1) IsNot Nothing Then
-                _Berechnung.m_HöhenOption = NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.Schneidend
+                _Berechnung.m_HöhenOption = Global.NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.Schneidend
             ElseIf _Punkt_Höhen(2) IsNot Nothing AndAlso _Punkt_Höhen(3) IsNot Nothing Then
-                _Berechnung.m_HöhenOption = NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.LotHöhe
+                _Berechnung.m_HöhenOption = Global.NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.LotHöhe
             Else
-                _Berechnung.m_HöhenOption = NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.Keine
+                _Berechnung.m_HöhenOption = Global.NorbeTia.Formeln.Formeln.Geradenschnitt.HöhenOptionen.Keine
                 If _Berechnung.Werte IsNot Nothing Then _Berechnung.Werte.Z = 0
             End If
 
@@ -531,7 +531,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
             ' and Strecke(1) in the first, Strecke(2) in the second.
             If Lotfußpunkt_Modus = False Then
                 Me.lbSchnittgüte.Value = _Berechnung.SchnittGüte.ToString("0.0000")
-                Me.lbSchnittwinkel.Value = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(_Berechnung.SchnittWinkel).ToString("0.0000")
+                Me.lbSchnittwinkel.Value = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(_Berechnung.SchnittWinkel).ToString("0.0000")
             Else
                 Me.lbSchnittgüte.Value = _Berechnung.Strecke(0).ToString("0.000") & "   " & _Berechnung.Strecke(1).ToString("0.000")
                 Me.lbSchnittwinkel.Value = _Berechnung.Strecke(2).ToString("0.000")

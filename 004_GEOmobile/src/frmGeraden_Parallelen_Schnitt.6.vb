@@ -13,10 +13,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
 #Region "Klassen-Fields und Properties"
 
 
-    Private Property Position_aktuell As Int32
-    Private Property Lotfußpunkt_Modus As Boolean
 
-    Private Property Punktcode_in_Combobox As Berechnungsschritt.mögliche_Punktcodes
 
 #End Region
 
@@ -94,7 +91,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                                         Dim DiffY As Double = NP_neu.Y
                                         If Not Lage1 Is Nothing Then DiffY = DiffY - Lage1.Y
                                         Dim DiffH As Double = NP_neu.Z
-                                        If Not Höhe1 Is Nothing Then DiffH = DiffH - Höhe1.Höhe
+                                        If Not Höhe1 Is Nothing Then DiffH = DiffH - Höhe1.ci
                                         DiffX = DiffX * -1
                                         DiffY = DiffY * -1
                                         DiffH = DiffH * -1
@@ -125,11 +122,11 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
             If Punkt_geändert OrElse Not alle_Punkte_Prüfen Then
                 If NP_neu.PNR <> "" AndAlso NP_neu.PNR <> "0" Then
                     If alle_Punkte_Prüfen Then
-                        SQL_Datenbankzugriff.Transaction_Begin()
+                        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                     End If
                     Punkt_im_Punktspeicher_speichern(NP_neu)
                     If alle_Punkte_Prüfen Then
-                        SQL_Datenbankzugriff.Transaction_Commit()
+                        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                     End If
                 End If
             End If
@@ -174,7 +171,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
             End If
 
             If NeuPunkt.Höhen.Count > 0 Then
-                NeuPunkt.Höhen(0).Höhe = NP.Z
+                NeuPunkt.Höhen(0).ci = NP.Z
                 NeuPunkt.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
                 NeuPunkt.Höhen(0).entstanden_bei_BerechnungsschrittID = NP.Berechnungsschritt_ID
             End If
@@ -323,7 +320,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
         Me._Neupunkte.Clear()
 
         Dim BSL As List(Of Berechnungsschritt)
-        BSL = SQL_Datenbankzugriff.getBerechnungsschritte(Me._Berechnung_zum_Bearbeiten.ID)
+        BSL = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Me._Berechnung_zum_Bearbeiten.ID)
         For i As Int32 = 0 To BSL.Count - 1
             If BSL(i).Typ = Berechnungsschritt.Typdefinitionen_BS.Geraden_Parallelenschnitt_Ausgangswerte Then
                 ' The LostFocus handler is called directly so the point lookup runs as if typed.

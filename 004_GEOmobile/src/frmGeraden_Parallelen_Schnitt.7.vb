@@ -493,7 +493,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
     Private Sub cmdPNR_3_Rechtsklick_Rechtsklick(ByVal sender As MideVo_Controls.ImageButton_MideVo) Handles cmdPNR_3_Rechtsklick.Rechtsklick
         ' Only choice index 1 ("Lotpunkt") turns on perpendicular-foot mode. Index 0 and any
         ' other result switch it off.
-        Lotfußpunkt_Modus = Messagebox_mit_Auswahlliste_anzeigen("Punkt 3 verwenden als...", eSymbole.KeinSymbol, _
+        Lotfußpunkt_Modus = Messagebox_mit_Auswahlliste_anzeigen("Punkt 3 verwenden als...", 0, _
             New String() {"Anfangspunkt Gerade 2", "Lotpunkt"}, 0) = 1
     End Sub
 End Class

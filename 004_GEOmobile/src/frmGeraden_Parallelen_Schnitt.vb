@@ -57,9 +57,9 @@ Partial Class frmGeraden_Parallelen_Schnitt
     ''' is used.
     ''' </summary>
     Private _Neupunkte As List(Of Neupunkt)
-    Private _Berechnung As NorbeTia.Formeln.Formeln.Geradenschnitt
-    Private _PP1 As NorbeTia.Formeln.Ortho
-    Private _PP2 As NorbeTia.Formeln.Ortho
+    Private _Berechnung As Global.NorbeTia.Formeln.Formeln.Geradenschnitt
+    Private _PP1 As Global.NorbeTia.Formeln.Ortho
+    Private _PP2 As Global.NorbeTia.Formeln.Ortho
     ''' <summary>
     ''' Like the other Boolean fields of this form, this flag starts as False when the form is
     ''' constructed.

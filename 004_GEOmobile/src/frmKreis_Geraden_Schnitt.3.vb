@@ -295,7 +295,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
                 _Wechsle_zu_Neupunkt_Button_geklickt = False
                 Exit Sub
             End If
-            If e.KeyChar = vbEsc Then
+            If e.KeyChar = ChrW(Keys.Escape) Then
                 e.Handled = True
                 _Verarbeite_Tastendruck = True
                 ' Escape closes the dialog directly in edit mode or when an on-screen keyboard is

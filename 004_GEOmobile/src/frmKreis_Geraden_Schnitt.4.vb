@@ -196,7 +196,6 @@ Punktnummernvervollständigung_und_def:
         _Zuletzt_Selektiertes_Control = Nothing
     End Sub
 
-    Private WithEvents Auswahlhilfe As ctrlAuswahlhilfe
 
     Private Sub Auswahlhilfe_anzeigen()
         _Auswahlhilfe_angezeigt = False
@@ -208,7 +207,7 @@ Punktnummernvervollständigung_und_def:
             Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Abmarkungsarten, txtABM, Me, -1, txtABM.Value, "Abmarkungsart")
         ElseIf _Auswahlhilfe_Item Is cmbOA Then
             ' The combobox index is converted to the object type here and back again on close.
-            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
         ElseIf _Auswahlhilfe_Item Is txtSY Then
             Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Symbolcode, txtSY, Me, -1, txtSY.Value, "Symbolcode")
         ElseIf _Auswahlhilfe_Item Is txtGST Then
@@ -358,7 +357,7 @@ Punktnummernvervollständigung_und_def:
         If Reset Then
             _Zuletzt_Selektiertes_Control = Nothing
 
-            _Berechnung = New NorbeTia.Formeln.Formeln.KreisGeradenschnitt
+            _Berechnung = New Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt
             DetailView1.CurrentPageIndex = 0
             _Neupunkte.Clear()
             ' _Neupunkte always holds at least one entry after a reset, so Position_aktuell 0 is
@@ -457,7 +456,7 @@ Punktnummernvervollständigung_und_def:
                 pkt.Punktnummer = txtPNR_Control.Text
                 pkt.Lagen.Item(0).Lagestatus = Parameter.LST
                 If pkt.Höhen.Count > 0 Then pkt.Höhen.Item(0).Höhenstatus = Parameter.HST
-                myfrmPunktBearbeitung.ReInit(pkt, Enums.Datenart.Punkt, Nothing, False, False)
+                myfrmPunktBearbeitung.ReInit(pkt, 0, Nothing, False, False)
                 If myfrmPunktBearbeitung.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     Punkt_Objekt = myfrmPunktBearbeitung.Einzelpunkt_aus_Dialog
                     Punkt_Objekt_Lage = Punkt_Objekt.Lagen.Item(0)
@@ -498,7 +497,7 @@ Punktnummernvervollständigung_und_def:
                 pkt.Punktnummer = txtPNR_Control.Text
                 pkt.Lagen.Item(0).Lagestatus = Parameter.LST
                 If pkt.Höhen.Count > 0 Then pkt.Höhen.Item(0).Höhenstatus = Parameter.HST
-                myfrmPunktBearbeitung.ReInit(pkt, Enums.Datenart.NurLage, Nothing, False, False)
+                myfrmPunktBearbeitung.ReInit(pkt, 1, Nothing, False, False)
 
                 If myfrmPunktBearbeitung.ShowDialog() = DialogResult.OK Then
 

@@ -1,7 +1,7 @@
 Imports NorbeTia.Basis
 
 Partial Public Class frmKreis_Geraden_Schnitt
-    Inherits GeoInt_Controls.Form
+    Inherits MideVo_Controls.Form
 
 #Region "Variablendefinitionen"
 
@@ -123,7 +123,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         Dim Punkt As Punkt
         Dim Höhe As Höhe
         Dim Lage As Lage
-        Dim Eingabefeld As ItemTextBox_GeoInt
+        Dim Eingabefeld As ItemTextBox_MideVo
         If sender Is Header1Pkt_X OrElse sender Is Header1Pkt_Y Then
             Punkt = _Punkt(0)
             Lage = _Punkt_Lagen(0)
@@ -237,23 +237,23 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
         _Berechnung_Läuft = True
 
-        _Berechnung = New NorbeTia.Formeln.Formeln.KreisGeradenschnitt
+        _Berechnung = New Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt
 
         ' A missing height enters the calculation as Z = 0. Ortho takes Y before X.
         If _Punkt_Höhen(0) Is Nothing Then
-            _Berechnung.PA = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
+            _Berechnung.PA = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, 0)
         Else
-            _Berechnung.PA = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
+            _Berechnung.PA = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(0).Y, _Punkt_Lagen(0).X, _Punkt_Höhen(0).ci)
         End If
         If _Punkt_Höhen(1) Is Nothing Then
-            _Berechnung.PE = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
+            _Berechnung.PE = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, 0)
         Else
-            _Berechnung.PE = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
+            _Berechnung.PE = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(1).Y, _Punkt_Lagen(1).X, _Punkt_Höhen(1).ci)
         End If
         If _Punkt_Höhen(2) Is Nothing Then
-            _Berechnung.PM = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
+            _Berechnung.PM = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, 0)
         Else
-            _Berechnung.PM = New NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
+            _Berechnung.PM = New Global.NorbeTia.Formeln.Ortho(_Punkt_Lagen(2).Y, _Punkt_Lagen(2).X, _Punkt_Höhen(2).ci)
         End If
 
         'Parallelpunkt laden
@@ -275,8 +275,8 @@ Partial Public Class frmKreis_Geraden_Schnitt
         ' Math.Sin and Math.Cos take radians, so EVX1 and ViA must come back from Richtungswinkel
         ' in radians. The sine part lies across the PA→PE direction and the cosine part lies along
         ' it. With equal directions, DI is 0 and Si is AVM1 / QStr.
-        DI = Math.Sin(EVX1 - ViA) * AVM1 / NorbeTia.Formeln.Rechenparameter.QStr
-        Si = Math.Cos(EVX1 - ViA) * AVM1 / NorbeTia.Formeln.Rechenparameter.QStr
+        DI = Math.Sin(EVX1 - ViA) * AVM1 / Global.NorbeTia.Formeln.Rechenparameter.QStr
+        Si = Math.Cos(EVX1 - ViA) * AVM1 / Global.NorbeTia.Formeln.Rechenparameter.QStr
 
         ' A parallel point overrides whatever offset is typed in. The offset derived from it is
         ' written back to txtRaute1 with three decimals before a1 is read.
@@ -302,7 +302,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         lbDY.Value = DI.ToString("0.000")
 
         'Schnittpunkt berechnen
-        Dim SP As NorbeTia.Formeln.Ortho = _Berechnung.ermittle_nächsten_Schnittpunkt()
+        Dim SP As Global.NorbeTia.Formeln.Ortho = _Berechnung.ermittle_nächsten_Schnittpunkt()
 
         lbYX.Value = SP.Y.ToString("0.000") & "   " & SP.X.ToString("0.000")
         lbZ.Value = SP.Z.ToString("0.000")
@@ -358,7 +358,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         pNeuer_Neupunkt.GST = txtGST.Value
         pNeuer_Neupunkt.DES = txtDES.Value
         pNeuer_Neupunkt.KST = txtKST.Value
-        Dim pKoordinaten As NorbeTia.Formeln.Ortho = _Berechnung.ermittle_nächsten_Schnittpunkt()
+        Dim pKoordinaten As Global.NorbeTia.Formeln.Ortho = _Berechnung.ermittle_nächsten_Schnittpunkt()
         ' Without an intersection, the new point keeps its default coordinates.
         If pKoordinaten IsNot Nothing Then
             pNeuer_Neupunkt.X = pKoordinaten.X
@@ -494,12 +494,12 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
         'Objektart eintragen
         'oa nach oa_selectedindex ermitteln
-        pPunkt_temp.ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
+        pPunkt_temp.ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
 
         'vorhandener Punkt suchen (auch bei Mittelungen soll Lage und Höhe berücksichtigt werden).
         Dim pVorhandener_Punkt As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(NP.PNR, -1)
         'Lage eintragen: entweder vorhandene oder neuzugehörige (dies holt auch neu hinzugefügte)
-        Funktionen.Neupunkt_zu_GEOINT_Punkt_Lagen_und_Höhen_Beibehalten(pVorhandener_Punkt, pPunkt_temp, Globale_Objekte.Parameter.LST, Globale_Objekte.Parameter.HST)
+        Funktionen.Neupunkt_zu_MIDEVO_Punkt_Lagen_und_Höhen_Beibehalten(pVorhandener_Punkt, pPunkt_temp, Globale_Objekte.Parameter.LST, Globale_Objekte.Parameter.HST)
 
         ' Checked after the merge with the stored point, so it sees the GST the merge leaves. ""
         ' and "0" both mean "none".

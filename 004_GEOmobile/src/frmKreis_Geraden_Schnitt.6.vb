@@ -136,9 +136,9 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
 
 #Region "Auswahlhilfe (Popup)"
-    Private Auswahlhilfe As New ctrlAuswahlhilfe
+    Private WithEvents Auswahlhilfe As New ctrlAuswahlhilfe
     Private _Auswahlhilfe_angezeigt As Boolean = False
-    Private _Auswahlhilfe_Item As DetailView.Item = Nothing
+    Private _Auswahlhilfe_Item As Resco.Controls.DetailView.Item = Nothing
     Private _txtPNR_LostFocus_läuft As Boolean = False
 #End Region
 
@@ -171,7 +171,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         _Neupunkte.Clear()
         ' Steps are processed in the order returned. If several start-value steps exist, the
         ' last one wins.
-        Dim Berechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        Dim Berechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
         If Berechnungsschritte.Count > 0 Then
             For i As Integer = 0 To Berechnungsschritte.Count - 1
 
@@ -213,7 +213,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
                     NP.OA = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
                     ' The combobox index is derived from the stored OA because change
                     ' detection compares OA_SelectedIndex, not OA.
-                    NP.OA_SelectedIndex = Objektart_ComboboxIndex_zu_OA(NP.OA)
+                    NP.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(NP.OA)
                     NP.SY = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
                     NP.Raute1 = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Raute1)
                     NP.Radius = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Radius1)
@@ -378,7 +378,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
             'Anlegen, wenn neu bestimmt und gespeichert und nicht bearbeitet wird
             Select Case NP.Punktcode
                 Case Berechnungsschritt.mögliche_Punktcodes.Neubestimmung
-                    Dim Pkt As Punkt = Neupunkt_zu_MideVoPunkt(NP)
+                    Dim Pkt As Punkt = Neupunkt_zu_GeoIntPunkt(NP)
                     Funktionen.Punkt_Global_aktualisieren(Pkt)
             End Select
         End If

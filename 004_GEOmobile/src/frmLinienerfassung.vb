@@ -1002,7 +1002,7 @@ Public Class frmLinienerfassung
                     For i As Integer = _Berechnungspunkte_GNSS.Count - 1 To 0 Step -1
                         Dim p As GPS_Punkt = _Berechnungspunkte_GNSS.Item(i)
                         If Me._BerechnungsschrittID = -1 OrElse p.BerechnungsschrittID < Me._BerechnungsschrittID Then
-                            For Each Linienerfassung As Linienerfassung In p.Linienerfassungen() 'nach Linienarten suchen 
+                            For Each Linienerfassung As Linienerfassung In p.Linienerfassungen 'nach Linienarten suchen 
                                 If Linienerfassung.Linienart = aktLienart.Linienart Then
                                     Select Case Linienerfassung.Linienfunktion
                                         Case Linienerfassung.eLinienfunktion.Linienpunkt
@@ -1034,7 +1034,7 @@ Public Class frmLinienerfassung
                     For i As Integer = _Berechnungspunkte_Polar.Count - 1 To 0 Step -1
                         Dim p As Polarpunkt = _Berechnungspunkte_Polar.Item(i)
                         If Me._BerechnungsschrittID = -1 OrElse p.BerechnungsschrittID < Me._BerechnungsschrittID Then
-                            For Each Linienerfassung As Linienerfassung In p.Linienerfassungen() 'nach Linienarten suchen 
+                            For Each Linienerfassung As Linienerfassung In p.Linienerfassungen 'nach Linienarten suchen 
                                 If Linienerfassung.Linienart = aktLienart.Linienart Then
                                     Select Case Linienerfassung.Linienfunktion
                                         Case Linienerfassung.eLinienfunktion.Linienpunkt 'weitersuchen 

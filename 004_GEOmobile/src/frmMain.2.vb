@@ -45,7 +45,7 @@ Partial Public Class frmMain
                     If GPS_Antenne.Echtzeitkorrekturen_verbunden Then
                         ' Real-time corrections are disconnected explicitly only for this
                         ' receiver type. Other types go straight to the antenna disconnect.
-                        If TypeOf GPS_Antenne Is NorbeTia.GPS.GPS_Alrinor_GG02_03 Then
+                        If TypeOf GPS_Antenne Is Global.NorbeTia.GPS.GPS_Alrinor_GG02_03 Then
                             Cursor_Waitcursor()
                             Application.DoEvents()
                             GPS_Antenne.Echtzeitkorrekturen_trennen()
@@ -97,17 +97,17 @@ Partial Public Class frmMain
             ' close leaves them unchanged.
             Geo8_Austausch_Überprüfungen_aktivieren(False)
             'sqlDatenbericht beenden
-            If SQL_Datenbank IsNot Nothing Then
+            If Globale_Objekte.SQL_Datenbank IsNot Nothing Then
                 If Beenden_Änderungen_Verwerfen = False Then
                     ' When changes are kept, the temporary database is deleted only if writing
                     ' it back returned True. A failed write-back leaves the temporary file in
                     ' place.
-                    If SQL_Datenbank.Temporärdatei_zurückspielen() Then
-                        SQL_Datenbank.Temporärdatei_Löschen()
+                    If Globale_Objekte.SQL_Datenbank.Temporärdatei_zurückspielen() Then
+                        Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                     End If
                 Else
                     ' Discarding deletes the temporary file without writing it back.
-                    SQL_Datenbank.Temporärdatei_Löschen()
+                    Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                 End If
             End If
         End If

@@ -10,6 +10,11 @@ Partial Public Class frmMain
   Inherits MideVo_Controls.Form
 
 #Region "Datenbank öffnen"
+  ''' <summary>Sets the project file that Datenbank_Öffnen opens next.</summary>
+  Public Sub Setze_Datenbanknamen(ByVal Dateiname As String)
+    _Dateiname = Dateiname
+  End Sub
+
   Public Function Datenbank_Öffnen() As Boolean
     If Not Debugger.IsAttached Then 'nicht im Debugmodus prüfen
       Dim MemoryStatus As New MemoryInfo.MEMORYSTATUS()
@@ -51,7 +56,7 @@ Partial Public Class frmMain
         If File.Exists(_Dateiname) Then
           'alle Sicherheitsabfragen wurden bestanden, also jetzt erst Temporärdatei anlegen
           'falls das Speicherkartenpasswort falsch eingegeben wurde, so führt das zu einer Exception und die Löschroutine "Catch" wird ausgeführt
-          NorbeTia.Basis.Funktionen.RemoveWriteProtection(_Dateiname)
+          Global.NorbeTia.Basis.Funktionen.RemoveWriteProtection(_Dateiname)
           File.Copy(_Dateiname, Datenbank_Temporär_Pfad, True)
         End If
         myfrmBitteWarten.itmInfotext.Text = "initialisiere Datenbank..."
@@ -189,7 +194,7 @@ Partial Public Class frmMain
       Dim datum_Uebertragung As DateTime = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdatei_Übertragungsdatum(Globale_Objekte.MeßstapelIndex) 'zuerst mal prüfen, ob der aktuelle Meßstapel schon übertragen wurde. Darf offensichtlich nicht übertragen werden, bevor der Anwender den aktuellen Meßstapel schließt
       'falls es sich um eine NorbeTia 1.4-Datenbank handelt, so wird keine Meldung ausgegeben: Es könnte sein, dass die DB in der Testphase bereits bei GEO8 abgeliefert wurde und die Meldung daher überflüssig ist!
       If datum_Uebertragung <> DateTime.MinValue Then
-        Dim datum_letzte_Abfrage As DateTime = NorbeTia.Basis.Funktionen.DateFromString(Globale_Objekte.SQL_Datenbankzugriff.getParameter("Datum_Uebertragungsdatumabfrage", ""))
+        Dim datum_letzte_Abfrage As DateTime = Global.NorbeTia.Basis.Funktionen.DateFromString(Globale_Objekte.SQL_Datenbankzugriff.getParameter("Datum_Uebertragungsdatumabfrage", ""))
         'prüfen, ob das Übertragungsdatum abgefragt wurde bzw. ob der Anwender überhaupt etwas an das Modul übertragen will (z.B. wegen Testübertragung)
         If datum_letzte_Abfrage < datum_Uebertragung Then
           If Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Der aktuelle Meßstapel .M" & Globale_Objekte.MeßstapelIndex.ToString.PadLeft(2, "0"c) & " wurde bereits am " & datum_Uebertragung.ToString("dd.MM.yyyy") & " um " & datum_Uebertragung.ToString("HH:mm") & " Uhr zu GEO8 übertragen." & Environment.NewLine & Environment.NewLine &

@@ -15,7 +15,7 @@ Partial Public Class frmMain
 
 #Region "Private Members"
 
-    Private WithEvents _Programminfo_OverlayForm As NorbeTia_OverlayForm
+    Private WithEvents _Programminfo_OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
 #End Region ' Private Members
 
@@ -495,7 +495,7 @@ Partial Public Class frmMain
             ' These fields point to objects that are disposed at End Using. The key handlers must
             ' not be reached after this method returns.
             _ProgrammInfo = myProgramminfo
-            Using myOverlayForm As New NorbeTia_OverlayForm
+            Using myOverlayForm As New MideVo_Controls.NorbeTia_OverlayForm
                 _Programminfo_OverlayForm = myOverlayForm
                 _Programminfo_OverlayForm.KeyPreview = True
                 _Programminfo_OverlayForm_abgebrochen = False
@@ -548,7 +548,7 @@ Partial Public Class frmMain
             Dim myStopWatch As New Stopwatch
             myStopWatch.Start()
 
-            SQL_Datenbankzugriff.Transaction_Begin()
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
             ' Saves are multiplied by the point count: 250 points give 25,000 Speichern calls.
             For x = 1 To 100

@@ -338,7 +338,7 @@ Partial Public Class frmMain
                 sortDatei.Sortierrichtung = If(_Sortierung_aufsteigend, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierrichtungen.aufsteigend, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierrichtungen.absteigend)
                 ' Column 2 is the date column of the grid. Any other column number sorts by file
                 ' name.
-                sortDatei.Sortierung_nach_Spalte = If(_Sortierung_nach_Spaltennr = 2, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierungen.Änderungszeit, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierungen.Dateiname)
+                sortDatei.Sortierung_nach_Spalte = If(_Sortierung_nach_Spaltennr = 2, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierungen.Änderungsdatum, Sorter_FileInfo_Änderungsdatum.mögliche_Sortierungen.Projektname)
 
                 Array.Sort(_Vorhandene_Dateien, sortDatei)
 
@@ -642,7 +642,7 @@ Partial Public Class frmMain
                 MeßstapelIndex = 1
                 ' More than one calculation file requires choosing a measurement set. Exactly one
                 ' keeps MeßstapelIndex 1. None creates a starting entry with index 1.
-                Berechnungsdateien = SQL_Datenbankzugriff.getBerechnungsdateiIndizes()
+                Berechnungsdateien = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiIndizes()
                 If Berechnungsdateien.Count > 1 Then
                     Form_Dispose_x86(myfrmMeßstapel)
                     If myfrmMeßstapel Is Nothing Then

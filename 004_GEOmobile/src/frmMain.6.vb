@@ -151,7 +151,7 @@ Partial Public Class frmMain
 
               ' Waits until the .pkt file is no longer locked, with 60000 and 500 passed as the
               ' limits, so a file still being written is not read.
-              NorbeTia.Basis.Funktionen.FileInUse_WaitForUnlock(PKT_Datei, 60000, 500)
+              Global.NorbeTia.Basis.Funktionen.FileInUse_WaitForUnlock(PKT_Datei, 60000, 500)
 
               'Daten importieren
               Dim ImportProjekt As New GEO_mobile.Import_neues_Projekt
@@ -336,7 +336,7 @@ Partial Public Class frmMain
 
       If Projektname_neu.ToLower.Trim.EndsWith(".db") Then Projektname_neu = Projektname_neu.Substring(0, Projektname_neu.IndexOf(".db"))
 
-      If NorbeTia.Basis.Funktionen.ist_gültiger_Dateiname(Projektname_neu) Then Exit Do
+      If Global.NorbeTia.Basis.Funktionen.ist_gültiger_Dateiname(Projektname_neu) Then Exit Do
 
       Messagebox_mit_Standardbuttons_anzeigen("Der Projektname enthält ungültige Zeichen - bitte korrigieren!",
                                               MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
@@ -426,11 +426,11 @@ Partial Public Class frmMain
       End If
     Else
       'Prüfen ob die automatische Sicherung aktiviert ist und auf aktuelles Verzeichnis setzen
-      If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Aktiv) = "1" Then
+      If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Aktiv) = "1" Then
         ' Nothing means the backup state has not been overridden in this run. After the user
         ' continues, it is set to "0", so later opens skip this check.
         If (Funktionen._Sicherung_Aktiv Is Nothing) OrElse (Funktionen._Sicherung_Aktiv = "1") Then
-          Dim strSicherungsverzeichnis As String = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Sicherung_Verzeichnis)
+          Dim strSicherungsverzeichnis As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Sicherung_Verzeichnis)
           If Not Directory.Exists(strSicherungsverzeichnis) Then
             Dim eButtonClicked As MsgBoxResult
             eButtonClicked = Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Das eingestellte Sicherungsverzeichnis '" & strSicherungsverzeichnis &
@@ -570,8 +570,8 @@ Partial Public Class frmMain
         DateiGröße = New FileInfo(Projektdatei)
       End If
       ' Total and free space refer to the drive root that holds the shown file.
-      Gesamtspeicher = NorbeTia.Basis.Funktionen.GetTotalSpace(DateiGröße.Directory.Root.Name)
-      Freierspeicher = NorbeTia.Basis.Funktionen.GetFreeSpace(DateiGröße.Directory.Root.Name)
+      Gesamtspeicher = Global.NorbeTia.Basis.Funktionen.GetTotalSpace(DateiGröße.Directory.Root.Name)
+      Freierspeicher = Global.NorbeTia.Basis.Funktionen.GetFreeSpace(DateiGröße.Directory.Root.Name)
 
       Messagebox_mit_Standardbuttons_anzeigen(Projektdatei_Kurzname.ToUpper & If(Projekt_is_open, " (aktuell geöffnet)", String.Empty) _
                                               & System.Environment.NewLine & System.Environment.NewLine _
@@ -579,7 +579,7 @@ Partial Public Class frmMain
                                               & "Meßstapel: " & Anzahl_Meßstapel & System.Environment.NewLine _
                                               & "Berechnungen: " & Anzahl_Berechnungsvorgänge & System.Environment.NewLine _
                                               & System.Environment.NewLine _
-                                              & "Größe: " & NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(DateiGröße.Length) & System.Environment.NewLine _
+                                              & "Größe: " & Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(DateiGröße.Length) & System.Environment.NewLine _
                                               & "--------------------------------" & System.Environment.NewLine _
                                               & "Speicher: " & Gesamtspeicher & " / verfügbar: " & Freierspeicher,
                                               MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))

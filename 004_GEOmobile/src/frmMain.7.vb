@@ -173,7 +173,7 @@ Partial Public Class frmMain
                                 Löschen_Fotopfad_prüfen(Absoluter_Pfad)
 
                                 'Löschen der Projektdatei, Schließen des Projektes
-                                SQL_Datenbank.Temporärdatei_Löschen()
+                                Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                                 ' Once the open project's file and working copy are gone, clearing
                                 ' Projektname means no project is treated as open any more.
                                 Projektname = ""
@@ -295,7 +295,7 @@ Partial Public Class frmMain
                                         ' Löschen durchführen:
                                         System.IO.File.Delete(Temp_Pfad)
                                         'Löschen der Projektdatei, Schließen des Projektes
-                                        SQL_Datenbank.Temporärdatei_Löschen()
+                                        Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                                         Projektname = ""
                                         Projekte_auflisten()
                                         GridProjekte.Focus()
@@ -413,7 +413,7 @@ Partial Public Class frmMain
                     If IO.File.Exists(neuer_Name) = False Then
 
                         'Vor dem Umbenennen sollte der Bentuzer die Sicherheit haben, dass die Projektübertragung erfolgreich ist:
-                        If SQL_Datenbank.Temporärdatei_zurückspielen() = False Then
+                        If Globale_Objekte.SQL_Datenbank.Temporärdatei_zurückspielen() = False Then
                             Messagebox_mit_Standardbuttons_anzeigen("Die temporäre Arbeitsdatei konnte nicht zurückgespielt werden!" & Environment.NewLine & "Umbenennen wird abgebrochen.", _
                                                                     MessageBoxButtons.OK, _
                                                                     MessageBoxDefaultButton.Button1, _
@@ -430,7 +430,7 @@ Partial Public Class frmMain
                         ' The old temporary file is removed before the working database is set up
                         ' again under the new name. After this point the app must not return
                         ' without completing the re-initialisation below.
-                        SQL_Datenbank.Temporärdatei_Löschen()
+                        Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                         Projekte_auflisten()
 
                         myfrmMain.Setze_Datenbanknamen(neuer_Name)
@@ -451,7 +451,7 @@ Partial Public Class frmMain
                             ' so the copied file can be written to.
                             System.IO.File.Copy(neuer_Name, Datenbank_Temporär_Pfad, True)
                         End If
-                        SQL_Datenbank.Init_Datenbank(Datenbank_Temporär_Pfad, Nothing, Nothing, True)
+                        Globale_Objekte.SQL_Datenbank.Init_Datenbank(Datenbank_Temporär_Pfad, Nothing, Nothing, True)
 
                         Dim Neue_Datei_Temp As New IO.FileInfo(TempDateiname)
                         TempDateiname = Neue_Datei_Temp.Name

@@ -214,13 +214,13 @@ Public Class frmMeßstapel
             _Projektdialog_gelöschte_Meßstapel.Clear()
             Me.GridBerechnungsdateien.Rows.Clear()
 
-            _Projektdialog_Vorhandene_Meßstapel_Indizes = SQL_Datenbankzugriff.getBerechnungsdateiIndizes
+            _Projektdialog_Vorhandene_Meßstapel_Indizes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiIndizes
             Dim i As Integer
             For i = 0 To _Projektdialog_Vorhandene_Meßstapel_Indizes.Count - 1
-                _Projektdialog_Vorhandene_Meßstapel_Anzahl_Berechnungen.Add(SQL_Datenbankzugriff.getBerechnungenAnzahl(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
-                _Projektdialog_Vorhandene_Meßstapel_letzte_Bearbeitung.Add(SQL_Datenbankzugriff.getBerechnungsdatei_jüngstes_Datum(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
-                _Projektdialog_Vorhandene_Meßstapel_Namen.Add(SQL_Datenbankzugriff.getBerechnungsdateiname(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
-                _Projektdialog_Vorhandene_Meßstapel_Übertragungsdatum.Add(SQL_Datenbankzugriff.getBerechnungsdatei_Übertragungsdatum(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
+                _Projektdialog_Vorhandene_Meßstapel_Anzahl_Berechnungen.Add(Globale_Objekte.SQL_Datenbankzugriff.getBerechnungenAnzahl(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
+                _Projektdialog_Vorhandene_Meßstapel_letzte_Bearbeitung.Add(Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdatei_jüngstes_Datum(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
+                _Projektdialog_Vorhandene_Meßstapel_Namen.Add(Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdateiname(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
+                _Projektdialog_Vorhandene_Meßstapel_Übertragungsdatum.Add(Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsdatei_Übertragungsdatum(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i)))
 
                 ' The index is padded to two digits: 7 becomes ".M07", 12 stays ".M12". The date
                 ' is passed as a string and reformatted in GridBerechnungsdateien_Zeile_hinzu.
@@ -429,7 +429,7 @@ Public Class frmMeßstapel
             If System.IO.File.Exists(dateiname) Then
 
                 Dim Liste_Meßstapel As List(Of Meßstapel)
-                Liste_Meßstapel = DeSerialisiereObjekt_XML(GetType(List(Of Meßstapel)), dateiname, True, Nothing)
+                Liste_Meßstapel = Global.NorbeTia.Basis.Funktionen.DeSerialisiereObjekt_XML(GetType(List(Of Meßstapel)), dateiname, True, Nothing)
                 If Liste_Meßstapel.Count > 0 Then
                     Liste_bisherige_Namen = New List(Of String)
                     For Each MS As Meßstapel In Liste_Meßstapel
@@ -492,7 +492,7 @@ Public Class frmMeßstapel
     Private Sub cmdAuftragsnr_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAuftragsnr_OK.Click
         Dim Meßstapel_gelöscht As Integer
         For Each Meßstapel_gelöscht In _Projektdialog_gelöschte_Meßstapel
-            SQL_Datenbankzugriff.deleteMeßstapelindex(Meßstapel_gelöscht)
+            Globale_Objekte.SQL_Datenbankzugriff.deleteMeßstapelindex(Meßstapel_gelöscht)
         Next
 
         'neue Meßstapel speichern
@@ -507,12 +507,12 @@ Public Class frmMeßstapel
         ' Names are written for every batch, not just renamed ones, because renames are held only
         ' in the name list until now.
         For i = 0 To _Projektdialog_Vorhandene_Meßstapel_Indizes.Count - 1
-            SQL_Datenbankzugriff.setBerechnungsdateiname(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i), _Projektdialog_Vorhandene_Meßstapel_Namen.Item(i))
+            Globale_Objekte.SQL_Datenbankzugriff.setBerechnungsdateiname(_Projektdialog_Vorhandene_Meßstapel_Indizes.Item(i), _Projektdialog_Vorhandene_Meßstapel_Namen.Item(i))
         Next
 
         If _Projektdialog_Neue_Meßstapel.Count > 0 Then
             ' The date is stored as "dd.MM.yyyy" and only when at least one batch was created.
-            SQL_Datenbankzugriff.setParameter("Datum_Messstapelabfrage", Now.ToString("dd.MM.yyyy"))
+            Globale_Objekte.SQL_Datenbankzugriff.setParameter("Datum_Messstapelabfrage", Now.ToString("dd.MM.yyyy"))
         End If
         Try
             ' The selected row becomes the active batch. Without a selection the lookup throws,

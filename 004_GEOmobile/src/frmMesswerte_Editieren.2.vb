@@ -17,7 +17,7 @@ Partial Public Class frmMesswerte_Editieren
     Private Sub frmMesswerte_Editieren_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         'Standatwerte abspeichern
-        Parameter.Vorwahl_Auswertung_MittelungPunktcodes = If(chkMittelung_Punktcodes.Checked, "1", "0")
+        Globale_Objekte.Parameter.Vorwahl_Auswertung_MittelungPunktcodes = If(chkMittelung_Punktcodes.Checked, "1", "0")
 
         'Zeitmessung beenden
         _Stopwatch_Zeit_seit_letztem_ButtonKlick.Stop()
@@ -31,7 +31,7 @@ Partial Public Class frmMesswerte_Editieren
         If e.KeyCode <> Keys.Tab Then
             If Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
                 e.Handled = True
-                SendKeys(If(e.Shift = True, "+", "") & "{TAB}")
+                Funktionen.SendKeys(If(e.Shift = True, "+", "") & "{TAB}")
                 ' The sent Tab comes back through this handler as Keys.Tab and is routed by the
                 ' focus cycle below.
                 Exit Sub
@@ -159,14 +159,14 @@ Partial Public Class frmMesswerte_Editieren
         End If
 
         'Zahl der pro PageUp, PageDwon zu verschiebenden Zeilen ermitteln
-        _PageUpDown_Scroll = CInt(Runden(advancedList1.Height / CDbl(advancedList1.Templates(0).Height), 0))
+        _PageUpDown_Scroll = CInt(Global.NorbeTia.Basis.Funktionen.Runden(advancedList1.Height / CDbl(advancedList1.Templates(0).Height), 0))
 
         'Vorwahl-Werte merken
-        _Default_LST = Parameter.LST
-        _Default_HST = Parameter.HST
-        _Default_optionale_LSTs = Parameter.optionale_LSTs_als_Liste
+        _Default_LST = Globale_Objekte.Parameter.LST
+        _Default_HST = Globale_Objekte.Parameter.HST
+        _Default_optionale_LSTs = Globale_Objekte.Parameter.optionale_LSTs_als_Liste
         ' The checkbox is restored from the parameter that Closing writes back as "1" or "0".
-        chkMittelung_Punktcodes.Checked = Parameter.Vorwahl_Auswertung_MittelungPunktcodes_interpretiert
+        chkMittelung_Punktcodes.Checked = Globale_Objekte.Parameter.Vorwahl_Auswertung_MittelungPunktcodes_interpretiert
 
         'Merker für zuletzt angeklickte Messwerte-DataRow löschen
         _zuletzt_selektierte_DataRow = 0

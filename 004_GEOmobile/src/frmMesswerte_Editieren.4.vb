@@ -74,7 +74,7 @@ Partial Public Class frmMesswerte_Editieren
                 ' The print flag is written for every measurement stack in cmbMessstapel, not only
                 ' the selected one. Each stack is identified by the number taken from its file
                 ' name.
-                SQL_Datenbankzugriff.setBerechnungen_InfoAusgeben(CStr(Meßstapelindex_aus_Dateiname_ermitteln(cmbMessstapel.Items.Item(Meßstapelindex).ToString())), chkAusgabe.Checked)
+                Globale_Objekte.SQL_Datenbankzugriff.setBerechnungen_InfoAusgeben(CStr(Meßstapelindex_aus_Dateiname_ermitteln(cmbMessstapel.Items.Item(Meßstapelindex).ToString())), chkAusgabe.Checked)
             Next
         End If
 
@@ -453,7 +453,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Bogenpunkteanzahl As Integer
         Dim mystrPunktcode As Berechnungsschritt.mögliche_Punktcodes
         Dim mystrDatarowIndex As Integer
-        Dim Berechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(BerechnungID)
+        Dim Berechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(BerechnungID)
 
         For DataRow_Index = 0 To Berechnungsschritte.Count - 1
             If Berechnungsschritte.Item(DataRow_Index).Typ = Berechnungsschritt.Typdefinitionen_BS.Kreisbogenberechnung_Ausgangswerte Then
@@ -502,7 +502,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Punktbereich_NR2 As String
         Dim Is_Punktgruppe As Integer
         Dim Nummernliste As List(Of String)
-        Dim Berechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(BerechnungID)
+        Dim Berechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(BerechnungID)
 
         For DataRow_Index = 0 To Berechnungsschritte.Count - 1
             With Berechnungsschritte

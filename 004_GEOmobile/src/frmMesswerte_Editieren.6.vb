@@ -192,7 +192,7 @@ Partial Public Class frmMesswerte_Editieren
                             ' Every planned point number is logged as not computed. The message
                             ' stays empty when the status is OK and reports a radius tolerance
                             ' overrun for any other status.
-                            _Fehler_Log.Add(New Messwerte_Log_Eintrag(Berechnung_zum_Bearbeiten, liZwischenpunkt_Punktnummern.Item(llPunkt), If(_Bogenberechnung.Status = Formeln.Formeln.ZwischenPunktberechnung.StatusCodes.OK, "", "Radius: Toleranz überschritten"), _Aktueller_Meßstapelname, _Aktuelle_Berechnung_Index))
+                            _Fehler_Log.Add(New Messwerte_Log_Eintrag(Berechnung_zum_Bearbeiten, liZwischenpunkt_Punktnummern.Item(llPunkt), If(_Bogenberechnung.Status = Formeln.Formeln.ZwischenPunktberechnung.StatusCodes.Normal, "", "Radius: Toleranz überschritten"), _Aktueller_Meßstapelname, _Aktuelle_Berechnung_Index))
                         Next
 
                         Exit For
@@ -373,9 +373,9 @@ Partial Public Class frmMesswerte_Editieren
                         ' Any other status leaves the message empty, but the point number is still
                         ' logged as not computed.
                         Select Case _Bogenschnitt.Status
-                            Case Formeln.Formeln.KreisBogenschnitt.InitCodes.Identisch
+                            Case Formeln.Formeln.KreisBogenschnitt.InitCodes.BogenpunkteGleich
                                 Fehler_String = "Bogenpunkte identisch"
-                            Case Formeln.Formeln.KreisBogenschnitt.InitCodes.keinSchnitt
+                            Case Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittMöglich
                                 Fehler_String = "kein Schnitt möglich"
                             Case Formeln.Formeln.KreisBogenschnitt.InitCodes.nurEinSchnittpunkt
                                 Fehler_String = "nur ein Schnittpunkt"
@@ -558,7 +558,7 @@ Partial Public Class frmMesswerte_Editieren
                         ' init message was set. Any other combination logs the point with an empty
                         ' message.
                         Select Case _Geraden_Parallelenschnitt.InitStatus
-                            Case Formeln.Formeln.Geradenschnitt.InitCodes.keinSchnitt
+                            Case Formeln.Formeln.Geradenschnitt.InitCodes.KeinSchnittmöglich
                                 Fehler_String = "kein Schnitt möglich"
                             Case Formeln.Formeln.Geradenschnitt.InitCodes.schleifenderSchnitt
                                 Fehler_String = "schleifender Schnitt"

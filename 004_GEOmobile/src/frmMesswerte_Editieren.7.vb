@@ -18,7 +18,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Ausgangspunkte As Punkt()
         Dim Ausgangslagen As Lage()
         Dim Ausgangshöhen As Höhe()
-        Dim Akt_Geradenschnittpunkt As NorbeTia.Formeln.Ortho
+        Dim Akt_Geradenschnittpunkt As Global.NorbeTia.Formeln.Ortho
         Dim GST As String
         Dim ABM As String
         Dim SY As String
@@ -38,13 +38,13 @@ Partial Public Class frmMesswerte_Editieren
         ReDim Ausgangslagen(Lösungsmethode)
         ReDim Ausgangshöhen(Lösungsmethode)
         'Berechnungsschritte laden
-        alle_Schritte = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        alle_Schritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
         R = 0
         h = 0
         Parallelpunkt = ""
         Ausgabe_Fehler_Statuscode = 0
         'Berechnungsschritte durchlaufen und Kreis-Geradenschnitt berechnen
-        SQL_Datenbankzugriff.Transaction_Begin()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
         If alle_Schritte.Count > 0 Then
             For Schritt_Index = 0 To alle_Schritte.Count - 1
                 If alle_Schritte(Schritt_Index).Typ = Berechnungsschritt.Typdefinitionen_BS.Kreis_Geradenschnitt_Ausgangswerte Then
@@ -78,8 +78,8 @@ Partial Public Class frmMesswerte_Editieren
                             ' dx is the part along the line and dy the part across it. If PM lies
                             ' on the line, the angle difference is 0, so dy is 0 (before a1 is
                             ' subtracted) and dx is sollstrecke / QStr.
-                            dy = Math.Sin(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / NorbeTia.Formeln.Rechenparameter.QStr
-                            dx = Math.Cos(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / NorbeTia.Formeln.Rechenparameter.QStr
+                            dy = Math.Sin(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / Global.NorbeTia.Formeln.Rechenparameter.QStr
+                            dx = Math.Cos(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / Global.NorbeTia.Formeln.Rechenparameter.QStr
                             dy = dy - _Kreis_Geradenschnitt.a1
                             Dim tmpAusgabe As Integer
                             tmpAusgabe = Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Schnitt, Gerade-Kreis" & Environment.NewLine & Environment.NewLine & "PNR 1 : " & Ausgangspunkte(0).Punktnummer & Environment.NewLine & "PNR 2 : " & Ausgangspunkte(1).Punktnummer & Environment.NewLine & "PNR KM: " & Ausgangspunkte(2).Punktnummer & Environment.NewLine & Environment.NewLine & "S 1-2: " & Strecke.ToString("0.000") & Environment.NewLine & Environment.NewLine & "ΔY: " & dy.ToString("0.000") & " / ΔX: " & dx.ToString("0.000"), 0, New String() {msgtxt_Button_OK, msgtxt_Button_OK_ohne_weitere_Abfragen}, -1)
@@ -154,15 +154,15 @@ Partial Public Class frmMesswerte_Editieren
                             ' Default text, which stays in place for any status not listed below.
                             Ausgabe_Fehler_Meldung = "kein Schnittpunkt"
                             Select Case _Kreis_Geradenschnitt.Status
-                                Case NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.AnfangsEndpunktIdentisch
+                                Case Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.AnfEndpktGleich
                                     Ausgabe_Fehler_Meldung = "Anfangs- und Endpunkt identisch"
-                                Case NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.kein_Schnittpunkt_vorhanden
+                                Case Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.KeinSchnittpunkt
                                     Ausgabe_Fehler_Meldung = "kein Schnittpunkt"
-                                Case NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.nur_ein_Schnittpunkt
+                                Case Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.NurEinSchnittpkt
                                     Ausgabe_Fehler_Meldung = "nur ein Schnittpunkt"
-                                Case NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.Radius_kleiner_Null
+                                Case Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.RadiusKleinerNull
                                     Ausgabe_Fehler_Meldung = "Radius < 0"
-                                Case NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.schleifender_Schnitt
+                                Case Global.NorbeTia.Formeln.Formeln.KreisGeradenschnitt.StatusCodes.SchleifenderSchnitt
                                     Ausgabe_Fehler_Meldung = "schleifender Schnitt"
                             End Select
                             ' One entry per point without an intersection, together with the batch
@@ -173,7 +173,7 @@ Partial Public Class frmMesswerte_Editieren
                 End If
             Next
         End If
-        SQL_Datenbankzugriff.Transaction_Commit()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
     End Sub
 
     ''' <summary>
@@ -217,7 +217,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Neupunkt_erfolgreich_berechnet As Boolean
 
         'Berechnungsschritte laden
-        alle_Schritte = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        alle_Schritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
         'Initialisierung:
         Dim GST_Default As Integer = 0  'Defaultwert bei der Ermittlung des kleinsten Genauigkeitswertes der zuletzt verwendeten Lagen (Paßpunkte)
         ' These lists are created once per calculation, not per start-value step. A second
@@ -229,7 +229,7 @@ Partial Public Class frmMesswerte_Editieren
         PN_Zielagen = New List(Of Lage)
         PN_Zielhöhen = New List(Of Höhe)
         'Berechnungsschritte durchlaufen und Helmerttransformation starten
-        SQL_Datenbankzugriff.Transaction_Begin()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
         If alle_Schritte.Count > 0 Then
             For Schritt_Index = 0 To alle_Schritte.Count - 1
                 If alle_Schritte(Schritt_Index).Typ = Berechnungsschritt.Typdefinitionen_BS.Transformation_Ausgangswerte Then
@@ -240,11 +240,11 @@ Partial Public Class frmMesswerte_Editieren
                     ' The comma lists are parallel by index i. The active list and the target list
                     ' need at least as many entries as the origin list. The two Altpunkt lists may
                     ' be shorter; a missing entry counts as False.
-                    PNR_Ursprung_Liste = NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_Liste), ",")
-                    PNR_Ziel_Liste = NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_Liste), ",")
-                    aktive_PNR_Liste = NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_aktiv_Liste), ",")
-                    PNR_Ursprung_ist_Altpunkt_Liste = NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_ist_Altpunkt_Liste), ",")
-                    PNR_Ziel_ist_Altpunkt_Liste = NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_ist_Altpunkt_Liste), ",")
+                    PNR_Ursprung_Liste = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_Liste), ",")
+                    PNR_Ziel_Liste = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_Liste), ",")
+                    aktive_PNR_Liste = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_aktiv_Liste), ",")
+                    PNR_Ursprung_ist_Altpunkt_Liste = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_ist_Altpunkt_Liste), ",")
+                    PNR_Ziel_ist_Altpunkt_Liste = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_ist_Altpunkt_Liste), ",")
                     'Ursprungs- und Zielpunkt der einzelnen Paßnummern ermitteln und den Punktlisten hinzufügen
                     If PNR_Ursprung_Liste.Count > 0 Then
                         For i = 0 To PNR_Ursprung_Liste.Count - 1
@@ -470,7 +470,7 @@ Partial Public Class frmMesswerte_Editieren
                 End If
             Next
         End If
-        SQL_Datenbankzugriff.Transaction_Commit()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
     End Sub
 
     ''' <summary>

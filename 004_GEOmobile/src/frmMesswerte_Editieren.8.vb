@@ -621,10 +621,10 @@ Partial Public Class frmMesswerte_Editieren
                     dS = Math.Sqrt(dY * dY + nzdY * nzdY) / Rechenparameter.QStr
 
                     Dim myMeldung As String = "Differenzen zu PNR " & Neupunkt.Punktnummer & Environment.NewLine & Environment.NewLine & _
-                            "ΔY: " & NorbeTia.Basis.Funktionen.fns(dY).ToString("0.000") & Environment.NewLine & _
-                            "ΔX: " & NorbeTia.Basis.Funktionen.fns(dX).ToString("0.000") & Environment.NewLine & _
-                            "ΔZ: " & NorbeTia.Basis.Funktionen.fns(dc).ToString("0.000") & Environment.NewLine & Environment.NewLine & _
-                            " S: " & NorbeTia.Basis.Funktionen.fns(dS).ToString("0.000")
+                            "ΔY: " & Global.NorbeTia.Basis.Funktionen.fns(dY).ToString("0.000") & Environment.NewLine & _
+                            "ΔX: " & Global.NorbeTia.Basis.Funktionen.fns(dX).ToString("0.000") & Environment.NewLine & _
+                            "ΔZ: " & Global.NorbeTia.Basis.Funktionen.fns(dc).ToString("0.000") & Environment.NewLine & Environment.NewLine & _
+                            " S: " & Global.NorbeTia.Basis.Funktionen.fns(dS).ToString("0.000")
 
                     Dim auswahl As Integer = Messagebox_mit_Auswahlliste_anzeigen(myMeldung, 0, New String() {msgtxt_Button_OK, msgtxt_Button_OK_ohne_weitere_Abfragen}, -1)
 
@@ -663,7 +663,7 @@ Partial Public Class frmMesswerte_Editieren
         Else
 
             '###    die vorherige Berechnung auf Ignorieren setzen    ###
-            Dim alleBerechnunen As List(Of Berechnung) = SQL_Datenbankzugriff.getBerechnungen()
+            Dim alleBerechnunen As List(Of Berechnung) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen()
 
             Dim gefunden_aktuelle_Berechnung As Boolean
 
@@ -681,7 +681,7 @@ Partial Public Class frmMesswerte_Editieren
                     If gefunden_aktuelle_Berechnung Then
 
                         'Berechnungsschritte der Berechnung laden
-                        Dim allebs As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(alleBerechnunen.Item(CounterBerechnungen).ID)
+                        Dim allebs As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(alleBerechnunen.Item(CounterBerechnungen).ID)
 
                         If allebs.Count > 0 Then
 

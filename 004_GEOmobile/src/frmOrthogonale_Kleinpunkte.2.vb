@@ -4,7 +4,6 @@ Imports MideVo_Controls.ComboBox_MideVo
 Partial Public Class frmOrthogonale_Kleinpunkte
     Inherits MideVo_Controls.Form
 
-    Private Property DetailView1 As DetailView_MideVo
 
     '--- Variablen/Konstanten ---------------------------------------------------------------------------------------
 

@@ -192,7 +192,7 @@ Eigenschaftsfelder_vorbelegen:
         If _Auswahlhilfe_Item Is txtABM Then
             Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Abmarkungsarten, txtABM, Me, -1, txtABM.Value, "Abmarkungsart")
         ElseIf _Auswahlhilfe_Item Is cmbOA Then
-            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
         ElseIf _Auswahlhilfe_Item Is txtSY Then
             Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Symbolcode, txtSY, Me, -1, txtSY.Value, "Symbolcode")
         ElseIf _Auswahlhilfe_Item Is txtGST Then
@@ -218,7 +218,7 @@ Eigenschaftsfelder_vorbelegen:
             If _Auswahlhilfe_Item Is txtABM Then
                 txtABM.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is cmbOA Then
-                cmbOA.SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                cmbOA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
             ElseIf _Auswahlhilfe_Item Is txtSY Then
                 txtSY.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is txtGST Then
@@ -251,7 +251,7 @@ Eigenschaftsfelder_vorbelegen:
         ' The short title is indented by the scale factor rounded away from zero plus seven
         ' spaces. For example, a factor of 1.5 gives 2 + 7 = 9 leading spaces. Portrait screens
         ' use the full title without padding.
-        HeaderTitel.Label = If(_Bearbeiten_Modus = False, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0)) + "       orthogon. Kleinpunkte", "orthogonale Kleinpunkte")
+        HeaderTitel.Label = If(_Bearbeiten_Modus = False, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", Global.NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0)) + "       orthogon. Kleinpunkte", "orthogonale Kleinpunkte")
         If Funktionen.ist_Hochformat_Bildschirm() Then HeaderTitel.Label = "orthogonale Kleinpunkte"
         HeaderNeupunkte.Label = HeaderTitel.Label
         HeaderAbsteckung.Label = HeaderTitel.Label

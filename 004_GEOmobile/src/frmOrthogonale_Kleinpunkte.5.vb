@@ -1,9 +1,9 @@
 Imports NorbeTia.Basis.Funktionen
 Imports Resco.Controls.DetailView
-Imports GEOInt = NorbeTia.Basis
+Imports GEOInt = GEO_mobile
 
 Partial Public Class frmOrthogonale_Kleinpunkte
-    Inherits GeoInt_Controls.Form
+    Inherits MideVo_Controls.Form
 
 #Region "Ereignisprozeduren"
 
@@ -387,7 +387,7 @@ Reset_Nei_Neu:
             _Zuletzt_Selektiertes_Control = Nothing
 
             ' KP-Berechnungsobjekt '
-            _KP_Berechnung = New NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+            _KP_Berechnung = New Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
 
             ' Seitenindex des Detailviews '
             DetailView1.CurrentPageIndex = 0
@@ -468,7 +468,7 @@ Reset_Nei_Neu:
         Dim NP As frmOrthogonale_Kleinpunkte.Neupunkt = _Neupunkte(Position_aktuell)
         ' New points with the Absteckung point code are saved as an Absteckung step. All others
         ' are saved as an orthogonal small-point step.
-        BS = New Berechnungsschritt(_Berechnung_zum_Bearbeiten.ID, If(NP.Punktcode = Berechnungsschritt.mögliche_Punktcodes.Absteckung, Berechnungsschritt.Typdefinitionen_BS.Absteckung, Berechnungsschritt.Typdefinitionen_BS.orthogonale_Kleinpunktberechnung))
+        BS = New Berechnungsschritt(_Berechnung_zum_Bearbeiten.ID, If(NP.Punktcode = Berechnungsschritt.mögliche_Punktcodes.Absteckung, Berechnungsschritt.Typdefinitionen_BS.orthogonale_Absteckung, Berechnungsschritt.Typdefinitionen_BS.orthogonale_Kleinpunktberechnung))
 
         ' The step ID already stored on the new point is carried over, so saving the same point
         ' again refers to its existing step.
@@ -530,7 +530,7 @@ Reset_Nei_Neu:
             ' A height entry is added only for a non-zero Z. With Z = 0 and no existing entry, the
             ' point stays without a height.
             If Ergebnispunkt.Höhen.Count = 0 AndAlso NP.Z <> 0 Then
-                Ergebnispunkt.Höhen.Add(New NorbeTia.Basis.Höhe)
+                Ergebnispunkt.Höhen.Add(New Höhe)
             End If
             If Ergebnispunkt.Höhen.Count > 0 Then
                 Ergebnispunkt.Höhen(0).ci = NP.Z
@@ -548,7 +548,7 @@ Reset_Nei_Neu:
         vgl_punkt = Ermittle_Punkt_zu_PNR(PNR, AnzahlGefundenerPunkte)
         ' Positions and heights of a point already stored under this number are merged into the
         ' result.
-        Neupunkt_zu_GEOINT_Punkt_Lagen_und_Höhen_Beibehalten(vgl_punkt, Ergebnispunkt, Parameter.LST, Parameter.HST)
+        Neupunkt_zu_MIDEVO_Punkt_Lagen_und_Höhen_Beibehalten(vgl_punkt, Ergebnispunkt, Parameter.LST, Parameter.HST)
 
         ' An empty or "0" accuracy level is replaced by a default derived from the A and E
         ' positions. Only the positions that are set are passed, so the list may be empty.

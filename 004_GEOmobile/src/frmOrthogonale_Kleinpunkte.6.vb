@@ -213,7 +213,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         If Not _Bearbeiten_Modus Then
             Select Case NP.Punktcode
                 Case Berechnungsschritt.mögliche_Punktcodes.Neubestimmung
-                    Dim Punkt As Punkt = Neupunkt_zu_MideVoPunkt(NP)
+                    Dim Punkt As Punkt = Neupunkt_zu_GeoIntPunkt(NP)
                     Funktionen.Punkt_Global_aktualisieren(Punkt, False, False, -1)
             End Select
         End If

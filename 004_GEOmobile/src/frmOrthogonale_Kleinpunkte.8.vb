@@ -1,5 +1,5 @@
 Partial Public Class frmOrthogonale_Kleinpunkte
-    Inherits NorbeTia.Basis.MideVo_Controls.Form
+    Inherits MideVo_Controls.Form
 
 #Region "Konstanten, Strukturen, Variablen, Initialisierung"
 
@@ -282,7 +282,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         Leeren(True, 0)
 
         _Neupunkte.Clear()
-        Dim Berechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        Dim Berechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
         If Berechnungsschritte.Count > 0 Then
             For i As Integer = 0 To Berechnungsschritte.Count - 1
                 If Berechnungsschritte(i).Typ = Berechnungsschritt.Typdefinitionen_BS.orthogonale_Ausgangswerte Then
@@ -328,7 +328,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
                     N.KST = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.KST_Koordinatenstatus)
                     N.Linie = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Linie)
                     N.OA = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-                    N.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(N.OA)
+                    N.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(N.OA)
                     N.seitlich = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Seitlich)
                     N.SY = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
 
@@ -355,7 +355,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
                     N.KST = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.KST_Koordinatenstatus)
                     N.Linie = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Linie)
                     N.OA = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-                    N.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(N.OA)
+                    N.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(N.OA)
                     N.seitlich = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Seitlich)
                     N.SY = Berechnungsschritte(i).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
 

@@ -76,7 +76,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
             txtABM_Absteckung.Text = Punkt_aktuell.ALKIS_Abmarkung
             txtSY_Absteckung.Text = Punkt_aktuell.Symbolcode
 
-            Dim OA_SelectedIndex As Integer = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Punkt_aktuell.ALKIS_Objektart)
+            Dim OA_SelectedIndex As Integer = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Punkt_aktuell.ALKIS_Objektart)
 
             ' If the object type has no valid combobox index, the raw object type text is shown
             ' instead.
@@ -321,7 +321,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         End Set
     End Property
 
-    Private Sub txtMass_A_Changed(ByVal sender As System.Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtMass_A.Changed
+    Private Sub txtMass_A_Changed_Seite1_dirty(ByVal sender As System.Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtMass_A.Changed
         Call Seite1_dirty()
     End Sub
 
@@ -349,5 +349,4 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         Call Auswahlhilfe_geschlossen()
     End Sub
 
-    Private Property Position_aktuell() As Integer
 End Class

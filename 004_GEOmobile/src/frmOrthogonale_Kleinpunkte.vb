@@ -71,7 +71,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
     ''' <summary>
     ''' This field is Nothing until it is assigned, so calculation code must not run before then.
     ''' </summary>
-    Dim _KP_Berechnung As NorbeTia.Formeln.Formeln.Kleinpunktberechnung
+    Dim _KP_Berechnung As Global.NorbeTia.Formeln.Formeln.Kleinpunktberechnung
     Dim _Punkt_A As Punkt
     Dim _Punkt_E As Punkt
     Dim _Punkt_A_Lage As Lage

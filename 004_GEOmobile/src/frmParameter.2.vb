@@ -18,7 +18,7 @@ Partial Public Class frmParameter
     ''' Callers get the list object itself, so ReadOnly only stops them from replacing the
     ''' reference. Items they add or remove change the list this form holds.
     ''' </summary>
-    Public ReadOnly Property Lagestaten_aus_XML() As System.Collections.Generic.List(Of NorbeTia.Lagestatus)
+    Public ReadOnly Property Lagestaten_aus_XML() As System.Collections.Generic.List(Of Lagestatus)
         Get
             Return _Lagestaten_aus_XML
         End Get

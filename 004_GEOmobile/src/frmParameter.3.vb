@@ -233,9 +233,9 @@ Partial Public Class frmParameter
         ' The constructor only stores the flag. ReInit also applies it to cmdAbbrechen.
         _Abbrechen_Erlaubt = Abbrechen_Erlaubt
         'GNSS_Antennentypen
-        Dim L_Antennentypen As List(Of String) = GNSS_Antennentypen()
-        Dim Antenne_NRC700 As String = Bezeichnung_zu_Antennentyp(mögliche_Antennentypen.Novatel_GPS_700)
-        Dim Antenne_Trimble As String = Bezeichnung_zu_Antennentyp(mögliche_Antennentypen.Trimble_GPS_5700_5800_R8)
+        Dim L_Antennentypen As List(Of String) = Global.NorbeTia.GPS.GPS_Antenne_Basis.GNSS_Antennentypen()
+        Dim Antenne_NRC700 As String = Global.NorbeTia.GPS.GPS_Antenne_Basis.Bezeichnung_zu_Antennentyp(Global.NorbeTia.GPS.GPS_Antenne_Basis.mögliche_Antennentypen.Novatel_GPS_700)
+        Dim Antenne_Trimble As String = Global.NorbeTia.GPS.GPS_Antenne_Basis.Bezeichnung_zu_Antennentyp(Global.NorbeTia.GPS.GPS_Antenne_Basis.mögliche_Antennentypen.Trimble_GPS_5700_5800_R8)
         ' Antenna types keep the order of GNSS_Antennentypen. The NovAtel 700 entry depends on the
         ' device reporting a supported GPS module. Every type not named here is always listed.
         For Each Antenne As String In L_Antennentypen

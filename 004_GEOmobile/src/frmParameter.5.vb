@@ -48,7 +48,7 @@ Partial Public Class frmParameter
         'GPS-Schnittstellenauswahl prüfen:
         If cmbGNSS_Antenne.SelectedIndex > 0 AndAlso _
            cmbGNSS_Schnittstelle.SelectedItem = Text_Bluetooth AndAlso
-           Parameter.Bluetooth_DeviceName_GPS = String.Empty AndAlso _
+           Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS = String.Empty AndAlso _
            cmbGNSS_Schnittstelle.Enabled AndAlso
            Not cmbGNSS_Antenne.SelectedItem.ToString.ToLower.Contains("test") Then
             Messagebox_mit_Standardbuttons_anzeigen("Um eine Bluetooth-Verbindung zur gewählten GPS-Antenne herzustellen, muss zunächst eine Suche nach dem Gerät durchgeführt werden." & System.Environment.NewLine & System.Environment.NewLine & _
@@ -63,7 +63,7 @@ Partial Public Class frmParameter
         'Tachymeter-Schnittstellenauswahl prüfen:
         If cmbTachymetertyp.SelectedIndex > 0 AndAlso _
            cmbTachymeterSchnittstelle.SelectedItem = Text_Bluetooth AndAlso
-           Parameter.Bluetooth_DeviceName_Tachymeter = String.Empty AndAlso _
+           Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter = String.Empty AndAlso _
            cmbTachymeterSchnittstelle.Enabled AndAlso
            Not cmbTachymetertyp.SelectedItem.ToString.ToLower.Contains("test") Then
             Messagebox_mit_Standardbuttons_anzeigen("Um eine Bluetooth-Verbindung zum gewählten Tachymeter herzustellen, muss zunächst eine Suche nach dem Gerät durchgeführt werden." & System.Environment.NewLine & System.Environment.NewLine & _
@@ -82,7 +82,7 @@ Partial Public Class frmParameter
         ' profiles in the same order as the combo items. Only a GSM phone profile is checked
         ' against the antenna here.
         If Not cmbGNSS_Antenne.SelectedItem Is Nothing AndAlso Not cmbGNSS_RTK_Profil.SelectedItem Is Nothing AndAlso
-           cmbGNSS_RTK_Profil.SelectedIndex >= 0 AndAlso _RTK_Profile.Item(cmbGNSS_RTK_Profil.SelectedIndex).Profilart = RTK_Profil.mögliche_Profilarten.GSM_Telefonverbindung Then
+           cmbGNSS_RTK_Profil.SelectedIndex >= 0 AndAlso _RTK_Profile.Item(cmbGNSS_RTK_Profil.SelectedIndex).Profilart = RTK_Profil.mögliche_Profilarten.Telefon Then
 
             _Antenne = GPS_Antenne_zu_Antennentyp(cmbGNSS_Antenne.SelectedItem.ToString, False)
             If Not _Antenne Is Nothing AndAlso Not _Antenne.Unterstützt_GSM_Telefonverbindung Then
@@ -140,12 +140,12 @@ Partial Public Class frmParameter
         ' A step in a Ziele_erfassen calculation whose Linie value is exactly 0 counts as not
         ' entered. The scan stops at the first nonzero value, so the database is read only as far
         ' as needed.
-        If Parameter.LinExzArt <> cmbLinExzArt.SelectedItem.ToString Then
+        If Globale_Objekte.Parameter.LinExzArt <> cmbLinExzArt.SelectedItem.ToString Then
             'Linearer Exzentrumstyp wurde geändert:
             Dim werte_bereits_vorhanden As Boolean = False
-            For Each _Berechnung As Berechnung In SQL_Datenbankzugriff.getBerechnungen("")
+            For Each _Berechnung As Berechnung In Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen("")
                 If _Berechnung.Typ = Berechnung.Typdefinitionen.Ziele_erfassen Then
-                    For Each _Schritt As Berechnungsschritt In SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
+                    For Each _Schritt As Berechnungsschritt In Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
                         If _Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.Linie) <> 0 Then
                             werte_bereits_vorhanden = True
                             Exit For
@@ -158,7 +158,7 @@ Partial Public Class frmParameter
                 ' Any answer but OK returns to the field and leaves the dialog open without
                 ' saving.
                 If Messagebox_mit_Standardbuttons_anzeigen("Art des linearen Exzentrums umgestellt:" & Environment.NewLine & Environment.NewLine & _
-                                                           Parameter.LinExzArt & " => " & cmbLinExzArt.SelectedItem.ToString & Environment.NewLine & Environment.NewLine & _
+                                                           Globale_Objekte.Parameter.LinExzArt & " => " & cmbLinExzArt.SelectedItem.ToString & Environment.NewLine & Environment.NewLine & _
                                                            "Bitte überprüfen Sie die bereits eingegebenen linearen Exzentren, da sich dieser Schalter auf das gesamte Projekt auswirkt.",
                                                            MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button1, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button2) <> MsgBoxResult.Ok Then
 
@@ -194,7 +194,7 @@ Partial Public Class frmParameter
 
         ' Only the HST text is compared here. An empty stored HST means none was set before, so a
         ' first selection gives no recalculation warning.
-        If Parameter.HST <> String.Empty AndAlso Parameter.HST <> cmbHST.SelectedItem.ToString Then
+        If Globale_Objekte.Parameter.HST <> String.Empty AndAlso Globale_Objekte.Parameter.HST <> cmbHST.SelectedItem.ToString Then
             'HST bzw. Undulationstabelle wurde verändert
 
             'Prüfe, ob schon GPS-Punkte oder Kugelanschlusspunkte ausgewertet wurden:
@@ -204,18 +204,18 @@ Partial Public Class frmParameter
             ' GPS_Sollhöhe, or a Ziele_erfassen step whose Bemerkung gives a height point
             ' (HP_aus_Bemerkung not Double.MinValue), sets the connection height flag. Only that
             ' second flag stops the scan early.
-            For Each _Berechnung As Berechnung In SQL_Datenbankzugriff.getBerechnungen("")
+            For Each _Berechnung As Berechnung In Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen("")
                 Select Case _Berechnung.Typ
                     Case Berechnung.Typdefinitionen.GPS_erfassen
                         gibt_es_GPS_Sollhöhen = True
-                        For Each _Schritt As Berechnungsschritt In SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
+                        For Each _Schritt As Berechnungsschritt In Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
                             If _Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.GPS_Sollhöhe) <> 0D Then
                                 gibt_es_Anschlusshöhen = True
                                 Exit For
                             End If
                         Next
                     Case Berechnung.Typdefinitionen.Ziele_erfassen
-                        For Each _Schritt As Berechnungsschritt In SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
+                        For Each _Schritt As Berechnungsschritt In Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung.ID)
                             Dim _Bemerkung_Schritt As String = _Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Bemerkung)
                             If HP_aus_Bemerkung(_Bemerkung_Schritt) <> Double.MinValue Then
                                 gibt_es_Anschlusshöhen = True
@@ -286,12 +286,12 @@ Partial Public Class frmParameter
     Private Sub Initialisiere_Rechenparameter()
 
         'LST in Projekt ist gewählt worden, Lagestatus aufsuchen und eintragen:
-        If Parameter.Lagestati.Count > 0 Then
-            For _Index As Integer = 0 To Parameter.Lagestati.Count - 1
-                If Parameter.Lagestati(_Index).LST = Parameter.LST Then
-                    Select Case Parameter.Lagestati(_Index).Abbildungsvorschrift
+        If Globale_Objekte.Parameter.Lagestati.Count > 0 Then
+            For _Index As Integer = 0 To Globale_Objekte.Parameter.Lagestati.Count - 1
+                If Globale_Objekte.Parameter.Lagestati(_Index).LST = Globale_Objekte.Parameter.LST Then
+                    Select Case Globale_Objekte.Parameter.Lagestati(_Index).Abbildungsvorschrift
                         Case Lagestatus.Abbildungsvorschriften.GK
-                            Rechenparameter.Abbildung = Rechenparameter.Abbildungen.GK
+                            Rechenparameter.Abbildung = Rechenparameter.Abbildungen.GaußKrüger
                         Case Lagestatus.Abbildungsvorschriften.lokal
                             Rechenparameter.Abbildung = Rechenparameter.Abbildungen.lokal
                         Case Lagestatus.Abbildungsvorschriften.UTM
@@ -301,15 +301,15 @@ Partial Public Class frmParameter
                             ' Berechnen.
                             Rechenparameter.Abbildung = Rechenparameter.Abbildungen.lokal
                     End Select
-                    Rechenparameter.Erdradius = Parameter.Lagestati(_Index).Erdradius
-                    Rechenparameter.MRW = Parameter.Lagestati(_Index).mittlerer_Rechtswert
-                    Rechenparameter.MGH = Parameter.Lagestati(_Index).mittlere_Gelände_Höhe
+                    Rechenparameter.Erdradius = Globale_Objekte.Parameter.Lagestati(_Index).Erdradius
+                    Rechenparameter.MRW = Globale_Objekte.Parameter.Lagestati(_Index).mittlerer_Rechtswert
+                    Rechenparameter.MGH = Globale_Objekte.Parameter.Lagestati(_Index).mittlere_Gelände_Höhe
                     Exit For
                 End If
             Next
         End If
 
-        Rechenparameter.Land = Parameter.Bundesland
+        Rechenparameter.Land = Globale_Objekte.Parameter.Bundesland
 
         'Weitere Parameter initialisieren
         Rechenparameter.MFaktorenBerechnen(False)
@@ -329,7 +329,7 @@ Partial Public Class frmParameter
         ' selection, gives lokal.
         Select Case cmbVorschrift.SelectedIndex
             Case 0
-                Rechenparameter.Abbildung = Rechenparameter.Abbildungen.GK
+                Rechenparameter.Abbildung = Rechenparameter.Abbildungen.GaußKrüger
             Case 2
                 Rechenparameter.Abbildung = Rechenparameter.Abbildungen.lokal
             Case 1

@@ -63,10 +63,10 @@ Partial Public Class frmParameter
 
         'Wenn die PNR-Nummernbereiche an verschiedenen Stellen liegen,  werden sie beim Einrichten des Projekts festgelegt und müssen nicht Parameter_Öffnen eingestellt werden
 
-        If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) = "1" Then
+        If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) = "1" Then
             For i As Integer = 0 To 8
                 'Lesen der aktuellen Nummernkreise für die 9 wichtigsten Objektarten
-                _nächste_PNR_zu_Objektart(i) = Funktionen.PNR_Inkrement(Parameter(i), False, 0D)
+                _nächste_PNR_zu_Objektart(i) = Funktionen.PNR_Inkrement(Globale_Objekte.Parameter(i), False, 0D)
             Next
             'cmbPNR_als_nächstes ist gewählt und Event löst aus, das die cmbPNR_als_nächstes verstellt
             cmbPNR_als_nächstes.SelectedIndex = 8
@@ -75,93 +75,93 @@ Partial Public Class frmParameter
             cmbPNR_als_nächstes.SelectedIndex = 0
         Else
             'Auf richtigen Nummernkreis stellen
-            DirectCast(txtPNR_als_nächstes, DetailView.Item).Text = Funktionen.PNR_Inkrement(Parameter(0), False, 0D)
+            DirectCast(txtPNR_als_nächstes, DetailView.Item).Text = Funktionen.PNR_Inkrement(Globale_Objekte.Parameter(0), False, 0D)
         End If
 
         ' An increment of 0 is shown and saved as 1.
-        If Parameter.PN_Inkrement = "0" Then Parameter.PN_Inkrement = "1"
-        txtPNInkrement.Value = Parameter.PN_Inkrement
+        If Globale_Objekte.Parameter.PN_Inkrement = "0" Then Globale_Objekte.Parameter.PN_Inkrement = "1"
+        txtPNInkrement.Value = Globale_Objekte.Parameter.PN_Inkrement
 
-        cmbSpeichernVorwahl.SelectedIndex = Parameter.Vorwahl_BerechnungSpeichern
+        cmbSpeichernVorwahl.SelectedIndex = Globale_Objekte.Parameter.Vorwahl_BerechnungSpeichern
 
-        Funktionen.Combobox_FindeWert(cmbBundesland, Parameter.Bundesland)
+        Funktionen.Combobox_FindeWert(cmbBundesland, Globale_Objekte.Parameter.Bundesland)
 
-        chkErsterStandpunktÖrtlich_Codierung_auswerten.Checked = Parameter.Auswertung_Codierung_erster_Standpunkt_örtlich_interpretiert
+        chkErsterStandpunktÖrtlich_Codierung_auswerten.Checked = Globale_Objekte.Parameter.Auswertung_Codierung_erster_Standpunkt_örtlich_interpretiert
 
         ' These values stay in fields while the form is open and are written back in
         ' Speichern_GNSS. CInt and CDbl throw if the stored text is not numeric.
-        _KQ_Prüfen = CInt(Parameter.GPS_KQ_prüfen)
-        _KQ_Grenzwert = CDbl(Parameter.GPS_KQ_max)
-        _DOP_Prüfen = CInt(Parameter.GPS_DOP_prüfen)
-        _DOP_Grenzwert = CDbl(Parameter.GPS_DOP_max)
-        _Epochen_Grenzwert = CDbl(Parameter.GPS_Abweichung_Epochen_max)
-        _Elevationswinkel = CInt(Parameter.GPS_Elevationswinkel)
-        _Höhenoffset = CDbl(Parameter.GPS_Höhenoffset)
-        _Messung_automatisch_beenden = Parameter.GPS_Messung_beenden
-        _Messung_automatisch_beenden_Epochen = CInt(Parameter.GPS_Messung_beenden_Epochen)
+        _KQ_Prüfen = CInt(Globale_Objekte.Parameter.GPS_KQ_prüfen)
+        _KQ_Grenzwert = CDbl(Globale_Objekte.Parameter.GPS_KQ_max)
+        _DOP_Prüfen = CInt(Globale_Objekte.Parameter.GPS_DOP_prüfen)
+        _DOP_Grenzwert = CDbl(Globale_Objekte.Parameter.GPS_DOP_max)
+        _Epochen_Grenzwert = CDbl(Globale_Objekte.Parameter.GPS_Abweichung_Epochen_max)
+        _Elevationswinkel = CInt(Globale_Objekte.Parameter.GPS_Elevationswinkel)
+        _Höhenoffset = CDbl(Globale_Objekte.Parameter.GPS_Höhenoffset)
+        _Messung_automatisch_beenden = Globale_Objekte.Parameter.GPS_Messung_beenden
+        _Messung_automatisch_beenden_Epochen = CInt(Globale_Objekte.Parameter.GPS_Messung_beenden_Epochen)
 
-        _Transformationssatz = Parameter.GPS_Transformationssatz
+        _Transformationssatz = Globale_Objekte.Parameter.GPS_Transformationssatz
 
-        DirectCast(txtGNSS_Seriennummer, DetailView.Item).Text = Parameter.GPS_Seriennummer_Antenne
+        DirectCast(txtGNSS_Seriennummer, DetailView.Item).Text = Globale_Objekte.Parameter.GPS_Seriennummer_Antenne
         cmbGNSS_Antenne.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbGNSS_Antenne, Parameter.GPS_Antennentyp)
+        Funktionen.Combobox_FindeWert(cmbGNSS_Antenne, Globale_Objekte.Parameter.GPS_Antennentyp)
         cmbGNSS_Schnittstelle.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbGNSS_Schnittstelle, Parameter.GPS_Schnittstelle)
+        Funktionen.Combobox_FindeWert(cmbGNSS_Schnittstelle, Globale_Objekte.Parameter.GPS_Schnittstelle)
 
         _Internetprofile = Internetprofil.Internetprofile_aus_INI_laden()
         Internetprofile_auflisten()
         ' Index 0 is a fallback used only when entries exist. Combobox_FindeWert then picks the
         ' stored profile if it is present.
         If cmbGNSS_Internetzugang.Items.Length > 0 Then cmbGNSS_Internetzugang.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbGNSS_Internetzugang, Parameter.GPS_Internetzugang)
+        Funktionen.Combobox_FindeWert(cmbGNSS_Internetzugang, Globale_Objekte.Parameter.GPS_Internetzugang)
 
         _RTK_Profile = RTK_Profil.RTK_Profile_aus_INI_laden
         RTK_Profile_auflisten()
         If cmbGNSS_RTK_Profil.Items.Length > 0 Then cmbGNSS_RTK_Profil.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbGNSS_RTK_Profil, Parameter.GPS_RTK_Profil)
+        Funktionen.Combobox_FindeWert(cmbGNSS_RTK_Profil, Globale_Objekte.Parameter.GPS_RTK_Profil)
 
-        cmbVorschrift.SelectedItem = Parameter.Abb_Vorschrift
-        txtmittlRechtswert.Value = Parameter.mittlerer_Rechtswert
-        txtmittlGelHöhe.Value = Parameter.mittlere_Gel_Höhe
-        txtErdradius.Value = Parameter.Erdradius
-        CType(txtKMQ, DetailView.Item).Value = Parameter.KMQ
-        cmbLinExzArt.SelectedItem = Parameter.LinExzArt
-        cmbSollwertabsteckung.SelectedIndex = Parameter.Sollwertabsteckung
+        cmbVorschrift.SelectedItem = Globale_Objekte.Parameter.Abb_Vorschrift
+        txtmittlRechtswert.Value = Globale_Objekte.Parameter.mittlerer_Rechtswert
+        txtmittlGelHöhe.Value = Globale_Objekte.Parameter.mittlere_Gel_Höhe
+        txtErdradius.Value = Globale_Objekte.Parameter.Erdradius
+        CType(txtKMQ, DetailView.Item).Value = Globale_Objekte.Parameter.KMQ
+        cmbLinExzArt.SelectedItem = Globale_Objekte.Parameter.LinExzArt
+        cmbSollwertabsteckung.SelectedIndex = Globale_Objekte.Parameter.Sollwertabsteckung
 
 
-        CType(txtoptionale_LST, DetailView.Item).Value = Parameter.optionale_LSTs
+        CType(txtoptionale_LST, DetailView.Item).Value = Globale_Objekte.Parameter.optionale_LSTs
         ' The same pattern applies here: start at the first entry, then move to the stored value
         ' if it is found.
         cmbTachymetertyp.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbTachymetertyp, Parameter.Tachymetertyp)
+        Funktionen.Combobox_FindeWert(cmbTachymetertyp, Globale_Objekte.Parameter.Tachymetertyp)
 
         cmbDistotyp.SelectedIndex = 0
-        Funktionen.Combobox_FindeWert(cmbDistotyp, Parameter.Distotyp)
+        Funktionen.Combobox_FindeWert(cmbDistotyp, Globale_Objekte.Parameter.Distotyp)
 
         cmbTachymeterSchnittstelle.SelectedIndex = 0
 
-        Dim Schnittstellen_Name As String = Parameter.Tachymeterschnittstelle
+        Dim Schnittstellen_Name As String = Globale_Objekte.Parameter.Tachymeterschnittstelle
         ' A stored interface under the old CTR16 name is mapped to the long-range Bluetooth entry,
         ' so such settings still find their combobox item.
         If Schnittstellen_Name = Text_ALRINOR_CTR16_Bluetooth_ALT Then Schnittstellen_Name = Text_ALRINOR_LongRange_Bluetooth
 
         Funktionen.Combobox_FindeWert(cmbTachymeterSchnittstelle, Schnittstellen_Name)
 
-        cmbFunkLinknummer.SelectedItem = Parameter.TachymeterFunk_Linknummer
-        cmbFunkKanal.SelectedItem = Parameter.TachymeterFunk_Kanal
-        cmbFunkNetzwerkID.SelectedItem = Parameter.TachymeterFunk_NetzwerkID
+        cmbFunkLinknummer.SelectedItem = Globale_Objekte.Parameter.TachymeterFunk_Linknummer
+        cmbFunkKanal.SelectedItem = Globale_Objekte.Parameter.TachymeterFunk_Kanal
+        cmbFunkNetzwerkID.SelectedItem = Globale_Objekte.Parameter.TachymeterFunk_NetzwerkID
 
         cmbLST.Clear()
         cmbHST.Clear()
 
         Dim VorhandeneLagestati As List(Of String) = _
-                SQL_Datenbankzugriff.getPunkte_VorhandeneLagestati
+                Globale_Objekte.SQL_Datenbankzugriff.getPunkte_VorhandeneLagestati
         Dim VorhandeneHöhenstati As List(Of String) = _
-                SQL_Datenbankzugriff.getPunkte_VorhandeneHöhenstati
+                Globale_Objekte.SQL_Datenbankzugriff.getPunkte_VorhandeneHöhenstati
 
-        Parameter.Lagestati_Laden()
+        Globale_Objekte.Parameter.Lagestati_Laden()
         _Lagestaten_Projekt.Clear()
-        Parameter.Höhenstati_Laden()
+        Globale_Objekte.Parameter.Höhenstati_Laden()
         _Höhenstaten_Projekt.Clear()
 
         cmbUndulationstabelle.Clear()
@@ -195,7 +195,7 @@ Partial Public Class frmParameter
         'cmbLST und cmbHST die aktuellen Stati auswählen
         cmbLST.SelectedIndex = 0
 
-        strLST = Parameter.LST
+        strLST = Globale_Objekte.Parameter.LST
         'Wenn noch kein LST-Status vorhanden ist (leere Projekte)
         'Dann den ersten vorhandenen LST anzeigen
         If strLST = String.Empty AndAlso VorhandeneLagestati.Count > 0 Then strLST = VorhandeneLagestati(0)
@@ -212,7 +212,7 @@ Partial Public Class frmParameter
 
         cmbHST.SelectedIndex = 0
 
-        strHST = Parameter.HST
+        strHST = Globale_Objekte.Parameter.HST
         'Wenn noch kein HST-Status vorhanden ist (leere Projekte)
         'Dann den ersten vorhandenen HST anzeigen
         If strHST = String.Empty AndAlso VorhandeneHöhenstati.Count > 0 Then strHST = VorhandeneHöhenstati(0)
@@ -240,33 +240,33 @@ Partial Public Class frmParameter
 
             'erst prüfen, bevor Einstellungen in ini-Datei geändert werden, da temporäre Tachymeterobjekte als globale Tachymeterobjekte übernommen werden.
 
-            If Parameter.Tachymetertyp <> cmbTachymetertyp.SelectedItem.ToString Then Neustart_Software = True
+            If Globale_Objekte.Parameter.Tachymetertyp <> cmbTachymetertyp.SelectedItem.ToString Then Neustart_Software = True
 
             ' The checks run only until one difference is found. A change of type, interface, any
             ' interface flag or the radio link number is enough to close the driver.
             If Not Neustart_Software Then
-                If Parameter.Tachymeterschnittstelle <> cmbTachymeterSchnittstelle.SelectedItem.ToString Then Neustart_Software = True
+                If Globale_Objekte.Parameter.Tachymeterschnittstelle <> cmbTachymeterSchnittstelle.SelectedItem.ToString Then Neustart_Software = True
             End If
 
             If Not Neustart_Software Then
                 ' Each flag is "1" only when the chosen interface text equals its constant. The
                 ' check compares the stored flag with what this save would write.
-                If Parameter.TachymeterBluetooth <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Bluetooth, "1", "0") Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterBluetooth <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Bluetooth, "1", "0") Then Neustart_Software = True
             End If
             If Not Neustart_Software Then
-                If Parameter.TachymeterFunk <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Funk, "1", "0") Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterFunk <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Funk, "1", "0") Then Neustart_Software = True
             End If
             If Not Neustart_Software Then
-                If Parameter.TachymeterFunk_Linknummer <> cmbFunkLinknummer.SelectedItem.ToString Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterFunk_Linknummer <> cmbFunkLinknummer.SelectedItem.ToString Then Neustart_Software = True
             End If
             If Not Neustart_Software Then
-                If Parameter.TachymeterTCP_IP <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_TCP_IP, "1", "0") Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterTCP_IP <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_TCP_IP, "1", "0") Then Neustart_Software = True
             End If
             If Not Neustart_Software Then
-                If Parameter.TachymeterUSB <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_USB, "1", "0") Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterUSB <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_USB, "1", "0") Then Neustart_Software = True
             End If
             If Not Neustart_Software Then
-                If Parameter.TachymeterALRINOR_LongRange_Bluetooth <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_ALRINOR_LongRange_Bluetooth, "1", "0") Then Neustart_Software = True
+                If Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth <> If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_ALRINOR_LongRange_Bluetooth, "1", "0") Then Neustart_Software = True
             End If
 
             ' Closing and dropping the driver means the next use does not keep the connection
@@ -276,75 +276,75 @@ Partial Public Class frmParameter
                 Tachymetertreiber = Nothing
             End If
 
-            SQL_Datenbankzugriff.Transaction_Begin()
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
-            Parameter.Projekt_erstmalig_in_GEO_geöffnet = False
+            Globale_Objekte.Parameter.Projekt_erstmalig_in_GEO_geöffnet = False
 
-            If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) = "1" Then
+            If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) = "1" Then
                 For x = 0 To 8
                     ' Indices 0 to 8 are the same nine object-type ranges read in Laden. Loading
                     ' passes False, saving passes True.
-                    Parameter(x) = Funktionen.PNR_Inkrement(_nächste_PNR_zu_Objektart(x), True, 0D)
+                    Globale_Objekte.Parameter(x) = Funktionen.PNR_Inkrement(_nächste_PNR_zu_Objektart(x), True, 0D)
                 Next
             Else
-                Parameter(0) = Funktionen.PNR_Inkrement(CType(txtPNR_als_nächstes, DetailView.Item).Value.ToString, True, 0D)
+                Globale_Objekte.Parameter(0) = Funktionen.PNR_Inkrement(CType(txtPNR_als_nächstes, DetailView.Item).Value.ToString, True, 0D)
             End If
 
-            Parameter.PN_Inkrement = txtPNInkrement.Value.ToString
-            Parameter.Vorwahl_BerechnungSpeichern = cmbSpeichernVorwahl.SelectedIndex.ToString
-            Parameter.Bundesland = cmbBundesland.SelectedItem.ToString
-            Parameter.Auswertung_Codierung_erster_Standpunkt_örtlich = If(chkErsterStandpunktÖrtlich_Codierung_auswerten.Checked, "1", "0")
+            Globale_Objekte.Parameter.PN_Inkrement = txtPNInkrement.Value.ToString
+            Globale_Objekte.Parameter.Vorwahl_BerechnungSpeichern = cmbSpeichernVorwahl.SelectedIndex.ToString
+            Globale_Objekte.Parameter.Bundesland = cmbBundesland.SelectedItem.ToString
+            Globale_Objekte.Parameter.Auswertung_Codierung_erster_Standpunkt_örtlich = If(chkErsterStandpunktÖrtlich_Codierung_auswerten.Checked, "1", "0")
 
             Speichern_GNSS()
 
-            Parameter.Abb_Vorschrift = cmbVorschrift.SelectedItem.ToString
-            Parameter.mittlerer_Rechtswert = txtmittlRechtswert.Value.ToString
-            Parameter.mittlere_Gel_Höhe = txtmittlGelHöhe.Value.ToString
-            Parameter.Erdradius = txtErdradius.Value.ToString
-            Parameter.KMQ = CType(txtKMQ, DetailView.Item).Value.ToString
+            Globale_Objekte.Parameter.Abb_Vorschrift = cmbVorschrift.SelectedItem.ToString
+            Globale_Objekte.Parameter.mittlerer_Rechtswert = txtmittlRechtswert.Value.ToString
+            Globale_Objekte.Parameter.mittlere_Gel_Höhe = txtmittlGelHöhe.Value.ToString
+            Globale_Objekte.Parameter.Erdradius = txtErdradius.Value.ToString
+            Globale_Objekte.Parameter.KMQ = CType(txtKMQ, DetailView.Item).Value.ToString
 
-            Parameter.Tachymetertyp = cmbTachymetertyp.SelectedItem.ToString
+            Globale_Objekte.Parameter.Tachymetertyp = cmbTachymetertyp.SelectedItem.ToString
             ' With no interface selected, all interface flags are reset and the radio values fall
             ' back to link 0, channel 1, network 1.
             If Not cmbTachymeterSchnittstelle.SelectedItem Is Nothing Then
-                Parameter.Tachymeterschnittstelle = cmbTachymeterSchnittstelle.SelectedItem.ToString
-                Parameter.TachymeterBluetooth = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Bluetooth, "1", "0")
-                Parameter.TachymeterFunk = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Funk, "1", "0")
-                Parameter.TachymeterFunk_Linknummer = cmbFunkLinknummer.SelectedItem.ToString
-                Parameter.TachymeterFunk_Kanal = cmbFunkKanal.SelectedItem.ToString
-                Parameter.TachymeterFunk_NetzwerkID = cmbFunkNetzwerkID.SelectedItem.ToString
-                Parameter.TachymeterUSB = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_USB, "1", "0")
-                Parameter.TachymeterTCP_IP = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_TCP_IP, "1", "0")
-                Parameter.TachymeterALRINOR_LongRange_Bluetooth = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_ALRINOR_LongRange_Bluetooth, "1", "0")
+                Globale_Objekte.Parameter.Tachymeterschnittstelle = cmbTachymeterSchnittstelle.SelectedItem.ToString
+                Globale_Objekte.Parameter.TachymeterBluetooth = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Bluetooth, "1", "0")
+                Globale_Objekte.Parameter.TachymeterFunk = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_Funk, "1", "0")
+                Globale_Objekte.Parameter.TachymeterFunk_Linknummer = cmbFunkLinknummer.SelectedItem.ToString
+                Globale_Objekte.Parameter.TachymeterFunk_Kanal = cmbFunkKanal.SelectedItem.ToString
+                Globale_Objekte.Parameter.TachymeterFunk_NetzwerkID = cmbFunkNetzwerkID.SelectedItem.ToString
+                Globale_Objekte.Parameter.TachymeterUSB = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_USB, "1", "0")
+                Globale_Objekte.Parameter.TachymeterTCP_IP = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_TCP_IP, "1", "0")
+                Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth = If(cmbTachymeterSchnittstelle.SelectedItem.ToString = Text_ALRINOR_LongRange_Bluetooth, "1", "0")
             Else
-                Parameter.TachymeterBluetooth = "0"
-                Parameter.TachymeterFunk = "0"
-                Parameter.TachymeterFunk_Linknummer = "0"
-                Parameter.TachymeterFunk_Kanal = "1"
-                Parameter.TachymeterFunk_NetzwerkID = "1"
-                Parameter.TachymeterTCP_IP = "0"
-                Parameter.TachymeterUSB = "0"
+                Globale_Objekte.Parameter.TachymeterBluetooth = "0"
+                Globale_Objekte.Parameter.TachymeterFunk = "0"
+                Globale_Objekte.Parameter.TachymeterFunk_Linknummer = "0"
+                Globale_Objekte.Parameter.TachymeterFunk_Kanal = "1"
+                Globale_Objekte.Parameter.TachymeterFunk_NetzwerkID = "1"
+                Globale_Objekte.Parameter.TachymeterTCP_IP = "0"
+                Globale_Objekte.Parameter.TachymeterUSB = "0"
 
                 Tachymetertreiber = Nothing
             End If
-            Parameter.LinExzArt = cmbLinExzArt.SelectedItem.ToString
-            Parameter.Sollwertabsteckung = cmbSollwertabsteckung.SelectedIndex.ToString
+            Globale_Objekte.Parameter.LinExzArt = cmbLinExzArt.SelectedItem.ToString
+            Globale_Objekte.Parameter.Sollwertabsteckung = cmbSollwertabsteckung.SelectedIndex.ToString
             ' An empty optional status field is stored as an empty string.
-            If Not CType(txtoptionale_LST, DetailView.Item).Value Is Nothing Then Parameter.optionale_LSTs = CType(txtoptionale_LST, DetailView.Item).Value.ToString Else Parameter.optionale_LSTs = ""
+            If Not CType(txtoptionale_LST, DetailView.Item).Value Is Nothing Then Globale_Objekte.Parameter.optionale_LSTs = CType(txtoptionale_LST, DetailView.Item).Value.ToString Else Globale_Objekte.Parameter.optionale_LSTs = ""
 
-            Parameter.Distotyp = cmbDistotyp.SelectedItem.ToString
+            Globale_Objekte.Parameter.Distotyp = cmbDistotyp.SelectedItem.ToString
             ' The project lists are refreshed from the form before they are assigned and saved.
             ' The selected status is stored after its list.
             Aktualisiere_Projekt_Lagestatus()
-            Parameter.Lagestati = _Lagestaten_Projekt
-            Parameter.Lagestati_Speichern()
-            Parameter.LST = cmbLST.SelectedItem.ToString
+            Globale_Objekte.Parameter.Lagestati = _Lagestaten_Projekt
+            Globale_Objekte.Parameter.Lagestati_Speichern()
+            Globale_Objekte.Parameter.LST = cmbLST.SelectedItem.ToString
 
             Aktualisiere_Projekt_Höhenstatus()
-            Parameter.Höhenstati = _Höhenstaten_Projekt
-            Parameter.Höhenstati_Speichern()
+            Globale_Objekte.Parameter.Höhenstati = _Höhenstaten_Projekt
+            Globale_Objekte.Parameter.Höhenstati_Speichern()
 
-            Parameter.HST = cmbHST.SelectedItem.ToString
+            Globale_Objekte.Parameter.HST = cmbHST.SelectedItem.ToString
 
         Catch ex As Exception
             Funktionen.Fehlerdialog(ex, "Fehler beim Speichern der Parameter!")
@@ -353,12 +353,12 @@ Partial Public Class frmParameter
         ' With a debugger attached, a failing commit breaks into the debugger instead of throwing.
         If Debugger.IsAttached Then
             Try
-                SQL_Datenbankzugriff.Transaction_Commit()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
             Catch ex As Exception
                 Debugger.Break()
             End Try
         Else
-            SQL_Datenbankzugriff.Transaction_Commit()
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
         End If
 
         Me.Enabled = True
@@ -371,28 +371,28 @@ Partial Public Class frmParameter
 
         ' This flag is True when no transaction was open on entry. Only then does Speichern_GNSS
         ' open and commit its own; called from Speichern it joins the outer transaction.
-        Transaction_aktiv_bei_Laden = Not SQL_Datenbankzugriff.Transaction_Aktiv
+        Transaction_aktiv_bei_Laden = Not Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
 
         If Transaction_aktiv_bei_Laden Then
-            SQL_Datenbankzugriff.Transaction_Begin()
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
         End If
 
-        Parameter.GPS_Antennentyp = cmbGNSS_Antenne.SelectedItem.ToString
-        Parameter.GPS_Schnittstelle = cmbGNSS_Schnittstelle.SelectedItem.ToString
+        Globale_Objekte.Parameter.GPS_Antennentyp = cmbGNSS_Antenne.SelectedItem.ToString
+        Globale_Objekte.Parameter.GPS_Schnittstelle = cmbGNSS_Schnittstelle.SelectedItem.ToString
 
 
-        Parameter.GPS_Seriennummer_Antenne = DirectCast(txtGNSS_Seriennummer, DetailView.Item).Text
+        Globale_Objekte.Parameter.GPS_Seriennummer_Antenne = DirectCast(txtGNSS_Seriennummer, DetailView.Item).Text
 
         'Internetprofil speichern
         Internetprofil.Internetprofile_in_INI_speichern(_Internetprofile)
         'Internetprofil in INI speichern:
         If Not cmbGNSS_Internetzugang.SelectedItem Is Nothing AndAlso _
             cmbGNSS_Internetzugang.SelectedIndex >= 0 Then
-            Parameter.GPS_Internetzugang = cmbGNSS_Internetzugang.SelectedItem.ToString
+            Globale_Objekte.Parameter.GPS_Internetzugang = cmbGNSS_Internetzugang.SelectedItem.ToString
             'Aktuelles Internetprofil setzen
             Globale_Objekte.GPS_Internetprofil = _Internetprofile(cmbGNSS_Internetzugang.SelectedIndex)
         Else
-            Parameter.GPS_Internetzugang = ""
+            Globale_Objekte.Parameter.GPS_Internetzugang = ""
             'Aktuelles Internetprofil setzen
             Globale_Objekte.GPS_Internetprofil = Nothing
         End If
@@ -401,29 +401,29 @@ Partial Public Class frmParameter
         RTK_Profil.RTK_Profile_in_INI_speichern(_RTK_Profile)
         If Not cmbGNSS_RTK_Profil.SelectedItem Is Nothing AndAlso cmbGNSS_RTK_Profil.SelectedIndex >= 0 Then
             'Aktuelles RTK-Profil setzen
-            Parameter.GPS_RTK_Profil = cmbGNSS_RTK_Profil.SelectedItem.ToString
+            Globale_Objekte.Parameter.GPS_RTK_Profil = cmbGNSS_RTK_Profil.SelectedItem.ToString
             ' The same index rule applies here: cmbGNSS_RTK_Profil entries must match _RTK_Profile
             ' one to one and in the same order.
             Globale_Objekte.GPS_RTK_Profil = _RTK_Profile(cmbGNSS_RTK_Profil.SelectedIndex)
         Else
             'Aktuelles RTK-Profil setzen
-            Parameter.GPS_RTK_Profil = ""
+            Globale_Objekte.Parameter.GPS_RTK_Profil = ""
             Globale_Objekte.GPS_RTK_Profil = Nothing
         End If
 
-        Parameter.GPS_KQ_prüfen = _KQ_Prüfen  'Nur bei 1=ein, wird in GNSS-Berechnung KQ geprüft = 0=aus, kein Flag festgelegt
-        Parameter.GPS_KQ_max = _KQ_Grenzwert  'Normalfall 0.05 = 5 %
-        Parameter.GPS_DOP_prüfen = _DOP_Prüfen
-        Parameter.GPS_DOP_max = _DOP_Grenzwert
-        Parameter.GPS_Abweichung_Epochen_max = _Epochen_Grenzwert
-        Parameter.GPS_Elevationswinkel = _Elevationswinkel
-        Parameter.GPS_Höhenoffset = _Höhenoffset
-        Parameter.GPS_Messung_beenden = _Messung_automatisch_beenden
-        Parameter.GPS_Messung_beenden_Epochen = _Messung_automatisch_beenden_Epochen
+        Globale_Objekte.Parameter.GPS_KQ_prüfen = _KQ_Prüfen  'Nur bei 1=ein, wird in GNSS-Berechnung KQ geprüft = 0=aus, kein Flag festgelegt
+        Globale_Objekte.Parameter.GPS_KQ_max = _KQ_Grenzwert  'Normalfall 0.05 = 5 %
+        Globale_Objekte.Parameter.GPS_DOP_prüfen = _DOP_Prüfen
+        Globale_Objekte.Parameter.GPS_DOP_max = _DOP_Grenzwert
+        Globale_Objekte.Parameter.GPS_Abweichung_Epochen_max = _Epochen_Grenzwert
+        Globale_Objekte.Parameter.GPS_Elevationswinkel = _Elevationswinkel
+        Globale_Objekte.Parameter.GPS_Höhenoffset = _Höhenoffset
+        Globale_Objekte.Parameter.GPS_Messung_beenden = _Messung_automatisch_beenden
+        Globale_Objekte.Parameter.GPS_Messung_beenden_Epochen = _Messung_automatisch_beenden_Epochen
 
-        Parameter.GPS_Transformationssatz = _Transformationssatz
+        Globale_Objekte.Parameter.GPS_Transformationssatz = _Transformationssatz
 
-        If Transaction_aktiv_bei_Laden Then SQL_Datenbankzugriff.Transaction_Commit()
+        If Transaction_aktiv_bei_Laden Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
     End Sub
 
@@ -456,7 +456,7 @@ Partial Public Class frmParameter
             If _Auswahlhilfe_Item Is cmdAuswahl Then
                 'Übernehmen der gewählten Kennungen (Punktkennungen)
                 EingabeFeld = _
-                        NorbeTia.Basis.Funktionen.Generic_List_zu_String(Auswahlhilfe.Gewählte_Kennungen, ", ")
+                        Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(Auswahlhilfe.Gewählte_Kennungen, ", ")
                 ' The chosen codes are joined with ", " into the optional status field.
                 CType(txtoptionale_LST, DetailView.Item).Value = EingabeFeld
                 DetailView1.UpdateControl()

@@ -184,7 +184,7 @@ Partial Public Class frmParameter
             Next
         End If
         ' The current selection comes from the comma-separated text field.
-        Dim akt_Werte As List(Of String) = String_zu_Generic_List(txtoptionale_LST.Text, ",")
+        Dim akt_Werte As List(Of String) = Global.NorbeTia.Basis.Funktionen.String_zu_Generic_List(txtoptionale_LST.Text, ",")
         ' The selection helper reports back later, and this item tells which control opened it.
         _Auswahlhilfe_Item = cmdAuswahl
         _Auswahlhilfe_angezeigt = True

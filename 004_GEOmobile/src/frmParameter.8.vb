@@ -9,7 +9,7 @@ Imports MideVo_Controls.NorbeTia_DetailView_Items
 Partial Public Class frmParameter
     Inherits MideVo_Controls.Form
 
-    Private WithEvents _OverlayForm As NorbeTia_OverlayForm
+    Private WithEvents _OverlayForm As MideVo_Controls.NorbeTia_OverlayForm
 
     '   Initialisierungsroutine
     Private Sub GPS_Antenne_initialisieren()
@@ -114,7 +114,7 @@ Partial Public Class frmParameter
                 ParameterGPS.Spezielle_Einstellung(ParameterGPS.eSpezielle_Einstellung.Alrinor_StaticMode) = INI_Wert_lesen(INIWert.Alrinor_StaticMode)
                 ParameterGPS.Spezielle_Einstellung(ParameterGPS.eSpezielle_Einstellung.SOKKIA_GRIL_Referenzantenne) = INI_Wert_lesen(INIWert.SOKKIA_GRIL_Referenzantenne)
                 ParameterGPS.Spezielle_Einstellung(ParameterGPS.eSpezielle_Einstellung.TPSDK_ControllerInternet) = INI_Wert_lesen(INIWert.TPSDK_ControllerInternet)
-                ParameterGPS.Spezielle_Einstellung(ParameterGPS.eSpezielle_Einstellung.TPSDK_Funk_COM_Port) = INI_Wert_lesen(INIWert.TPSDK_Funk_COM_Port)
+                ParameterGPS.Spezielle_Einstellung(ParameterGPS.eSpezielle_Einstellung.TRIMBLE_Funk_COM_Port) = INI_Wert_lesen(INIWert.TPSDK_Funk_COM_Port)
 
                 ParameterGPS.Verbindung.Bluetooth_DeviceAddress = CStr(Globale_Objekte.Parameter.Bluetooth_DeviceAddress_GPS)
                 ParameterGPS.Verbindung.Bluetooth_DeviceName = Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS

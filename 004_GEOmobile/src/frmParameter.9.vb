@@ -596,11 +596,11 @@ Partial Public Class frmParameter
         RegWrite_MIDEVO("GNSS_Einstellungen_Default", "RTK", cmbGNSS_RTK_Profil.SelectedItem)
 
         'Evul_GNSS in der INI speichern
-        INI_Werte_Klasse.GPS_KQ_prüfen = If(_KQ_Prüfen = 0, INI_Werte_Klasse.enum_GPS_KQ_prüfen.prüfe_nicht, INI_Werte_Klasse.enum_GPS_KQ_prüfen.prüfe_KQ)
+        INI_Werte_Klasse.GPS_KQ_prüfen = If(_KQ_Prüfen = 0, INI_Werte_Klasse.enum_GPS_KQ_prüfen.nur_Pos, INI_Werte_Klasse.enum_GPS_KQ_prüfen.Pos_und_Höhe)
         ' Decimals are written with a fixed number of places and a comma as separator, whatever
         ' the culture formats. For example, 0.05 becomes "0,050" and 2.34567 becomes "2,346".
         INI_Wert_schreiben(INIWert.GPS_KQ_max, _KQ_Grenzwert.ToString("0.000").Replace(".", ","))
-        INI_Werte_Klasse.GPS_DOP_prüfen = If(_DOP_Prüfen = 1, INI_Werte_Klasse.enum_GPS_DOP_prüfen.prüfe_DOP, INI_Werte_Klasse.enum_GPS_DOP_prüfen.prüfe_nicht)
+        INI_Werte_Klasse.GPS_DOP_prüfen = If(_DOP_Prüfen = 1, INI_Werte_Klasse.enum_GPS_DOP_prüfen.PDOP, INI_Werte_Klasse.enum_GPS_DOP_prüfen.HDOP)
         ' DOP keeps one decimal place, so 1.25 is stored as a one-decimal value and 3 becomes
         ' "3,0".
         INI_Wert_schreiben(INIWert.GPS_DOP_max, _DOP_Grenzwert.ToString("0.0").Replace(".", ","))

@@ -79,7 +79,7 @@ Public Class frmParameter_Bluetooth
         ' sent twice.
         If e.KeyCode <> Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
             e.Handled = True
-            SendKeys((If(e.Shift, "+", "")) & "{TAB}")
+            Funktionen.SendKeys((If(e.Shift, "+", "")) & "{TAB}")
         ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F10 Then
             e.Handled = True
             ' F10 acts as OK only while OK is enabled, which means only while a device is
@@ -116,57 +116,57 @@ Public Class frmParameter_Bluetooth
         Try
             If lbGefunden.Items.Count = 0 Then
                 If _Gerätetyp = Gerätetyp.Tachymeter_per_ALRINOR_LongRangeBT Then
-                    If Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device <> String.Empty Then
-                        lbGefunden.Items.Add(Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device)
+                    If Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device <> String.Empty Then
+                        lbGefunden.Items.Add(Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device)
                         Dim b As New TEMP_BluetoothDeviceInfo()
-                        b.Name = Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device
+                        b.Name = Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device
                         ' Long Range devices have no real address. Address 0 is only a carrier for
                         ' the device name.
                         b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(0))
-                        b.BluetoothDeviceInfo.DeviceName = Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device
+                        b.BluetoothDeviceInfo.DeviceName = Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device
                         _Bluetooth_Devices.Add(b)
                     End If
                 ElseIf _Gerätetyp = Gerätetyp.Disto_per_BluetoothLE Then
-                    If Parameter.Bluetooth_DeviceName_Disto <> String.Empty Then
-                        lbGefunden.Items.Add(Parameter.Bluetooth_DeviceName_Disto)
+                    If Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto <> String.Empty Then
+                        lbGefunden.Items.Add(Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto)
                         Dim b As New TEMP_BluetoothDeviceInfo()
-                        b.Name = Parameter.Bluetooth_DeviceName_Disto
+                        b.Name = Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto
                         ' The Bluetooth LE entry holds only name and address, with no
                         ' BluetoothDeviceInfo.
-                        b.Adresse = Parameter.Bluetooth_DeviceAddress_Disto
+                        b.Adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Disto
                         _Bluetooth_Devices.Add(b)
                     End If
                 ElseIf _Gerätetyp = Gerätetyp.Tachymeter Then
-                    If Parameter.Bluetooth_DeviceName_Tachymeter <> String.Empty Then
-                        lbGefunden.Items.Add(Parameter.Bluetooth_DeviceName_Tachymeter)
+                    If Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter <> String.Empty Then
+                        lbGefunden.Items.Add(Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter)
                         Dim b As New TEMP_BluetoothDeviceInfo()
-                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Parameter.Bluetooth_DeviceAddress_Tachymeter))
-                        b.BluetoothDeviceInfo.DeviceName = Parameter.Bluetooth_DeviceName_Tachymeter
-                        b.Adresse = Parameter.Bluetooth_DeviceAddress_Tachymeter
-                        b.Name = Parameter.Bluetooth_DeviceName_Tachymeter
+                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Tachymeter))
+                        b.BluetoothDeviceInfo.DeviceName = Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter
+                        b.Adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Tachymeter
+                        b.Name = Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter
                         _Bluetooth_Devices.Add(b)
                     End If
                 ElseIf _Gerätetyp = Gerätetyp.GPS_Antenne Then
                     ' The saved GPS device is only restored when its name differs from the total
                     ' station's. If the names are equal, the list stays empty and focus goes to
                     ' the search button.
-                    If Parameter.Bluetooth_DeviceName_GPS <> Parameter.Bluetooth_DeviceName_Tachymeter AndAlso Parameter.Bluetooth_DeviceName_GPS <> String.Empty Then
-                        lbGefunden.Items.Add(Parameter.Bluetooth_DeviceName_GPS)
+                    If Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS <> Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter AndAlso Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS <> String.Empty Then
+                        lbGefunden.Items.Add(Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS)
                         Dim b As New TEMP_BluetoothDeviceInfo()
-                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Parameter.Bluetooth_DeviceAddress_GPS))
-                        b.BluetoothDeviceInfo.DeviceName = Parameter.Bluetooth_DeviceName_GPS
-                        b.Adresse = Parameter.Bluetooth_DeviceAddress_GPS
-                        b.Name = Parameter.Bluetooth_DeviceName_GPS
+                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Globale_Objekte.Parameter.Bluetooth_DeviceAddress_GPS))
+                        b.BluetoothDeviceInfo.DeviceName = Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS
+                        b.Adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_GPS
+                        b.Name = Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS
                         _Bluetooth_Devices.Add(b)
                     End If
                 ElseIf _Gerätetyp = Gerätetyp.Disto Then
-                    If Parameter.Bluetooth_DeviceName_Disto <> String.Empty Then
-                        lbGefunden.Items.Add(Parameter.Bluetooth_DeviceName_Disto)
+                    If Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto <> String.Empty Then
+                        lbGefunden.Items.Add(Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto)
                         Dim b As New TEMP_BluetoothDeviceInfo()
-                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Parameter.Bluetooth_DeviceAddress_Disto))
-                        b.BluetoothDeviceInfo.DeviceName = Parameter.Bluetooth_DeviceName_Disto
-                        b.Adresse = Parameter.Bluetooth_DeviceAddress_Disto
-                        b.Name = Parameter.Bluetooth_DeviceName_Disto
+                        b.BluetoothDeviceInfo = New InTheHand.Net.Sockets.BluetoothDeviceInfo(New InTheHand.Net.BluetoothAddress(Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Disto))
+                        b.BluetoothDeviceInfo.DeviceName = Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto
+                        b.Adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Disto
+                        b.Name = Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto
                         _Bluetooth_Devices.Add(b)
                     End If
                 End If
@@ -224,18 +224,18 @@ Public Class frmParameter_Bluetooth
         ' OK without a selection still closes with DialogResult.OK but stores nothing.
         If lbGefunden.Items.Count > 0 AndAlso lbGefunden.SelectedIndex >= 0 Then
             If _Gerätetyp = Gerätetyp.Tachymeter Then
-                Parameter.Bluetooth_DeviceAddress_Tachymeter = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
-                Parameter.Bluetooth_DeviceName_Tachymeter = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
+                Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Tachymeter = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
+                Globale_Objekte.Parameter.Bluetooth_DeviceName_Tachymeter = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
             ElseIf _Gerätetyp = Gerätetyp.GPS_Antenne Then
-                Parameter.Bluetooth_DeviceAddress_GPS = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
-                Parameter.Bluetooth_DeviceName_GPS = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
+                Globale_Objekte.Parameter.Bluetooth_DeviceAddress_GPS = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
+                Globale_Objekte.Parameter.Bluetooth_DeviceName_GPS = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
             ElseIf _Gerätetyp = Gerätetyp.Disto_per_BluetoothLE OrElse _Gerätetyp = Gerätetyp.Disto Then
-                Parameter.Bluetooth_DeviceAddress_Disto = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
-                Parameter.Bluetooth_DeviceName_Disto = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
+                Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Disto = _Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse
+                Globale_Objekte.Parameter.Bluetooth_DeviceName_Disto = _Bluetooth_Devices(lbGefunden.SelectedIndex).Name
             ElseIf _Gerätetyp = Gerätetyp.Tachymeter_per_ALRINOR_LongRangeBT Then
                 ' Long Range devices are stored by their list text only, since no usable address
                 ' exists for them.
-                Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device = lbGefunden.Items.Item(lbGefunden.SelectedIndex).ToString
+                Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device = lbGefunden.Items.Item(lbGefunden.SelectedIndex).ToString
             End If
         End If
         ' Setting DialogResult on a modal form closes it. Cancel works the same way.
@@ -311,7 +311,7 @@ Public Class frmParameter_Bluetooth
                     cmdSuchen.Focus()
                 End If
             Else
-                If Schnittstelle_Bluetooth.Bluetooth_Aktivieren() Then
+                If Globale_Objekte.Schnittstelle_Bluetooth.Bluetooth_Aktivieren() Then
                     erster_Durchlauf = False
                     Do
                         _DiscoverDevices_läuft = True
@@ -336,7 +336,7 @@ Public Class frmParameter_Bluetooth
                             ' colon. The first pass is then thrown away and discovery runs again
                             ' after 2500 ms.
                             For i = 0 To _Devices.Length - 1
-                                If NorbeTia.Basis.Funktionen.String_Zeichenhäufigkeit(_Devices(i).Name, ":"c) > 1 Then
+                                If Global.NorbeTia.Basis.Funktionen.String_Zeichenhäufigkeit(_Devices(i).Name, ":"c) > 1 Then
                                     mehrfach_gefunden = True
                                     Exit For
                                 End If
@@ -365,7 +365,7 @@ Public Class frmParameter_Bluetooth
                 End If
                 ' This runs whether or not activation or the search succeeded, so the adapter goes
                 ' back to its earlier state.
-                Schnittstelle_Bluetooth.Bluetooth_Status_wiederherstellen()
+                Globale_Objekte.Schnittstelle_Bluetooth.Bluetooth_Status_wiederherstellen()
             End If
             warten.Stoppen()
         End Using
@@ -376,7 +376,7 @@ Public Class frmParameter_Bluetooth
         _DiscoverDevices_Exception = Nothing
 
         If _Gerätetyp = Gerätetyp.Tachymeter_per_ALRINOR_LongRangeBT Then
-            Dim devices As List(Of String) = Schnittstelle_ALRINOR_LongRange_Bluetooth.Suche_Bluetooth_Devices
+            Dim devices As List(Of String) = Globale_Objekte.Schnittstelle_ALRINOR_LongRange_Bluetooth.Suche_Bluetooth_Devices
             Dim dev As TEMP_BluetoothDeviceInfo
             If devices.Count > 0 Then
                 ReDim _Devices(devices.Count - 1)
@@ -436,11 +436,11 @@ Public Class frmParameter_Bluetooth
             If _Gerätetyp <> Gerätetyp.Tachymeter_per_ALRINOR_LongRangeBT Then
                 Dim adresse As ULong
                 If _Gerätetyp = Gerätetyp.Tachymeter Then
-                    adresse = Parameter.Bluetooth_DeviceAddress_Tachymeter
+                    adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Tachymeter
                 ElseIf _Gerätetyp = Gerätetyp.GPS_Antenne Then
-                    adresse = Parameter.Bluetooth_DeviceAddress_GPS
+                    adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_GPS
                 ElseIf _Gerätetyp = Gerätetyp.Disto Then
-                    adresse = Parameter.Bluetooth_DeviceAddress_Disto
+                    adresse = Globale_Objekte.Parameter.Bluetooth_DeviceAddress_Disto
                 End If
                 lbGefunden.SelectedIndex = 0
                 For i As Integer = 0 To lbGefunden.Items.Count - 1
@@ -456,7 +456,7 @@ Public Class frmParameter_Bluetooth
                 ' Long Range entries all carry address 0, so they can only be matched by name.
                 lbGefunden.SelectedIndex = 0
                 For i As Integer = 0 To lbGefunden.Items.Count - 1
-                    If _Bluetooth_Devices(i).Name = Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device Then
+                    If _Bluetooth_Devices(i).Name = Globale_Objekte.Parameter.TachymeterALRINOR_LongRange_Bluetooth_Device Then
                         lbGefunden.SelectedIndex = i
                         Exit For
                     End If
@@ -472,8 +472,8 @@ Public Class frmParameter_Bluetooth
             Dim result As Boolean
             Dim b_adresse As InTheHand.Net.BluetoothAddress
             If _Gerätetyp = Gerätetyp.Tachymeter_per_ALRINOR_LongRangeBT Then
-                result = Schnittstelle_ALRINOR_LongRange_Bluetooth.Öffnen(lbGefunden.SelectedItem, Me)
-                Schnittstelle_ALRINOR_LongRange_Bluetooth.Schließen()
+                result = Globale_Objekte.Schnittstelle_ALRINOR_LongRange_Bluetooth.Öffnen(lbGefunden.SelectedItem, Me)
+                Globale_Objekte.Schnittstelle_ALRINOR_LongRange_Bluetooth.Schließen()
             ElseIf _Gerätetyp = Gerätetyp.Disto_per_BluetoothLE Then
                 result = False
             Else
@@ -481,11 +481,11 @@ Public Class frmParameter_Bluetooth
                 b_adresse = New InTheHand.Net.BluetoothAddress(_Bluetooth_Devices(lbGefunden.SelectedIndex).Adresse)
                 scho = False
                 If Not scho Then
-                    result = Schnittstelle_Bluetooth.Öffnen(b_adresse, _Bluetooth_Devices(lbGefunden.SelectedIndex).Name, "", 10000)
+                    result = Globale_Objekte.Schnittstelle_Bluetooth.Öffnen(b_adresse, _Bluetooth_Devices(lbGefunden.SelectedIndex).Name, "", 10000)
                     ' After a successful open, the link is held for one second before it is
                     ' closed.
                     If result Then System.Threading.Thread.Sleep(1000)
-                    Schnittstelle_Bluetooth.Schließen()
+                    Globale_Objekte.Schnittstelle_Bluetooth.Schließen()
                 End If
             End If
             ' The caller reads this through Verbindungstest_fehlgeschlagen. Only the last test

@@ -88,7 +88,7 @@ Partial Public Class frmPolarpunktberechnung
 
                 'Gesamte Berechnung zurücksetzen
                 DetailView1.CurrentPageIndex = 0
-                Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
+                Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
                 _Polarpunkte.Clear() : _Polarpunkte.TrimExcess()
                 ' The list always keeps at least one entry after a reset, because the page-change
                 ' handler reads _Polarpunkte(Count - 1) and would fail on an empty list. Because
@@ -105,7 +105,7 @@ Partial Public Class frmPolarpunktberechnung
             End If 'Reset
 
             ' Re-read on every call, including partial clears.
-            _lokaler_LST_laut_INI = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Lokaler_LST)
+            _lokaler_LST_laut_INI = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Lokaler_LST)
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler beim Zurücksetzen des Dialogs!")
         End Try
@@ -181,9 +181,9 @@ Partial Public Class frmPolarpunktberechnung
                 'Vorauswahl von Buttons
                 If Not _Absteckpunkt_Lage Is Nothing Then
                     Select Case Messmodus
-                        Case NorbeTia.Tachymeter.Parameter.Messmodus.Richtung
+                        Case Global.NorbeTia.Tachymeter.Parameter.Messmodus.Richtung
                             cmdAbsteckung_R.Focus()
-                        Case NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
+                        Case Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
                             cmdAbsteckung_I.Focus()
                         Case Else
                             cmdAbsteckung_R.Focus()
@@ -281,13 +281,13 @@ Partial Public Class frmPolarpunktberechnung
     Private Sub cmdMessung_Click(sender As Object)
         If sender Is cmdMessung_E Then
             ' The previous mode is stored before switching to Telemetriemessung.
-            _Messmodus_E_Cache = Messmodus : Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Telemetriemessung
+            _Messmodus_E_Cache = Messmodus : Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Telemetriemessung
         ElseIf sender Is cmdMessung_I Then
-            Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
+            Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung
         ElseIf sender Is cmdMessung_R Then
-            Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Richtung
+            Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Richtung
         ElseIf sender Is cmdMessung_W Then
-            Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.WinkelUndStrecke
+            Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.WinkelUndStrecke
         End If
         Me.DetailView1.Focus()
         DetailView1.SelectedItem = txtPNR_N
@@ -316,7 +316,7 @@ Partial Public Class frmPolarpunktberechnung
         Me._cmd_Messung_MouseDown.Start()
     End Sub
 
-    Private Sub cmdAbsteckung_I_Rechtsklick(sender As ImageButton_MideVo) Handles cmdMessung_W.Rechtsklick, cmdMessung_R.Rechtsklick, cmdMessung_I.Rechtsklick, cmdMessung_E.Rechtsklick, cmdAbsteckung_I.Rechtsklick, cmdAbsteckung_R.Rechtsklick, cmdAbsteckung_T.Rechtsklick, cmdMessung_GW.Rechtsklick
+    Private Sub cmdAbsteckung_I_Rechtsklick(sender As MideVo_Controls.ImageButton_MideVo) Handles cmdMessung_W.Rechtsklick, cmdMessung_R.Rechtsklick, cmdMessung_I.Rechtsklick, cmdMessung_E.Rechtsklick, cmdAbsteckung_I.Rechtsklick, cmdAbsteckung_R.Rechtsklick, cmdAbsteckung_T.Rechtsklick, cmdMessung_GW.Rechtsklick
         ' Set in MouseDown while stopping tracking, so that the same press does not also open the
         ' menu.
         If Me._cmd_Messung_MouseUp_ignorieren Then Exit Sub
@@ -324,16 +324,16 @@ Partial Public Class frmPolarpunktberechnung
             Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
         Else
             Select Case Tachymetertreiber.Tachymetertyp
-                Case NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_ES_Serie, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_Virtuell, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_GTS102N, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_GTS7xx
+                Case Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_ES_Serie, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_Virtuell, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_GTS102N, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Selvatro_GTS7xx
                     Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
-                Case NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_5500, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_S6, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_Virtuell
+                Case Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_5500, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_S6, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_Virtuell
                     Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
-                Case NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.NDS_Nivel210
+                Case Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.NDS_Nivel210
                     Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
-                Case NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.NDS_Virtuell
+                Case Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.NDS_Virtuell
                     Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
                 ' These types have no menu. Aktualisiere_I_Button still runs for every type.
-                Case NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_VX, NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Masterfile
+                Case Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Trimble_VX, Global.NorbeTia.Tachymeter.Tachymeter_Basis.eTachymetertypen.Masterfile
             End Select
         End If
         Aktualisiere_I_Button()
@@ -364,10 +364,10 @@ Partial Public Class frmPolarpunktberechnung
     Private Shared Sub letzte_Messung_globale_Infos_zurücksetzen()
         ' Double.MinValue marks prism constant and PPM as not yet delivered. The date is set again
         ' only after a successful measurement.
-        NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante = Double.MinValue
-        NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_PPM = Double.MinValue
-        NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Nothing
-        NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenname = String.Empty
+        Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante = Double.MinValue
+        Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_PPM = Double.MinValue
+        Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Nothing
+        Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenname = String.Empty
     End Sub
 
     Private Sub Messwerte_ermitteln_Start(Absteckungsmodus As Boolean)
@@ -406,14 +406,14 @@ Partial Public Class frmPolarpunktberechnung
         Try
             If Not Tachymetertreiber Is Nothing Then
                 Select Case Me.Messmodus
-                    Case NorbeTia.Tachymeter.Parameter.Messmodus.Telemetriemessung
+                    Case Global.NorbeTia.Tachymeter.Parameter.Messmodus.Telemetriemessung
                         'E-Messung
-                        Me._Messung_erfolgreich = Tachymetertreiber.Messen(NorbeTia.Tachymeter.Parameter.Messmodus.WinkelUndStrecke,
+                        Me._Messung_erfolgreich = Tachymetertreiber.Messen(Global.NorbeTia.Tachymeter.Parameter.Messmodus.WinkelUndStrecke,
                                                                            Me._Messung_Richtung, Me._Messung_Strecke, Me._Messung_Zenit)
                     Case Else
                         ' ATR status and prism are only recorded for Winkelmessung. If reading the
                         ' prism fails, the error is swallowed and _Messung_Prisma stays Nothing.
-                        If Me.Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung Then
+                        If Me.Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung Then
                             Me._Messung_ATR_aktiviert = Tachymetertreiber.ATR_Anzielhilfe_Status
                             If Tachymetertreiber.unterstützt_Telemetrie Then
                                 Try
@@ -450,7 +450,7 @@ Partial Public Class frmPolarpunktberechnung
         End Try
 
         If Me._Messung_erfolgreich Then
-            NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Now()
+            Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Now()
         End If
 
         ' This flag is set last, after every result field is written. It is also set after a

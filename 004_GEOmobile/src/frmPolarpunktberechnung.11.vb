@@ -68,7 +68,7 @@ Partial Public Class frmPolarpunktberechnung
         End If
 
         If Globale_Objekte.Tachymetertreiber.ist_Trimble_TPSDK_Treiber Then
-            If Not CType(Globale_Objekte.Tachymetertreiber, NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).ist_verbunden Then
+            If Not CType(Globale_Objekte.Tachymetertreiber, Global.NorbeTia.Tachymeter.Trimble_TPSDK_Tachymeter).ist_verbunden Then
                 If Not _Messung_im_Absteckungmodus Then
                     ' While the Trimble driver is not connected, this replaces the measuring text,
                     ' and the flag below makes "VERBINDE" blink as well.
@@ -183,7 +183,7 @@ Partial Public Class frmPolarpunktberechnung
                             ' In this mode the fields are not overwritten directly;
                             ' Messung_E_auswerten computes the offset and then restores the
                             ' previous mode.
-                            If _Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.MittlereVorlage Then
+                            If _Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.MittlereVorlage Then
                                 Call Me.Messung_E_auswerten()
                             Else
                                 If Not _Messung_Kanalpunkt_oberes_Prisma Then
@@ -279,7 +279,7 @@ Partial Public Class frmPolarpunktberechnung
 
         ' Only with INI value "1" is the zenith angle taken over; otherwise the previous zenith
         ' stays.
-        If CStr(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Messung_E_Winkel)) = "1" Then
+        If CStr(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Messung_E_Winkel)) = "1" Then
             txtZ.Value = _Messung_Zenit
         End If
 
@@ -306,38 +306,38 @@ Partial Public Class frmPolarpunktberechnung
     Private Shared Sub Kanalprisma_berechne_Koordinaten_und_Fehler(ByVal S1 As Double, ByVal R1 As Double, ByVal Z1 As Double, ByVal S2 As Double, ByVal R2 As Double, ByVal Z2 As Double, Optional ByRef Y As Double = Nothing, Optional ByRef X As Double = Nothing, Optional ByRef Z As Double = Nothing, Optional ByRef dFehlerUO As Double = Nothing, Optional ByVal Koordinaten_berechnen As Boolean = True, Optional ByVal mittlere_Orientierung As Double = Nothing, Optional ByVal Reflektorhöhe As Double = 0.0)
 
         Try
-            Dim dPrismenabstand As Double = CDbl(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Kanal_Prismenabstand))
+            Dim dPrismenabstand As Double = CDbl(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_Prismenabstand))
 
-            R1 = NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1)
-            Z1 = NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)
-            R2 = NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2)
-            Z2 = NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)
+            R1 = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1)
+            Z1 = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)
+            R2 = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2)
+            Z2 = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)
 
             ' ZweiteLage works on radian values, which is why the angles are converted there and
             ' back.
             Funktionen.ZweiteLage(R1, Z1)
             Funktionen.ZweiteLage(R2, Z2)
 
-            R1 = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(R1)
-            Z1 = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Z1)
-            R2 = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(R2)
-            Z2 = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Z2)
+            R1 = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(R1)
+            Z1 = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Z1)
+            R2 = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(R2)
+            Z2 = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Z2)
 
             'Strecken der Messung oberes Prisma reduzieren 
-            Dim RedStreckeLot1 As Double = Math.Sin(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)) * S1  'Reduzierte Strecke nach Z1
+            Dim RedStreckeLot1 As Double = Math.Sin(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)) * S1  'Reduzierte Strecke nach Z1
             ' Y and X are offsets from the station without station coordinates. With
             ' mittlere_Orientierung = 0 they refer to the instrument's zero direction.
-            Dim RedStreckeLotY1 As Double = Math.Sin(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1 + mittlere_Orientierung)) * RedStreckeLot1      'y-1
-            Dim RedStreckeLotX1 As Double = Math.Cos(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1 + mittlere_Orientierung)) * RedStreckeLot1      'x-1
+            Dim RedStreckeLotY1 As Double = Math.Sin(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1 + mittlere_Orientierung)) * RedStreckeLot1      'y-1
+            Dim RedStreckeLotX1 As Double = Math.Cos(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R1 + mittlere_Orientierung)) * RedStreckeLot1      'x-1
             ' This is the height of the prism above the instrument axis (cos Z * S), not an
             ' absolute height.
-            Dim RedStreckeLotZ1 As Double = Math.Cos(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)) * S1  '1
+            Dim RedStreckeLotZ1 As Double = Math.Cos(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z1)) * S1  '1
 
             'Strecke der Messung unteres Prisma reduzieren 
-            Dim RedStreckeLot2 As Double = Math.Sin(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)) * S2  'Reduzierte Strecke nach Z2
-            Dim RedStreckeLotY2 As Double = Math.Sin(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2 + mittlere_Orientierung)) * RedStreckeLot2  'y-2
-            Dim RedStreckeLotX2 As Double = Math.Cos(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2 + mittlere_Orientierung)) * RedStreckeLot2   'x-2
-            Dim RedStreckeLotZ2 As Double = Math.Cos(NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)) * S2  '2
+            Dim RedStreckeLot2 As Double = Math.Sin(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)) * S2  'Reduzierte Strecke nach Z2
+            Dim RedStreckeLotY2 As Double = Math.Sin(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2 + mittlere_Orientierung)) * RedStreckeLot2  'y-2
+            Dim RedStreckeLotX2 As Double = Math.Cos(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(R2 + mittlere_Orientierung)) * RedStreckeLot2   'x-2
+            Dim RedStreckeLotZ2 As Double = Math.Cos(Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z2)) * S2  '2
 
             'RTP mit Kanalprisma
             Dim dRichtung As Double
@@ -347,7 +347,7 @@ Partial Public Class frmPolarpunktberechnung
 
             ' This is the spatial distance between the prisms, from the horizontal separation and
             ' the height difference. Example: 0.3 m and 0.4 m give 0.5 m.
-            Dim Kanal_Messung_Entfernung As Double = NorbeTia.Basis.Funktionen.fns(Math.Sqrt(dFehlerRL ^ 2.0 + dFehlerUO_nach_X_RL ^ 2.0))
+            Dim Kanal_Messung_Entfernung As Double = Global.NorbeTia.Basis.Funktionen.fns(Math.Sqrt(dFehlerRL ^ 2.0 + dFehlerUO_nach_X_RL ^ 2.0))
             ' A positive value means the measured prisms are closer together than the configured
             ' spacing.
             dFehlerUO = dPrismenabstand - Kanal_Messung_Entfernung 'dFehlerUO: Fehler im Prismenabstand (Kanal)
@@ -356,11 +356,11 @@ Partial Public Class frmPolarpunktberechnung
                 Dim reduzierte_Entfernung As Double
                 Dim Strecke_bis_Kanalpunkt As Double
 
-                Dim Kanalstabkonstante As Double = CDbl(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Kanal_Kanalstabkonstante))
+                Dim Kanalstabkonstante As Double = CDbl(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_Kanalstabkonstante))
 
                 ' With "1" the measured spacing is used as the scale, so a spacing error is spread
                 ' over the extrapolation. Otherwise the configured spacing is used.
-                If CStr(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Kanal_FehlerVerteilen)) = "1" Then
+                If CStr(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_FehlerVerteilen)) = "1" Then
                     'Fehler verteilen
                     reduzierte_Entfernung = Kanal_Messung_Entfernung
                 Else
@@ -388,7 +388,7 @@ Partial Public Class frmPolarpunktberechnung
     Private Sub Kanalprisma_Messergebnisse_verarbeiten()
         Dim dFehlerUO As Double
         Try
-            Dim dFehlertoleranzPrismenabstand As Double = CDbl(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Kanal_Fehlertoleranz))
+            Dim dFehlertoleranzPrismenabstand As Double = CDbl(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_Fehlertoleranz))
 
             Dim aktueller_Polarpunkt As Polarpunkt = Me._Polarpunkte(Position_aktuell)
             Dim S1 As Double = aktueller_Polarpunkt.Messdaten.S

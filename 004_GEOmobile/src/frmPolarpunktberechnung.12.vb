@@ -51,7 +51,7 @@ Partial Public Class frmPolarpunktberechnung
                 If Not IsNothing(_Standpunkt_Höhe) Then
                     ' In free stationing the station X and Y are passed as Double.MinValue; the
                     ' station height is passed only when one is known.
-                    Berechne_örtliche_Koordinaten(NP, Double.MinValue, Double.MinValue, _Standpunkt_Höhe.Höhe_abs, True, 0, False)
+                    Berechne_örtliche_Koordinaten(NP, Double.MinValue, Double.MinValue, _Standpunkt_Höhe.ci, True, 0, False)
                 Else
                     Berechne_örtliche_Koordinaten(NP, Double.MinValue, Double.MinValue, Double.MinValue, True, 0, False)
                 End If
@@ -106,12 +106,12 @@ Partial Public Class frmPolarpunktberechnung
             If _Achsabsteckung_Punkt_Höhen(0) Is Nothing Then
                 PAa = New Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
             Else
-                PAa = New Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).Höhe_abs)
+                PAa = New Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
             End If
             If _Achsabsteckung_Punkt_Höhen(1) Is Nothing Then
                 PEa = New Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
             Else
-                PEa = New Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).Höhe_abs)
+                PEa = New Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
             End If
 
             ' Order matters. The line, the target and the axis measures are set, then Init and
@@ -151,7 +151,7 @@ Partial Public Class frmPolarpunktberechnung
             Header_pnl_SG_X.Text = _X_Neupunkt_auf_Sollstrecke.ToString("0.000")
             Header_pnl_SG_Y.Text = _Y_Neupunkt_auf_Sollstrecke.ToString("0.000")
             '--------------------------------- Achtung bei Telemetrie - Tachymeter umgekehrt nach links anzeigen! ---------------------------------------------
-            If _Tachymeter_ist_Telemetrietachymeter AndAlso MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Telemetrie_vom_Standpunkt) <> "1" Then 'Oder vom Ziel!
+            If _Tachymeter_ist_Telemetrietachymeter AndAlso GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Telemetrie_vom_Standpunkt) <> "1" Then 'Oder vom Ziel!
                 _dX = _dX * -1
                 _dY = _dY * -1
             End If
@@ -249,7 +249,7 @@ Partial Public Class frmPolarpunktberechnung
                         ' used as a radian angle. If PF lies in the direction from PA2 to PE2, the
                         ' difference is 0 and the product is _ZWR. In the opposite direction it is
                         ' π, the product is -_ZWR, and the forward arrow is selected.
-                        deltawr = NorbeTia.Basis.Funktionen.fns(Math.Cos(deltaWinkel) * _ZWR)
+                        deltawr = Global.NorbeTia.Basis.Funktionen.fns(Math.Cos(deltaWinkel) * _ZWR)
                         ' 11.02.2014 veränderte Anzeigen
                         If deltawr > 0 Then  'Massan positiv - Neupunkt zurück setzen
                             Header_pnl_SG_VerbesserungPic.Image = ImageList_Pfeile.Images.Item(3)
@@ -323,7 +323,7 @@ Partial Public Class frmPolarpunktberechnung
 
         If Anzeigen Then
             If Not _SRZ_Manuelle_Eingabe Then
-                If _Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.senkrechte_Tachymeter Then
+                If _Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.senkrechte_Tachymeter Then
                     cmdAchsabsteckung_O.Focus()
                 Else
                     cmdAchsabsteckung_I.Focus()

@@ -8,9 +8,6 @@ Imports NorbeTia.Tachymeter.Globale_Objekte
 Partial Public Class frmPolarpunktberechnung
     Inherits MideVo_Controls.Form
 
-    Private Property Position_aktuell As Integer
-    Private Property Messung_läuft As Boolean
-    Private Property Punktcode_in_Combobox As Berechnungsschritt.mögliche_Punktcodes
 
     ''' <summary>
     ''' Writes the fields on screen into a new Polarpunkt, replaces the entry at Position_aktuell,
@@ -238,7 +235,7 @@ Partial Public Class frmPolarpunktberechnung
                                                             ' Only a point already stored as a calculation step
                                                             ' gets its stored code changed.
                                                             If _Polarpunkte(iIndex_Loop).BerechnungsschrittID > 0 Then
-                                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(iIndex_Loop).BerechnungsschrittID)
+                                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(iIndex_Loop).BerechnungsschrittID)
                                                                 If Chemalige_BerechnungsschritteID_des_Punktes IsNot Nothing Then
                                                                     Chemalige_BerechnungsschritteID_des_Punktes.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Punktcode_Index, 2)
                                                                     Chemalige_BerechnungsschritteID_des_Punktes.Speichern(Nothing)
@@ -255,13 +252,13 @@ Partial Public Class frmPolarpunktberechnung
                                     End If
                                     'Nur wenn die Mittelung released wurde und die Option "Mittelungen interpretiert setzen" auf Ja ist
                                     If eineMittelungReleased AndAlso _Bearbeiten_Automatikmodus AndAlso
-                               Parameter.Vorwahl_Auswertung_MittelungPunktcodes_interpretiert Then
+                               Globale_Objekte.Parameter.Vorwahl_Auswertung_MittelungPunktcodes_interpretiert Then
                                         'Punkte mit gleicher PNR bei Neuberechnung auf Ignorieren setzen
                                         If letzer_Punkt_verworfen OrElse Mittelung_wird_nicht_verwendet Then
                                             ' Only possible for a point that already has a stored
                                             ' calculation step.
                                             If Polar_neu.BerechnungsschrittID > 0 Then
-                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Polar_neu.BerechnungsschrittID)
+                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Polar_neu.BerechnungsschrittID)
                                                 If Chemalige_BerechnungsschritteID_des_Punktes IsNot Nothing Then
                                                     frmMesswerte_Editieren.PNR_Neuberechnung_auf_Ignorieren_setzen(Polar_neu.PNR, Chemalige_BerechnungsschritteID_des_Punktes, letzer_Punkt_verworfen)
                                                 End If
@@ -401,9 +398,9 @@ Partial Public Class frmPolarpunktberechnung
                Polar_neu.PNR <> "0" Then
 
                     ' The transaction is only opened here when alle_Punkte_Prüfen is True.
-                    If alle_Punkte_Prüfen Then SQL_Datenbankzugriff.Transaction_Begin()
+                    If alle_Punkte_Prüfen Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                     Punkt_im_Punktspeicher_speichern(Polar_neu)
-                    If alle_Punkte_Prüfen Then SQL_Datenbankzugriff.Transaction_Commit()
+                    If alle_Punkte_Prüfen Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                 End If
             End If
         Catch ex As Exception

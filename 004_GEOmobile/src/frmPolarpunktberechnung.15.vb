@@ -64,7 +64,7 @@ Partial Public Class frmPolarpunktberechnung
             _Default_LST = Default_LST
             _Default_HST = Default_HST
 
-            Dim Schritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+            Dim Schritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
             For x = 0 To Schritte.Count - 1
                 If Schritte(x).Typ = Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen_Ausgangswerte Then
                     ' Lese_Berechnungsschritt_Ausgangswerte calls txtPNR_1_LostFocus; this flag
@@ -295,7 +295,7 @@ Partial Public Class frmPolarpunktberechnung
                                                         Me.Neuauswertung_wurde_abgebrochen = True
                                                         GoTo weiter
                                                     ElseIf Resultat_Anschlusspunkt_falscheLageVorhanden = 0 Then
-                                                        Dim Schritt As Berechnungsschritt = SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(x).BerechnungsschrittID)
+                                                        Dim Schritt As Berechnungsschritt = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(x).BerechnungsschrittID)
                                                         Schritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt, CStr(Not _Polarpunkte(x).Ziel_ALT_Koordinaten))
                                                         Schritt.Speichern(Nothing)
                                                         _Polarpunkte(x).Ziel_ALT_Koordinaten = Not _Polarpunkte(x).Ziel_ALT_Koordinaten
@@ -414,7 +414,7 @@ weiter:
             Polarpunkt_Ziel.Messdaten.R2 = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.Richtung2)
             Polarpunkt_Ziel.Messdaten.Z2 = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.Zenit2)
             Polarpunkt_Ziel.OA = Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-            Polarpunkt_Ziel.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Polarpunkt_Ziel.OA)
+            Polarpunkt_Ziel.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Polarpunkt_Ziel.OA)
             Polarpunkt_Ziel.SY = Schritt.hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
             Polarpunkt_Ziel.Messung_Prismenkonstante = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.Prismenkonstante)
             Polarpunkt_Ziel.Messung_PPM = Schritt.hole_Wert_Double(Berechnungsschritt.mögliche_Eigenschaften.PPM)

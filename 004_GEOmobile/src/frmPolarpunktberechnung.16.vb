@@ -287,7 +287,7 @@ Partial Public Class frmPolarpunktberechnung
         Try
             ' The INI value must be exactly "1", and at least two polar points are required.
             ' Otherwise the function returns True without asking.
-            If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Polar_freier_Standpunkt_ohne_Ziele_immer_örtlich) = "1" AndAlso (chkFortgesetzteMessung.Checked = False) AndAlso (chkFreieStationierung.Checked = True) AndAlso (_Polarpunkte.Count >= 2) Then
+            If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Polar_freier_Standpunkt_ohne_Ziele_immer_örtlich) = "1" AndAlso (chkFortgesetzteMessung.Checked = False) AndAlso (chkFreieStationierung.Checked = True) AndAlso (_Polarpunkte.Count >= 2) Then
                 ' Counts the points coded Anschluss_YXZ or Anschluss_YX.
                 Dim HzT_vorhanden As Integer = 0
                 For i As Integer = 0 To _Polarpunkte.Count - 1

@@ -229,7 +229,7 @@ Berechnen_ab_Anfang:
                                             ' from control targets, Z is shifted by (typed height
                                             ' - 100). Example: typed 245.30 and Z 101.20 give
                                             ' 101.20 - (100 - 245.30) = 246.50.
-                                            Temppolarpunkt_i.Z_Koordinate = NorbeTia.Basis.Funktionen.fns(Temppolarpunkt_i.Z_Koordinate - (100 - txtStandpunkthöhe.Value))
+                                            Temppolarpunkt_i.Z_Koordinate = Global.NorbeTia.Basis.Funktionen.fns(Temppolarpunkt_i.Z_Koordinate - (100 - txtStandpunkthöhe.Value))
                                         End If
                                     End If
                                 End If

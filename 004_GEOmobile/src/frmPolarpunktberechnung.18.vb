@@ -168,7 +168,7 @@ Partial Public Class frmPolarpunktberechnung
                         msgtxts(0) = frmMesswerte_Editieren.msgtxt_Button_OK
                         msgtxts(1) = frmMesswerte_Editieren.msgtxt_Button_OK_ohne_weitere_Abfragen
 
-                        Dim Auswahl As Integer = Messagebox_mit_Auswahlliste_anzeigen(msgtext, , msgtxts)
+                        Dim Auswahl As Integer = Messagebox_mit_Auswahlliste_anzeigen(msgtext, 0, msgtxts)
                         If Auswahl <> 0 Then
                             _Bearbeiten_Automatik_mit_Info = False
                         End If
@@ -286,9 +286,9 @@ Partial Public Class frmPolarpunktberechnung
                         End If
                         If PP_Liste(p).Punktcode_SelectedIndex = Berechnungsschritt.mögliche_Punktcodes.Anschluss_YX OrElse PP_Liste(p).Punktcode_SelectedIndex = Berechnungsschritt.mögliche_Punktcodes.Anschluss_YXZ Then
                             If Not StandardLage Is Nothing Then
-                                Dim StandardOrtho As New Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X)
-                                Dim Vergleichsortho As New Ortho(StandardLage.Y, StandardLage.X)
-                                Richtungswinkel(Zielpunktdatensatz.Strecke_aus_Koordinaten, Zielpunktdatensatz.Richtungswinkel_aus_Koordinaten, StandardOrtho, Vergleichsortho, False)
+                                Dim StandardOrtho As New Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X, 0)
+                                Dim Vergleichsortho As New Ortho(StandardLage.Y, StandardLage.X, 0)
+                                Funktionen.Richtungswinkel(Zielpunktdatensatz.Strecke_aus_Koordinaten, Zielpunktdatensatz.Richtungswinkel_aus_Koordinaten, StandardOrtho, Vergleichsortho, False)
                                 Zielpunktdatensatz.Strecke_aus_Koordinaten = fns(Zielpunktdatensatz.Strecke_aus_Koordinaten)
                                 dY = fns(StandardLage.Y - _Standpunkt_Lage.Y)
                                 dX = fns(StandardLage.X - _Standpunkt_Lage.X)
@@ -432,7 +432,7 @@ Partial Public Class frmPolarpunktberechnung
                         ' once stays rejected without asking again.
                         If (_Bearbeiten_Automatikmodus = False AndAlso _Neuberechnung_läuft = False) OrElse _mittlere_Orientierung_verworfen = False Then
                             If myfrmPolarPunktBerechnung_Orientierung Is Nothing Then myfrmPolarPunktBerechnung_Orientierung = New frmPolarpunktberechnung_Orientierung
-                            myfrmPolarPunktBerechnung_Orientierung.Initialisiere_Werte(Zielpunkt_Liste, _Standpunkt.Punktnummer, mittlere_Orientierung, , mittlere_Höhe)
+                            myfrmPolarPunktBerechnung_Orientierung.Initialisiere_Werte(Zielpunkt_Liste, _Standpunkt.Punktnummer, mittlere_Orientierung, _Trafo_Maßstab, mittlere_Höhe)
                             Dialogergebnis = myfrmPolarPunktBerechnung_Orientierung.ShowDialog()
                             Form_Dispose_x86(myfrmPolarPunktBerechnung_Orientierung)
                         Else

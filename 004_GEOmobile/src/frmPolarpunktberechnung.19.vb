@@ -65,7 +65,7 @@ Partial Public Class frmPolarpunktberechnung
                     End If
                 End If
 
-                .ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
+                .ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(NP.OA_SelectedIndex)
 
                 Dim myPunkt As Punkt
                 ' The stored point with the same PNR is looked up here, so a point still held only
@@ -233,9 +233,9 @@ Partial Public Class frmPolarpunktberechnung
                 'Transformationsdaten in den Berechnungsschritt einfügen
                 myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Restklaffen_verteilen, _Trafo_Restklaffen_verteilen)
                 myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Maßstab, _Trafo_Maßstab)
-                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_Liste, NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Ursprung, ", "))
-                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_Liste, NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Ziel, ", "))
-                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_aktiv_Liste, NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Aktiv, ", "))
+                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ursprung_Liste, Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Ursprung, ", "))
+                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_Ziel_Liste, Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Ziel, ", "))
+                myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_PNR_aktiv_Liste, Global.NorbeTia.Basis.Funktionen.Generic_List_zu_String(_Trafo_PNR_Liste_Aktiv, ", "))
             End If
 
             '''''''''''''''''''''''''''''''''''''''''
@@ -294,12 +294,12 @@ Partial Public Class frmPolarpunktberechnung
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.HST_Höhenstatus, myNP.HST)
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Bemerkung, myNP.Bemerkung)
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Reflektorhöhe, myNP.Reflektorhöhe)
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Strecke, NorbeTia.Basis.Funktionen.fns(myNP.Messdaten.S))
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Richtung, NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.R))
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Zenit, NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.Z))
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Strecke2, NorbeTia.Basis.Funktionen.fns(myNP.Messdaten.S2))
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Richtung2, NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.R2))
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Zenit2, NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.Z2))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Strecke, Global.NorbeTia.Basis.Funktionen.fns(myNP.Messdaten.S))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Richtung, Global.NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.R))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Zenit, Global.NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.Z))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Strecke2, Global.NorbeTia.Basis.Funktionen.fns(myNP.Messdaten.S2))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Richtung2, Global.NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.R2))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Zenit2, Global.NorbeTia.Basis.Funktionen.fnr(myNP.Messdaten.Z2))
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Linie, myNP.Messdaten.Exz_Lin)
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Seitlich, myNP.Messdaten.Exz_Seit)
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart, myNP.OA)
@@ -469,7 +469,7 @@ Init_Punkt_nicht_speichern:
             'Prüfung können Localsystem-Messungen berechnet werden 
             If Abfrage_örtliches_System_wenn_keine_Ziele_vorhanden() Then
                 ''''''''''''''''''''''''''''''''''''''''
-                SQL_Datenbankzugriff.Transaction_Begin()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                 ''''''''''''''''''''''''''''''''''''''''
 
                 For myposition As Integer = 0 To _Polarpunkte.Count - 1
@@ -490,7 +490,7 @@ Init_Punkt_nicht_speichern:
 
                 Next
 
-                SQL_Datenbankzugriff.Transaction_Commit()
+                Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                 ''''''''''''''''''''''''''''''''''''''
             End If
             ''''''''''''''''''''''''''''''''''

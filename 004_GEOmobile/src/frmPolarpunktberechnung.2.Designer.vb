@@ -1,55 +1,55 @@
 Partial Class frmPolarpunktberechnung
-    Inherits GeoInt_Controls.Form
+    Inherits MideVo_Controls.Form
 
-    Friend WithEvents DetailView1 As DetailView_GeoInt
+    Friend WithEvents DetailView1 As DetailView_MideVo
     Friend WithEvents HeaderTitel As Resco.Controls.DetailView.Item
     Friend WithEvents HeaderTitel2 As Resco.Controls.DetailView.Item
     Friend WithEvents Item4 As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdPNR_1 As ItemLink_GeoInt
+    Friend WithEvents cmdPNR_1 As ItemLink_MideVo
     Friend WithEvents Header1Pkt_Y As Resco.Controls.DetailView.Item
     Friend WithEvents Header1Pkt_X As Resco.Controls.DetailView.Item
     Friend WithEvents Item32 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtBeobachter As ItemTextBox_GeoInt
+    Friend WithEvents txtBeobachter As ItemTextBox_MideVo
     Friend WithEvents Item33 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtBemerkungStandpunkt As ItemTextBox_GeoInt
+    Friend WithEvents txtBemerkungStandpunkt As ItemTextBox_MideVo
     Friend WithEvents Item10 As Resco.Controls.DetailView.Item
     Friend WithEvents Item48 As Resco.Controls.DetailView.Item
     Friend WithEvents chkMitHöhenberechnung As Resco.Controls.DetailView.ItemCheckBox
-    Friend WithEvents txtInstrumentenhöhe As ItemNumeric_GeoInt
+    Friend WithEvents txtInstrumentenhöhe As ItemNumeric_MideVo
     Friend WithEvents Item40 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtStandpunkthöhe As ItemNumeric_GeoInt
+    Friend WithEvents txtStandpunkthöhe As ItemNumeric_MideVo
     Friend WithEvents Item49 As Resco.Controls.DetailView.Item
     Friend WithEvents Item38 As Resco.Controls.DetailView.Item
     Friend WithEvents Item36 As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdSeiteWechseln As ItemLink_GeoInt
-    Friend WithEvents ItemPageBreak1 As ItemPageBreak_GeoInt
+    Friend WithEvents cmdSeiteWechseln As ItemLink_MideVo
+    Friend WithEvents ItemPageBreak1 As ItemPageBreak_MideVo
     Friend WithEvents HeaderNeupunkte As Resco.Controls.DetailView.Item
     Friend WithEvents Item6 As Resco.Controls.DetailView.Item
-    Friend WithEvents cmbPunktcode As ItemCombobox_GeoInt
+    Friend WithEvents cmbPunktcode As ItemCombobox_MideVo
     Friend WithEvents Item50 As Resco.Controls.DetailView.Item
-    Friend WithEvents cmdPNR_N As ItemLink_GeoInt
+    Friend WithEvents cmdPNR_N As ItemLink_MideVo
     Friend WithEvents Item44 As Resco.Controls.DetailView.Item
     Friend WithEvents Item51 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtS As ItemNumeric_GeoInt
+    Friend WithEvents txtS As ItemNumeric_MideVo
     Friend WithEvents Item52 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtR As ItemNumeric_GeoInt
+    Friend WithEvents txtR As ItemNumeric_MideVo
     Friend WithEvents Item53 As Resco.Controls.DetailView.Item
-    Friend WithEvents txtZ As ItemNumeric_GeoInt
+    Friend WithEvents txtZ As ItemNumeric_MideVo
     Friend WithEvents Item43 As Resco.Controls.DetailView.Item
     Friend WithEvents Item7 As Resco.Controls.DetailView.Item
     Friend WithEvents Item46 As Resco.Controls.DetailView.Item
     Friend WithEvents Item47 As Resco.Controls.DetailView.Item
     Friend WithEvents Item11 As Resco.Controls.DetailView.Item
-    Friend WithEvents ItemPageBreak2 As ItemPageBreak_GeoInt
-    Friend WithEvents cmdMessung_W As GeoInt_Controls.ImageButton_GeoInt
-    Friend WithEvents cmdMessung_R As GeoInt_Controls.ImageButton_GeoInt
-    Friend WithEvents cmdMessung_I As GeoInt_Controls.ImageButton_GeoInt
-    Friend WithEvents cmdMessung_E As GeoInt_Controls.ImageButton_GeoInt
+    Friend WithEvents ItemPageBreak2 As ItemPageBreak_MideVo
+    Friend WithEvents cmdMessung_W As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdMessung_R As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdMessung_I As MideVo_Controls.ImageButton_MideVo
+    Friend WithEvents cmdMessung_E As MideVo_Controls.ImageButton_MideVo
     Friend WithEvents tmr_Messung As System.Windows.Forms.Timer
-    Friend WithEvents txtReflektorhöhe As ItemNumeric_GeoInt
-    Friend WithEvents txtBemerkungZielpunkt As GEO_mobile.ItemTextBox_GeoInt
-    Friend WithEvents txtABM As GEO_mobile.ItemNumeric_GeoInt
-    Friend WithEvents txtGST As GEO_mobile.ItemNumeric_GeoInt
-    Friend WithEvents txtDES As GEO_mobile.ItemNumeric_GeoInt
-    Friend WithEvents txtKST As GEO_mobile.ItemNumeric_GeoInt
+    Friend WithEvents txtReflektorhöhe As ItemNumeric_MideVo
+    Friend WithEvents txtBemerkungZielpunkt As GEO_mobile.ItemTextBox_MideVo
+    Friend WithEvents txtABM As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents txtGST As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents txtDES As GEO_mobile.ItemNumeric_MideVo
+    Friend WithEvents txtKST As GEO_mobile.ItemNumeric_MideVo
 End Class

@@ -289,17 +289,17 @@ Partial Public Class frmPolarpunktberechnung
         Dim DistanzAA As Double = Double.MinValue
         Try
             If _Achsabsteckung_Punkt(0) IsNot Nothing AndAlso _Achsabsteckung_Punkt_Lagen(0) IsNot Nothing AndAlso _Achsabsteckung_Punkt(1) IsNot Nothing AndAlso _Achsabsteckung_Punkt_Lagen(1) IsNot Nothing Then
-                Dim PunktA As NorbeTia.Formeln.Ortho
+                Dim PunktA As Global.NorbeTia.Formeln.Ortho
                 If _Achsabsteckung_Punkt_Höhen(0) Is Nothing Then
-                    PunktA = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
+                    PunktA = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
                 Else
-                    PunktA = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
+                    PunktA = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
                 End If
-                Dim PunktE As NorbeTia.Formeln.Ortho
+                Dim PunktE As Global.NorbeTia.Formeln.Ortho
                 If _Achsabsteckung_Punkt_Höhen(1) Is Nothing Then
-                    PunktE = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
+                    PunktE = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
                 Else
-                    PunktE = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
+                    PunktE = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
                 End If
                 Dim RP_Berechnung As New Kleinpunktberechnung
                 RP_Berechnung.Höhen = True
@@ -338,23 +338,23 @@ Partial Public Class frmPolarpunktberechnung
 
             'Werte sammeln
             Dim Xsoll, Ysoll As Double
-            Dim Standpunkt As NorbeTia.Formeln.Ortho
-            Dim Zielpunkt As NorbeTia.Formeln.Ortho
+            Dim Standpunkt As Global.NorbeTia.Formeln.Ortho
+            Dim Zielpunkt As Global.NorbeTia.Formeln.Ortho
             Dim RP_Berechnung As Kleinpunktberechnung
-            Dim PolamB As NorbeTia.Formeln.Ortho
+            Dim PolamB As Global.NorbeTia.Formeln.Ortho
 
             Xsoll = CDbl(txtSG_Sollwert_X.Value)
             Ysoll = CDbl(txtSG_Sollwert_Y.Value)
 
             If _Achsabsteckung_Punkt_Höhen(0) Is Nothing Then
-                Standpunkt = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
+                Standpunkt = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, 0)
             Else
-                Standpunkt = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
+                Standpunkt = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(0).Y, _Achsabsteckung_Punkt_Lagen(0).X, _Achsabsteckung_Punkt_Höhen(0).ci)
             End If
             If _Achsabsteckung_Punkt_Höhen(1) Is Nothing Then
-                Zielpunkt = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
+                Zielpunkt = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, 0)
             Else
-                Zielpunkt = New NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
+                Zielpunkt = New Global.NorbeTia.Formeln.Ortho(_Achsabsteckung_Punkt_Lagen(1).Y, _Achsabsteckung_Punkt_Lagen(1).X, _Achsabsteckung_Punkt_Höhen(1).ci)
             End If
             RP_Berechnung = New Kleinpunktberechnung
             RP_Berechnung.PA = Standpunkt
@@ -382,15 +382,15 @@ Partial Public Class frmPolarpunktberechnung
                 If Not _Standpunkt_Lage Is Nothing Then
                     ' m_Werte holds the computed target point, given to Ortho in Y, X, Z order
                     ' like the end points.
-                    PolamB = New NorbeTia.Formeln.Ortho(RP_Berechnung.m_Werte.Y, RP_Berechnung.m_Werte.X, RP_Berechnung.m_Werte.Z)
-                    Dim StandpunktAbsteckung As NorbeTia.Formeln.Ortho
+                    PolamB = New Global.NorbeTia.Formeln.Ortho(RP_Berechnung.m_Werte.Y, RP_Berechnung.m_Werte.X, RP_Berechnung.m_Werte.Z)
+                    Dim StandpunktAbsteckung As Global.NorbeTia.Formeln.Ortho
                     If _Standpunkt_Höhe Is Nothing Then
-                        StandpunktAbsteckung = New NorbeTia.Formeln.Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X, 0)
+                        StandpunktAbsteckung = New Global.NorbeTia.Formeln.Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X, 0)
                     Else
-                        StandpunktAbsteckung = New NorbeTia.Formeln.Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X, _Standpunkt_Höhe.ci)
+                        StandpunktAbsteckung = New Global.NorbeTia.Formeln.Ortho(_Standpunkt_Lage.Y, _Standpunkt_Lage.X, _Standpunkt_Höhe.ci)
                     End If
                     Dim Strecke, Richtung As Double
-                    Richtungswinkel(Strecke, Richtung, StandpunktAbsteckung, PolamB, False)
+                    Funktionen.Richtungswinkel(Strecke, Richtung, StandpunktAbsteckung, PolamB, False)
                     HeaderSG_Strecke.Value = Strecke.ToString("0.000")
                     'Orientierung ggf. rauskürzen
                     If Not chkFreieStationierung.Checked Then Richtung = Richtung - Gradmaß_zu_Bogenmaß(_letzte_mittlere_Orientierung)

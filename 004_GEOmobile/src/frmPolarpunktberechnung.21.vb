@@ -354,9 +354,9 @@ Partial Public Class frmPolarpunktberechnung
         ' With a known station the mean orientation is subtracted to get the circle reading to
         ' turn to. In the free-stationing frame the orientation is 0.
         If Not chkFreieStationierung.Checked Then
-            _Absteckung_Absteckrichtung = Zielrichtung - Gradmaß_zu_Bogenmaß(_letzte_mittlere_Orientierung)
+            _Absteckung_Absteckrichtung = Zielrichtung - Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(_letzte_mittlere_Orientierung)
         End If
-        _Absteckung_Absteckrichtung = Bogenmaß_zu_Gradmaß(_Absteckung_Absteckrichtung)
+        _Absteckung_Absteckrichtung = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(_Absteckung_Absteckrichtung)
         ' Wraps one full circle of 400 gon. Example: -20 becomes 380 and 410 becomes 10. Values
         ' below -400 or above 800 stay out of range, and exactly 0 or 400 are kept.
         If _Absteckung_Absteckrichtung < 0 OrElse _Absteckung_Absteckrichtung > 400 Then _Absteckung_Absteckrichtung = _Absteckung_Absteckrichtung - (400 * (Math.Sign(_Absteckung_Absteckrichtung)))
@@ -369,12 +369,12 @@ Partial Public Class frmPolarpunktberechnung
             ' Zenith = 100 - atan(dh / distance) in gon, where dh = target height - station height
             ' - instrument height + reflector height. Example: dh 1.0 m over 100 m gives 100 -
             ' 0.6366 = 99.3634. This runs only with a non-zero distance and both heights known.
-            _Absteckung_Zenitwinkel = fnr(100 - Bogenmaß_zu_Gradmaß(Math.Atan(((ZielLageObject.Z - StandpunktLageObjekt.Z) - txtInstrumentenhöhe.Value + txtAbsteckung_RH.Value) / Zielstrecke)))
+            _Absteckung_Zenitwinkel = Global.NorbeTia.Basis.Funktionen.fnr(100 - Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Math.Atan(((ZielLageObject.Z - StandpunktLageObjekt.Z) - txtInstrumentenhöhe.Value + txtAbsteckung_RH.Value) / Zielstrecke)))
         End If
 
         'Und die Winkelanzeigewerte
-        HeaderAbsteckungStrecke.Value = fns(Zielstrecke).ToString("0.000")
-        HeaderAbsteckungRichtung.Value = fnr(_Absteckung_Absteckrichtung).ToString("0.0000")
+        HeaderAbsteckungStrecke.Value = Global.NorbeTia.Basis.Funktionen.fns(Zielstrecke).ToString("0.000")
+        HeaderAbsteckungRichtung.Value = Global.NorbeTia.Basis.Funktionen.fnr(_Absteckung_Absteckrichtung).ToString("0.0000")
         'Nun die Zustellwerte errechnen
         'Dq Dl Dz rechnen und ausgeben
 
@@ -389,12 +389,12 @@ Partial Public Class frmPolarpunktberechnung
             Dim MessungZenit As Double
             Dim MessungStrecke_orig As Double
 
-            MessungStrecke = _Messung_Strecke : MessungRichtung = Gradmaß_zu_Bogenmaß(_Messung_Richtung) : MessungZenit = Gradmaß_zu_Bogenmaß(_Messung_Zenit) 'Richtung und Strecke ist immer in Gradmaß. Nie in Bogenmaß
+            MessungStrecke = _Messung_Strecke : MessungRichtung = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(_Messung_Richtung) : MessungZenit = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(_Messung_Zenit) 'Richtung und Strecke ist immer in Gradmaß. Nie in Bogenmaß
 
             ' Eccentricities change slope distance, zenith and direction in place, so they must
             ' run before the horizontal distance is taken.
-            If txtAbsteckung_LEH.Value <> 0 Then ExzAusLin(CDbl(txtAbsteckung_LEH.Value), MessungStrecke, MessungZenit, Globale_Objekte.Parameter.LinExzArt_ist_schräg)
-            If txtAbsteckung_SE.Value <> 0 Then ExzAusSeit(CDbl(txtAbsteckung_SE.Value), MessungStrecke, MessungRichtung, MessungZenit)
+            If txtAbsteckung_LEH.Value <> 0 Then Global.NorbeTia.Basis.Funktionen.ExzAusLin(CDbl(txtAbsteckung_LEH.Value), MessungStrecke, MessungZenit, Globale_Objekte.Parameter.LinExzArt_ist_schräg)
+            If txtAbsteckung_SE.Value <> 0 Then Global.NorbeTia.Basis.Funktionen.ExzAusSeit(CDbl(txtAbsteckung_SE.Value), MessungStrecke, MessungRichtung, MessungZenit)
 
             ' Horizontal distance = slope distance · sin(zenith) · QStr, after the eccentricity
             ' corrections. Example: 50 m at 90 gon gives 49.38 m before QStr.
@@ -430,7 +430,7 @@ Partial Public Class frmPolarpunktberechnung
 
             ' The station orientation turns the circle reading into a grid bearing before the
             ' polar point is computed.
-            Messrichtung_orientiert = MessungRichtung + Gradmaß_zu_Bogenmaß(StandpunktOrientierung)
+            Messrichtung_orientiert = MessungRichtung + Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(StandpunktOrientierung)
             Dim MessungY As Double = Y + (Math.Sin(Messrichtung_orientiert) * MessungStrecke_orig) * DifferenzStrecke
             Dim MessungX As Double = X + (Math.Cos(Messrichtung_orientiert) * MessungStrecke_orig) * DifferenzStrecke
             Dim AbsteckpunktDistanz As Double = Math.Sqrt((Y - MessungY) ^ 2 + (X - MessungX) ^ 2)
@@ -466,7 +466,7 @@ Partial Public Class frmPolarpunktberechnung
             If _Tachymeter_ist_Telemetrietachymeter Then
                 ' Unless the INI value is "1", both offsets change sign, so the arrows refer to
                 ' the opposite viewing direction.
-                If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Telemetrie_vom_Standpunkt) <> "1" Then
+                If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Telemetrie_vom_Standpunkt) <> "1" Then
                     KopflotDistanzZumPunkt = KopflotDistanzZumPunkt * -1
                     LotDistanzZumPunkt = LotDistanzZumPunkt * -1
                 End If
@@ -488,7 +488,7 @@ Partial Public Class frmPolarpunktberechnung
     Private Sub Absteckung_zeige_Messwert(ByRef HeaderAbsteckungDelta As Resco.Controls.DetailView.Item, ByVal Wert As Double)
 
         ' Rounding first makes tiny values count as zero, so no arrow is shown for them.
-        Wert = fns(Wert)
+        Wert = Global.NorbeTia.Basis.Funktionen.fns(Wert)
         If HeaderAbsteckungDelta Is HeaderAbsteckungDQ Then
             ' The number is blanked only when it is zero and its arrow picture is hidden.
             If HeaderAbsteckungDQPic.Visible OrElse Wert <> 0 Then
@@ -535,7 +535,7 @@ Partial Public Class frmPolarpunktberechnung
                 If Wert = 0 OrElse Wert = Double.MinValue Then
                     HeaderAbsteckungDZ.Text = "-"
                 Else
-                    HeaderAbsteckungDZ.Value = fns(Wert).ToString("0.000")
+                    HeaderAbsteckungDZ.Value = Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000")
                 End If
                 HeaderAbsteckungDZPic.Image = Nothing
             End If

@@ -51,9 +51,9 @@ Partial Public Class frmPolarpunktberechnung
         ' The button that was pressed chooses the mode: cmdAbsteckung_R measures without prism,
         ' all other buttons use F_GR.
         If sender Is Me.cmdAbsteckung_R Then
-            Me.Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.F_NonPrism
+            Me.Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.F_NonPrism
         Else
-            Me.Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.F_GR
+            Me.Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.F_GR
         End If
 
         Dim Absteckung_Suchmessung_erfolgreich As Boolean = False
@@ -84,7 +84,7 @@ Partial Public Class frmPolarpunktberechnung
                         Dim Richtung As Double = _Absteckung_manuelleEingabe_letzterWert_R
                         Dim Zenit As Double = _Absteckung_manuelleEingabe_letzterWert_Z
                         If SRZ_über_manuelle_Eingabe_abfragen(strecke, Richtung, Zenit, "") Then
-                            NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Now
+                            Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum = Now
                             _Messung_Strecke = strecke
                             _Messung_Richtung = Richtung
                             _Messung_Zenit = Zenit
@@ -155,7 +155,7 @@ Partial Public Class frmPolarpunktberechnung
         Try
             ' A non-prism measurement normally uses reflector height 0, so the user is asked to
             ' reset it.
-            If Me.Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.F_NonPrism AndAlso Not Me.txtAbsteckung_RH.Value = 0 Then
+            If Me.Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.F_NonPrism AndAlso Not Me.txtAbsteckung_RH.Value = 0 Then
                 Dim Result As MsgBoxResult = Messagebox_mit_Standardbuttons_anzeigen("Reflektorhöhe auf 0 setzen?", MessageBoxButtons.YesNo, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
 
                 If Result = MsgBoxResult.Yes Then
@@ -436,7 +436,7 @@ Partial Public Class frmPolarpunktberechnung
         _Fortgesetzte_Messung_vorherige_Punkte.Clear()
         _Fortgesetzte_Messung_vorherige_Punkte.TrimExcess()
 
-        Dim Berechnungsliste As List(Of Berechnung) = SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
+        Dim Berechnungsliste As List(Of Berechnung) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
         For i As Integer = 0 To Berechnungsliste.Count - 1
             If Berechnungsliste(i).Typ = Berechnung.Typdefinitionen.Ziele_erfassen Then
                 If _Berechnung_zum_Bearbeiten Is Nothing OrElse (_Berechnung_zum_Bearbeiten.ID <> Berechnungsliste(i).ID AndAlso Berechnungsliste(i).ID <= _Berechnung_zum_Bearbeiten.ID) Then
@@ -460,13 +460,13 @@ Partial Public Class frmPolarpunktberechnung
         Try
             If Not _Bearbeiten_Modus Then
                 'Reflektorhöhe des letzten Zielpunktes der letzten Zielerfassung übernehmen
-                Dim Berechnungsliste As List(Of Berechnung) = SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
+                Dim Berechnungsliste As List(Of Berechnung) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
                 If Berechnungsliste.Count > 0 Then
                     ' Only the newest Ziele_erfassen calculation is used. If it has no steps, the
                     ' reflector height stays unchanged and no older calculation is tried.
                     For i As Integer = Berechnungsliste.Count - 1 To 0 Step -1
                         If Berechnungsliste(i).Typ = Berechnung.Typdefinitionen.Ziele_erfassen Then
-                            Dim Schritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnungsliste(i).ID)
+                            Dim Schritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnungsliste(i).ID)
                             If Schritte.Count > 0 Then
                                 Dim letzterPunkt As Polarpunkt = Lese_Berechnungsschritt_Polarpunkt(Schritte(Schritte.Count - 1))
                                 txtReflektorhöhe.Value = letzterPunkt.Reflektorhöhe
@@ -487,7 +487,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' calculation's points only when the start-values step comes before its point steps.
     ''' </summary>
     Private Sub Fortgesetzte_Messung_hole_vorherige_Punktdaten_rekursiv(Fortgesetzte_Messung_BerechnungID As Integer)
-        Dim Schritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Fortgesetzte_Messung_BerechnungID)
+        Dim Schritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Fortgesetzte_Messung_BerechnungID)
 
         For i As Integer = 0 To Schritte.Count - 1
             If Schritte(i).Typ = Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen_Ausgangswerte Then
@@ -497,7 +497,7 @@ Partial Public Class frmPolarpunktberechnung
                     Lese_Berechnungsschritt_Ausgangswerte(Schritte(i))
                 Else
                     'auch die vorherige Berechnung war eine fortgesetzte Messung
-                    Dim Berechnungsliste As List(Of Berechnung) = SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
+                    Dim Berechnungsliste As List(Of Berechnung) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
                     If Berechnungsliste.Count > 0 Then
                         For j As Integer = Berechnungsliste.Count - 1 To 0 Step -1
                             ' The search runs from the end of the list. It takes the first active

@@ -40,7 +40,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' </summary>
     Private Function Lese_SRZ_aus_Datei(ByRef S As Double, ByRef R As Double, ByRef Z As Double) As Boolean
         Try
-            If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Polar_DummyModus) = "1" Then
+            If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Polar_DummyModus) = "1" Then
                 If Me._SRZ_Manuelle_Eingabe AndAlso File.Exists(Me._SRZ_DummyWerte_Dateiname) Then
                     If Me._SRZ_DummyWerte Is Nothing Then
                         Me._SRZ_DummyWerte = New List(Of Polarpunkt.clsMessdaten)
@@ -143,7 +143,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' </summary>
     Private Property Punktcode_in_Combobox() As Berechnungsschritt.mögliche_Punktcodes
         Get
-            If Parameter.Punktcode_Kontrollpunkt_anbieten Then  ' Filterung: Kontrollpunkt anbieten
+            If Globale_Objekte.Parameter.Punktcode_Kontrollpunkt_anbieten Then  ' Filterung: Kontrollpunkt anbieten
                 If Punktcodes_Kontrolle_Abmarkung_und_GNSS_auflisten() Then
                     ' Anomalien3.0 m Kontrolle Abmarkung GNSS fortf VP Anschluss YXZ YX Z
                     Select Case Me.cmbPunktcode.SelectedIndex
@@ -204,7 +204,7 @@ Partial Public Class frmPolarpunktberechnung
         End Get
         Set(ByVal value As Berechnungsschritt.mögliche_Punktcodes)
             ' Überprüfen, ob alle Punktcodes möglich sind.
-            If Parameter.Punktcode_Kontrollpunkt_anbieten Then  ' Filterung: Kontrollpunkt anbieten
+            If Globale_Objekte.Parameter.Punktcode_Kontrollpunkt_anbieten Then  ' Filterung: Kontrollpunkt anbieten
                 If Punktcodes_Kontrolle_Abmarkung_und_GNSS_auflisten() Then
                     ' Anomalien3.0 m Kontrolle Abmarkung GNSS fortf VP Anschluss YXZ YX Z
                     Select Case value
@@ -355,22 +355,22 @@ Partial Public Class frmPolarpunktberechnung
         Try
             ' With no line types in the database, there is nothing to cycle through, so line
             ' management opens instead.
-            If Parameter.Linienerfassung_Linienarten_in_DB.Count = 0 Then
+            If Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Count = 0 Then
                 Linienverwaltung_aufrufen()
             Else
                 Dim Text As String = Me.cmdAGLinienarten.Text
                 If Text = String.Empty Then
-                    Me.cmdAGLinienarten.Text = Parameter.Linienerfassung_Linienarten_in_DB.Item(0)
+                    Me.cmdAGLinienarten.Text = Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Item(0)
                 Else
                     ' The comparison uses the saved old text, not the button text set in the loop,
                     ' so the type advances exactly once. The last type wraps to the first. Text
                     ' that matches no type, such as a multi-capture summary, stays unchanged.
-                    For i As Integer = 0 To Parameter.Linienerfassung_Linienarten_in_DB.Count - 1
-                        If Parameter.Linienerfassung_Linienarten_in_DB.Item(i) = Text Then
-                            If i = Parameter.Linienerfassung_Linienarten_in_DB.Count - 1 Then
-                                Me.cmdAGLinienarten.Text = Parameter.Linienerfassung_Linienarten_in_DB.Item(0)
+                    For i As Integer = 0 To Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Count - 1
+                        If Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Item(i) = Text Then
+                            If i = Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Count - 1 Then
+                                Me.cmdAGLinienarten.Text = Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Item(0)
                             Else
-                                Me.cmdAGLinienarten.Text = Parameter.Linienerfassung_Linienarten_in_DB.Item(i + 1)
+                                Me.cmdAGLinienarten.Text = Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB.Item(i + 1)
                             End If
                         End If
                     Next
@@ -504,7 +504,7 @@ Partial Public Class frmPolarpunktberechnung
                             ' unchanged.
                             If bpp IsNot Nothing Then
                                 Me._Polarpunkte.Item(i).Linienerfassungen = bpp.Linienerfassungen
-                                With SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Me._Polarpunkte.Item(i).BerechnungsschrittID)
+                                With Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Me._Polarpunkte.Item(i).BerechnungsschrittID)
                                     .setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Linienerfassungen, Linienerfassung.ToXMLString(Me._Polarpunkte.Item(i).Linienerfassungen))
                                     .Speichern(Nothing) ' Linienerfassung aktualisieren
                                 End With

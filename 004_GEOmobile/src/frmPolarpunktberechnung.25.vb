@@ -423,17 +423,17 @@ Partial Public Class frmPolarpunktberechnung
                 Dim Z_p_Winkel_Radiant As Double
                 ' ZweiteLage runs before the division, so the Sin below uses the zenith value as
                 ' it stands after that call.
-                Z_p_Winkel_Radiant = Basis.Gradmaß_zu_Bogenmaß(P_3.Messdaten.Z)
+                Z_p_Winkel_Radiant = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(P_3.Messdaten.Z)
                 Funktionen.ZweiteLage(RW, Z_p_Winkel_Radiant)
 
                 'Jetzt die Strecke mit Hilfe der Palette bestimmen
                 Str /= Sin(Z_p_Winkel_Radiant)
 
-                _GW_Ergebnis.S = Str.Runden(3)
-                _GW_Ergebnis.R = Basis.Bogenmaß_zu_Gradmaß(RW).Runden(4)
+                _GW_Ergebnis.S = Global.NorbeTia.Basis.Funktionen.Runden(Str, 3)
+                _GW_Ergebnis.R = Global.NorbeTia.Basis.Funktionen.Runden(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(RW), 4)
                 ' The result's zenith is taken from the direction measurement to P, not from the
                 ' intersected height.
-                _GW_Ergebnis.Z = P_3.Messdaten.Z.Runden(4)
+                _GW_Ergebnis.Z = Global.NorbeTia.Basis.Funktionen.Runden(P_3.Messdaten.Z, 4)
                 Header_P_gerechnet.Text = "S: " & _GW_Ergebnis.S.ToString("0.000") & " / R: " & _GW_Ergebnis.R.ToString("0.0000") & " / Z: " & _GW_Ergebnis.Z.ToString("0.0000")
 
             End If
@@ -476,14 +476,14 @@ Partial Public Class frmPolarpunktberechnung
                 Funktionen.Richtungswinkel(Str, RW, New Formeln.Ortho(X_P, Y_P, Z_P), P_Geschnitten, False)
                 'mit S und Z den Radiant "Palette" berechnen
                 Dim Z_p_Winkel_Radiant As Double
-                Z_p_Winkel_Radiant = Basis.Gradmaß_zu_Bogenmaß(Z_P_Winkel)
+                Z_p_Winkel_Radiant = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Z_P_Winkel)
                 Funktionen.ZweiteLage(RW, Z_p_Winkel_Radiant)
                 'Jetzt die Strecke mit Hilfe der Palette bestimmen
                 Str /= Sin(Z_p_Winkel_Radiant)
 
-                _GW_Ergebnis.S = Str.Runden(3)
-                _GW_Ergebnis.R = Basis.Bogenmaß_zu_Gradmaß(RW).Runden(4)
-                _GW_Ergebnis.Z = (Z_P_Winkel.Runden(4))
+                _GW_Ergebnis.S = Global.NorbeTia.Basis.Funktionen.Runden(Str, 3)
+                _GW_Ergebnis.R = Global.NorbeTia.Basis.Funktionen.Runden(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(RW), 4)
+                _GW_Ergebnis.Z = (Global.NorbeTia.Basis.Funktionen.Runden(Z_P_Winkel, 4))
                 Header_P_gerechnet2.Text = "S: " & _GW_Ergebnis.S.ToString("0.000") & " / R: " & _GW_Ergebnis.R.ToString("0.0000") & " / Z: " & _GW_Ergebnis.Z.ToString("0.0000")
 
             End If
@@ -571,25 +571,25 @@ Partial Public Class frmPolarpunktberechnung
                 PPM As Double
 
             'Messparameter in Abhängigkeit von der letzten Messung zwischenspeichern
-            If Tachymeter_letzte_Messung_Datum <> Nothing Then
-                Messung_Datum = Tachymeter_letzte_Messung_Datum
-                Prisma = Tachymeter_letzte_Messung_Prismenname
+            If Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum <> Nothing Then
+                Messung_Datum = Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Datum
+                Prisma = Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenname
             Else
                 Messung_Datum = _Polarpunkte(Position_aktuell).Messung_Datum
                 Prisma = _Polarpunkte(Position_aktuell).Messung_Prismenname
             End If
             ' Double.MinValue marks a value not yet received from the instrument. In that case the
             ' stored point's value is used.
-            If Tachymeter_letzte_Messung_Prismenkonstante = Double.MinValue Then
+            If Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante = Double.MinValue Then
                 Prismenkonstante = _Polarpunkte(Position_aktuell).Messung_Prismenkonstante
             Else
-                Prismenkonstante = Tachymeter_letzte_Messung_Prismenkonstante
+                Prismenkonstante = Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante
             End If
-            If Tachymeter_letzte_Messung_PPM = Double.MinValue Then
+            If Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_PPM = Double.MinValue Then
                 PPM = _Polarpunkte(Position_aktuell).Messung_PPM
             Else
                 ' Only the live PPM value is rounded, to one decimal.
-                PPM = Tachymeter_letzte_Messung_PPM.Runden(1)
+                PPM = Global.NorbeTia.Basis.Funktionen.Runden(Global.NorbeTia.Tachymeter.Globale_Objekte.Tachymeter_letzte_Messung_PPM, 1)
             End If
 
             'Parameter vorbereiten

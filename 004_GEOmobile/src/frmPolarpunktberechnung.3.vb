@@ -204,8 +204,8 @@ Partial Public Class frmPolarpunktberechnung
     ''' <summary>
     ''' Every assignment repaints the mode buttons, even if the value is unchanged.
     ''' </summary>
-    Public Property Messmodus() As NorbeTia.Tachymeter.Parameter.Messmodus
-        Set(ByVal value As NorbeTia.Tachymeter.Parameter.Messmodus)
+    Public Property Messmodus() As Global.NorbeTia.Tachymeter.Parameter.Messmodus
+        Set(ByVal value As Global.NorbeTia.Tachymeter.Parameter.Messmodus)
             _Messmodus = value
             Aktuellen_Messmodus_darstellen()
         End Set
@@ -220,15 +220,15 @@ Partial Public Class frmPolarpunktberechnung
         ' through BackColor. At most one of E, I, R and W is highlighted. Any other mode leaves
         ' all four in normal color.
         If cmdMessung_E.ButtonStyle = ButtonType.AppearanceBorder Then
-            cmdMessung_E.GradientColors.EndColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Distanzmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_I.GradientColors.EndColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Prismensuche, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_R.GradientColors.EndColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Richtungsmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_W.GradientColors.EndColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung_Satz, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_E.GradientColors.EndColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Distanzmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_I.GradientColors.EndColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Prismensuche, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_R.GradientColors.EndColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Richtungsmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_W.GradientColors.EndColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung_Satz, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
         Else
-            cmdMessung_E.BackColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Distanzmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_I.BackColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Prismensuche, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_R.BackColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Richtungsmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
-            cmdMessung_W.BackColor = If(Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung_Satz, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_E.BackColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Distanzmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_I.BackColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Prismensuche, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_R.BackColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Richtungsmessung, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
+            cmdMessung_W.BackColor = If(Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Winkelmessung_Satz, Button_GradientStandard_Focused.EndColor, Button_GradientStandard_Normal.EndColor)
         End If
         cmdMessung_E.Refresh()
         cmdMessung_I.Refresh()

@@ -63,7 +63,7 @@ Partial Public Class frmPolarpunktberechnung
                     Dim fehler As Boolean = False
                     Try
                         ' Saving all points and deleting the old steps happen in one transaction.
-                        SQL_Datenbankzugriff.Transaction_Begin()
+                        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
                         Dim ii As Integer
                         For ii = 0 To _Polarpunkte.Count - 1
@@ -91,7 +91,7 @@ Partial Public Class frmPolarpunktberechnung
                             '"aktueller Polarpunkte anzeigen(x)" funktionieren.)
                             Dim iv As Integer
                             For iv = 0 To alte_Schritte.Count - 1
-                                SQL_Datenbankzugriff.deleteBerechnungsschritt(alte_Schritte(iv))
+                                Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritt(alte_Schritte(iv))
                             Next
 
                         End If
@@ -103,9 +103,9 @@ Partial Public Class frmPolarpunktberechnung
 
 
                     If Not fehler Then
-                        SQL_Datenbankzugriff.Transaction_Commit()
+                        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
                     Else
-                        SQL_Datenbankzugriff.Transaction_Rollback()
+                        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Rollback()
                     End If
 
                     Cursor_Default()
@@ -119,7 +119,7 @@ Partial Public Class frmPolarpunktberechnung
             'und darf im Bearbeitungs-, sowie im Automatikmodus NICHT gelöscht werden!
             If _Polarpunkte.Count > 1 AndAlso _Polarpunkte(_Polarpunkte.Count - 1).BerechnungsschrittID > -1 _
                 AndAlso Not _Polarpunkte(_Polarpunkte.Count - 1).Messdaten_SRZ_vorhanden Then
-                SQL_Datenbankzugriff.deleteBerechnungsschritt(_Polarpunkte(_Polarpunkte.Count - 1).BerechnungsschrittID)
+                Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritt(_Polarpunkte(_Polarpunkte.Count - 1).BerechnungsschrittID)
             End If
 
             If Not _Bearbeiten_Modus AndAlso Not _Berechnung_zum_Bearbeiten Is Nothing Then
@@ -138,7 +138,7 @@ Partial Public Class frmPolarpunktberechnung
                 If lösche_Berechnung Then
                     ' A calculation with more than one Ziele_erfassen step is kept even if this
                     ' form left it unused.
-                    Dim alle_Berechnungsschritte = SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
+                    Dim alle_Berechnungsschritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
                     Dim iii As Integer
                     Dim counter_Ziele_erfassen As Integer = 0
                     For iii = 0 To alle_Berechnungsschritte.Count - 1
@@ -171,7 +171,7 @@ Partial Public Class frmPolarpunktberechnung
         RegWrite_MIDEVO("Polar", "letzte_Achse", cmbAchse.Text)
 
         ' The axes are stored under the current MeßstapelIndex before the list is released.
-        SQL_Datenbankzugriff.setAchsen_für_Achsabsteckung(_Achsabsteckung_Achsen, MeßstapelIndex)
+        Globale_Objekte.SQL_Datenbankzugriff.setAchsen_für_Achsabsteckung(_Achsabsteckung_Achsen, MeßstapelIndex)
         Me._Achsabsteckung_Achsen = Nothing
 
         _Berechnung_zum_Bearbeiten = Nothing

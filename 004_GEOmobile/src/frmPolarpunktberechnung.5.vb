@@ -263,7 +263,7 @@ Tab_Taste:
                     ' When a combobox list is dropped down, Down is left to the list so its
                     ' entries can still be stepped through.
                     If e.KeyCode = Keys.Down AndAlso Funktionen.Detailview_Combobox_selektiert(DetailView1) _
-                        AndAlso CType(DetailView1.SelectedItem, MideVo_Controls.ItemCombobox_MideVo).DroppedDown Then Exit Sub
+                        AndAlso CType(DetailView1.SelectedItem, ItemCombobox_MideVo).DroppedDown Then Exit Sub
                     e.Handled = True
 
 
@@ -430,7 +430,7 @@ NächstesControl:
             If e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Tab AndAlso e.Shift Then
                 If DetailView1.Focused Then
                     If e.KeyCode = Keys.Up AndAlso Funktionen.Detailview_Combobox_selektiert(DetailView1) _
-                        AndAlso CType(DetailView1.SelectedItem, MideVo_Controls.ItemCombobox_MideVo).DroppedDown Then Exit Sub
+                        AndAlso CType(DetailView1.SelectedItem, ItemCombobox_MideVo).DroppedDown Then Exit Sub
 
                     If DetailView1.SelectedItem Is cmbPunktcode Then
                         cmdLöschen.Focus()

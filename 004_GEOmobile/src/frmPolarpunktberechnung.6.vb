@@ -49,7 +49,7 @@ Partial Public Class frmPolarpunktberechnung
                                         ' reduced by 0.100.
                                         GPS_Neupunkt_Neu.Antennenhöhe -= ggf_Höhenoffset
 
-                                        Dim Punkt_MideVo As Punkt = GPS.GPS_Neupunkt_zu_MideVoPunkt(GPS_Neupunkt_Neu, -1, -1, -1)
+                                        Dim Punkt_MideVo As Punkt = Funktionen.GPS.GPS_Neupunkt_zu_GeoIntPunkt(GPS_Neupunkt_Neu, -1, -1, -1)
 
                                         Funktionen.Punkt_Global_aktualisieren(Punkt_MideVo, False, False, -1)
                                         'Punkt anlegen und in Berechnung ergänzen (+ speichern!)

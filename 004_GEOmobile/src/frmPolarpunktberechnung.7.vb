@@ -52,7 +52,7 @@ Partial Public Class frmPolarpunktberechnung
                     ' otherwise it passes unchanged.
                     If System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
                         e.Handled = True
-                        SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
+                        Funktionen.SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
                     End If
                 ElseIf Char.ToLower(e.KeyChar) = Char.ToLower("O") Then
                     e.Handled = True
@@ -94,7 +94,7 @@ Partial Public Class frmPolarpunktberechnung
                 ElseIf e.KeyChar = "." Then
                     If System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
                         e.Handled = True
-                        SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
+                        Funktionen.SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
                     End If
                 End If
 
@@ -698,7 +698,7 @@ DetailView1.SelectedItem Is Me.txtPNR_Absteckung Then
             If e.KeyChar = "." Then
                 If System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
                     e.Handled = True
-                    SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
+                    Funktionen.SendKeys(",") 'Punkt als Dezimaltrennzeichen durch Komma ersetzen
 
 
                 End If

@@ -528,7 +528,7 @@ Partial Public Class frmPolarpunktberechnung
 
                 If cmdAbsteckung_T.Visible Then
                     cmdAbsteckung_T.Focus()
-                ElseIf Messmodus = NorbeTia.Tachymeter.Parameter.Messmodus.Anzeige Then
+                ElseIf Messmodus = Global.NorbeTia.Tachymeter.Parameter.Messmodus.Anzeige Then
                     cmdAbsteckung_I.Focus()
                 Else
                     cmdAbsteckung_R.Focus()

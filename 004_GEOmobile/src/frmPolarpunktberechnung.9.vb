@@ -119,7 +119,7 @@ Partial Public Class frmPolarpunktberechnung
 
             TABLET_numerische_Tastatur_anzeigen()
 
-            _lokaler_LST_laut_INI = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Lokaler_LST)
+            _lokaler_LST_laut_INI = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Lokaler_LST)
 
             LinExzArt_Anzeige_aktualisieren()
 
@@ -157,8 +157,8 @@ Partial Public Class frmPolarpunktberechnung
             ' Standpunkt anlegen oder laden
             ' -----------------------------
             If _Bearbeiten_Modus = False Then
-                _Default_LST = Parameter.LST
-                _Default_HST = Parameter.HST
+                _Default_LST = Globale_Objekte.Parameter.LST
+                _Default_HST = Globale_Objekte.Parameter.HST
                 Leeren(True, 0)
                 ' Page 3 can be paged to only for a new setup and is locked in edit mode.
                 DetailView1.Pages.Item(3).PagingItem.Enabled = True
@@ -232,14 +232,14 @@ Partial Public Class frmPolarpunktberechnung
 
         Try
 
-            letzte_Berechnung = SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
+            letzte_Berechnung = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungen(CStr(MeßstapelIndex))
             letzter_Standpunkt_PNR1 = ""
             BS_StA_letzter_Stapel = Nothing
             ' Ggf. geht Berechnung für freie Stationierung über mehrere Berechnungsschritte - daher hier nochmals explizit darauf prüfen
             If letzte_Berechnung.Count > 0 AndAlso
                 letzte_Berechnung(letzte_Berechnung.Count - 1).Typ = Berechnung.Typdefinitionen.Ziele_erfassen Then
 
-                letzte_Berechnungsschritte = SQL_Datenbankzugriff.getBerechnungsschritte(letzte_Berechnung(letzte_Berechnung.Count - 1).ID)
+                letzte_Berechnungsschritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(letzte_Berechnung(letzte_Berechnung.Count - 1).ID)
                 For i = 0 To letzte_Berechnungsschritte.Count - 1
                     ' Free stationing can span several steps, so the first initial-values step
                     ' supplies the station.
@@ -357,7 +357,7 @@ Partial Public Class frmPolarpunktberechnung
                 Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Abmarkungsarten, txtABM, Me, -1, CStr(txtABM.Value), "Abmarkungsart")
 
             ElseIf _Auswahlhilfe_Item Is cmbOA Then
-                Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
+                Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbOA, Me, -1, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbOA.SelectedIndex), "Objektart")
 
             ElseIf _Auswahlhilfe_Item Is txtSY Then
                 Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.Symbolcode, txtSY, Me, Index, CStr(txtSY.Value), "Symbolcode")
@@ -423,7 +423,7 @@ Partial Public Class frmPolarpunktberechnung
                 If _Auswahlhilfe_Item Is txtABM Then
                     txtABM.Value = Auswahlhilfe.Gewählte_Kennung
                 ElseIf _Auswahlhilfe_Item Is cmbOA Then
-                    cmbOA.SelectedIndex = Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                    cmbOA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
                 ElseIf _Auswahlhilfe_Item Is txtSY Then
                     txtSY.Value = Auswahlhilfe.Gewählte_Kennung
                     ' The symbol's label is passed on so that the remark can be linked to it.

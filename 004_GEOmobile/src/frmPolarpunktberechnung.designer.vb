@@ -1,5 +1,5 @@
 Partial Class frmPolarpunktberechnung
-    Inherits GeoInt_Controls.Form
+    Inherits MideVo_Controls.Form
 
     'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
     <System.Diagnostics.DebuggerNonUserCode()> _

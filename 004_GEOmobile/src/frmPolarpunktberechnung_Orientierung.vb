@@ -17,7 +17,7 @@ Public Class frmPolarpunktberechnung_Orientierung
             _DES_in_Grid_anzeigen = False
             ' DES is used only when the flag is on and the INI setting reads "des" in any letter
             ' case. Every set resets it first, so turning the flag off also clears DES.
-            If value AndAlso MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen_Art).ToLower = "des" Then _DES_in_Grid_anzeigen = True
+            If value AndAlso GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen_Art).ToLower = "des" Then _DES_in_Grid_anzeigen = True
         End Set
     End Property
 
@@ -33,7 +33,7 @@ Public Class frmPolarpunktberechnung_Orientierung
         If e.KeyCode <> Keys.Tab AndAlso _
              (Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB) Then
             e.Handled = True
-            SendKeys((If(e.Shift, "+", "")) & "{TAB}")
+            Funktionen.SendKeys((If(e.Shift, "+", "")) & "{TAB}")
         ElseIf Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F6 Then
             e.Handled = True
             Zeige_TelemetrieTachymeter_Menü(Me, False, False)
@@ -370,7 +370,7 @@ Public Class frmPolarpunktberechnung_Orientierung
         InitializeComponent()
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
-        Me.GST_bzw_DES_in_Grid_anzeigen = CBool(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen))
+        Me.GST_bzw_DES_in_Grid_anzeigen = CBool(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen))
 
         'Hochformat: Controls versetzen bzw. vergrößern:
         If ist_Hochformat_Bildschirm() Then

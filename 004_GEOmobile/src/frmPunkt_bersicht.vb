@@ -1,5 +1,5 @@
 Imports GEO_mobile.Standard_Klasse_Punktattribute
-Imports GEO_mobile.MIDEVO_INI
+Imports GEO_mobile.GEOINT_INI
 Public Class frmPunktübersicht
 
   ''' <summary>
@@ -45,7 +45,7 @@ Public Class frmPunktübersicht
       If Value = False Then
         Me.GridPunkte.Columns.Item(3).HeaderText = "LST"
       Else
-        If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen_Art).ToLower = "des" Then
+        If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen_Art).ToLower = "des" Then
           Me._DES_in_Grid_anzeigen = True
           Me.GridPunkte.Columns.Item(3).HeaderText = "DES"
         Else
@@ -1098,7 +1098,7 @@ zurück:
 
   Public Sub New()
     InitializeComponent()
-    Me.GST_bzw_DES_in_Grid_anzeigen = CBool(MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen))
+    Me.GST_bzw_DES_in_Grid_anzeigen = CBool(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktliste_GST_bzw_DES_anzeigen))
     Me.DetailView1.OnScreen_Tastatur_ENTER_nach_OK_senden = False
     ' Portrait screens override the designer layout.
     If ist_Hochformat_Bildschirm() Then

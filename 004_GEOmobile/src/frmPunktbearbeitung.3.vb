@@ -22,13 +22,13 @@ Partial Public Class frmPunktbearbeitung
         Dim suche_nach_Hilfspunkt As Boolean = False
         ' Only the exact INI value "1" keeps the auxiliary line points; then the list stays as
         ' copied.
-        suche_nach_Hilfspunkt = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Linien_Hilfspunkte_suchen) = "1"
+        suche_nach_Hilfspunkt = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Linien_Hilfspunkte_suchen) = "1"
         If suche_nach_Hilfspunkt = True Then
             Return
         End If
 
         Dim linienHilfspunkteGST As String
-        linienHilfspunkteGST = MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Linien_Hilfspunkte_GST)
+        linienHilfspunkteGST = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Linien_Hilfspunkte_GST)
         ' An empty GST setting means there is nothing to filter by.
         If linienHilfspunkteGST = String.Empty Then
             Return

@@ -427,7 +427,7 @@ Partial Public Class frmPunktbearbeitung
     ''' The commit follows the point save, and the list updates come after the commit.
     ''' </summary>
     Private Sub Aktuellen_Punkt_speichern()
-        SQL_Datenbankzugriff.Transaction_Begin()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
 
         Dim PNR_eingegeben_ist_anderer_Punkt As Boolean
         'Aktuellen Punkt aktualisieren:
@@ -445,7 +445,7 @@ Partial Public Class frmPunktbearbeitung
 
         'ID bleibt erhalten
         P.ALKIS_Abmarkung = txtALKIS_ABM.Text
-        P.ALKIS_Objektart = NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbALKIS_OA.SelectedIndex)
+        P.ALKIS_Objektart = Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbALKIS_OA.SelectedIndex)
         P.Symbolcode = txtSY.Value
         P.Punktnummer = txtPNR.Text.Trim
 
@@ -512,7 +512,7 @@ Partial Public Class frmPunktbearbeitung
         Else
             P.Speichern(True, True, Nothing, True, True)
         End If
-        SQL_Datenbankzugriff.Transaction_Commit()
+        Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
         'Filterpunkte aktualisieren:
         If Filter_Modus Then

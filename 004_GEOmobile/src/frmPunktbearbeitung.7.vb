@@ -224,7 +224,7 @@ Partial Public Class frmPunktbearbeitung
 
         ElseIf _Auswahlhilfe_Item Is cmbALKIS_OA Then
             'Objektart
-            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbALKIS_OA, Me, -1, NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbALKIS_OA.SelectedIndex), "Objektart")
+            Auswahlhilfe.Init(Funktionen_Auswahlhilfe.Typ.UnterstuetzeAlkisPunktObjekte, cmbALKIS_OA, Me, -1, Global.NorbeTia.Basis.Funktionen.Objektart_OA_zu_ComboboxIndex(cmbALKIS_OA.SelectedIndex), "Objektart")
 
         ElseIf _Auswahlhilfe_Item Is txtLagenALKIS_Genauigkeit Then
             'Genauigkeitsstufen
@@ -272,7 +272,7 @@ Partial Public Class frmPunktbearbeitung
                 txtALKIS_ABM.Value = Auswahlhilfe.Gewählte_Kennung
             ElseIf _Auswahlhilfe_Item Is cmbALKIS_OA Then
                 'Objektart
-                cmbALKIS_OA.SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
+                cmbALKIS_OA.SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Auswahlhilfe.Gewählte_Bezeichnung)
             ElseIf _Auswahlhilfe_Item Is txtLagenALKIS_Genauigkeit Then
                 'Genauigkeitsstufen
                 txtLagenALKIS_Genauigkeit.Value = Auswahlhilfe.Gewählte_Kennung

@@ -301,11 +301,11 @@ Partial Public Class frmPunktmatrix
         _Letzte_Scrollposition = picGrafik.Panel1.AutoScrollPosition
 
         ' Scroll position, zoom and screen width are written as parameters when the form closes.
-        SQL_Datenbankzugriff.setParameter("Grafik_Position_X", _Letzte_Scrollposition.X)
-        SQL_Datenbankzugriff.setParameter("Grafik_Position_Y", _Letzte_Scrollposition.Y)
-        SQL_Datenbankzugriff.setParameter("Grafik_Zoom", picGrafik.CtrlPunktmatrix1.Zoom_Faktor)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_Position_X", _Letzte_Scrollposition.X)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_Position_Y", _Letzte_Scrollposition.Y)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_Zoom", picGrafik.CtrlPunktmatrix1.Zoom_Faktor)
 
-        SQL_Datenbankzugriff.setParameter("Grafik_Breite", Bildschirm_width)
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_Breite", Bildschirm_width)
 
 
         picGrafik.CtrlPunktmatrix1.Linien_Änderungen_speichern()
@@ -367,7 +367,7 @@ Partial Public Class frmPunktmatrix
             Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
 
             e.Handled = True
-            SendKeys((If(e.Shift, "+", "")) & "{TAB}")
+            Funktionen.SendKeys((If(e.Shift, "+", "")) & "{TAB}")
             Exit Sub
         End If
 

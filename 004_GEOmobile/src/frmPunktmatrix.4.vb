@@ -179,7 +179,7 @@ Partial Public Class frmPunktmatrix
             ' Punkt speichern, nachsehen ob der Button "Hinzu" aktuell sein muss
 
             Dim Pkt As New Gewählter_Punkt
-            Pkt.bn = P.MideVo_Punkt
+            Pkt.bn = P.GeoInt_Punkt
             Pkt.ist_Altpunkt = P.ist_ALT_Punkt
 
             ' Positions are 1-based and the list index is position minus 1. The current slot is
@@ -198,16 +198,16 @@ Partial Public Class frmPunktmatrix
                     ' Punktwahl_bisher_selektiert_IDs is changed together with
                     ' _Punktwahl_Gewählte_Punkte at the same index, so the graphic marks the same
                     ' points as the list.
-                    picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs(_Punktwahl_Aktuelle_Position - 1) = P.MideVo_Punkt.ID
+                    picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs(_Punktwahl_Aktuelle_Position - 1) = P.GeoInt_Punkt.ID
                 Else
                     ' Hinzufügen als neuer Punkt
                     _Punktwahl_Gewählte_Punkte.Add(Pkt)
-                    picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(P.MideVo_Punkt.ID)
+                    picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(P.GeoInt_Punkt.ID)
                 End If
             Else
                 ' neuer Punkt
                 _Punktwahl_Gewählte_Punkte.Add(Pkt)
-                picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(P.MideVo_Punkt.ID)
+                picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(P.GeoInt_Punkt.ID)
             End If
             Me.cmdHinzu.Enabled = True
         End If
@@ -293,7 +293,7 @@ Partial Public Class frmPunktmatrix
                 Dim ObjA As String = P.OA
                 ' If the lookup throws, the raw OA code is shown.
                 Try
-                    ObjA = NorbeTia.Basis.Funktionen.Combobox_Liste_OA_Objektarten()(NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(P.OA))
+                    ObjA = Global.NorbeTia.Basis.Funktionen.Combobox_Liste_OA_Objektarten()(Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(P.OA))
                 Catch ex As Exception
                 End Try
                 PI &= " (OA: " & ObjA & ")"
@@ -539,7 +539,7 @@ Partial Public Class frmPunktmatrix
         End If
 
         CtrlMaßstab1.Width = Maßstabsleiste_Pixellänge_real
-        CtrlMaßstab1.Maßstab_Text = NorbeTia.Basis.Funktionen.Runden(Maßstabsleiste_reale_Länge, 2) & " " & Maß
+        CtrlMaßstab1.Maßstab_Text = Global.NorbeTia.Basis.Funktionen.Runden(Maßstabsleiste_reale_Länge, 2) & " " & Maß
     End Sub
 
     Private Sub cmdEinstellungen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEinstellungen.Click
@@ -588,36 +588,36 @@ Partial Public Class frmPunktmatrix
     Private Sub Einstellungen_laden()
         ' Values are stored as "1" or "0", and anything other than "1" reads as unchecked.
         ' Defaults are numbers hidden, lines, labels and areas shown, grid off, and 5 digits.
-        Dim Param As String = SQL_Datenbankzugriff.getParameter("pnr_anzeigen", "0") ' Standardeinstellung PNRn NICHT anzeigen
+        Dim Param As String = Globale_Objekte.SQL_Datenbankzugriff.getParameter("pnr_anzeigen", "0") ' Standardeinstellung PNRn NICHT anzeigen
         Me.chkPNR_Anzeigen.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Linien_anzeigen", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Linien_anzeigen", "1")
         Me.chkLinien_Anzeigen.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Beschriftungen_anzeigen", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Beschriftungen_anzeigen", "1")
         Me.chkBeschriftungen_Anzeigen.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Flächen_anzeigen", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Flächen_anzeigen", "1")
         Me.chkFlächen_Anzeigen.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Gitter_anzeigen", "0")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Gitter_anzeigen", "0")
         Me.chkKMQGitter.Checked = Param = "1"
 
-        Param = SQL_Datenbankzugriff.getParameter("pnr_kürzen", "0")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("pnr_kürzen", "0")
         Me.chkPNR_Kürzen.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("pnr_stellen", "5")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("pnr_stellen", "5")
         Me.txtPNR_Anzahl_Stellen.Value = Param
 
-        Param = SQL_Datenbankzugriff.getParameter("alternative_lsts", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("alternative_lsts", "1")
         Me.chkAlternative_LSTs.Checked = Param = "1"
 
         ' The default comes from the INI file. CInt throws on a non-numeric value.
-        Param = SQL_Datenbankzugriff.getParameter("Grafik_alt_oder_neu_Vorwahl", INI_Wert_lesen(INIWert.Grafik_Punktauswahl_AltNeu))
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Grafik_alt_oder_neu_Vorwahl", INI_Wert_lesen(INIWert.Grafik_Punktauswahl_AltNeu))
         Me.cmbAltNeu_Vorwahl.SelectedIndex = CInt(Param)
 
-        Param = SQL_Datenbankzugriff.getParameter("Grafik_anzeigen_alt", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Grafik_anzeigen_alt", "1")
         Me.chkAnzeigen_Alt.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Grafik_anzeigen_neu", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Grafik_anzeigen_neu", "1")
         Me.chkAnzeigen_Neu.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Grafik_Berechnungspunkte_markieren", "1")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Grafik_Berechnungspunkte_markieren", "1")
         Me.chkBerechnungspunkteMarkieren.Checked = Param = "1"
-        Param = SQL_Datenbankzugriff.getParameter("Altbestand_Anzeige", "0")
+        Param = Globale_Objekte.SQL_Datenbankzugriff.getParameter("Altbestand_Anzeige", "0")
         Me.cmbAltbestand.SelectedIndex = CInt(Param)
 
         ' Sonstiges zurücksetzen

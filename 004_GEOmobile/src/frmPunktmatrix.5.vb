@@ -30,21 +30,21 @@ Partial Public Class frmPunktmatrix
         ' saved.
         DetailView1.UpdateControl()
 
-        SQL_Datenbankzugriff.setParameter("pnr_anzeigen", If(chkPNR_Anzeigen.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Linien_anzeigen", If(chkLinien_Anzeigen.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Beschriftungen_anzeigen", If(chkBeschriftungen_Anzeigen.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Flächen_anzeigen", If(chkFlächen_Anzeigen.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Gitter_anzeigen", If(chkKMQGitter.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("pnr_kürzen", If(chkPNR_Kürzen.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("pnr_stellen", CStr(txtPNR_Anzahl_Stellen.Value))
-        SQL_Datenbankzugriff.setParameter("alternative_lsts", If(chkAlternative_LSTs.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("pnr_anzeigen", If(chkPNR_Anzeigen.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Linien_anzeigen", If(chkLinien_Anzeigen.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Beschriftungen_anzeigen", If(chkBeschriftungen_Anzeigen.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Flächen_anzeigen", If(chkFlächen_Anzeigen.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Gitter_anzeigen", If(chkKMQGitter.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("pnr_kürzen", If(chkPNR_Kürzen.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("pnr_stellen", CStr(txtPNR_Anzahl_Stellen.Value))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("alternative_lsts", If(chkAlternative_LSTs.Checked, "1", "0"))
         ' Stored as the selected index, so the item order of the combo must not change.
-        SQL_Datenbankzugriff.setParameter("Grafik_alt_oder_neu_Vorwahl", CStr(cmbAltNeu_Vorwahl.SelectedIndex))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_alt_oder_neu_Vorwahl", CStr(cmbAltNeu_Vorwahl.SelectedIndex))
 
-        SQL_Datenbankzugriff.setParameter("Grafik_anzeigen_alt", If(chkAnzeigen_Alt.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Grafik_anzeigen_neu", If(chkAnzeigen_Neu.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Grafik_Berechnungspunkte_markieren", If(chkBerechnungspunkteMarkieren.Checked, "1", "0"))
-        SQL_Datenbankzugriff.setParameter("Altbestand_Anzeige", CStr(cmbAltbestand.SelectedIndex))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_anzeigen_alt", If(chkAnzeigen_Alt.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_anzeigen_neu", If(chkAnzeigen_Neu.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Grafik_Berechnungspunkte_markieren", If(chkBerechnungspunkteMarkieren.Checked, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Altbestand_Anzeige", CStr(cmbAltbestand.SelectedIndex))
     End Sub
 
     Private Sub Einstellungen_auf_Grafik_anwenden(neu_zeichnen As Boolean)
@@ -217,7 +217,7 @@ Partial Public Class frmPunktmatrix
         picGrafik.CtrlPunktmatrix1.Punktnummern_anzeigen() = Not picGrafik.CtrlPunktmatrix1.Punktnummern_anzeigen()
         ' The toolbar toggle is saved immediately and mirrored to the settings checkbox, so both
         ' stay in step.
-        SQL_Datenbankzugriff.setParameter("pnr_anzeigen", If(picGrafik.CtrlPunktmatrix1.Punktnummern_anzeigen = True, "1", "0"))
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("pnr_anzeigen", If(picGrafik.CtrlPunktmatrix1.Punktnummern_anzeigen = True, "1", "0"))
         chkPNR_Anzeigen.Checked = picGrafik.CtrlPunktmatrix1.Punktnummern_anzeigen()
 
         Punktnummernanzeige_Button_aktualisieren()

@@ -82,7 +82,7 @@ Public Class frmStreckenberechnung
             If _Gespeicherte_Berechnungen_IDs.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To _Gespeicherte_Berechnungen_IDs.Count - 1
-                    SQL_Datenbankzugriff.deleteBerechnung(_Gespeicherte_Berechnungen_IDs(i))
+                    Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnung(_Gespeicherte_Berechnungen_IDs(i))
                 Next
             End If
         Else
@@ -522,8 +522,8 @@ Public Class frmStreckenberechnung
             End If
         ElseIf _Bearbeiten_Modus Then
             'alte Berechnung überschreiben, den Berechnungsschritt löschen und neu anlegen:
-            SQL_Datenbankzugriff.Transaction_Begin()
-            SQL_Datenbankzugriff.deleteBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+            Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritte(_Berechnung_zum_Bearbeiten.ID)
             Dim myBerechnungsschritt As New Berechnungsschritt(_Berechnung_zum_Bearbeiten.ID, Berechnungsschritt.Typdefinitionen_BS.Richtungswinkel_und_Entfernung)
             myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1, PNR_1)
             myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt, Me.txtPNR_1.Tag)
@@ -531,7 +531,7 @@ Public Class frmStreckenberechnung
             myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR2_istAltpunkt, Me.txtPNR_2.Tag)
             myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Strecke, Me.txtStreckeGemessen.Text)
             myBerechnungsschritt.Speichern(Nothing)
-            SQL_Datenbankzugriff.Transaction_Commit()
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
         End If
     End Sub
     '---------------------------------------------------------------------------------------------------
@@ -765,7 +765,7 @@ Public Class frmStreckenberechnung
         Me.DetailView1.BackgroundImage = Image_Korrekturmodus
         Call Leeren()
         _Infos_ausgeben = Infos_Ausgeben
-        Dim myBerechnungsschritte As List(Of Berechnungsschritt) = SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
+        Dim myBerechnungsschritte As List(Of Berechnungsschritt) = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
         If myBerechnungsschritte.Count > 0 Then
             Dim i As Integer
             ' Every step of this type overwrites the fields, so the last matching step wins.

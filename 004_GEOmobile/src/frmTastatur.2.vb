@@ -176,7 +176,7 @@ Partial Public Class frmTastatur
     End Sub
     Private Sub CustomKeyboard_1_KeyboardKeyUp(ByVal sender As Object, ByVal e As Resco.Controls.Keyboard.KeyPressedEventArgs) Handles CustomKeyboard_1.KeyboardKeyUp
         ' The key click plays only when the INI setting reads exactly "1".
-        If MIDEVO_INI.INI_Wert_lesen(MIDEVO_INI.INIWert.Tastenton_ausgeben) = "1" Then
+        If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Tastenton_ausgeben) = "1" Then
             GEO_mobile.Funktionen.Sound_abspielen(GEO_mobile.Funktionen.Midevo_Sound.Tastenton)
         End If
         ' Shift toggles case. _Umschalttaste_aktiv starts True, so the first press switches to

@@ -202,7 +202,7 @@ Partial Public Class frmTransformation
 								pt_unvollständig.Punktnummer = pnr
 								pt_unvollständig.Lagen(0).Lagestatus = cmbLST_alt.Text
 								If pt_unvollständig.Höhen.Count > 0 Then
-									pt_unvollständig.Höhen(0).Höhenstatus = Parameter.HST
+									pt_unvollständig.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
 								End If
 								' A blank point preset with the chosen reference system is edited.
 								' Only the resulting position is appended to the existing point.
@@ -287,7 +287,7 @@ Partial Public Class frmTransformation
 									pt_unvollständig.Punktnummer = pnr
 									pt_unvollständig.Lagen(0).Lagestatus = cmbLST_alt.Text
 									If pt_unvollständig.Höhen.Count > 0 Then
-										pt_unvollständig.Höhen(0).Höhenstatus = Parameter.HST
+										pt_unvollständig.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
 									End If
 									myfrmPunktBearbeitung.ReInit(pt_unvollständig, 1, Nothing, False, False)
 									If myfrmPunktBearbeitung.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -444,7 +444,7 @@ Partial Public Class frmTransformation
 							    NB.Höhen.Add(New Höhe)
 						    End If
 
-						    NB.Höhen(0).Höhenstatus = Parameter.HST
+						    NB.Höhen(0).Höhenstatus = Globale_Objekte.Parameter.HST
 						    If Polarpunkte(i).Punktcode_SelectedIndex <> Berechnungsschritt.mögliche_Punktcodes.Anschluss_YX Then
 							    NB.Höhen(0).ci = Polarpunkte(i).Z_Koordinate
 						    Else
@@ -530,9 +530,9 @@ Partial Public Class frmTransformation
 		If Anzahl_Passpunkte(True) >= 2 Then
 			_Berechnung.TrafoNeu(Y, X, Z, _Paßpunkte.RestVert, _Paßpunkte, True)
 		Else
-			Y = fns(Y)
-			X = fns(X)
-			Z = fns(Z)
+			Y = Global.NorbeTia.Basis.Funktionen.fns(Y)
+			X = Global.NorbeTia.Basis.Funktionen.fns(X)
+			Z = Global.NorbeTia.Basis.Funktionen.fns(Z)
 		End If
 
 	End Sub
@@ -673,7 +673,7 @@ Partial Public Class frmTransformation
 	''' </summary>
 	Private Property Punktcode_in_Combobox() As Berechnungsschritt.mögliche_Punktcodes
 		Get
-			If Parameter.Punktcode_Kontrollpunkt_anbieten Then
+			If Globale_Objekte.Parameter.Punktcode_Kontrollpunkt_anbieten Then
 				Select Case cmbNeupunkt_Art.SelectedIndex
 					Case 1
 						Return Berechnungsschritt.mögliche_Punktcodes.Kontrollpunkt
@@ -693,7 +693,7 @@ Partial Public Class frmTransformation
 		End Get
 		Set(ByVal value As Berechnungsschritt.mögliche_Punktcodes)
 			' Without the control-point option, setting Kontrollpunkt selects index 0.
-			If Parameter.Punktcode_Kontrollpunkt_anbieten Then
+			If Globale_Objekte.Parameter.Punktcode_Kontrollpunkt_anbieten Then
 				Select Case value
 					Case Berechnungsschritt.mögliche_Punktcodes.Ignorieren
 						cmbNeupunkt_Art.SelectedIndex = 2

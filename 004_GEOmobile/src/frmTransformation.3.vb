@@ -83,7 +83,7 @@ Partial Public Class frmTransformation
     Private _Transformationssatz_gespeichert As Boolean = False
 
     'Auswahlhilfe für Strecken
-    Private _ctrlStrecken As New ctrlAuswahlhilfe
+    Private WithEvents _ctrlStrecken As New ctrlAuswahlhilfe
 
     Private _Seite1_dirty As Boolean = False
 
@@ -102,7 +102,7 @@ Partial Public Class frmTransformation
 
     Private _Verarbeite_Tastendruck As Boolean = False
 
-    Private Auswahlhilfe As New ctrlAuswahlhilfe
+    Private WithEvents Auswahlhilfe As New ctrlAuswahlhilfe
     Private _Auswahlhilfe_angezeigt As Boolean = False
     Private _Auswahlhilfe_Item As ItemTextBox_MideVo = Nothing
     Private _txt_PNR_alt_geändert As Boolean = False

@@ -79,7 +79,7 @@ Partial Public Class frmTransformation
 
         ' Outside edit and polar mode the title is padded with as many leading spaces as
         ' Skalierungsfaktor_X rounds to, plus six. A factor of 1.5 gives 2 + 6 = 8 spaces.
-        HeaderTitel.Label = If(Not _Bearbeiten_Modus AndAlso Not _Polarpunkt_Transformation, NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0))) + "      Helmerttransformation", "Helmerttransformation")
+        HeaderTitel.Label = If(Not _Bearbeiten_Modus AndAlso Not _Polarpunkt_Transformation, Global.NorbeTia.Basis.Funktionen.String_anhand_Zeichen_und_Anzahl(" ", CInt(Global.NorbeTia.Basis.Funktionen.RoundAwayFromZero(Skalierungsfaktor_X, 0))) + "      Helmerttransformation", "Helmerttransformation")
         ' The station number is appended only when it is neither Nothing, empty nor "0".
         If _Polarpunkt_Transformation AndAlso Not (_Polarpunkt_Transformation_Standpunktnummer Is Nothing OrElse _Polarpunkt_Transformation_Standpunktnummer = "" OrElse _Polarpunkt_Transformation_Standpunktnummer = "0") Then
             HeaderTitel.Label += ", <" + _Polarpunkt_Transformation_Standpunktnummer + ">"
@@ -210,7 +210,7 @@ Partial Public Class frmTransformation
                     ' this handler and passes the checks above.
                     Case ","c
                         e.Handled = True
-                        SendKeys(".")
+                        Funktionen.SendKeys(".")
                         Exit Sub
 
 
@@ -421,7 +421,7 @@ Partial Public Class frmTransformation
         ' Kleines sollte in Textfeldern und PiuntNuummerfedern in Combomode nicht auftreten.
         If e.KeyChar = "." AndAlso System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator = "," Then
             e.Handled = True
-            SendKeys(",")
+            Funktionen.SendKeys(",")
         End If
 
 

@@ -550,7 +550,7 @@ Partial Public Class frmTransformation
 
                 ' ASys, NSys and PPAktiv share one index per control point.
                 For i = 0 To _Paßpunkte.AnzPP - 1
-                    Dim paßsatz As New Paßpunkt
+                    Dim paßsatz As New Transformationssatz.Paßpunkt
                     paßsatz.PNR_alt = _Paßpunkte.ASys(i).pn
                     paßsatz.PNR_neu = _Paßpunkte.NSys(i).pn
                     paßsatz.Aktiv = _Paßpunkte.PPAktiv(i)
@@ -653,8 +653,8 @@ Partial Public Class frmTransformation
                 ' control points are listed, by source number.
                 myfrmPunktmatrix.Sonderfall_TrafoAnzeige_AktivePasspunktnummern.Clear()
                 For i1 = 0 To _Paßpunkte.AnzPP - 1
-                    If _Paßpunkte.PPAktiv.Item(i1) Then
-                        myfrmPunktmatrix.Sonderfall_TrafoAnzeige_AktivePasspunktnummern.Add(_Paßpunkte.ASys.Item(i1).pn)
+                    If _Paßpunkte.PPAktiv(i1) Then
+                        myfrmPunktmatrix.Sonderfall_TrafoAnzeige_AktivePasspunktnummern.Add(_Paßpunkte.ASys(i1).pn)
                     End If
                 Next
             End If
@@ -667,6 +667,5 @@ Partial Public Class frmTransformation
     End Sub
 
 
-    Private WithEvents _ctrlStrecken As ctrlAuswahlhilfe
 
 End Class

@@ -248,7 +248,7 @@ Partial Class frmTransformation
         If _Paßpunkte.AnzPP > 2 Then
             Dim _Strecken_sotiert As List(Of String), Fehlergrenze As Double, QStr As Double
 
-            QStr = NorbeTia.Formeln.Rechenparameter.QStr
+            QStr = Global.NorbeTia.Formeln.Rechenparameter.QStr
             ' The distance factor comes from the source system only when it is set, not "polar"
             ' and different from the target. Berechne_Faktoren must run before Faktoren is read.
             If _Paßpunkte.LST_Quellsystem <> "" AndAlso _Paßpunkte.LST_Quellsystem.ToLower.Trim <> "polar" AndAlso _Paßpunkte.LST_Quellsystem <> _Paßpunkte.LST_Zielsystem Then
@@ -274,7 +274,7 @@ Partial Class frmTransformation
                                 _Berechnung_dStrDiff.Add(Math.Abs(Richtungswinkel_2 * _Paßpunkte.Mass - Richtungswinkel_1))
 
                                 'Strecken vergleichen und neue Strecke anhängen
-                                _Berechnung_Strecken.Add(fns(_Berechnung_dStrDiff(_Berechnung_dStrDiff.Count - 1)).ToString("0.000") & " = " & _Paßpunkte.ASys(Lauf1_Startneupunkt).pn.ToString.Replace(",", ".") & " - " & _Paßpunkte.ASys(Lauf1).pn.ToString.Replace(",", "."))
+                                _Berechnung_Strecken.Add(Global.NorbeTia.Basis.Funktionen.fns(_Berechnung_dStrDiff(_Berechnung_dStrDiff.Count - 1)).ToString("0.000") & " = " & _Paßpunkte.ASys(Lauf1_Startneupunkt).pn.ToString.Replace(",", ".") & " - " & _Paßpunkte.ASys(Lauf1).pn.ToString.Replace(",", "."))
                             End If
                         End If
                     End If
@@ -293,7 +293,7 @@ Partial Class frmTransformation
             For Lauf1 = 0 To _Berechnung_dStrDiff.Count - 1
                 For Lauf2 = 0 To _Strecken_sotiert.Count - 1
                     Dim _Strecke As String = _Strecken_sotiert(Lauf2)
-                    If _Strecke.StartsWith(fns(_Berechnung_dStrDiff(Lauf1)).ToString("0.000")) Then
+                    If _Strecke.StartsWith(Global.NorbeTia.Basis.Funktionen.fns(_Berechnung_dStrDiff(Lauf1)).ToString("0.000")) Then
                         _Berechnung_Strecken.Add(_Strecken_sotiert(Lauf2))
                         _Strecken_sotiert.RemoveAt(Lauf2)
                         Exit For
@@ -318,14 +318,14 @@ Partial Class frmTransformation
         ' entered value keeps the user's choice across recalculations.
         cmbMaßstab.Clear()
         cmbMaßstab.Add(1.ToString("0.000000"))
-        cmbMaßstab.Add(Runden(_Paßpunkte.Mass_berechnet, 6).ToString("0.000000"))
+        cmbMaßstab.Add(Global.NorbeTia.Basis.Funktionen.Runden(_Paßpunkte.Mass_berechnet, 6).ToString("0.000000"))
         cmbMaßstab.SelectedIndex = If(Maßstab = 1, 0, 1)
 
         'maximale Höhendifferenz anzeigen (muß hier angezeigt werden, da auch der Einfluß von Z0 berücksichtigt werden muß, der erst in der TrafoRech gebildet wird)
         If (Teilred = 0) Then
             itmMaxDH.Text = "<o.Hv>"
         Else
-            itmMaxDH.Text = fnr(Teilred).ToString("0.000")
+            itmMaxDH.Text = Global.NorbeTia.Basis.Funktionen.fnr(Teilred).ToString("0.000")
         End If
 
         'Polarpunktbestimmung: Standpunkthöhe des STP berechnen
@@ -355,7 +355,7 @@ Partial Class frmTransformation
             itmStandpunkthöhe.Visible = False
         End If
 
-        itmVerdrehung.Text = fnr(Bogenmaß_zu_Gradmaß(_Paßpunkte.Verdr)).ToString("0.0000")
+        itmVerdrehung.Text = Global.NorbeTia.Basis.Funktionen.fnr(Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(_Paßpunkte.Verdr)).ToString("0.0000")
 
         'Prüfung: Wieviele Passpunkte sind übrig?
         _mehr_als_zwei_Passpunkte = (_Paßpunkte.AnzPP > 2)    'Merker setzen, ob mehr als zwei Paßpunkte vorhanden sind
@@ -367,9 +367,9 @@ Partial Class frmTransformation
         ' RestY(0) and RestY(1).
         If _Paßpunkte.AnzPP = 2 Then
             'nur 2 Paßpunkte -> gesamte Klaffe auszugeben
-            itmStrecke.Text = fns(_Paßpunkte.RestY(0)).ToString("0.000")
-            itmDS.Text = fns(_Paßpunkte.RestY(1) - _Paßpunkte.RestY(0)).ToString("0.000")
-            itmDS_erlaubt.Text = fns(ermittle_Fehlergrenze(_Paßpunkte.RestY(0), Fehlergrenzen.mögliche_Formelkennungen.Streckenvergleich, Fehlergrenzen.mögliche_Fehlergrenzen.nicht_definiert)).ToString("0.000")
+            itmStrecke.Text = Global.NorbeTia.Basis.Funktionen.fns(_Paßpunkte.RestY(0)).ToString("0.000")
+            itmDS.Text = Global.NorbeTia.Basis.Funktionen.fns(_Paßpunkte.RestY(1) - _Paßpunkte.RestY(0)).ToString("0.000")
+            itmDS_erlaubt.Text = Global.NorbeTia.Basis.Funktionen.fns(Fehlergrenzen.ermittle_Fehlergrenze(_Paßpunkte.RestY(0), Fehlergrenzen.mögliche_Formelkennungen.Streckenvergleich, Fehlergrenzen.mögliche_Fehlergrenzen.nicht_definiert)).ToString("0.000")
         Else
             Dim Pkt_Residuum_Zeile As Resco.Controls.SmartGrid.Row
 
@@ -400,7 +400,7 @@ Partial Class frmTransformation
                                     Restklaffe_HP = 0
                                     ' With Restklaffe_HP = 0 this shows HoehenverPkt itself, e.g.
                                     ' -0.012 gives "-0.012".
-                                    Position_Höhenverpunktung = fns(-(Restklaffe_HP - _Paßpunkte.HoehenverPkt(aP))).ToString("0.000")
+                                    Position_Höhenverpunktung = Global.NorbeTia.Basis.Funktionen.fns(-(Restklaffe_HP - _Paßpunkte.HoehenverPkt(aP))).ToString("0.000")
                                     If Math.Abs(_Paßpunkte.HoehenverPkt(aP)) = max_absHch_A Then Position_Höhenverpunktung = "! " & Position_Höhenverpunktung
                             End Select
                         End If
@@ -409,7 +409,7 @@ Partial Class frmTransformation
                         With Pkt_Residuum_Zeile
                             ' Position residual as the length of (RestY, RestX), e.g. 0.003 and
                             ' 0.004 give 0.005.
-                            .StringData = {_Paßpunkte.ASys(aP).pn.ToString.Replace(",", "."), fns(Math.Sqrt((_Paßpunkte.RestY(aP) ^ 2) + (_Paßpunkte.RestX(aP) ^ 2))).ToString("0.000"), fns(_Paßpunkte.RestM1(aP)).ToString("0.000"), fns(_Paßpunkte.Teilred(aP)).ToString("0.000"), Position_Höhenverpunktung}
+                            .StringData = {_Paßpunkte.ASys(aP).pn.ToString.Replace(",", "."), Global.NorbeTia.Basis.Funktionen.fns(Math.Sqrt((_Paßpunkte.RestY(aP) ^ 2) + (_Paßpunkte.RestX(aP) ^ 2))).ToString("0.000"), Global.NorbeTia.Basis.Funktionen.fns(_Paßpunkte.RestM1(aP)).ToString("0.000"), Global.NorbeTia.Basis.Funktionen.fns(_Paßpunkte.Teilred(aP)).ToString("0.000"), Position_Höhenverpunktung}
                             .Height = Grid_Paßpunkte.EditingTextBox.Height
                         End With
                         Grid_Ergebnisse.Rows.Add(Pkt_Residuum_Zeile)
@@ -421,7 +421,7 @@ Partial Class frmTransformation
                             'Punkt besteht nur als Höhenpaßpunkt
                             'nach Durchrechnung sollte die Höhe des Neupunktes Null ergeben
                             Restklaffe_HP = 0 'Spalte5
-                            Restklaffe_HP_Text = fns(-(Restklaffe_HP - _Paßpunkte.HoehenverPkt(aP))).ToString("0.000")
+                            Restklaffe_HP_Text = Global.NorbeTia.Basis.Funktionen.fns(-(Restklaffe_HP - _Paßpunkte.HoehenverPkt(aP))).ToString("0.000")
                             If Math.Abs(_Paßpunkte.HoehenverPkt(aP)) = max_absHch_A Then Restklaffe_HP_Text = "! " & Restklaffe_HP_Text
 
                             Pkt_Residuum_Zeile = New Resco.Controls.SmartGrid.Row
@@ -461,7 +461,7 @@ Partial Class frmTransformation
                             ' matching grid rows.
                             With Grid_Ergebnisse.Rows(Lauf)
                                 'nachdem der Verbesserungsmaßstab abgezogen war, stimmen die Spalten nicht mehr
-                                .StringData(2) = fns(_Paßpunkte.RestM1(aP)).ToString("0.000")
+                                .StringData(2) = Global.NorbeTia.Basis.Funktionen.fns(_Paßpunkte.RestM1(aP)).ToString("0.000")
                                 Lauf += 1
                             End With
                         End If

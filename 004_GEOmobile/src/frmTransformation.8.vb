@@ -2,9 +2,8 @@ Imports NorbeTia.Formeln
 Imports NorbeTia
 
 Partial Public Class frmTransformation
-    Inherits GeoInt_Controls.Form
+    Inherits MideVo_Controls.Form
 
-    Private WithEvents Auswahlhilfe As ctrlAuswahlhilfe
 
 #Region "Import/Export"
     Private Sub Neupunktseite_Anzahl_gefundene_Punkte_aktualisieren()
@@ -119,7 +118,7 @@ Partial Public Class frmTransformation
             If Aktuelle_Punktdaten_geändert OrElse Not alle_Punkte_Prüfen Then
                 ' The transaction is begun and committed under the same flag, so with
                 ' alle_Punkte_Prüfen False no transaction is opened here.
-                If alle_Punkte_Prüfen Then SQL_Datenbankzugriff.Transaction_Begin()
+                If alle_Punkte_Prüfen Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                 Dim erster As Boolean
                 For Each CurrentPNR As String In Neupunkt_Neu.PNR_Liste
 
@@ -188,7 +187,7 @@ Partial Public Class frmTransformation
                     End If
 
                 Next
-                If alle_Punkte_Prüfen Then SQL_Datenbankzugriff.Transaction_Commit()
+                If alle_Punkte_Prüfen Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
 
             End If
@@ -300,7 +299,7 @@ Partial Public Class frmTransformation
             ' Only entries with a positive step ID have a calculation step in the database.
             ' Unsaved entries are just removed from the list.
             If _Neupunkte.Item(Position_aktuell).Berechnungsschritt_ID > 0 Then
-                SQL_Datenbankzugriff.deleteBerechnungsschritt(_Neupunkte.Item(Position_aktuell).Berechnungsschritt_ID)
+                Globale_Objekte.SQL_Datenbankzugriff.deleteBerechnungsschritt(_Neupunkte.Item(Position_aktuell).Berechnungsschritt_ID)
             End If
             _Neupunkte.RemoveAt(Position_aktuell)
             ' The view moves to the previous entry, clamped at 0.
@@ -422,7 +421,7 @@ Partial Public Class frmTransformation
         Dim Lage As Lage
 
         ' vorhandene Lagen und Höhen beibehalten
-        Neupunkt_zu_GEOINT_Punkt_Lagen_und_Höhen_Beibehalten(Ermittle_Punkt_zu_PNR(PNR, -1), Punkt, NP.LST, NP.HST)
+        Neupunkt_zu_MIDEVO_Punkt_Lagen_und_Höhen_Beibehalten(Ermittle_Punkt_zu_PNR(PNR, -1), Punkt, NP.LST, NP.HST)
 
         ' An empty or "0" accuracy level is replaced by a default taken from all source and target
         ' positions, with Nothing entries skipped.

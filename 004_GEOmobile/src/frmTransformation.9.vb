@@ -9,7 +9,6 @@ Imports NorbeTia.Berechnungen
 Partial Public Class frmTransformation
     Inherits MideVo_Controls.Form
 
-    Private Property Position_aktuell As Integer
 
     ''' <summary>
     ''' Turns the link red when a point with this number already exists and black when none is
@@ -420,7 +419,7 @@ Partial Public Class frmTransformation
                     Gefundener_Neupunkt.KST = BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.KST_Koordinatenstatus)
                     Gefundener_Neupunkt.LST = BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.LST_Lagestatus)
                     Gefundener_Neupunkt.OA = BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
-                    Gefundener_Neupunkt.OA_SelectedIndex = NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Gefundener_Neupunkt.OA)
+                    Gefundener_Neupunkt.OA_SelectedIndex = Global.NorbeTia.Basis.Funktionen.Objektart_ComboboxIndex_zu_OA(Gefundener_Neupunkt.OA)
                     Gefundener_Neupunkt.SY = BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
                     Gefundener_Neupunkt.Einzel_oder_Gruppe_SelectedIndex = CInt(BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Einzelpunkt_oder_Punktgruppe))
                     Gefundener_Neupunkt.Berechnungsschritt_ID = BSe(BS).ID

@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Xml.Serialization
 
 ''' <summary>Wiederverwendbare Funktionen, Events und Hilfsmethoden unter Windows Mobile</summary>
-Public NotInheritable Class Funktionen
+Public Class Funktionen
 
 #Region "Events"
 
@@ -418,6 +418,8 @@ Public NotInheritable Class Funktionen
                                 ' The line prefix format is "dd.MM.yyyy HH:mm:ss.fff: ", with the
                                 ' milliseconds padded to three digits.
                                 Case eLogdatei_Datumsausgabe.Datum_und_Uhrzeit_mit_Millisekunden : strZeilenAnfang = Now.ToString("dd.MM.yyyy HH:mm:ss") & "." & Now.Millisecond.ToString.PadLeft(3, "0"c) & ": "
+                                Case eLogdatei_Datumsausgabe.Datum_einmalig_nur_bei_erstem_Aufruf
+                                    If _Logdateien_mit_Datum.Add(Dateiname) Then strZeilenAnfang = Now.ToString("dd.MM.yyyy HH:mm:ss") & ": "
 
                             End Select
 
@@ -463,6 +465,9 @@ Public NotInheritable Class Funktionen
     ''' never reset.
     ''' </summary>
     Private Shared _Logdatei_Fehler_ignorieren As Boolean = False
+
+    ''' <summary>Log files that already got their date in this process (Datum_einmalig_nur_bei_erstem_Aufruf).</summary>
+    Private Shared _Logdateien_mit_Datum As New HashSet(Of String)
 
     ''' <summary>Konvertiert einen String in ein Byte-Array</summary>
     ''' <param name="str">String</param>
@@ -1763,6 +1768,9 @@ Public NotInheritable Class Funktionen
         ohne = 0
         Datum_und_Uhrzeit = 1
         Datum_und_Uhrzeit_mit_Millisekunden = 2
+        Datum_einmalig_nur_bei_erstem_Aufruf = 3
+        Standard = ohne
+        immer = Datum_und_Uhrzeit
     End Enum
 
 #End Region

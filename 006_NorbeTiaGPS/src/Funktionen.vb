@@ -8,7 +8,7 @@ Imports NorbeTia.Basis
 ''' Shared helpers only; every method works on the lists and strings passed in and keeps no state of
 ''' its own, apart from reading the antenna capabilities in Globale_Objekte.
 ''' </summary>
-Public NotInheritable Class Funktionen
+Public NotInheritable Class Funktionen : Inherits NorbeTia.Basis.Funktionen
 
     ''' <summary>
     ''' Den aktuellsten Satz einer bestimmten Satzart aus dem Cache auslesen

@@ -107,7 +107,7 @@ Public Class GPS_Altus_APS_NR2
                 ' AutoReceive(True) starts a new thread.
                 If Not TypeOf ex Is Threading.ThreadAbortException Then
                     lesen = False
-                    NorbeTia.Basis.Fehler_Log_Datei_schreiben(ex, "Fehler bei der Auswertung der Antennendaten!", False)
+                    NorbeTia.Basis.Funktionen.Fehler_Log_Datei_schreiben(ex, "Fehler bei der Auswertung der Antennendaten!", False)
                 End If
             End Try
         End While
@@ -143,7 +143,7 @@ Public Class GPS_Altus_APS_NR2
 
     Public Overrides Sub Antenne_trennen(Optional ByVal nur_Geräteverbindung_trennen As Boolean = False)
         Log_Verbindung.Verbindung_trennen_Start()
-        NorbeTia.Basis.Cursor_Waitcursor()
+        NorbeTia.Basis.Funktionen.Cursor_Waitcursor()
         If nur_Geräteverbindung_trennen = False Then
             ' Corrections are shut down first because those commands need the device link that is
             ' closed below.
@@ -163,8 +163,8 @@ Public Class GPS_Altus_APS_NR2
                 Bluetooth_Verbindung_Schließen()
         End Select
 
-        NorbeTia.Basis.WarteDialogSchließen()
-        NorbeTia.Basis.Cursor_Default()
+        NorbeTia.Basis.Funktionen.WarteDialogSchließen()
+        NorbeTia.Basis.Funktionen.Cursor_Default()
         Log_Verbindung.Verbindung_trennen_Ende()
     End Sub
 
@@ -184,7 +184,7 @@ Public Class GPS_Altus_APS_NR2
     Public Overrides Function Antenne_verbinden(Optional ByVal nur_Geräteverbindung_initialisieren As Boolean = False) As Boolean
 
         Log_Verbindung.Verbindung_Start()
-        NorbeTia.Basis.Cursor_Waitcursor()
+        NorbeTia.Basis.Funktionen.Cursor_Waitcursor()
         Einstellungen.Laden()
         Dim Verbindungsaufbau_Erfolgreich As Boolean = False
 
@@ -213,7 +213,7 @@ Public Class GPS_Altus_APS_NR2
 
         If Verbindungsaufbau_Erfolgreich Then
             System.Threading.Thread.Sleep(250)
-            Basis.Cursor_Default()
+            Basis.Funktionen.Cursor_Default()
             If nur_Geräteverbindung_initialisieren = False Then
                 Echtzeitkorrekturen_verbinden()
                 ' A failed correction setup also closes the device link, so Antenne_verbinden then
@@ -224,7 +224,7 @@ Public Class GPS_Altus_APS_NR2
             End If
 
         Else
-            Basis.Cursor_Default()
+            Basis.Funktionen.Cursor_Default()
         End If
 
         ' Returns the real link state, not Verbindungsaufbau_Erfolgreich, so a link closed after
@@ -295,8 +295,8 @@ Public Class GPS_Altus_APS_NR2
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
         Dim ByteBuffer As Byte()
         If mit_Progressbar Then
-            NorbeTia.Basis.Cursor_Waitcursor()
-            NorbeTia.Basis.WarteDialogAnzeigen(ParentForm, 7, "prüfe Batterien", "Bitte warten...", False, False)
+            NorbeTia.Basis.Funktionen.Cursor_Waitcursor()
+            NorbeTia.Basis.Funktionen.WarteDialogAnzeigen(ParentForm, 7, "prüfe Batterien", "Bitte warten...", False, False)
             ' The reply is read raw from the port, so NMEA output and the reader are stopped
             ' first. Callers that pass no progress bar stop NMEA themselves beforehand, as the
             ' connect and disconnect paths do.
@@ -328,7 +328,7 @@ Public Class GPS_Altus_APS_NR2
                     ' value and is stored as 0.
                     _BatteryStatus1 = (ByteBuffer(20) / 100)
                 End If
-                _BatteryAktiv1 = NorbeTia.Basis.IsBitSet(ByteBuffer(21), 2)
+                _BatteryAktiv1 = NorbeTia.Basis.Funktionen.IsBitSet(ByteBuffer(21), 2)
                 If _BatteryStatus1 > 0 Then
                     ' Remaining time is high byte * 255 + low byte, e.g. 1 and 16 give 271. A
                     ' battery with 0 charge reports 0.
@@ -342,7 +342,7 @@ Public Class GPS_Altus_APS_NR2
                 Else
                     _BatteryStatus2 = (ByteBuffer(28) / 100)
                 End If
-                _BatteryAktiv2 = NorbeTia.Basis.IsBitSet(ByteBuffer(29), 2)
+                _BatteryAktiv2 = NorbeTia.Basis.Funktionen.IsBitSet(ByteBuffer(29), 2)
                 If _BatteryStatus2 > 0 Then
                     _Battery2_Restdauer = ByteBuffer(31) * 255 + ByteBuffer(30)
                 Else
@@ -368,20 +368,20 @@ Public Class GPS_Altus_APS_NR2
         End If
         If mit_Progressbar Then
             Start_NMEA()
-            NorbeTia.Basis.WarteDialogSchließen()
-            Basis.Cursor_Default()
+            NorbeTia.Basis.Funktionen.WarteDialogSchließen()
+            Basis.Funktionen.Cursor_Default()
         End If
     End Sub
 
     Public Overrides Sub Echtzeitkorrekturen_trennen()
-        NorbeTia.Basis.Cursor_Waitcursor()
+        NorbeTia.Basis.Funktionen.Cursor_Waitcursor()
         Echtzeitkorrekturen_trennen_intern()
         Start_NMEA()
-        NorbeTia.Basis.Cursor_Default()
+        NorbeTia.Basis.Funktionen.Cursor_Default()
     End Sub
 
     Private Sub Echtzeitkorrekturen_trennen_intern()
-        Basis.WarteDialogAnzeigen(ParentForm, 4, "trenne Netzwerk", "Bitte warten...", Treiber_initialisiert, False)
+        Basis.Funktionen.WarteDialogAnzeigen(ParentForm, 4, "trenne Netzwerk", "Bitte warten...", Treiber_initialisiert, False)
 
         Log_Verbindung.Verbindung_RTK_trennen_Start()
 
@@ -395,7 +395,7 @@ Public Class GPS_Altus_APS_NR2
         End If
 
         Stop_NMEA()
-        Basis.WarteDialogPerformStep(1)
+        Basis.Funktionen.WarteDialogPerformStep(1)
 
         ' Signalstärke auf Initialwert zurücksetzen
         _Signalstärke = -1
@@ -405,14 +405,14 @@ Public Class GPS_Altus_APS_NR2
         Dim strRückgabe As String = String.Empty
         ' NMEA output was stopped just above, so the battery reply can be read directly.
         Akkuabfrage()
-        Basis.WarteDialogPerformStep(1)
+        Basis.Funktionen.WarteDialogPerformStep(1)
 
         SendWaitFor("setNTRIPSettings, all, off", True, , 5, , strRückgabe)
         SendWaitFor("setCellularDataCall, off", True, , 5, , strRückgabe)
 
         System.Threading.Thread.Sleep(1000)
 
-        Basis.WarteDialogPerformStep(1)
+        Basis.Funktionen.WarteDialogPerformStep(1)
 
         SendWaitFor("setCellularParameters, on, off", True, , 10, , strRückgabe)
 
@@ -421,22 +421,22 @@ Public Class GPS_Altus_APS_NR2
         ' Cleared regardless of the replies above, whose results are not checked.
         _Echtzeitkorrekturen_verbunden = False
 
-        Basis.WarteDialogPerformStep(1)
+        Basis.Funktionen.WarteDialogPerformStep(1)
 
         Log_Verbindung.Verbindung_RTK_trennen_Ende()
-        Basis.WarteDialogSchließen()
+        Basis.Funktionen.WarteDialogSchließen()
     End Sub
 
     Public Overrides Sub Echtzeitkorrekturen_verbinden()
         Log_Verbindung.Verbindung_RTK_Start()
-        NorbeTia.Basis.Cursor_Waitcursor()
+        NorbeTia.Basis.Funktionen.Cursor_Waitcursor()
 
         ' Signalstärke auf Initialwert zurücksetzen
         _Signalstärke = -1
         _Netzbetreiber = Nothing
         _Verbindungsart_2G_3G_4G = Nothing
 
-        NorbeTia.Basis.WarteDialogAnzeigen(ParentForm, 15, "starte Antenne", "Bitte warten...", False, False)
+        NorbeTia.Basis.Funktionen.WarteDialogAnzeigen(ParentForm, 15, "starte Antenne", "Bitte warten...", False, False)
         Dim rückgabe As String = String.Empty
 
         Try
@@ -446,28 +446,28 @@ Public Class GPS_Altus_APS_NR2
             ' Any failed step leaves through Exit Try, skipping the remaining configuration and
             ' the NMEA start.
             If Stop_NMEA() = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             Akkuabfrage()
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setWiFiMode, off", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setCellularParameters, on, off", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setPVTMode, rover, StandAlone+DGPS+RTK", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setAntennaOffset, Main,0,0,0", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setElevationMask, PVT, " & Einstellungen_ReadOnly.ElevationsMaske, True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setGeoidUndulation, manual, 0", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             ' Constellation sets are tried from widest to narrowest. The first three do not repeat
             ' on "$R?", so an unsupported set fails fast, and only the final GPS+GLONASS attempt
@@ -476,20 +476,20 @@ Public Class GPS_Altus_APS_NR2
                     (SendWaitFor("setSatelliteTracking, GPS+GLONASS+GALILEO", True, , 5, , rückgabe, False) = False) AndAlso
                     (SendWaitFor("setSatelliteTracking, GPS+GLONASS+BEIDOU", True, , 5, , rückgabe, False) = False) AndAlso
                     (SendWaitFor("setSatelliteTracking, GPS+GLONASS", True, , 5, , rückgabe) = False) Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             ' The result is ignored, so a rejected signal list does not stop the setup.
             SendWaitFor("setSignalTracking, GPSL1CA+GPSL2PY+GPSL2C+GLOL1CA+GLOL2CA+GALL1BC+GALE5a+GALE5b+GEOL1+BDSB1+BDSB2+QZSL1CA+QZSL2C+IRNL5", True, , 5, , rückgabe, False)
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If SendWaitFor("setNMEAVersion, v4x", True, , 5, , rückgabe) = False Then Exit Try
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
 
             If ControllerNTRIPVerwenden Then
 
                 ' ControllerNTRIP anmelden
 
-                Basis.WarteDialogPerformStepMitInfoText("initialisiere Internetverbindung...")
+                Basis.Funktionen.WarteDialogPerformStepMitInfoText("initialisiere Internetverbindung...")
 
                 _Korrekturdaten_empfangen = False
 
@@ -520,7 +520,7 @@ Public Class GPS_Altus_APS_NR2
                 Select Case Einstellungen.Verbindungsart
                     Case RTK_Profil.mögliche_Profilarten.Internet
                         ' Internetverbindung aufbauen
-                        Basis.WarteDialogPerformStepMitInfoText("initialisiere Internetverbindung...")
+                        Basis.Funktionen.WarteDialogPerformStepMitInfoText("initialisiere Internetverbindung...")
 
                         If SendWaitFor("setNTRIPSettings, all, off", True, , 5, , rückgabe) = False Then Exit Try
                         If SendWaitFor("setNTRIPSettings, NTR1, Client, " & Einstellungen_ReadOnly.NtripIpAdresse & ", " & Einstellungen_ReadOnly.NtripPort & ", " & Einstellungen_ReadOnly.NtripBenutzername & ", " & Einstellungen_ReadOnly.NtripPasswort & ", " & Einstellungen_ReadOnly.NtripMountPoint & ", v2, auto", True, , 5, , rückgabe) = False Then Exit Try
@@ -535,7 +535,7 @@ Public Class GPS_Altus_APS_NR2
 
                     Case RTK_Profil.mögliche_Profilarten.Telefon
                         ' GSM Verbindung aufbauen
-                        Basis.WarteDialogPerformStepMitInfoText("initialisiere GSM-Verbindung...")
+                        Basis.Funktionen.WarteDialogPerformStepMitInfoText("initialisiere GSM-Verbindung...")
 
                         If SendWaitFor("setDataInOut, DCL1, auto", True, , 5, , rückgabe) = False Then Exit Try
                         ' The Telefon profile uses NtripBenutzername as the target of the data
@@ -636,7 +636,7 @@ Public Class GPS_Altus_APS_NR2
                                 tmp(Tmplänge) = ByteBuffer(i)
                                 Tmplänge += 1
                             Next
-                            _Netzbetreiber = NorbeTia.Basis.ByteArrayToString(tmp)
+                            _Netzbetreiber = NorbeTia.Basis.Funktionen.ByteArrayToString(tmp)
                             Log_Verbindung.Log("Netz: " & _Netzbetreiber, False)
                         Catch ex As Exception
 
@@ -700,7 +700,7 @@ Public Class GPS_Altus_APS_NR2
                     If CellularStatus = 4 Then
 
                         If Einstellungen.Verbindungsart = RTK_Profil.mögliche_Profilarten.Internet Then
-                            Basis.WarteDialogPerformStepMitInfoText("verbinde zum RTK-Dienst...")
+                            Basis.Funktionen.WarteDialogPerformStepMitInfoText("verbinde zum RTK-Dienst...")
                             Dim NTRIPClientStatus As Integer = 0
                             ErrorCode = 0
                             MaxWarten.Reset() : MaxWarten.Start()
@@ -750,12 +750,12 @@ Public Class GPS_Altus_APS_NR2
             End If
 
             If _Echtzeitkorrekturen_verbunden Then
-                Basis.WarteDialogPerformStepMitInfoText("starte NMEA Ausgabe...")
+                Basis.Funktionen.WarteDialogPerformStepMitInfoText("starte NMEA Ausgabe...")
                 Start_NMEA()
 
                 If ControllerNTRIPVerwenden Then
 
-                    Basis.WarteDialogPerformStepMitInfoText("warte auf Korrekturdaten...")
+                    Basis.Funktionen.WarteDialogPerformStepMitInfoText("warte auf Korrekturdaten...")
 
                     Dim Corr As New Stopwatch
                     Corr.Start()
@@ -772,13 +772,13 @@ Public Class GPS_Altus_APS_NR2
                         End If
                     Loop
                 End If
-                Basis.WarteDialogPerformStep(1)
+                Basis.Funktionen.WarteDialogPerformStep(1)
             End If
         Catch ex As Exception
-            NorbeTia.Basis.Fehlerdialog(ex, "Fehler beim Verbindungsaufbau!")
+            NorbeTia.Basis.Funktionen.Fehlerdialog(ex, "Fehler beim Verbindungsaufbau!")
         End Try
-        NorbeTia.Basis.WarteDialogSchließen()
-        NorbeTia.Basis.Cursor_Default()
+        NorbeTia.Basis.Funktionen.WarteDialogSchließen()
+        NorbeTia.Basis.Funktionen.Cursor_Default()
         Log_Verbindung.Verbindung_RTK_Ende()
 
     End Sub
@@ -1106,16 +1106,16 @@ Public Class GPS_Altus_APS_NR2
 
         Else
 
-            Basis.WarteDialogAnzeigen(ParentForm, 5, Mountpointliste_ermitteln_Text_frmProgress, "Bitte warten...", False, False)
+            Basis.Funktionen.WarteDialogAnzeigen(ParentForm, 5, Mountpointliste_ermitteln_Text_frmProgress, "Bitte warten...", False, False)
             ' This is a full connect, including the correction setup.
             Antenne_verbinden()
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
             AutoReceive(False)
             Stop_NMEA()
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
             Dim RetStr As String = String.Empty
             SendWaitFor("setCellularParameters, on, on," & Einstellungen_ReadOnly.APN & ", " & Einstellungen_ReadOnly.APN_Benutzername & ", " & Einstellungen_ReadOnly.APN_Kennwort, True, , 30, , RetStr)
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
             '!!! funzt erst nach einigen Minuten -falls vorher noch kein Mountpointverzeichnis ansprechend.
             RetStr = String.Empty
             ' Waits for "ENDSOURCETABLE" using the default 60 s per attempt. If it never arrives,
@@ -1125,10 +1125,10 @@ Public Class GPS_Altus_APS_NR2
                 SourceTable = NTRIP_Sourcetable_ermittle_Mountpoints(RetStr)
             End If
 
-            Basis.WarteDialogPerformStep(1)
+            Basis.Funktionen.WarteDialogPerformStep(1)
             Antenne_trennen()
-            Basis.WarteDialogPerformStep(1)
-            NorbeTia.Basis.WarteDialogSchließen()
+            Basis.Funktionen.WarteDialogPerformStep(1)
+            NorbeTia.Basis.Funktionen.WarteDialogSchließen()
         End If
         Log_Verbindung.Mountpointliste_Ende()
         Return SourceTable

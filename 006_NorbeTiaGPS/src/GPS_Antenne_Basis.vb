@@ -18,6 +18,7 @@ Public MustInherit Class GPS_Antenne_Basis
     Public Enum mögliche_Verbindungsarten
         serielle_Schnittstelle
         Bluetooth
+        Com = serielle_Schnittstelle
     End Enum
     Public Verbindungsart As mögliche_Verbindungsarten
     <CLSCompliant(False)> _
@@ -65,6 +66,14 @@ Public MustInherit Class GPS_Antenne_Basis
         TRIMBLE_R6_R8
         TRIMBLE_R10
         TRIMBLE_MOCK
+        Selvatro_HiPer_II
+        Selvatro_Hyper_V_TPSDialog
+        SOKKIA_GRIL
+        Novatel_GPS_700
+        Simulation = Antennendummy
+        Alrinor_SmartAntenna = ALRINOR_GG02_03
+        Trimble_GPS_5700_5800_R8 = TRIMBLE_R6_R8
+        Trimble5700 = TRIMBLE_R6_R8
     End Enum
     Public MustOverride ReadOnly Property Antennentyp As mögliche_Antennentypen
     ''' <summary>

@@ -25,6 +25,8 @@ Public NotInheritable Class GPS_Datensatz
 
         nicht_definiert
 
+        GGA_String = GGA_GPS_Positionsdaten ' 004's name
+
     End Enum
 
     Public Enum mögliche_Hemisphären
@@ -316,6 +318,7 @@ Public NotInheritable Class GPS_Datensatz
                 GALILEO
                 BEIDOU
                 nicht_definiert
+                GPS_oder_GLONAS = GLONASS ' 004's name: counted in the total only
             End Enum
 
             Public Satelliten_Art As mögliche_Satelliten_Arten = mögliche_Satelliten_Arten.nicht_definiert

@@ -2,7 +2,7 @@ Imports System.Collections.Generic
 Imports System.Threading
 Imports System.IO.Ports
 Imports System.ComponentModel
-Imports NorbeTia.Basis.clsLog_Verbindung
+Imports NorbeTia.GPS.clsLog_Verbindung
 Imports NorbeTia.Basis.Einstellungen
 Imports NorbeTia.Basis.Funktionen
 Imports System.Globalization

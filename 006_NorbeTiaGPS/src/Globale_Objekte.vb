@@ -12,7 +12,7 @@ Public Class Globale_Objekte
         Get
             If _ProgrammPfad_CACHE Is Nothing Then
 
-                Dim v As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+                Dim v As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
                 _ProgrammPfad_CACHE = v
                 Return v

@@ -9,7 +9,8 @@ Public Class ParameterGPS
         TPSDK_ControllerInternet
         TRIMBLE_Funk_COM_Port
         internes_GPS_COM_Port
-
+        RefNetworkType = GPS_RefNetworkType
+        TPSDK_Funk_COM_Port = TRIMBLE_Funk_COM_Port
     End Enum
 
     Private Shared _dictSpezielleEinstellungen As New Dictionary(Of eSpezielle_Einstellung, String)
@@ -77,6 +78,7 @@ Public Class ParameterGPS
         Public Enum eVerbindungsart
             seriell
             Bluetooth
+            Com = seriell
         End Enum
 
 

@@ -63,7 +63,7 @@ Public Class clsControllerNTRIP
   Private Shared Sub Log(ByVal txt As String)
     ' Writes to the log file only while a debugger is attached.
     If Debugger.IsAttached Then
-      Funktionen.Logdatei_Ausgabe(IO.Path.Combine(Globale_Objekte.ProgrammPfad, "RTK_Log.txt"), txt, Funktionen.eLogdatei_Datumsausgabe.Immer)
+      Funktionen.Logdatei_Ausgabe(IO.Path.Combine(Globale_Objekte.ProgrammPfad, "RTK_Log.txt"), txt, Funktionen.eLogdatei_Datumsausgabe.Datum_und_Uhrzeit)
     End If
   End Sub
 

@@ -137,7 +137,8 @@ namespace ALRINOR {
                 Unknown = 0x0,
                 GPS = 0x1,
                 Glonass = 0x2,
-                Galileo = 0x4
+                Galileo = 0x4,
+                GLONASS = Glonass
             }
 
             struct GNSSFlag {

@@ -18,6 +18,7 @@ namespace ALRINOR
                 /// <summary>
                 /// Antenna code unknown.
                 /// </summary>
+                Invalid = -1,
                 Unknown = 0x0,
                 /// <summary>
                 /// Antenna code AT501.

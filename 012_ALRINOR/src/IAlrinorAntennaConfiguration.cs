@@ -29,7 +29,8 @@ namespace ALRINOR
                 /// <summary>
                 /// Antenna configuration GPS and glonass.
                 /// </summary>
-                GPSAndGlonass = 101
+                GPSAndGlonass = 101,
+                GNSS_GS25_ANT_CONFIG = 102
             };
 
             /// <summary>

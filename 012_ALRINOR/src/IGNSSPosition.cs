@@ -47,7 +47,10 @@ namespace ALRINOR
                 /// <summary>
                 /// Post-processed float phase solution type.
                 /// </summary>
-                PostProcessedPhaseFloat
+                PostProcessedPhaseFloat,
+                Code = RealTimeCode,
+                Fixed = RealTimePhaseFloat,
+                PhaseFixed = RealTimePhaseFixed
             };
 
             /// <summary>

@@ -1,4 +1,3 @@
-using ALRINOR.Zeno.Constants;
 
 namespace ALRINOR {
 

@@ -19,7 +19,8 @@ namespace ALRINOR
             /// Level takes the next free bit after GNSS; a new type would need 0x8 to keep the bits
             /// distinct.
             /// </summary>
-            Level = 0x4
+            Level = 0x4,
+            Gnss = GNSS
         };
 
 

@@ -206,8 +206,9 @@ namespace Resco.Controls.DetailView
     }
 
     /// <summary>Item with a clickable text (link or button look).</summary>
-    public class ItemLink : Item
+    public class ItemLink : ItemTextBox
     {
+        internal override Control GetEditor(DetailView view) { return null; }
         public static int LinkWidth { get; set; }
         /// <summary>Drawn as a button instead of a link.</summary>
         public bool ButtonLike { get; set; }

@@ -40,6 +40,7 @@ namespace Resco.Controls.ProgressBar
         public int BarBlockWidth { get; set; }
         public bool ShowText { get; set; }
         public int MarqueeBlockCount { get; set; } = 5;
+        public int MarqueeWidth { get; set; } = 20;
         public Color BorderColor { get; set; } = SystemColors.ControlDark;
         public void StartMarquee() { _marquee.Enabled = true; }
         public void StopMarquee() { _marquee.Enabled = false; Invalidate(); }
@@ -59,7 +60,7 @@ namespace Resco.Controls.ProgressBar
             var m = BarMargins ?? new MarginPadding(0, 0, 0, 0);
             var inner = new Rectangle(m.Left, m.Top, Math.Max(0, Width - m.Left - m.Right), Math.Max(0, Height - m.Top - m.Bottom));
             Rectangle bar;
-            if (_style == ProgressBarBarStyle.Marquee) bar = new Rectangle(inner.X + _marqueePos, inner.Y, Math.Max(4, inner.Width / 5), inner.Height);
+            if (_style == ProgressBarBarStyle.Marquee) bar = new Rectangle(inner.X + _marqueePos, inner.Y, Math.Max(4, MarqueeWidth), inner.Height);
             else bar = new Rectangle(inner.X, inner.Y, _max > _min ? (int)((long)inner.Width * (_value - _min) / (_max - _min)) : 0, inner.Height);
             if (bar.Width > 0)
             {

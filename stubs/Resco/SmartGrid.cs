@@ -78,6 +78,7 @@ namespace Resco.Controls.SmartGrid
         public Row() : this(0, new string[0]) { }
         public Row(int height, string[] data) { Height = height; _data = data ?? new string[0]; }
         public Row(string[] data) : this(0, data) { }
+        public Row(System.Collections.Generic.List<string> data) : this(0, data.ToArray()) { }
         /// <summary>An empty row with the given number of cells.</summary>
         public Row(int cellCount) : this(0, new string[Math.Max(0, cellCount)]) { }
         public int Height { get; set; }

@@ -39,6 +39,13 @@ Public Class FunktionenTests
         Funktionen.Logdatei_Ausgabe(datei, New List(Of String) From {"zweite", Nothing, "dritte"})
         Assert.Equal(New String() {"erste Zeile", "zweite", "dritte"}, File.ReadAllLines(datei))
         File.Delete(datei)
+        ' The date goes before the first line a process writes to a file, and only there.
+        Funktionen.Logdatei_Ausgabe(datei, "a", Funktionen.eLogdatei_Datumsausgabe.Datum_einmalig_nur_bei_erstem_Aufruf)
+        Funktionen.Logdatei_Ausgabe(datei, "b", Funktionen.eLogdatei_Datumsausgabe.Datum_einmalig_nur_bei_erstem_Aufruf)
+        Dim zeilen As String() = File.ReadAllLines(datei)
+        Assert.Matches("^\d\d\.\d\d\.\d{4} \d\d:\d\d:\d\d: a$", zeilen(0))
+        Assert.Equal("b", zeilen(1))
+        File.Delete(datei)
 
         AddHandler Funktionen.EventFehlerlogDateiSchreiben, AddressOf Fehlerlog_merken
         Try

@@ -21,6 +21,7 @@ Namespace Formeln
 			BA_BE_Radius_P1
 			BA_BE_Radius_P2
 			BA_BE
+			Bogen = BA_BE_BM ' 004's name
 		End Enum
 		Enum StatusCodes As Byte
 			Normal
@@ -31,6 +32,11 @@ Namespace Formeln
 			Bogenlänge
 			Pfeilhöhe
 			AnzahlBogenpunkte
+			' 004's names: a count of points, or the entered length
+			Kreisbogenberechnung = AnzahlBogenpunkte
+			Kreisbogen = AnzahlBogenpunkte
+			auf_Kreisbogen = AnzahlBogenpunkte
+			Sehnenberechnung = Bogenlänge
 		End Enum
 		Public Property Linksdrehung() As Boolean
 			Get

@@ -55,12 +55,20 @@ Public NotInheritable Class Geradenschnitt
       G1 = 1
       G2 = 2
       G1_G2 = 3
+      ' Names 004 uses: heights on all four points, on line 1, on line 2, between the points of line 1.
+      PunkteVorgegeben = G1_G2
+      Schneidend = G1
+      LotHöhe = G2
+      ZwischenPunkten = G1
    End Enum
 
    Public Enum StatusCodes As Byte
       Normal = 0
       Code4 = 1
       SchnittpunktAußerhalb = 2
+      ' Names 004 uses for the intersection outside the segment.
+      Schnitt_AP = SchnittpunktAußerhalb
+      SchnitthalbgeradeRückwärts = SchnittpunktAußerhalb
    End Enum
 
    ''' <summary>

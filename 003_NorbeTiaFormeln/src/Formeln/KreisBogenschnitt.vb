@@ -21,6 +21,14 @@ Public NotInheritable Class KreisBogenschnitt
       NureinSchnittpunkt = 3
       SchleifenderSchnitt = 4
       BerechnungTrotzFehler = 5
+      ' Names 004 uses: the same states, and the map's states that this computation never gives.
+      Fehler = KeinSchnittMöglich
+      OKMitHinweis = SchleifenderSchnitt
+      LösungStandpunkt = OK
+      Lösung2Bögen = 6
+      LösungMittelPunkt = 7
+      ZweideutigeStandpunkte = 8
+      UnendlichVieleLösungen = 9
    End Enum
 
    Public Enum StatusCodes As Byte

@@ -36,6 +36,11 @@ Public NotInheritable Class KreisGeradenschnitt
 		KeinSchnittpunkt
 		RadiusKleinerNull
 		AnfEndpktGleich
+		' Names 004 uses for the same states; ZweideutigeStandpunkte is never given here.
+		NurTangente = NurEinSchnittpkt
+		Ergebnis2Schnittpunkte = OK
+		KreisUndGeradeSindParallel = KeinSchnittpunkt
+		ZweideutigeStandpunkte = 7
 	End Enum
 
 	Public Sub Init()

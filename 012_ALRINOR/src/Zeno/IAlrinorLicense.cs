@@ -20,7 +20,13 @@ namespace ALRINOR.Zeno {
         /// <summary>
         /// Zeno Connect
         /// </summary>
-        ZenoConnect = 2
+        ZenoConnect = 2,
+
+        Rover = ZenoField,
+
+        Survey = 3,
+
+        Explorer = 4
     }
 
     /// <summary>

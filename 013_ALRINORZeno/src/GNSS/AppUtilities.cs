@@ -12,8 +12,6 @@ using Microsoft.Win32;
 using ALRINOR.Zeno.CoordinateSystem;
 using ALRINOR.Zeno.Utilities;
 using Alrinor.Zeno.Geodesy;
-using ALRINOR.Zeno.GNSS.LTK;
-using ALRINOR.Zeno.GNSS.Devices.LTK;
 using log4net;
 
 namespace ALRINOR.Zeno.GNSS

@@ -20,7 +20,6 @@ using ALRINOR.Zeno.Forms;
 using ALRINOR.Zeno.GNSS.Devices;
 using ALRINOR.Zeno.GNSS.NMEA;
 using ALRINOR.Zeno.GNSS.Realtime;
-using ALRINOR.Zeno.ISR.RTCM.Rev23;
 using ALRINOR.Zeno.Ports;
 using ALRINOR.Zeno.Wizards;
 using ALRINOR.Zeno.Wizards.ComPort;
@@ -1350,10 +1349,10 @@ namespace ALRINOR.Zeno.GNSS
                 switch (rtProfile.Type)
                 {
                     case RealtimeProfileType.Internet:
-                        wzPropPage = new InternetPropertiesWizardPage();
+                        wzPropPage = new RTKServerPropertiesWizardPage();
                         break;
                     case RealtimeProfileType.Dialup:
-                        wzPropPage = new DialupPropertiesWizardPage();
+                        wzPropPage = new Wizards.DialUp.DialUpStationDetailsWizardPage(PageOpenMode.Edit);
                         break;
                     case RealtimeProfileType.Radio:
                         wzPropPage = new RadioPropertiesWizardPage();

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using System.Runtime.InteropServices;
 using ALRINOR.Zeno.GNSS.Devices;
 using ALRINOR.Zeno.CoordinateSystem;
-using ALRINOR.Zeno.Wizards.NewProfile;
 
 namespace ALRINOR.Zeno.GNSS
 {
@@ -14,7 +13,7 @@ namespace ALRINOR.Zeno.GNSS
     // Remarks:
     //     This GNSS survey engine provides data access to the GNSS manager. It
     //     should be the entry point to connect Zeno with a GNSS receiver.
-    internal sealed class GNSSSurveyEngine : 
+    public class GNSSSurveyEngine : 
 		ALRINOR.Zeno.ISurveyEngine, 
 		ALRINOR.Zeno.ISurveyEngineUI,
 		ALRINOR.Zeno.ISurveyEngineSettings,		

@@ -7,7 +7,9 @@ namespace ALRINOR.Zeno.Devices
     {
         Analog = 0,
         ISDN110 = 1,
-        ISDN120 = 2
+        ISDN120 = 2,
+        Isdn110 = ISDN110,
+        Isdn120 = ISDN120
     }
 
     /// <summary>

@@ -653,14 +653,10 @@ namespace ALRINOR.Zeno.GNSS
                                 break;
                             case MdbRecordType.Job:
                                 break;
-                            case MdbRecordType.Attributes:
-                                break;
                             case MdbRecordType.System:
                                 break;
                             case MdbRecordType.AntennaType:
                                 DataRecord = new AlrinorMdbAntennaTypeRecord();
-                                break;
-                            case MdbRecordType.AntennaHeight:
                                 break;
                             case MdbRecordType.DateTimePos:
                                 break;

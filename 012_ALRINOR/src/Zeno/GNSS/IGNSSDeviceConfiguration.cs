@@ -19,7 +19,9 @@ namespace ALRINOR.Zeno.GNSS {
             GPS8_Glonass6 = 4,         // 8 GPS channels + 6 Glonass channels
             GPS10_Glonass3_SBAS1 = 5,  // 10 GPS channels + 3 Glonass channels + 1 SBAS channel
             GPS16_Glonass14_SBAS4 = 6, // 16 GPS channels + 14 Glonass channels + 4 SBAS channels
-            GPS16 = 7                  // 16 GPS channels
+            GPS16 = 7,                 // 16 GPS channels
+            Channels10GPS3Glonass = GPS10_Glonass3_SBAS1, Channels10GPS4Glonass = GPS10_Glonass4, ChannelsMax13GPS = GPS13_SBAS1, ChannelsMax14GPS = GPS14,
+            Channels8GPS6Glonass = GPS8_Glonass6, Channles16GPS14Glonass = GPS16_Glonass14_SBAS4, Channels16GPS = GPS16
         };
 
         /// <summary>

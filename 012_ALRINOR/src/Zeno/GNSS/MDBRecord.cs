@@ -7,6 +7,7 @@ namespace ALRINOR.Zeno.GNSS
     using Data;
 
     #region Record Type
+#if MDBRECORD_OWN_TYPES // built once, from EnumType.cs (the fuller list)
     /// <summary>
     /// Enumeration of record types
     /// </summary>
@@ -21,6 +22,7 @@ namespace ALRINOR.Zeno.GNSS
 
         Initialization = 78
     }
+#endif
     #endregion
 
     #region Base record class

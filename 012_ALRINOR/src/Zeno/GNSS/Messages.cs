@@ -65,6 +65,13 @@ namespace ALRINOR.Zeno.GNSS
             QueryCommand = 168,
             SetSBASParameters = 170,
             #endregion 
+
+            NavigationParameter = NavigationParameters,
+            CommandParameter = QueryCommandParameters,
+            NavigationParameterRequest = QueryNavigationParameters,
+            MessageRate = SetMessageRate,
+            CommandParameterRequest = QueryCommand,
+            SBASParameters = SetSBASParameters,
         }
         /// <summary>
         /// The nessage ID

@@ -5,7 +5,7 @@ namespace ALRINOR.Zeno.GNSS
     using System;
     using System.Text;
     using System.IO;
-    using Utilities;
+    using ALRINOR.Zeno.Utilities;
 
     #endregion
 

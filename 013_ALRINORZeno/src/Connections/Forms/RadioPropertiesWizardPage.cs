@@ -8,7 +8,6 @@ using log4net;
 
 using ALRINOR.Zeno.GNSS;
 using ALRINOR.Zeno.GNSS.Realtime;
-using ALRINOR.Zeno.GNSS.Serialization;
 using ALRINOR.Zeno.Forms;
 using ALRINOR.Zeno.Controls;
 using ALRINOR.Zeno.Wizards.RadioWizard;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Xml;
 using System.Threading;
-using ALRINOR.Zeno.PersistenceServices;
 
 namespace ALRINOR.Zeno.GNSS.Realtime
 {

@@ -506,7 +506,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
 
         #region IWizardPage Members
 
-        public ALRINOR.Zeno.Wizards.IWizard Wizard
+        public ALRINOR.Zeno.IWizard Wizard
         {
             get
             {
@@ -563,7 +563,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
             this.StartProcess();
         }
 
-        public bool Deactivate(ALRINOR.Zeno.Wizards.PageNavigationType eType)
+        public bool Deactivate(ALRINOR.Zeno.PageNavigationType eType)
         {
             try
             {

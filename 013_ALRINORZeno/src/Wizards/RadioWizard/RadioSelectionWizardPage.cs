@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using ALRINOR.Zeno.CoordinateSystem.Screens;
 using ALRINOR.Zeno.GNSS;
 using ALRINOR.Zeno.GNSS.Realtime;
 using ALRINOR.Zeno.Wizards.NewProfile;

@@ -1,5 +1,4 @@
 using System;
-using ALRINOR.Zeno.GNSS.GenericDevice;
 
 namespace ALRINOR.Zeno.GNSS.NMEA
 {

@@ -24,7 +24,8 @@ namespace ALRINOR.Zeno.GNSS.NMEA
         VTG = 6,
         RME = 7,
         GGQ = 8,
-        GST = 9
+        GST = 9,
+        Gga = GGA, Gll = GLL, Gsa = GSA, Gsv = GSV, Rmc = RMC, Vtg = VTG, Ggq = GGQ, Gst = GST
     };
 
     /// <summary>
