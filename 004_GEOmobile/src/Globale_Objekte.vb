@@ -275,7 +275,7 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property ProgrammPfad() As String
         Get
             If _ProgrammPfad_CACHE IsNot Nothing Then Return _ProgrammPfad_CACHE
-            Dim theValue As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            Dim theValue As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
             _ProgrammPfad_CACHE = theValue
             Return theValue
         End Get

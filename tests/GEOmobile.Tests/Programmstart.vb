@@ -1,0 +1,154 @@
+' Test-only helpers for 004 (never part of the program): Programmstart does what NorbeTia.Main does
+' around the licence check and opens frmMain; Dialoge answers the modal windows the program shows.
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports GEO_mobile
+Imports Xunit
+
+' Windows Forms on Mono: one window thread at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Programmstart
+
+    Private _verbunden As Boolean
+    ' Module NorbeTia (Main) is Friend in the program
+    Private ReadOnly _NorbeTia As Type = GetType(frmMain).Assembly.GetType("GEO_mobile.NorbeTia")
+
+    ''' <summary>Runs the program's Sub Main with these arguments.</summary>
+    Public Sub Main(ParamArray args() As String)
+        _NorbeTia.GetMethod("Main").Invoke(Nothing, {args})
+    End Sub
+
+    ''' <summary>Main's steps before the licence check, then its steps after it ("start" argument, event
+    ''' joins, SQLite in ProgrammPfad); opens frmMain as Main does, but non-modally, and returns it.</summary>
+    Public Function frmMain_öffnen() As frmMain
+        If Not _verbunden Then
+            For Each schritt As String In {"Test_neue_Funktionen", "Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
+                _NorbeTia.GetMethod(schritt, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+            Next
+            Funktionen.Initialisiere_Resco_Messagebox()
+            Ereignisse_verbinden()
+            _verbunden = True
+        End If
+        ' Argument "start"
+        Globale_Objekte.Vollbildmodus_initialisieren = False
+        Funktionen.Vollbildmodus_initialisiere_Status(True)
+        ' SQLite once in the program folder, as Main does
+        Dim sqlitedummyName As String = IO.Path.Combine(Globale_Objekte.ProgrammPfad, "sql.tmp")
+        If Not IO.File.Exists(sqlitedummyName) Then System.Data.SQLite.SQLiteConnection.CreateFile(sqlitedummyName)
+        Using verbindung As New System.Data.SQLite.SQLiteConnection("Data Source=" & sqlitedummyName & ";Version=3;")
+            verbindung.Open()
+        End Using
+        IO.File.Delete(sqlitedummyName)
+
+        Globale_Objekte.myfrmMain = New frmMain
+        Globale_Objekte.myfrmMain.Show()
+        Application.DoEvents()
+        Return Globale_Objekte.myfrmMain
+    End Function
+
+    ''' <summary>What Main does when frmMain has closed.</summary>
+    Public Sub frmMain_schließen()
+        If Globale_Objekte.myfrmMain Is Nothing Then Return
+        Funktionen.Vollbildmodus_deaktivieren()
+        Globale_Objekte.myfrmMain.Dispose()
+        Globale_Objekte.myfrmMain = Nothing
+    End Sub
+
+    Private Sub Ereignisse_verbinden()
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerlogDateiSchreiben, AddressOf Funktionen.Fehler_Log_Datei_schreiben
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweis_mit_Timeout_schließen, AddressOf Funktionen.Hinweis_mit_Timeout_schließen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf Funktionen.Hinweis_mit_Timeout_anzeigen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox_mit_Auswahlliste_anzeigen, AddressOf Funktionen.Messagebox_mit_Auswahlliste_anzeigen_mit_ByRef_Rückgabe
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogAnzeigen, AddressOf Funktionen.WarteDialogAnzeigen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogPerformStep, AddressOf Funktionen.WarteDialogPerformStep
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogPerformStepMitInfoText, AddressOf Funktionen.WarteDialogPerformStepMitInfoText
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogAbgebrochenPrüfen, AddressOf Funktionen.WarteDialogAbgebrochenPrüfen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogSchließen, AddressOf Funktionen.WarteDialogSchließen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventBluetooth_Geräte_Auswahldialog, AddressOf Funktionen.GPS.Bluetooth_Geräte_Auswahldialog_GPS
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventInit_Verbindungstest_GPS, AddressOf Funktionen.GPS.Init_Verbindungstest_GPS
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventLog_Verbindungstest_GPS, AddressOf Funktionen.GPS.Log_Verbindungstest_GPS
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventLog_Verbindungstest_anzeigen_GPS, AddressOf Funktionen.GPS.Log_Verbindungstest_anzeigen_GPS
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventCursor_Default, AddressOf Funktionen.Cursor_Default
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventCursor_Waitcursor, AddressOf Funktionen.Cursor_Waitcursor
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventGetVersionsnummer, AddressOf Funktionen.GetVersionsnummer
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventistIXRITRALizenz, AddressOf Funktionen.ist_IXRITRA_Lizenz_mit_ByRef_Rückgabe
+    End Sub
+
+End Module
+
+''' <summary>Answers the modal windows (message boxes, ShowDialog forms) while a test runs: a timer on the
+''' test's thread records each open modal window and answers it with the next queued answer (a button
+''' caption to press, or an Action(Of Form)); with none queued it closes the window (cancel).</summary>
+Public Module Dialoge
+
+    ''' <summary>Message text (Resco message box) or window title of each modal window seen.</summary>
+    Public ReadOnly Texte As New List(Of String)
+    ''' <summary>Type name of each modal window seen.</summary>
+    Public ReadOnly Fenster As New List(Of String)
+    Private ReadOnly _antworten As New Queue(Of Object)
+    Private ReadOnly _beantwortet As New HashSet(Of Form)
+    Private WithEvents _uhr As Timer
+
+    ''' <summary>Starts answering on the calling thread; clears what was seen and queued.</summary>
+    Public Sub Starten(ParamArray antworten() As Object)
+        Beenden()
+        Texte.Clear() : Fenster.Clear() : _antworten.Clear() : _beantwortet.Clear()
+        For Each a As Object In antworten : _antworten.Enqueue(a) : Next
+        _uhr = New Timer With {.Interval = 150}
+        _uhr.Start()
+    End Sub
+
+    ''' <summary>Queues further answers.</summary>
+    Public Sub Antworten(ParamArray antworten() As Object)
+        For Each a As Object In antworten : _antworten.Enqueue(a) : Next
+    End Sub
+
+    Public Sub Beenden()
+        If _uhr Is Nothing Then Return
+        _uhr.Stop() : _uhr.Dispose() : _uhr = Nothing
+    End Sub
+
+    Private Sub _uhr_Tick(sender As Object, e As EventArgs) Handles _uhr.Tick
+        Dim f As Form = Nothing
+        For Each offen As Form In Application.OpenForms
+            If offen.Modal AndAlso offen.Visible AndAlso Not _beantwortet.Contains(offen) Then f = offen
+        Next
+        If f Is Nothing Then Return
+        _beantwortet.Add(f)
+        Dim meldung As Control = f.Controls("Text")
+        Texte.Add(If(meldung IsNot Nothing, meldung.Text, f.Text))
+        Fenster.Add(f.GetType().Name)
+        Dim antwort As Object = If(_antworten.Count > 0, _antworten.Dequeue(), Nothing)
+        If TypeOf antwort Is Action(Of Form) Then
+            DirectCast(antwort, Action(Of Form))(f)
+        ElseIf TypeOf antwort Is String Then
+            Drücken(f, DirectCast(antwort, String))
+        Else
+            f.Close()
+        End If
+    End Sub
+
+    ''' <summary>Clicks the control of the window whose text is the given caption.</summary>
+    Public Sub Drücken(f As Control, beschriftung As String)
+        Dim c As Control = Finden(f, beschriftung)
+        If c Is Nothing Then Throw New InvalidOperationException("Kein Knopf '" & beschriftung & "' in " & f.GetType().Name)
+        If TypeOf c Is IButtonControl Then
+            DirectCast(c, IButtonControl).PerformClick()
+        Else
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+        End If
+    End Sub
+
+    Private Function Finden(c As Control, beschriftung As String) As Control
+        For Each k As Control In c.Controls
+            If k.Text = beschriftung Then Return k
+            Dim tiefer As Control = Finden(k, beschriftung)
+            If tiefer IsNot Nothing Then Return tiefer
+        Next
+        Return Nothing
+    End Function
+
+End Module
