@@ -19,7 +19,7 @@ Partial Public Class frmMain
     ''' antenna. Each driver has its own Try, so a driver error does not stop the remaining
     ''' steps.
     ''' </summary>
-    Private Sub frmMain_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
         Try
             CtrlMenü1.Enabled = False
             Cursor_Waitcursor()
@@ -76,7 +76,7 @@ Partial Public Class frmMain
     ''' Runs before the form closes. Cancelling clears both exit flags, so the next close
     ''' attempt asks again and keeps changes unless the discard option is chosen again.
     ''' </summary>
-    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         CtrlMenü1.AdvancedList1.TouchScrolling = False
         Application.DoEvents()
         Dim result As MsgBoxResult
@@ -114,7 +114,7 @@ Partial Public Class frmMain
     End Sub
 #End Region
 
-    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' A key that maps to TAB but is not the real Tab key (code 9) is re-sent as a real
         ' Tab. Handling stops here, so the original key triggers nothing else.
         If e.KeyCode <> 9 AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
@@ -259,7 +259,7 @@ Partial Public Class frmMain
         CtrlMenü1.Focus()
     End Sub
 
-    Private Sub frmMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub frmMain_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' ESC is only handled in project management. In work-file mode the first ESC moves
         ' focus to the file name box, and a second ESC cancels.
         If e.KeyChar = Chr(27) Then ' Es wurde ESC gedrückt -> Projektverwaltung verlassen
@@ -319,8 +319,10 @@ Partial Public Class frmMain
     ''' <summary>
     ''' The splash screen shows progress in steps from 5 to 90 while the dialogs are preloaded.
     ''' </summary>
-    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
+        _mySplash = New frmSplashscreen
+        _mySplash.Show()
         'Vorladen der Instanzen
         _mySplash.PerformStep("wird gestartet...", 5, False)
         ' Portrait screens get the shorter entries. The developer test entry appears only with

@@ -3,7 +3,7 @@ Imports Softlock
 Partial Public Class frmMain
     Inherits MideVo_Controls.Form
 
-    Private Sub tmrSekündlich_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tmrSekündlich_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrSekündlich.Tick
 
         ' tmrSekündlich als Backup-Timer, in den Sekundentakt bzw. Millisekundentakt absolut 
         ' alles einzufügen was getimed werden soll
@@ -766,7 +766,7 @@ Partial Public Class frmMain
     ''' Handles three cases in turn: leaving grid multi-delete mode, leaving or closing the project
     ''' manager, or discarding a working copy.
     ''' </summary>
-    Private Sub cmdAuftragsnr_Abbrechen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdAuftragsnr_Abbrechen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAuftragsnr_Abbrechen.Click
 
         ' Auftragsnr-Dialog abbrechen: 
         '   - falls Arbeitsdateimodus, dann die Arbeitsdatei verwerfen,

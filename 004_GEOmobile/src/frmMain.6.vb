@@ -26,7 +26,7 @@ Partial Public Class frmMain
     Return strDBName
   End Function
 
-  Private Sub cmbAuftragsnr_Dateiname_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
+  Private Sub cmbAuftragsnr_Dateiname_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles cmbAuftragsnr_Dateiname.KeyPress
     If e.KeyChar = Chr(Keys.Return) Then
       ' In work-file mode Enter selects directly. Otherwise it opens only when the open button is
       ' enabled, i.e. a row is selected and multi-delete mode is off.
@@ -42,7 +42,7 @@ Partial Public Class frmMain
     End If
   End Sub
 
-  Private Sub GridBerechnungsdateien_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+  Private Sub GridBerechnungsdateien_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles GridProjekte.GotFocus
     If TypeOf sender Is Resco.Controls.SmartGrid.SmartGrid Then
       With DirectCast(sender, Resco.Controls.SmartGrid.SmartGrid)
         .SelectionBackColor = Color.DarkBlue
@@ -51,7 +51,7 @@ Partial Public Class frmMain
     End If
   End Sub
 
-  Private Sub GridBerechnungsdateien_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+  Private Sub GridBerechnungsdateien_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles GridProjekte.LostFocus
     If TypeOf sender Is Resco.Controls.SmartGrid.SmartGrid Then
       With DirectCast(sender, Resco.Controls.SmartGrid.SmartGrid)
         .SelectionBackColor = Color.LightSteelBlue
@@ -107,7 +107,7 @@ Partial Public Class frmMain
     End Try
   End Sub
 
-  Private Sub tmrGeo8_Austausch_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+  Private Sub tmrGeo8_Austausch_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrGeo8_Austausch.Tick
     Dim aktualisieren As Boolean
 
     ' The timer stays off for the whole tick, so the dialogs and DoEvents calls below cannot start
@@ -291,13 +291,13 @@ Partial Public Class frmMain
 
 #Region " Projektverwaltung "
 
-  Private Sub GridProjekte_DoubleClick(sender As Object, e As System.EventArgs)
+  Private Sub GridProjekte_DoubleClick(sender As Object, e As System.EventArgs) Handles GridProjekte.DoubleClick
     If GridProjekte.ActiveRowIndex >= 0 AndAlso Me.gewähltes_Projekt <> "" Then
       cmdProjekt_öffnen_Click(Me.cmdProjekt_öffnen, New System.EventArgs)
     End If
   End Sub
 
-  Private Sub GridProjekte_SelectionChanged(sender As Object, e As System.EventArgs)
+  Private Sub GridProjekte_SelectionChanged(sender As Object, e As System.EventArgs) Handles GridProjekte.SelectionChanged
     Dim zelleSelektiert As Boolean = False
 
     If Not GridProjekte.SelectedCell Is Nothing AndAlso GridProjekte.ActiveRowIndex >= 0 Then
@@ -323,7 +323,7 @@ Partial Public Class frmMain
     DetailView1.Refresh()
   End Sub
 
-  Private Sub cmdProjekt_neu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub cmdProjekt_neu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProjekt_neu.Click
     Dim Projektname_neu As String
     Dim Projektname_Vorgabe As String = Globale_Objekte.Startprojektname
     Dim Projekt_Vorhanden_Index As Integer
@@ -411,7 +411,7 @@ Partial Public Class frmMain
     End If
   End Sub
 
-  Private Sub cmdProjekt_öffnen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub cmdProjekt_öffnen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProjekt_öffnen.Click
     If gewähltes_Projekt = "" Then
       Messagebox_mit_Standardbuttons_anzeigen("Bitte wählen Sie ein Projekt aus oder geben einen Namen für ein neues Projekt an.",
                                               MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Error, CType(-1, MessageBoxDefaultButton))
@@ -479,7 +479,7 @@ Partial Public Class frmMain
     Return String.Empty
   End Function
 
-  Private Sub cmdProjekt_Info_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub cmdProjekt_Info_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProjekt_Info.Click
     Dim Projektdatei As String = In_Grid_Gewähltes_Projekt(True)
     Dim Projektdatei_Kurzname As String = In_Grid_Gewähltes_Projekt(False)
 

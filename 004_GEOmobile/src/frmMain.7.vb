@@ -99,7 +99,7 @@ Partial Public Class frmMain
     ''' projects. The open project always needs an extra confirmation, and every project is backed
     ''' up before its file is deleted.
     ''' </summary>
-    Private Sub cmdProjekt_löschen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdProjekt_löschen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProjekt_löschen.Click
 
         If _GridBerechnungsdateien_Multi_Löschmodus_aktiv = False Then
 
@@ -346,11 +346,11 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdSpeichern_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdSpeichern_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSpeichern.Click
         Projekt_ausgewählt()
     End Sub
 
-    Private Sub cmdProjekt_umbenennen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdProjekt_umbenennen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdProjekt_umbenennen.Click
 
         Dim Absoluter_Pfad As String = In_Grid_Gewähltes_Projekt(True)
         If Absoluter_Pfad <> "" Then
@@ -493,7 +493,7 @@ Partial Public Class frmMain
     ''' ascending. Column 0 is the checkbox column and never sorts. A click with no cell does
     ''' nothing.
     ''' </summary>
-    Private Sub GridProjekte_HeaderClick(ByVal sender As Object, ByVal e As Resco.Controls.SmartGrid.CellEventArgs)
+    Private Sub GridProjekte_HeaderClick(ByVal sender As Object, ByVal e As Resco.Controls.SmartGrid.CellEventArgs) Handles GridProjekte.HeaderClick
 
         If e.Cell IsNot Nothing Then
             '(nur wenn der Nutzer einen Header angeklickt hat)
@@ -513,7 +513,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdSchließen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdSchließen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSchließen.Click
         ' Closing behaves exactly like cancelling the job number selection.
         cmdAuftragsnr_Abbrechen_Click(cmdAuftragsnr_Abbrechen, New System.EventArgs)
     End Sub
@@ -523,7 +523,7 @@ Partial Public Class frmMain
     ''' GPS device is used, converted from latitude and longitude to UTM, with the height taken
     ''' unchanged.
     ''' </summary>
-    Private Sub cmdGPS_Position_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmdGPS_Position_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdGPS_Position.Click
 
         Dim NetCom_Position As frmGPS_Messung.PNR_gemittelte_Koordinaten = Nothing
 

@@ -13,3 +13,7 @@ void SendMessage(void *hwnd, int msg, int wparam, int lparam) { (void)hwnd; (voi
 void SendMessageW(void *hwnd, int msg, int wparam, int lparam) { SendMessage(hwnd, msg, wparam, lparam); }
 /* GetDesktopWindow (Zeno GNSS engine start-up): Mono's Windows Forms has no native desktop window, so no handle. */
 void *GetDesktopWindow(void) { return (void *)0; }
+/* RegisterHotKey / UnregisterFunc1 (004: every form binds the device's hardware buttons on Load): this
+   machine has no such buttons, so nothing is registered or released and both report failure (FALSE). */
+int RegisterHotKey(void *hwnd, int id, unsigned int modifiers, unsigned int key) { (void)hwnd; (void)id; (void)modifiers; (void)key; return 0; }
+int UnregisterFunc1(unsigned int modifiers, int key) { (void)modifiers; (void)key; return 0; }

@@ -30,6 +30,8 @@ Public Module Programmstart
             Ereignisse_verbinden()
             _verbunden = True
         End If
+        ' What a passed check leaves behind: a licence object (here one with no module licensed)
+        If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
         ' Argument "start"
         Globale_Objekte.Vollbildmodus_initialisieren = False
         Funktionen.Vollbildmodus_initialisiere_Status(True)
@@ -54,6 +56,20 @@ Public Module Programmstart
         Globale_Objekte.myfrmMain.Dispose()
         Globale_Objekte.myfrmMain = Nothing
     End Sub
+
+    ''' <summary>Reads a Friend or Private member (a WithEvents control, a field) of a program object.</summary>
+    Public Function Element(Of T)(objekt As Object, name As String) As T
+        Const alle As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim typ As Type = objekt.GetType()
+        Do
+            Dim p As PropertyInfo = typ.GetProperty(name, alle Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return CType(p.GetValue(objekt), T)
+            Dim f As FieldInfo = typ.GetField(name, alle Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return CType(f.GetValue(objekt), T)
+            typ = typ.BaseType
+        Loop While typ IsNot Nothing
+        Throw New MissingMemberException(objekt.GetType().Name, name)
+    End Function
 
     Private Sub Ereignisse_verbinden()
         AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
@@ -88,6 +104,10 @@ Public Module Dialoge
     Public ReadOnly Texte As New List(Of String)
     ''' <summary>Type name of each modal window seen.</summary>
     Public ReadOnly Fenster As New List(Of String)
+    ''' <summary>Exceptions that reached Windows Forms (an event handler that threw, e.g. in Load);
+    ''' recorded here instead of Mono's default, which ends the message loops.</summary>
+    Public ReadOnly Ausnahmen As New List(Of Exception)
+    Private _ausnahmen_verbunden As Boolean
     Private ReadOnly _antworten As New Queue(Of Object)
     Private ReadOnly _beantwortet As New HashSet(Of Form)
     Private WithEvents _uhr As Timer
@@ -95,7 +115,11 @@ Public Module Dialoge
     ''' <summary>Starts answering on the calling thread; clears what was seen and queued.</summary>
     Public Sub Starten(ParamArray antworten() As Object)
         Beenden()
-        Texte.Clear() : Fenster.Clear() : _antworten.Clear() : _beantwortet.Clear()
+        Texte.Clear() : Fenster.Clear() : Ausnahmen.Clear() : _antworten.Clear() : _beantwortet.Clear()
+        If Not _ausnahmen_verbunden Then
+            AddHandler Application.ThreadException, Sub(o, e) Ausnahmen.Add(e.Exception)
+            _ausnahmen_verbunden = True
+        End If
         For Each a As Object In antworten : _antworten.Enqueue(a) : Next
         _uhr = New Timer With {.Interval = 150}
         _uhr.Start()

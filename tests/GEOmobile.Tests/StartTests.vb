@@ -1,4 +1,5 @@
 Imports GEO_mobile
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class StartTests
@@ -15,6 +16,38 @@ Public Class StartTests
         End Try
         Assert.StartsWith("Keine Lizenzdatei gefunden!", Assert.Single(Dialoge.Texte))
         Assert.Null(Globale_Objekte.myfrmMain)
+    End Sub
+
+    ' Behind the check frmMain opens with its menu: both pages are listed, and choosing an entry
+    ' (double click, as frmMain.4.vb CtrlMenü1_Menüpunkt_gewählt takes it) opens its screen.
+    <Fact>
+    Public Sub Hauptfenster_Menü_öffnet_Bildschirm()
+        Dim geöffnet As String = Nothing
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Programmstart.frmMain_öffnen()
+            Dim menü As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
+            Dim liste As Resco.Controls.AdvancedList.AdvancedList = Programmstart.Element(Of Resco.Controls.AdvancedList.AdvancedList)(menü, "AdvancedList1")
+            Dim seiten As New List(Of String)
+            For i As Integer = 1 To 2
+                seiten.Add(Programmstart.Element(Of Control)(menü, "cmdTitel").Text)
+                menü.Menü_wechseln(True)
+            Next
+            Assert.Contains("NorbeTia - Berechnung", seiten)
+            Assert.Contains("NorbeTia - Verwaltung", seiten)
+            Assert.Equal("13 - Taschenrechner", liste.DataRows(12)(0).ToString())
+            Dialoge.Antworten(New Action(Of Form)(Sub(fenster)
+                                                       geöffnet = fenster.GetType().Name
+                                                       fenster.Close()
+                                                   End Sub))
+            liste.SelectedRow = liste.DataRows(12)
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(liste, {EventArgs.Empty})
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal("frmTaschenrechner", geöffnet)
     End Sub
 
 End Class
