@@ -309,7 +309,8 @@ namespace Resco.Controls.AdvancedList
 
         private void PaintCell(Graphics g, Row r, RowTemplate t, Cell c, Rectangle row)
         {
-            object data = c.GetData(r);
+            // A cell with no source set shows the row's field at the cell's place in its template (ctrlMenü).
+            object data = c.CellSource.ColumnIndex < 0 && c.CellSource.ConstantData == null ? r[t.CellTemplates.IndexOf(c)] : c.GetData(r);
             if (c.CustomizeCell && CustomizeCell != null) { var a = new CustomizeCellEventArgs(r, c, data); CustomizeCell(this, a); data = a.Data; }
             if (!c.Visible) return;
             var cr = CellRect(c, row);
