@@ -277,6 +277,12 @@ Partial Public Class frmParameter
         For k As Integer = 1 To 255
             cmbFunkNetzwerkID.Add(k.ToString)
         Next
+        ' Choices the designer leaves empty, in the order the callers read the index or text
+        For Each s As String In {"Gauß-Krüger", "UTM", "lokal"} : cmbVorschrift.Add(s) : Next
+        For Each s As String In {"LExz. schräg", "LExz. schräg (x)", "LExz. rechtwinklig"} : cmbLinExzArt.Add(s) : Next
+        For Each s As String In {"Hz anfahren", "Hz und V anfahren"} : cmbSollwertabsteckung.Add(s) : Next
+        For Each s As String In {"speichern", "nicht speichern"} : cmbSpeichernVorwahl.Add(s) : Next
+        For k As Integer = 0 To 15 : cmbFunkLinknummer.Add(k.ToString) : Next
         ' This runs after the visibility check, so the combobox starts disabled whether it is
         ' shown or hidden.
         cmbUndulationstabelle.Enabled = False
