@@ -283,6 +283,7 @@ Partial Public Class frmParameter
         For Each s As String In {"Hz anfahren", "Hz und V anfahren"} : cmbSollwertabsteckung.Add(s) : Next
         For Each s As String In {"speichern", "nicht speichern"} : cmbSpeichernVorwahl.Add(s) : Next
         For k As Integer = 0 To 15 : cmbFunkLinknummer.Add(k.ToString) : Next
+        For Each s As String In {"BW", "BY", "BE", "BB", "HB", "HH", "HE", "MV", "NI", "NW", "RP", "SL", "SN", "ST", "SH", "TH"} : cmbBundesland.Add(s) : Next
         ' This runs after the visibility check, so the combobox starts disabled whether it is
         ' shown or hidden.
         cmbUndulationstabelle.Enabled = False

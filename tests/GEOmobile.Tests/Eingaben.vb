@@ -18,7 +18,6 @@ Public Module Eingaben
     End Sub
 
     Private Sub _uhr_Tick(sender As Object, e As EventArgs) Handles _uhr.Tick
-        IO.File.WriteAllText("/tmp/d13.log", String.Join(Environment.NewLine, Dialoge.Fenster) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Texte) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen))
         If _texte.Count = 0 Then Return
         For Each f As Form In Application.OpenForms
             Dim c As ctrlInputbox = f.Controls.OfType(Of ctrlInputbox).FirstOrDefault()

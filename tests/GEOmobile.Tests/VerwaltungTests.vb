@@ -33,24 +33,155 @@ Public Class VerwaltungTests
                End Sub
     End Function
 
-    ' 1: a new project gets its schema and is opened as the working copy <name>_tmp.db
+    ' frmMain opened as Main does, as in a new process (a test before may have loaded the forms and
+    ' left a project name).
+    Private Shared Function Öffnen(Optional arbeitsdateien_lassen As Boolean = False) As frmMain
+        If Not arbeitsdateien_lassen Then
+            For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "*_tmp.db*") : IO.File.Delete(d) : Next
+        End If
+        Globale_Objekte.Forms_laden_abgeschlossen = False
+        Globale_Objekte.Projektname = ""
+        Return Programmstart.frmMain_öffnen()
+    End Function
+
+    ' The menu entry of the administration page chosen as a user does (double click).
+    Private Shared Sub Menü(f As frmMain, index As Integer)
+        Dim m As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
+        Do Until Programmstart.Element(Of Control)(m, "cmdTitel").Text.Contains("Verwaltung")
+            m.Menü_wechseln(True)
+        Loop
+        Dim liste = Programmstart.Element(Of Resco.Controls.AdvancedList.AdvancedList)(m, "AdvancedList1")
+        liste.SelectedRow = liste.DataRows(index)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(liste, {EventArgs.Empty})
+    End Sub
+
+    ' The project's row chosen in the project list.
+    Private Shared Sub Wählen(f As frmMain, projekt As String)
+        Dim grid = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridProjekte")
+        For i As Integer = 0 To grid.Rows.Count - 1
+            If grid.Rows(i)(1).ToString() = projekt Then grid.ActivateCell(i, 0) : Return
+        Next
+        Throw New InvalidOperationException(projekt)
+    End Sub
+
+    ' A project database made by the program (new, opened, exit writes it back).
+    Private Shared Sub Projekt_anlegen(name As String)
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
+        Dim f As frmMain = Öffnen()
+        Eingaben.Eingeben(name)
+        Dialoge.Antworten(Mit("cmdOK"))
+        Knopf(f, "cmdProjekt_neu")
+        Beenden(f)
+    End Sub
+
+    ' Menu "Beenden": confirmed, the working copy is written back.
+    Private Shared Sub Beenden(f As frmMain)
+        Dialoge.Antworten("OK")
+        Menü(f, 9)
+        Programmstart.frmMain_schließen()
+    End Sub
+
+    Private Shared Function Tabellen(datei As String) As List(Of String)
+        Dim l As New List(Of String)
+        Using c As New SQLiteConnection("Data Source=" & datei & ";Version=3;")
+            c.Open()
+            Using cmd As New SQLiteCommand("SELECT name FROM sqlite_master WHERE type='table'", c)
+                Using r = cmd.ExecuteReader()
+                    While r.Read() : l.Add(r.GetString(0)) : End While
+                End Using
+            End Using
+        End Using
+        Return l
+    End Function
+
+    ' 1 + 11: a new project gets its schema and is opened as the working copy <name>_tmp.db; exit
+    ' writes it back and removes the working copy.
     <Fact>
-    Public Sub Projekt_neu_anlegen_und_öffnen()
+    Public Sub Projekt_neu_öffnen_und_beenden()
         For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu1*") : IO.File.Delete(d) : Next
         Dialoge.Starten()
         Try
-            Dim f As frmMain = Programmstart.frmMain_öffnen()
+            Dim f As frmMain = Öffnen()
             Eingaben.Eingeben("Neu1")
             Dialoge.Antworten(Mit("cmdOK"))
             Knopf(f, "cmdProjekt_neu")
-            Assert.True(IO.File.Exists(Daten("Neu1_tmp.db")))
             Assert.Equal("Neu1", Globale_Objekte.Projektname)
+            Assert.True(IO.File.Exists(Daten("Neu1_tmp.db")))
+            Beenden(f)
         Finally
             Dialoge.Beenden()
-            Console.WriteLine(String.Join(Environment.NewLine, Dialoge.Texte))
-            For Each a In Dialoge.Ausnahmen : Console.WriteLine(a) : Next
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
+        Assert.Contains("NorbeTia beenden?", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("Neu1_tmp.db")))
+        Assert.Contains("PUNKTE", Tabellen(Daten("Neu1.db")))
+    End Sub
+
+    ' 1: a name with characters a file name cannot hold is refused, the input is asked again.
+    <Fact>
+    Public Sub Projekt_neu_ungültiger_Name()
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Öffnen()
+            Eingaben.Eingeben("a/b", Nothing)
+            Knopf(f, "cmdProjekt_neu")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains("Der Projektname enthält ungültige Zeichen - bitte korrigieren!", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("a/b.db")))
+    End Sub
+
+    ' 1: rename and info of a closed project, then delete it.
+    <Fact>
+    Public Sub Projekt_umbenennen_Info_löschen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Alt2")
+            For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu2*") : IO.File.Delete(d) : Next
+            Dim f As frmMain = Öffnen()
+            Wählen(f, "Alt2")
+            Eingaben.Eingeben("Neu2")
+            Knopf(f, "cmdProjekt_umbenennen")
+            Assert.True(IO.File.Exists(Daten("Neu2.db")))
+            Assert.False(IO.File.Exists(Daten("Alt2.db")))
+            Wählen(f, "Neu2")
+            Knopf(f, "cmdProjekt_Info")
+            Dialoge.Antworten("Löschen", "Löschen")
+            Knopf(f, "cmdProjekt_löschen")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("NEU2") AndAlso t.Contains("Punkte: 0") AndAlso t.Contains("Meßstapel: 1"))
+        Assert.False(IO.File.Exists(Daten("Neu2.db")))
+    End Sub
+
+    ' 1: a working copy left over from a crash is found at start and written back (Save).
+    <Fact>
+    Public Sub Arbeitsdatei_wiederherstellen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Rest3")
+            IO.File.Copy(Daten("Rest3.db"), Daten("Rest3_tmp.db"))
+            Using c As New SQLiteConnection("Data Source=" & Daten("Rest3_tmp.db") & ";Version=3;")
+                c.Open()
+                Using cmd As New SQLiteCommand("CREATE TABLE MARKE (X INTEGER)", c) : cmd.ExecuteNonQuery() : End Using
+            End Using
+            Dim f As frmMain = Öffnen(True)
+            Assert.True(Programmstart.Element(Of Control)(f, "lbArbeitsdatei").Visible)
+            Knopf(f, "cmdSpeichern")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.False(IO.File.Exists(Daten("Rest3_tmp.db")))
+        Assert.Contains("MARKE", Tabellen(Daten("Rest3.db")))
     End Sub
 
 End Class
