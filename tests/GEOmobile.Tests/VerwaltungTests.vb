@@ -19,15 +19,19 @@ Public Class VerwaltungTests
     ' The answer to a ShowDialog form: its button clicked once the form has been shown (a dialog
     ' whose Load pumps messages is seen by the answering timer while it still loads).
     Private Shared Function Mit(name As String) As Action(Of Form)
+        Return Gezeigt(Sub(fenster) Knopf(fenster, name))
+    End Function
+
+    Private Shared Function Gezeigt(aktion As Action(Of Form)) As Action(Of Form)
         Return Sub(fenster)
-                   Dim gezeigt As Boolean = False, ticks As Integer = 0
-                   AddHandler fenster.Shown, Sub() gezeigt = True
+                   Dim da As Boolean = False, ticks As Integer = 0
+                   AddHandler fenster.Shown, Sub() da = True
                    Dim uhr As New Timer With {.Interval = 100}
                    AddHandler uhr.Tick, Sub()
                                             ticks += 1
-                                            If Not gezeigt AndAlso ticks < 20 Then Return
+                                            If Not da AndAlso ticks < 20 Then Return
                                             uhr.Dispose()
-                                            Knopf(fenster, name)
+                                            aktion(fenster)
                                         End Sub
                    uhr.Start()
                End Sub
@@ -182,6 +186,69 @@ Public Class VerwaltungTests
         End Try
         Assert.False(IO.File.Exists(Daten("Rest3_tmp.db")))
         Assert.Contains("MARKE", Tabellen(Daten("Rest3.db")))
+    End Sub
+
+    ' The first value of a query on a closed project database.
+    Private Shared Function Wert(datei As String, sql As String) As Object
+        Using c As New SQLiteConnection("Data Source=" & datei & ";Version=3;")
+            c.Open()
+            Using cmd As New SQLiteCommand(sql, c)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ' A project opened from the list (its parameters confirmed).
+    Private Shared Function Projekt_öffnen(name As String) As frmMain
+        Dim f As frmMain = Öffnen()
+        Wählen(f, name)
+        Dialoge.Antworten(Mit("cmdOK"))
+        Knopf(f, "cmdProjekt_öffnen")
+        Return f
+    End Function
+
+    ' 2: batches: a further one is refused while the last one is still empty; the batch gets a name.
+    <Fact>
+    Public Sub Stapel_hinzu_benennen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Stapel4")
+            Dim f As frmMain = Projekt_öffnen("Stapel4")
+            Dialoge.Antworten(Gezeigt(Sub(st As Form)
+                                          Knopf(st, "cmdStapelHinzu")
+                                          Eingaben.Eingeben("Nordseite")
+                                          Knopf(st, "cmdStapelUmbenennen")
+                                          Knopf(st, "cmdAuftragsnr_OK")
+                                      End Sub))
+            Menü(f, 1)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Im aktuellen Meßstapel sind noch keine Berechnungen vorhanden!"))
+        Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & Integer.MinValue))
+    End Sub
+
+    ' 11: exit and discard asks twice, then drops the working copy and keeps the project as it was.
+    <Fact>
+    Public Sub Beenden_und_verwerfen()
+        Dim vorher As Date
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Verw5")
+            vorher = IO.File.GetLastWriteTime(Daten("Verw5.db"))
+            Dim f As frmMain = Projekt_öffnen("Verw5")
+            Globale_Objekte.SQL_Datenbankzugriff.setParameter("Marke", "1")
+            Dialoge.Antworten("OK", "OK")
+            Menü(f, 10)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains("Wirklich beenden und verwerfen?", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("Verw5_tmp.db")))
+        Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'Marke'"))
     End Sub
 
 End Class
