@@ -37,6 +37,18 @@ Public Class VerwaltungTests
                End Sub
     End Function
 
+    ' A form the program keeps and shows again (Dialoge answers each window once): its button
+    ' clicked when it is shown next.
+    Private Shared Sub Wieder_gezeigt(fenster As Form, name As String)
+        Dim uhr As New Timer With {.Interval = 200}
+        AddHandler uhr.Tick, Sub()
+                                 If Not fenster.Visible Then Return
+                                 uhr.Dispose()
+                                 Knopf(fenster, name)
+                             End Sub
+        uhr.Start()
+    End Sub
+
     ' frmMain opened as Main does, as in a new process (a test before may have loaded the forms and
     ' left a project name).
     Private Shared Function Öffnen(Optional arbeitsdateien_lassen As Boolean = False) As frmMain
@@ -249,6 +261,42 @@ Public Class VerwaltungTests
         Assert.Contains("Wirklich beenden und verwerfen?", Dialoge.Texte)
         Assert.False(IO.File.Exists(Daten("Verw5_tmp.db")))
         Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'Marke'"))
+    End Sub
+
+    ' 5: a GEO8 point file in Import\ taken into the project (menu "Projekt importieren", type
+    ' "Projekt aus GEO8 (Datei)"); a file that is not GEO8 brings nothing.
+    <Theory>
+    <InlineData("Geo8a", "v4~1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1~1002|:|4500010.000|:|5600000.456|:|101.000|:||:||:||:|1|:||:||:||:|1~L|:|1001|:|1002|:|1|:|0", 2L)>
+    <InlineData("Geo8b", "Dies ist keine GEO8-Datei", 0L)>
+    Public Sub Import_GEO8_Datei(name As String, inhalt As String, punkte As Long)
+        IO.File.WriteAllText(IO.Path.Combine(Globale_Objekte.ImportPfad, name & ".pkt"), inhalt.Replace("~", vbCrLf))
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen(name)
+            Dim f As frmMain = Projekt_öffnen(name)
+            Dialoge.Antworten(Gezeigt(Sub(d As Form)
+                                          Dim typ = Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(d, "cmbDatenaustauschTyp")
+                                          typ.SelectedIndex = 1
+                                          Dim grid = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(d, "GridDateien")
+                                          For r As Integer = 0 To grid.Rows.Count - 1
+                                              If grid.Rows(r)(0).ToString().StartsWith(name) Then grid.ActivateCell(r, 0)
+                                          Next
+                                          ' after the import: its report, the note on the new LST, and the
+                                          ' project settings it opens for that LST
+                                          If punkte > 0 Then Dialoge.Antworten(Nothing, Nothing) : Wieder_gezeigt(Globale_Objekte.myfrmParameter, "cmdAbbrechen")
+                                          Knopf(d, "cmdOK")
+                                          If d.Visible Then d.Close()
+                                      End Sub))
+            Menü(f, 4)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal(punkte, Wert(Daten(name & ".db"), "SELECT COUNT(*) FROM PUNKTE"))
+        If punkte > 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Importvorgang beendet!"))
+        If punkte = 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("In der Datei wurden keine von NorbeTia verwertbaren Daten gefunden!"))
     End Sub
 
 End Class
