@@ -50,13 +50,15 @@ Public Class VerwaltungTests
     End Sub
 
     ' frmMain opened as Main does, as in a new process (a test before may have loaded the forms and
-    ' left a project name).
+    ' left a project name or the exit flags).
     Private Shared Function Öffnen(Optional arbeitsdateien_lassen As Boolean = False) As frmMain
         If Not arbeitsdateien_lassen Then
             For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "*_tmp.db*") : IO.File.Delete(d) : Next
         End If
         Globale_Objekte.Forms_laden_abgeschlossen = False
         Globale_Objekte.Projektname = ""
+        Globale_Objekte.Beenden_ohne_Nachfrage = False
+        Globale_Objekte.Beenden_Änderungen_Verwerfen = False
         Return Programmstart.frmMain_öffnen()
     End Function
 
