@@ -37,14 +37,14 @@ Public Class VerwaltungTests
                End Sub
     End Function
 
-    ' A form the program keeps and shows again (Dialoge answers each window once): its button
-    ' clicked when it is shown next.
-    Private Shared Sub Wieder_gezeigt(fenster As Form, name As String)
+    ' A form the program keeps and shows again (Dialoge answers each window once): answered when it
+    ' is shown next.
+    Private Shared Sub Wieder_gezeigt(fenster As Form, aktion As Action(Of Form))
         Dim uhr As New Timer With {.Interval = 200}
         AddHandler uhr.Tick, Sub()
                                  If Not fenster.Visible Then Return
                                  uhr.Dispose()
-                                 Knopf(fenster, name)
+                                 aktion(fenster)
                              End Sub
         uhr.Start()
     End Sub
@@ -128,7 +128,6 @@ Public Class VerwaltungTests
             Beenden(f)
         Finally
             Dialoge.Beenden()
-            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
         Assert.Contains("NorbeTia beenden?", Dialoge.Texte)
@@ -146,7 +145,6 @@ Public Class VerwaltungTests
             Knopf(f, "cmdProjekt_neu")
         Finally
             Dialoge.Beenden()
-            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
         Assert.Contains("Der Projektname enthält ungültige Zeichen - bitte korrigieren!", Dialoge.Texte)
@@ -172,7 +170,6 @@ Public Class VerwaltungTests
             Knopf(f, "cmdProjekt_löschen")
         Finally
             Dialoge.Beenden()
-            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
         Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("NEU2") AndAlso t.Contains("Punkte: 0") AndAlso t.Contains("Meßstapel: 1"))
@@ -195,7 +192,6 @@ Public Class VerwaltungTests
             Knopf(f, "cmdSpeichern")
         Finally
             Dialoge.Beenden()
-            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
         Assert.False(IO.File.Exists(Daten("Rest3_tmp.db")))
@@ -262,7 +258,7 @@ Public Class VerwaltungTests
         End Try
         Assert.Contains("Wirklich beenden und verwerfen?", Dialoge.Texte)
         Assert.False(IO.File.Exists(Daten("Verw5_tmp.db")))
-        Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'Marke'"))
+        Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'marke'"))
     End Sub
 
     ' 5: a GEO8 point file in Import\ taken into the project (menu "Projekt importieren", type
@@ -285,7 +281,7 @@ Public Class VerwaltungTests
                                           Next
                                           ' after the import: its report, the note on the new LST, and the
                                           ' project settings it opens for that LST
-                                          If punkte > 0 Then Dialoge.Antworten(Nothing, Nothing) : Wieder_gezeigt(Globale_Objekte.myfrmParameter, "cmdAbbrechen")
+                                          If punkte > 0 Then Dialoge.Antworten(Nothing, Nothing) : Wieder_gezeigt(Globale_Objekte.myfrmParameter, Sub(p) Knopf(p, "cmdAbbrechen"))
                                           Knopf(d, "cmdOK")
                                           If d.Visible Then d.Close()
                                       End Sub))
@@ -293,12 +289,38 @@ Public Class VerwaltungTests
             Beenden(f)
         Finally
             Dialoge.Beenden()
-            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
             Programmstart.frmMain_schließen()
         End Try
         Assert.Equal(punkte, Wert(Daten(name & ".db"), "SELECT COUNT(*) FROM PUNKTE"))
         If punkte > 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Importvorgang beendet!"))
         If punkte = 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("In der Datei wurden keine von NorbeTia verwertbaren Daten gefunden!"))
+    End Sub
+
+    ' 4: project settings (menu "Projekt- & Systemeinstellungen"): an interface the chosen instrument
+    ' does not support is refused; a changed point number step is stored in the PARAMETER table.
+    <Fact>
+    Public Sub Einstellungen_speichern()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Par7")
+            Dim f As frmMain = Projekt_öffnen("Par7")
+            Wieder_gezeigt(Globale_Objekte.myfrmParameter, Sub(p)
+                                                               Dim schnittstelle = Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(p, "cmbTachymeterSchnittstelle")
+                                                               Dim vorher As Integer = schnittstelle.SelectedIndex
+                                                               schnittstelle.SelectedIndex = Array.FindIndex(schnittstelle.Items, Function(i) i.ToString().Contains("USB"))
+                                                               Knopf(p, "cmdOK")
+                                                               schnittstelle.SelectedIndex = vorher
+                                                               Programmstart.Element(Of Resco.Controls.DetailView.ItemNumeric)(p, "txtPNInkrement").Value = 7
+                                                               Knopf(p, "cmdOK")
+                                                           End Sub)
+            Menü(f, 3)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Die USB-Schnittstelle wird vom gewählten Tachymetertreiber nicht unterstützt."))
+        Assert.Equal("7", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'pninkrement'"))
     End Sub
 
 End Class
