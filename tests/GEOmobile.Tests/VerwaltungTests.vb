@@ -323,4 +323,49 @@ Public Class VerwaltungTests
         Assert.Equal("7", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'pninkrement'"))
     End Sub
 
+    ' A control the program shows in its own overlay window (no modal form): acted on once it is there.
+    Private Shared Sub Sobald(Of T As Control)(aktion As Action(Of T))
+        Dim uhr As New Timer With {.Interval = 150}
+        AddHandler uhr.Tick, Sub()
+                                 For Each fenster As Form In Application.OpenForms
+                                     Dim c As T = fenster.Controls.OfType(Of T).FirstOrDefault()
+                                     If c Is Nothing OrElse Not c.Visible Then Continue For
+                                     uhr.Dispose()
+                                     aktion(c)
+                                     Return
+                                 Next
+                             End Sub
+        uhr.Start()
+    End Sub
+
+    ' 8: program info shows the program's version; its licence overview lists the modules of the
+    ' licence (here the one a passed check leaves, with no module licensed).
+    <Fact>
+    Public Sub Programminfo_und_Lizenzübersicht()
+        Dim version As String = Nothing, geoint As String = Nothing, gps As String = Nothing
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Info8")
+            Dim f As frmMain = Projekt_öffnen("Info8")
+            Sobald(Of ctrlProgrammInfo)(Sub(info)
+                                            version = Programmstart.Element(Of Resco.Controls.DetailView.Item)(info, "itmVersion").Text
+                                            Sobald(Of ctrlLizenzübersicht)(Sub(lz)
+                                                                               geoint = Programmstart.Element(Of Resco.Controls.DetailView.Item)(lz, "ItemGEOINT").Text
+                                                                               gps = Programmstart.Element(Of Resco.Controls.DetailView.Item)(lz, "ItemGPS_ERFASSUNG").Text
+                                                                               Knopf(lz, "cmdOK")
+                                                                           End Sub)
+                                            Knopf(info, "cmdLizenzInfo")
+                                            Knopf(info, "cmdOK")
+                                        End Sub)
+            Menü(f, 6)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("13.5.27.1", version)
+        Assert.Equal("keine Lizenz", geoint)
+        Assert.Equal("keine Lizenz", gps)
+    End Sub
+
 End Class
