@@ -368,4 +368,25 @@ Public Class VerwaltungTests
         Assert.Equal("keine Lizenz", gps)
     End Sub
 
+    ' 9: map view (menu "Grafik"): the key "l" switches the lines off; the display setting is kept
+    ' in the project.
+    <Fact>
+    Public Sub Grafik_Einstellung_gespeichert()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Karte9")
+            Dim f As frmMain = Projekt_öffnen("Karte9")
+            Dialoge.Antworten(Gezeigt(Sub(k)
+                                          k.GetType().GetMethod("frmPunktmatrix_KeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {k, New KeyPressEventArgs("l"c)})
+                                          k.Close()
+                                      End Sub))
+            Menü(f, 7)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
+    End Sub
+
 End Class
