@@ -389,4 +389,26 @@ Public Class VerwaltungTests
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
     End Sub
 
+    ' 7: automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the
+    ' point file into a new project <name>.db; the request file is removed.
+    <Fact>
+    Public Sub GEO8_Austausch_automatisch()
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Auto7*") : IO.File.Delete(d) : Next
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Öffnen()
+            IO.File.WriteAllLines(IO.Path.Combine(Globale_Objekte.ImportPfad, "Auto7.pkt"), {"v4", "1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1"})
+            IO.File.WriteAllText(IO.Path.Combine(Globale_Objekte.ImportPfad, "Auto7.s"), "")
+            Dim bis As Date = Date.Now.AddSeconds(30)
+            Do While IO.File.Exists(IO.Path.Combine(Globale_Objekte.ImportPfad, "Auto7.s")) AndAlso Date.Now < bis
+                Application.DoEvents() : Threading.Thread.Sleep(50)
+            Loop
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.False(IO.File.Exists(IO.Path.Combine(Globale_Objekte.ImportPfad, "Auto7.s")))
+        Assert.Equal(1L, Wert(Daten("Auto7.db"), "SELECT COUNT(*) FROM PUNKTE"))
+    End Sub
+
 End Class
