@@ -411,4 +411,27 @@ Public Class VerwaltungTests
         Assert.Equal(1L, Wert(Daten("Auto7.db"), "SELECT COUNT(*) FROM PUNKTE"))
     End Sub
 
+    ' 30: automatic backup: with backup switched on in geoint.ini, the project's working copy is
+    ' copied into "<backup folder>\NorbeTia Sicherung" while it is worked on.
+    <Fact>
+    Public Sub Automatische_Sicherung()
+        Dim ordner As String = IO.Path.Combine(IO.Path.GetTempPath(), "Sicherung30")
+        If IO.Directory.Exists(ordner) Then IO.Directory.Delete(ordner, True)
+        IO.Directory.CreateDirectory(ordner)
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Sicherung_Aktiv, "1")
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Sicherung_Verzeichnis, ordner)
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Sicherung_Intervall, "0")
+        Funktionen._Sicherung_Aktiv = Nothing
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Sich30")
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+            GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Sicherung_Aktiv, "0")
+            Funktionen._Sicherung_Aktiv = Nothing
+        End Try
+        Assert.Contains("PUNKTE", Tabellen(IO.Path.Combine(ordner, "NorbeTia Sicherung", "Sich30.db")))
+    End Sub
+
 End Class
