@@ -13,4 +13,520 @@ Partial Class frmPolarpunktberechnung
     'Wird vom Windows Form-Designer benötigt.
     Private components As System.ComponentModel.IContainer
 
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' Creates the controls declared for this form: the detail view items page by page (station,
+    ''' new points, stakeout, axis stakeout), the panel views and buttons, the other controls on the form.
+    ''' </summary>
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Me.ItemPageBreak1 = New ItemPageBreak_MideVo
+        Me.HeaderTitel = New Resco.Controls.DetailView.Item
+        Me.HeaderTitel2 = New Resco.Controls.DetailView.Item
+        Me.Item4 = New Resco.Controls.DetailView.Item
+        Me.cmdPNR_1 = New ItemLink_MideVo
+        Me.Header1Pkt_Y = New Resco.Controls.DetailView.Item
+        Me.Header1Pkt_X = New Resco.Controls.DetailView.Item
+        Me.Item32 = New Resco.Controls.DetailView.Item
+        Me.txtBeobachter = New ItemTextBox_MideVo
+        Me.Item33 = New Resco.Controls.DetailView.Item
+        Me.txtBemerkungStandpunkt = New ItemTextBox_MideVo
+        Me.Item10 = New Resco.Controls.DetailView.Item
+        Me.Item48 = New Resco.Controls.DetailView.Item
+        Me.chkMitHöhenberechnung = New Resco.Controls.DetailView.ItemCheckBox
+        Me.txtInstrumentenhöhe = New ItemNumeric_MideVo
+        Me.Item40 = New Resco.Controls.DetailView.Item
+        Me.txtStandpunkthöhe = New ItemNumeric_MideVo
+        Me.Item49 = New Resco.Controls.DetailView.Item
+        Me.Item38 = New Resco.Controls.DetailView.Item
+        Me.Item36 = New Resco.Controls.DetailView.Item
+        Me.cmdSeiteWechseln = New ItemLink_MideVo
+        Me.chkFreieStationierung = New Resco.Controls.DetailView.ItemCheckBox
+        Me.Item1_XY = New Resco.Controls.DetailView.Item
+        Me.Item23 = New Resco.Controls.DetailView.Item
+        Me.chkFortgesetzteMessung = New Resco.Controls.DetailView.ItemCheckBox
+        Me.Item24 = New Resco.Controls.DetailView.Item
+        Me.txtPNR_1 = New GEO_mobile.ItemTextBox_MideVo
+        Me.ItemPageBreak2 = New ItemPageBreak_MideVo
+        Me.HeaderNeupunkte = New Resco.Controls.DetailView.Item
+        Me.Item6 = New Resco.Controls.DetailView.Item
+        Me.cmbPunktcode = New ItemCombobox_MideVo
+        Me.Item50 = New Resco.Controls.DetailView.Item
+        Me.cmdPNR_N = New ItemLink_MideVo
+        Me.Item44 = New Resco.Controls.DetailView.Item
+        Me.Item51 = New Resco.Controls.DetailView.Item
+        Me.txtS = New ItemNumeric_MideVo
+        Me.Item52 = New Resco.Controls.DetailView.Item
+        Me.txtR = New ItemNumeric_MideVo
+        Me.Item53 = New Resco.Controls.DetailView.Item
+        Me.txtZ = New ItemNumeric_MideVo
+        Me.Item43 = New Resco.Controls.DetailView.Item
+        Me.Item7 = New Resco.Controls.DetailView.Item
+        Me.Item46 = New Resco.Controls.DetailView.Item
+        Me.Item47 = New Resco.Controls.DetailView.Item
+        Me.Item11 = New Resco.Controls.DetailView.Item
+        Me.txtReflektorhöhe = New ItemNumeric_MideVo
+        Me.txtBemerkungZielpunkt = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtABM = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtGST = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtDES = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtKST = New GEO_mobile.ItemNumeric_MideVo
+        Me.cmbOA = New GEO_mobile.ItemCombobox_MideVo
+        Me.txtSE = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtLEH = New GEO_mobile.ItemNumeric_MideVo
+        Me.Item2 = New Resco.Controls.DetailView.Item
+        Me.txtMittelung_PNR = New GEO_mobile.ItemTextBox_MideVo
+        Me.Item3 = New Resco.Controls.DetailView.Item
+        Me.txtMittelung_DY = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtMittelung_DX = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtMittelung_DZ = New GEO_mobile.ItemTextBox_MideVo
+        Me.Item1 = New Resco.Controls.DetailView.Item
+        Me.cmbMittel_Auswahl = New GEO_mobile.ItemCombobox_MideVo
+        Me.Item5 = New Resco.Controls.DetailView.Item
+        Me.Item8 = New Resco.Controls.DetailView.Item
+        Me.HeaderMessung = New Resco.Controls.DetailView.Item
+        Me.Item35 = New Resco.Controls.DetailView.Item
+        Me.Item37 = New Resco.Controls.DetailView.Item
+        Me.ItemPicture_Dummy = New ItemPicture_MideVo
+        Me.ItemPicture_Dummy2 = New ItemPicture_MideVo
+        Me.Item39 = New Resco.Controls.DetailView.Item
+        Me.Item41 = New Resco.Controls.DetailView.Item
+        Me.Item42 = New Resco.Controls.DetailView.Item
+        Me.Item45 = New Resco.Controls.DetailView.Item
+        Me.ItemAbst_XY = New Resco.Controls.DetailView.Item
+        Me.ItemSGA_XY = New Resco.Controls.DetailView.Item
+        Me.ItemSGE_XY = New Resco.Controls.DetailView.Item
+        Me.txtSE_Hochformat = New ItemNumeric_MideVo
+        Me.txtLEH_Hochformat = New ItemNumeric_MideVo
+        Me.Item54 = New Resco.Controls.DetailView.Item
+        Me.Item55 = New Resco.Controls.DetailView.Item
+        Me.Item56 = New Resco.Controls.DetailView.Item
+        Me.Item57 = New Resco.Controls.DetailView.Item
+        Me.ItemAGLinienartOben = New Resco.Controls.DetailView.Item
+        Me.ItemAGLinienartUnten = New Resco.Controls.DetailView.Item
+        Me.ItmAGLinienart = New ItemTextBox_MideVo
+        Me.cmbTopografieModus = New ItemCombobox_MideVo
+        Me.txtSY = New GEO_mobile.ItemTextBox_MideVo
+        Me.Item29 = New Resco.Controls.DetailView.Item
+        Me.Item30 = New Resco.Controls.DetailView.Item
+        Me.Item31 = New Resco.Controls.DetailView.Item
+        Me.Item34 = New Resco.Controls.DetailView.Item
+        Me.cmdNeuAuswerten = New GEO_mobile.ItemLink_MideVo
+        Me.txtPNR_N = New GEO_mobile.ItemTextBox_MideVo
+        Me.cmdNeupunktePosition = New GEO_mobile.ItemLink_MideVo
+        Me.Item15 = New Resco.Controls.DetailView.Item
+        Me.Item28 = New Resco.Controls.DetailView.Item
+        Me.ItemPageBreak4 = New GEO_mobile.ItemPageBreak_MideVo
+        Me.HeaderAbstPkt_Y = New Resco.Controls.DetailView.Item
+        Me.HeaderAbstPkt_X = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckung = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungPosition = New Resco.Controls.DetailView.Item
+        Me.Item19 = New Resco.Controls.DetailView.Item
+        Me.Item18 = New Resco.Controls.DetailView.Item
+        Me.Item16 = New Resco.Controls.DetailView.Item
+        Me.Item17 = New Resco.Controls.DetailView.Item
+        Me.Item20 = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungStrecke = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungRichtung = New Resco.Controls.DetailView.Item
+        Me.Item21 = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDQ = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDL = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDZ = New Resco.Controls.DetailView.Item
+        Me.Item22 = New Resco.Controls.DetailView.Item
+        Me.HeaderAbsteckungDQPic = New ItemPicture_MideVo
+        Me.HeaderAbsteckungDLPic = New ItemPicture_MideVo
+        Me.txtAbsteckung_LEH = New ItemNumeric_MideVo
+        Me.txtAbsteckung_SE = New ItemNumeric_MideVo
+        Me.txtAbsteckung_SY = New ItemTextBox_MideVo
+        Me.txtAbsteckung_Bemerkung = New ItemTextBox_MideVo
+        Me.HeaderAbsteckungDZPic = New GEO_mobile.ItemPicture_MideVo
+        Me.cmdAbsteckung_Anfahren = New GEO_mobile.ItemLink_MideVo
+        Me.HeaderMessungAbsteckmodus = New Resco.Controls.DetailView.Item
+        Me.cmdPNR_Absteckung = New GEO_mobile.ItemLink_MideVo
+        Me.txtPNR_Absteckung = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtAbsteckung_RH = New GEO_mobile.ItemNumeric_MideVo
+        Me.ItemPageBreak3 = New GEO_mobile.ItemPageBreak_MideVo
+        Me.HeaderAchsabsteckung = New Resco.Controls.DetailView.Item
+        Me.HeaderAchsabsteckung2 = New Resco.Controls.DetailView.Item
+        Me.Item9 = New Resco.Controls.DetailView.Item
+        Me.HeaderAPkt_Y = New Resco.Controls.DetailView.Item
+        Me.HeaderAPkt_X = New Resco.Controls.DetailView.Item
+        Me.HeaderEPkt_Y = New Resco.Controls.DetailView.Item
+        Me.HeaderEPkt_X = New Resco.Controls.DetailView.Item
+        Me.Item12 = New Resco.Controls.DetailView.Item
+        Me.Item13 = New Resco.Controls.DetailView.Item
+        Me.HeaderSG_Länge = New Resco.Controls.DetailView.Item
+        Me.HeaderSG_Winkel = New Resco.Controls.DetailView.Item
+        Me.Item14 = New Resco.Controls.DetailView.Item
+        Me.cmdSG_Punkt_A = New GEO_mobile.ItemLink_MideVo
+        Me.cmdSG_Punkt_E = New GEO_mobile.ItemLink_MideVo
+        Me.txtSG_Sollwert_Y = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtSG_Sollwert_X = New GEO_mobile.ItemNumeric_MideVo
+        Me.txtAchsabsteckung_LEH = New ItemNumeric_MideVo
+        Me.txtAchsabsteckung_SE = New ItemNumeric_MideVo
+        Me.txtSG_Sollwert_Z = New ItemNumeric_MideVo
+        Me.cmbAchse = New ItemCombobox_MideVo
+        Me.HeaderSG_Strecke = New Resco.Controls.DetailView.Item
+        Me.HeaderSG_Richtung = New Resco.Controls.DetailView.Item
+        Me.txtSG_Punkt_A = New GEO_mobile.ItemTextBox_MideVo
+        Me.txtSG_Punkt_E = New GEO_mobile.ItemTextBox_MideVo
+        Me.Header_pnl_SG_Z = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dZ_Pic = New ItemPicture_MideVo
+        Me.Header_pnl_SG_dZ = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_X_Pic_Dummy = New ItemPicture_MideVo
+        Me.Header_pnl_SG_Z_Pic_Dummy = New ItemPicture_MideVo
+        Me.Header_pnl_SG_Verbesserung = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_VerbesserungPic = New ItemPicture_MideVo
+        Me.Header_pnl_SG_Verbesserung2 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_PNR = New Resco.Controls.DetailView.Item
+        Me.Item26 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_Y = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_X = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dY_Pic = New GEO_mobile.ItemPicture_MideVo
+        Me.Item27 = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dY = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_dX_Pic = New GEO_mobile.ItemPicture_MideVo
+        Me.Header_pnl_SG_dX = New Resco.Controls.DetailView.Item
+        Me.Item25 = New Resco.Controls.DetailView.Item
+        Me.ItemÜbernehmenFrage = New Resco.Controls.DetailView.Item
+        Me.Header_pnl_SG_Y_Pic = New GEO_mobile.ItemPicture_MideVo
+        Me.Header_pnl_SG_MessungLäuft = New Resco.Controls.DetailView.Item
+        Me.HeaderGW = New Resco.Controls.DetailView.Item
+        Me.Item59 = New Resco.Controls.DetailView.Item
+        Me.Item58 = New Resco.Controls.DetailView.Item
+        Me.Item60 = New Resco.Controls.DetailView.Item
+        Me.Header_HP1_Messwerte = New Resco.Controls.DetailView.Item
+        Me.Item61 = New Resco.Controls.DetailView.Item
+        Me.Header_HP2_Messwerte = New Resco.Controls.DetailView.Item
+        Me.Item62 = New Resco.Controls.DetailView.Item
+        Me.Header_P_Messwerte = New Resco.Controls.DetailView.Item
+        Me.Item63 = New Resco.Controls.DetailView.Item
+        Me.Header_GW_Messen = New Resco.Controls.DetailView.Item
+        Me.Item64 = New Resco.Controls.DetailView.Item
+        Me.Header_P_gerechnet = New Resco.Controls.DetailView.Item
+        Me.Item65 = New Resco.Controls.DetailView.Item
+        Me.Header_P_Abstand = New Resco.Controls.DetailView.Item
+        Me.ItemPicture_MideVo1 = New GEO_mobile.ItemPicture_MideVo
+        Me.Header_GW_Länge = New Resco.Controls.DetailView.Item
+        Me.ItemPageBreak_GWS_P_Messen = New GEO_mobile.ItemPageBreak_MideVo
+        Me.ItemPageBreak_GWS_P_Abstand = New GEO_mobile.ItemPageBreak_MideVo
+        Me.HeaderGW2 = New Resco.Controls.DetailView.Item
+        Me.Item66 = New Resco.Controls.DetailView.Item
+        Me.Header_HP1_Messwerte2 = New Resco.Controls.DetailView.Item
+        Me.Item67 = New Resco.Controls.DetailView.Item
+        Me.Header_HP2_Messwerte2 = New Resco.Controls.DetailView.Item
+        Me.Item69 = New Resco.Controls.DetailView.Item
+        Me.cmbAbstand_P_HP1HP2 = New GEO_mobile.ItemCombobox_MideVo
+        Me.txtAbstand_P_HP1HP2 = New GEO_mobile.ItemNumeric_MideVo
+        Me.Item70 = New Resco.Controls.DetailView.Item
+        Me.Header_GW_Messen2 = New Resco.Controls.DetailView.Item
+        Me.Item71 = New Resco.Controls.DetailView.Item
+        Me.Header_P_gerechnet2 = New Resco.Controls.DetailView.Item
+        Me.Item72 = New Resco.Controls.DetailView.Item
+        Me.Header_P_Abstand2 = New Resco.Controls.DetailView.Item
+        Me.ItemPicture_MideVo2 = New GEO_mobile.ItemPicture_MideVo
+        Me.DetailView1 = New DetailView_MideVo
+        Me.cmdMessung_W = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdMessung_R = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdMessung_I = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdMessung_E = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdLöschen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdHinzu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdRechtsNeu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdLinksNeu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdSG_OK = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdSG_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_T = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchsabsteckung_T = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchsabsteckung_I = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchsabsteckung_O = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchse_Hinzu = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchse_Löschen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchse_Maße = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAGBogenfunktion = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAGLinienfunktion = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAGLinienarten = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAGDialog = New MideVo_Controls.ImageButton_MideVo
+        Me.pnlAchsabsteckung_Messwerte = New System.Windows.Forms.Panel
+        Me.cmdAbsteckung_I = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_R = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_Übernehmen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAbsteckung_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdFoto = New MideVo_Controls.ImageButton_MideVo
+        Me.pnlGeradeWinkelMessung = New System.Windows.Forms.Panel
+        Me.cmdMessung_GW = New MideVo_Controls.ImageButton_MideVo
+        Me.tmr_Messung = New System.Windows.Forms.Timer(Me.components)
+        Me.ImageList_Messbutton_Spezialfunktionen = New System.Windows.Forms.ImageList
+        Me.ImageList_Pfeile = New System.Windows.Forms.ImageList
+        Me.tmrTrackingmessung = New System.Windows.Forms.Timer(Me.components)
+        Me.DetailView2 = New GEO_mobile.DetailView_MideVo
+        Me.cmdAchsabsteckung_Meßwerte_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchsabsteckung_Meßwerte_OK = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdAchsabsteckung_Meßwerte_neu_Messen = New MideVo_Controls.ImageButton_MideVo
+        Me.DetailView3 = New GEO_mobile.DetailView_MideVo
+        Me.cmdGW_Abbrechen = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdGW_OK = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdGW_Messung_I = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdGW_Messung_W = New MideVo_Controls.ImageButton_MideVo
+        Me.cmdGW_Messung_O = New MideVo_Controls.ImageButton_MideVo
+        Me.TouchRadioButton_P = New Resco.Controls.CommonControls.TouchRadioButton
+        Me.TouchRadioButton_HP2 = New Resco.Controls.CommonControls.TouchRadioButton
+        Me.TouchRadioButton_HP1 = New Resco.Controls.CommonControls.TouchRadioButton
+        Me.pnlAchsabsteckung_Messwerte.Visible = False
+        Me.pnlGeradeWinkelMessung.Visible = False
+        Me.DetailView1.Items.Add(Me.ItemPageBreak1)
+        Me.DetailView1.Items.Add(Me.HeaderTitel)
+        Me.DetailView1.Items.Add(Me.HeaderTitel2)
+        Me.DetailView1.Items.Add(Me.Item4)
+        Me.DetailView1.Items.Add(Me.cmdPNR_1)
+        Me.DetailView1.Items.Add(Me.Header1Pkt_Y)
+        Me.DetailView1.Items.Add(Me.Header1Pkt_X)
+        Me.DetailView1.Items.Add(Me.Item32)
+        Me.DetailView1.Items.Add(Me.txtBeobachter)
+        Me.DetailView1.Items.Add(Me.Item33)
+        Me.DetailView1.Items.Add(Me.txtBemerkungStandpunkt)
+        Me.DetailView1.Items.Add(Me.Item10)
+        Me.DetailView1.Items.Add(Me.Item48)
+        Me.DetailView1.Items.Add(Me.chkMitHöhenberechnung)
+        Me.DetailView1.Items.Add(Me.txtInstrumentenhöhe)
+        Me.DetailView1.Items.Add(Me.Item40)
+        Me.DetailView1.Items.Add(Me.txtStandpunkthöhe)
+        Me.DetailView1.Items.Add(Me.Item49)
+        Me.DetailView1.Items.Add(Me.Item38)
+        Me.DetailView1.Items.Add(Me.Item36)
+        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
+        Me.DetailView1.Items.Add(Me.chkFreieStationierung)
+        Me.DetailView1.Items.Add(Me.Item1_XY)
+        Me.DetailView1.Items.Add(Me.Item23)
+        Me.DetailView1.Items.Add(Me.chkFortgesetzteMessung)
+        Me.DetailView1.Items.Add(Me.Item24)
+        Me.DetailView1.Items.Add(Me.txtPNR_1)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
+        Me.DetailView1.Items.Add(Me.HeaderNeupunkte)
+        Me.DetailView1.Items.Add(Me.Item6)
+        Me.DetailView1.Items.Add(Me.cmbPunktcode)
+        Me.DetailView1.Items.Add(Me.Item50)
+        Me.DetailView1.Items.Add(Me.cmdPNR_N)
+        Me.DetailView1.Items.Add(Me.Item44)
+        Me.DetailView1.Items.Add(Me.Item51)
+        Me.DetailView1.Items.Add(Me.txtS)
+        Me.DetailView1.Items.Add(Me.Item52)
+        Me.DetailView1.Items.Add(Me.txtR)
+        Me.DetailView1.Items.Add(Me.Item53)
+        Me.DetailView1.Items.Add(Me.txtZ)
+        Me.DetailView1.Items.Add(Me.Item43)
+        Me.DetailView1.Items.Add(Me.Item7)
+        Me.DetailView1.Items.Add(Me.Item46)
+        Me.DetailView1.Items.Add(Me.Item47)
+        Me.DetailView1.Items.Add(Me.Item11)
+        Me.DetailView1.Items.Add(Me.txtReflektorhöhe)
+        Me.DetailView1.Items.Add(Me.txtBemerkungZielpunkt)
+        Me.DetailView1.Items.Add(Me.txtABM)
+        Me.DetailView1.Items.Add(Me.txtGST)
+        Me.DetailView1.Items.Add(Me.txtDES)
+        Me.DetailView1.Items.Add(Me.txtKST)
+        Me.DetailView1.Items.Add(Me.cmbOA)
+        Me.DetailView1.Items.Add(Me.txtSE)
+        Me.DetailView1.Items.Add(Me.txtLEH)
+        Me.DetailView1.Items.Add(Me.Item2)
+        Me.DetailView1.Items.Add(Me.txtMittelung_PNR)
+        Me.DetailView1.Items.Add(Me.Item3)
+        Me.DetailView1.Items.Add(Me.txtMittelung_DY)
+        Me.DetailView1.Items.Add(Me.txtMittelung_DX)
+        Me.DetailView1.Items.Add(Me.txtMittelung_DZ)
+        Me.DetailView1.Items.Add(Me.Item1)
+        Me.DetailView1.Items.Add(Me.cmbMittel_Auswahl)
+        Me.DetailView1.Items.Add(Me.Item5)
+        Me.DetailView1.Items.Add(Me.Item8)
+        Me.DetailView1.Items.Add(Me.HeaderMessung)
+        Me.DetailView1.Items.Add(Me.Item35)
+        Me.DetailView1.Items.Add(Me.Item37)
+        Me.DetailView1.Items.Add(Me.ItemPicture_Dummy)
+        Me.DetailView1.Items.Add(Me.ItemPicture_Dummy2)
+        Me.DetailView1.Items.Add(Me.Item39)
+        Me.DetailView1.Items.Add(Me.Item41)
+        Me.DetailView1.Items.Add(Me.Item42)
+        Me.DetailView1.Items.Add(Me.Item45)
+        Me.DetailView1.Items.Add(Me.ItemAbst_XY)
+        Me.DetailView1.Items.Add(Me.ItemSGA_XY)
+        Me.DetailView1.Items.Add(Me.ItemSGE_XY)
+        Me.DetailView1.Items.Add(Me.txtSE_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtLEH_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item54)
+        Me.DetailView1.Items.Add(Me.Item55)
+        Me.DetailView1.Items.Add(Me.Item56)
+        Me.DetailView1.Items.Add(Me.Item57)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
+        Me.DetailView1.Items.Add(Me.ItmAGLinienart)
+        Me.DetailView1.Items.Add(Me.cmbTopografieModus)
+        Me.DetailView1.Items.Add(Me.txtSY)
+        Me.DetailView1.Items.Add(Me.Item29)
+        Me.DetailView1.Items.Add(Me.Item30)
+        Me.DetailView1.Items.Add(Me.Item31)
+        Me.DetailView1.Items.Add(Me.Item34)
+        Me.DetailView1.Items.Add(Me.cmdNeuAuswerten)
+        Me.DetailView1.Items.Add(Me.txtPNR_N)
+        Me.DetailView1.Items.Add(Me.cmdNeupunktePosition)
+        Me.DetailView1.Items.Add(Me.Item15)
+        Me.DetailView1.Items.Add(Me.Item28)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_X)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungPosition)
+        Me.DetailView1.Items.Add(Me.Item19)
+        Me.DetailView1.Items.Add(Me.Item18)
+        Me.DetailView1.Items.Add(Me.Item16)
+        Me.DetailView1.Items.Add(Me.Item17)
+        Me.DetailView1.Items.Add(Me.Item20)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungStrecke)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungRichtung)
+        Me.DetailView1.Items.Add(Me.Item21)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQ)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDL)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZ)
+        Me.DetailView1.Items.Add(Me.Item22)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDLPic)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_LEH)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_SE)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZPic)
+        Me.DetailView1.Items.Add(Me.cmdAbsteckung_Anfahren)
+        Me.DetailView1.Items.Add(Me.HeaderMessungAbsteckmodus)
+        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak3)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung2)
+        Me.DetailView1.Items.Add(Me.Item9)
+        Me.DetailView1.Items.Add(Me.HeaderAPkt_Y)
+        Me.DetailView1.Items.Add(Me.HeaderAPkt_X)
+        Me.DetailView1.Items.Add(Me.HeaderEPkt_Y)
+        Me.DetailView1.Items.Add(Me.HeaderEPkt_X)
+        Me.DetailView1.Items.Add(Me.Item12)
+        Me.DetailView1.Items.Add(Me.Item13)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Winkel)
+        Me.DetailView1.Items.Add(Me.Item14)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.txtSG_Sollwert_Y)
+        Me.DetailView1.Items.Add(Me.txtSG_Sollwert_X)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_LEH)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_SE)
+        Me.DetailView1.Items.Add(Me.txtSG_Sollwert_Z)
+        Me.DetailView1.Items.Add(Me.cmbAchse)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Strecke)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Richtung)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Z)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ_Pic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_X_Pic_Dummy)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Z_Pic_Dummy)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_VerbesserungPic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung2)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_PNR)
+        Me.DetailView2.Items.Add(Me.Item26)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Y)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_X)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dY_Pic)
+        Me.DetailView2.Items.Add(Me.Item27)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dY)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dX_Pic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dX)
+        Me.DetailView2.Items.Add(Me.Item25)
+        Me.DetailView2.Items.Add(Me.ItemÜbernehmenFrage)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Y_Pic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_MessungLäuft)
+        Me.DetailView3.Items.Add(Me.HeaderGW)
+        Me.DetailView3.Items.Add(Me.Item59)
+        Me.DetailView3.Items.Add(Me.Item58)
+        Me.DetailView3.Items.Add(Me.Item60)
+        Me.DetailView3.Items.Add(Me.Header_HP1_Messwerte)
+        Me.DetailView3.Items.Add(Me.Item61)
+        Me.DetailView3.Items.Add(Me.Header_HP2_Messwerte)
+        Me.DetailView3.Items.Add(Me.Item62)
+        Me.DetailView3.Items.Add(Me.Header_P_Messwerte)
+        Me.DetailView3.Items.Add(Me.Item63)
+        Me.DetailView3.Items.Add(Me.Header_GW_Messen)
+        Me.DetailView3.Items.Add(Me.Item64)
+        Me.DetailView3.Items.Add(Me.Header_P_gerechnet)
+        Me.DetailView3.Items.Add(Me.Item65)
+        Me.DetailView3.Items.Add(Me.Header_P_Abstand)
+        Me.DetailView3.Items.Add(Me.ItemPicture_MideVo1)
+        Me.DetailView3.Items.Add(Me.Header_GW_Länge)
+        Me.DetailView3.Items.Add(Me.ItemPageBreak_GWS_P_Messen)
+        Me.DetailView3.Items.Add(Me.ItemPageBreak_GWS_P_Abstand)
+        Me.DetailView3.Items.Add(Me.HeaderGW2)
+        Me.DetailView3.Items.Add(Me.Item66)
+        Me.DetailView3.Items.Add(Me.Header_HP1_Messwerte2)
+        Me.DetailView3.Items.Add(Me.Item67)
+        Me.DetailView3.Items.Add(Me.Header_HP2_Messwerte2)
+        Me.DetailView3.Items.Add(Me.Item69)
+        Me.DetailView3.Items.Add(Me.cmbAbstand_P_HP1HP2)
+        Me.DetailView3.Items.Add(Me.txtAbstand_P_HP1HP2)
+        Me.DetailView3.Items.Add(Me.Item70)
+        Me.DetailView3.Items.Add(Me.Header_GW_Messen2)
+        Me.DetailView3.Items.Add(Me.Item71)
+        Me.DetailView3.Items.Add(Me.Header_P_gerechnet2)
+        Me.DetailView3.Items.Add(Me.Item72)
+        Me.DetailView3.Items.Add(Me.Header_P_Abstand2)
+        Me.DetailView3.Items.Add(Me.ItemPicture_MideVo2)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.DetailView2)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_Abbrechen)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_OK)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_neu_Messen)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.DetailView3)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Abbrechen)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_OK)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Messung_I)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Messung_W)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Messung_O)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_P)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_HP2)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_HP1)
+        Me.Controls.Add(Me.DetailView1)
+        Me.Controls.Add(Me.cmdMessung_W)
+        Me.Controls.Add(Me.cmdMessung_R)
+        Me.Controls.Add(Me.cmdMessung_I)
+        Me.Controls.Add(Me.cmdMessung_E)
+        Me.Controls.Add(Me.cmdLöschen)
+        Me.Controls.Add(Me.cmdHinzu)
+        Me.Controls.Add(Me.cmdRechtsNeu)
+        Me.Controls.Add(Me.cmdLinksNeu)
+        Me.Controls.Add(Me.cmdSG_OK)
+        Me.Controls.Add(Me.cmdSG_Abbrechen)
+        Me.Controls.Add(Me.cmdAbsteckung_T)
+        Me.Controls.Add(Me.cmdAchsabsteckung_T)
+        Me.Controls.Add(Me.cmdAchsabsteckung_I)
+        Me.Controls.Add(Me.cmdAchsabsteckung_O)
+        Me.Controls.Add(Me.cmdAchse_Hinzu)
+        Me.Controls.Add(Me.cmdAchse_Löschen)
+        Me.Controls.Add(Me.cmdAchse_Maße)
+        Me.Controls.Add(Me.cmdAGBogenfunktion)
+        Me.Controls.Add(Me.cmdAGLinienfunktion)
+        Me.Controls.Add(Me.cmdAGLinienarten)
+        Me.Controls.Add(Me.cmdAGDialog)
+        Me.Controls.Add(Me.pnlAchsabsteckung_Messwerte)
+        Me.Controls.Add(Me.cmdAbsteckung_I)
+        Me.Controls.Add(Me.cmdAbsteckung_R)
+        Me.Controls.Add(Me.cmdAbsteckung_Übernehmen)
+        Me.Controls.Add(Me.cmdAbsteckung_Abbrechen)
+        Me.Controls.Add(Me.cmdFoto)
+        Me.Controls.Add(Me.pnlGeradeWinkelMessung)
+        Me.Controls.Add(Me.cmdMessung_GW)
+    End Sub
 End Class
