@@ -16,6 +16,18 @@ Partial Class frmPolarpunktberechnung
 
     Public Sub New()
         InitializeComponent()
+        ' The lists and arrays the dialog fills: points of the setup, two axis points, three
+        ' line/angle measurements.
+        _Polarpunkte = New List(Of Polarpunkt)
+        _Fortgesetzte_Messung_vorherige_Punkte = New List(Of Polarpunkt)
+        _letzte_Paßpunkte_freie_Stationierung = New List(Of Polarpunkt)
+        ReDim _Achsabsteckung_Punkt(1) : ReDim _Achsabsteckung_Punkt_Lagen(1) : ReDim _Achsabsteckung_Punkt_Höhen(1)
+        _Trafo_PNR_Liste_Ursprung = New List(Of String) : _Trafo_PNR_Liste_Ziel = New List(Of String) : _Trafo_PNR_Liste_Aktiv = New List(Of String)
+        _Linienerfassungen = New List(Of Linienerfassung)
+        _Foto_Dateinamen = New List(Of String) : _Foto_Dateinamen_Absteckung = New List(Of String)
+        ReDim _GW_Messdaten(2)
+        _cmd_Messung_MouseDown = New Stopwatch
+        tmrTrackingmessung = New System.Windows.Forms.Timer(Me.components)
     End Sub
 
     ''' <summary>
@@ -263,7 +275,6 @@ Partial Class frmPolarpunktberechnung
         Me.tmr_Messung = New System.Windows.Forms.Timer(Me.components)
         Me.ImageList_Messbutton_Spezialfunktionen = New System.Windows.Forms.ImageList
         Me.ImageList_Pfeile = New System.Windows.Forms.ImageList
-        Me.tmrTrackingmessung = New System.Windows.Forms.Timer(Me.components)
         Me.DetailView2 = New GEO_mobile.DetailView_MideVo
         Me.cmdAchsabsteckung_Meßwerte_Abbrechen = New MideVo_Controls.ImageButton_MideVo
         Me.cmdAchsabsteckung_Meßwerte_OK = New MideVo_Controls.ImageButton_MideVo
