@@ -288,6 +288,12 @@ Partial Class frmPolarpunktberechnung
         Me.TouchRadioButton_P = New Resco.Controls.CommonControls.TouchRadioButton
         Me.TouchRadioButton_HP2 = New Resco.Controls.CommonControls.TouchRadioButton
         Me.TouchRadioButton_HP1 = New Resco.Controls.CommonControls.TouchRadioButton
+        ' The choices of the combo items (point codes as Punktcode_in_Combobox maps them; the
+        ' others as in the sibling calculation forms).
+        Me.cmbPunktcode.StringData = New String() {"Neubestimmung", "Anschluss YXZ", "Anschluss YX", "Anschluss Z", "Ignorieren", "Kanalprisma"}
+        Me.cmbOA.StringData = New String() {"", "LageFP", "GrenzPkt", "SicherPkt", "SonstVP", "BesGebP", "BesBWP", "BesTopP"}
+        Me.cmbMittel_Auswahl.StringData = New String() {"Mittel bilden", "alten Punkt halten", "neuen Punkt einführen", "Y/X (alt) / Z (neu)", "Y/X (neu) / Z (alt)"}
+        Me.cmbTopografieModus.StringData = New String() {"Einzelpunkte", "Topografie"}
         Me.pnlAchsabsteckung_Messwerte.Visible = False
         Me.pnlGeradeWinkelMessung.Visible = False
         Me.DetailView1.Items.Add(Me.ItemPageBreak1)

@@ -1,0 +1,140 @@
+Imports System.Windows.Forms
+Imports GEO_mobile
+Imports NorbeTia.StandIn
+Imports Resco.Controls.DetailView
+Imports Xunit
+Imports Xunit.Abstractions
+
+''' <summary>Jobs 14, 25, 26, 75 (and 15): measuring screens against the stand-in devices.</summary>
+Public Class MessungTests
+    Private ReadOnly o As ITestOutputHelper
+    Public Sub New(o As ITestOutputHelper)
+        Me.o = o
+    End Sub
+
+    Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
+        Dim sw = Diagnostics.Stopwatch.StartNew
+        While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Shared _vorbereitet As Boolean
+    ''' <summary>Main's steps around the licence check (as Programmstart), and frmMain's Load: the XML pick lists.</summary>
+    Private Shared Sub Vorbereiten()
+        If _vorbereitet Then Return
+        Dim nt As Type = GetType(frmMain).Assembly.GetType("GEO_mobile.NorbeTia")
+        For Each schritt As String In {"Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
+            nt.GetMethod(schritt, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Next
+        Funktionen.Initialisiere_Resco_Messagebox()
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf Funktionen.Hinweis_mit_Timeout_anzeigen
+        If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
+        Funktionen_Auswahlhilfe.Lade_XMLs()
+        _vorbereitet = True
+    End Sub
+
+    ''' <summary>What frmMain does when a project is opened (frmMain.5.vb, frmMain.3.vb): a new project
+    ''' database holding the given points (PNR, Y, X), batch 1, points and lines loaded.</summary>
+    Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
+        Vorbereiten()
+        Dim db = IO.Path.Combine(IO.Path.GetTempPath, "messung15_" & Process.GetCurrentProcess.Id & ".db")
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        If IO.File.Exists(db) Then IO.File.Delete(db)
+        Globale_Objekte.SQL_Datenbank.Init_Datenbank(db)
+        Globale_Objekte.Parameter.Reset()
+        For Each p In punkte
+            Dim pkt As New Punkt With {.Punktnummer = CStr(p(0))}
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(pkt)
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = CDbl(p(1)), .X = CDbl(p(2)), .Lagestatus = Globale_Objekte.Parameter.LST}, id)
+        Next
+        Globale_Objekte.MeßstapelIndex = 1
+        Dim b As New Berechnung("1", Berechnung.Typdefinitionen.Dateibeginn)
+        b.Speichern()
+        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+        Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
+        Globale_Objekte.Tachymetertreiber = Nothing
+    End Sub
+
+    Private Shared Function Feld(Of T)(f As Object, name As String) As T
+        Return Programmstart.Element(Of T)(f, name)
+    End Function
+
+    ''' <summary>Selects the item, enters the value, and leaves the item (as the user's tab key does).</summary>
+    Private Shared Sub Eingeben(f As Object, name As String, wert As Object)
+        Dim item As Item = Feld(Of Item)(f, name)
+        Dim dv As DetailView = item.Parent
+        dv.SelectedItem = item
+        If TypeOf item Is ItemComboBox Then
+            DirectCast(item, ItemComboBox).SelectedIndex = CInt(wert)
+        Else
+            item.Value = wert
+        End If
+        dv.SelectedItem = Nothing
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>A short press of a button: MouseDown, and MouseUp 100 ms later (the button waits for
+    ''' the release in its MouseDown to tell a press from a long press).</summary>
+    Private Shared Sub Drücken(f As Object, name As String)
+        Dim b As Control = Feld(Of Control)(f, name)
+        Dim a As New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)
+        Dim los As New Timer With {.Interval = 100}
+        AddHandler los.Tick, Sub()
+                                 los.Stop()
+                                 GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {a})
+                             End Sub
+        los.Start()
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {a})
+        Warten(150)
+        los.Dispose()
+    End Sub
+
+    Private Sub Ausgeben(f As Object, Optional Gerät As Tachymeter = Nothing)
+        For Each s In Dialoge.Texte : o.WriteLine("MSG: " & s) : Next
+        For Each s In Dialoge.Ausnahmen : o.WriteLine("EX: " & s.ToString) : Next
+        If Gerät IsNot Nothing Then
+            For Each s In Gerät.Anfragen : o.WriteLine("REQ: " & s) : Next
+        End If
+        For Each fi In f.GetType.GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly)
+            Dim it = TryCast(fi.GetValue(f), Item)
+            If it IsNot Nothing AndAlso it.Visible AndAlso (it.Text & "" & it.Label & "" & CStr(If(TypeOf it.Value Is String OrElse TypeOf it.Value Is Double, it.Value, ""))) <> "" Then
+                o.WriteLine("OUT " & fi.Name & ": " & it.Label & " = " & it.Text & " / " & CStr(it.Value))
+            End If
+        Next
+    End Sub
+
+    ' Station 1 (Y 1000, X 2000), orientation on 2 (due north, 100 m); the stand-in reads Hz 50 gon
+    ' to 2, so the orientation is 350 gon; new point 10 at Hz 150, V 100, S 50: bearing 100 gon,
+    ' Y 1050, X 2000.
+    <Fact>
+    Public Sub Polarpunkt_messen()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000}, {"2", 1000, 2100})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
+            Globale_Objekte.Parameter.TachymeterTCP_IP = "1"
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM) With {.Hz = 50, .V = 100, .Strecke = 100}
+                Gerät.StartTcp()
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Eingeben(f, "txtPNR_1", "1")
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                Warten(200)
+                Eingeben(f, "txtPNR_N", "2")
+                Eingeben(f, "cmbPunktcode", 1)
+                Drücken(f, "cmdMessung_W")
+                Warten(3000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+                Warten(300)
+                Ausgeben(f, Gerät)
+                f.Close()
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+End Class
