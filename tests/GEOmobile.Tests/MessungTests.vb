@@ -45,6 +45,10 @@ Public Class MessungTests
         If IO.File.Exists(db) Then IO.File.Delete(db)
         Globale_Objekte.SQL_Datenbank.Init_Datenbank(db)
         Globale_Objekte.Parameter.Reset()
+        ' The settings a new project gets in frmParameter: a local position status (NRW 96 limits).
+        Globale_Objekte.Parameter.Lagestati = New List(Of Lagestatus) From {New Lagestatus With {.LST = "-00", .Wert = "-00", .Abbildungsvorschrift = Lagestatus.Abbildungsvorschriften.lokal, .Fehlergrenze = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(Fehlergrenzen.mögliche_Fehlergrenzen.NRW_96)}}
+        Globale_Objekte.Parameter.Lagestati_Speichern()
+        Globale_Objekte.Parameter.LST = "-00"
         For Each p In punkte
             Dim pkt As New Punkt With {.Punktnummer = CStr(p(0))}
             Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(pkt)
@@ -57,6 +61,11 @@ Public Class MessungTests
         Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
         Globale_Objekte.Tachymetertreiber = Nothing
     End Sub
+
+    ''' <summary>Pseudo-terminal for the program's side of the serial line (socat makes the pair).</summary>
+    Private Shared Function Pty(name As String) As String
+        Return IO.Path.Combine(IO.Path.GetTempPath, name & "_" & Process.GetCurrentProcess.Id)
+    End Function
 
     Private Shared Function Feld(Of T)(f As Object, name As String) As T
         Return Programmstart.Element(Of T)(f, name)
@@ -92,6 +101,11 @@ Public Class MessungTests
         los.Dispose()
     End Sub
 
+    Private Shared Sub Klicken(f As Object, name As String)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Feld(Of Control)(f, name), {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
     Private Sub Ausgeben(f As Object, Optional Gerät As Tachymeter = Nothing)
         For Each s In Dialoge.Texte : o.WriteLine("MSG: " & s) : Next
         For Each s In Dialoge.Ausnahmen : o.WriteLine("EX: " & s.ToString) : Next
@@ -115,9 +129,9 @@ Public Class MessungTests
         Try
             Projekt_öffnen({"1", 1000, 2000}, {"2", 1000, 2100})
             Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
-            Globale_Objekte.Parameter.TachymeterTCP_IP = "1"
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("geocom")
             Using Gerät As New Tachymeter(Protokoll.GeoCOM) With {.Hz = 50, .V = 100, .Strecke = 100}
-                Gerät.StartTcp()
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
                 Dim f As New frmPolarpunktberechnung
                 Globale_Objekte.myfrmPolarPunktBerechnung = f
                 f.Show()
@@ -126,12 +140,31 @@ Public Class MessungTests
                 Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
                 Warten(200)
                 Eingeben(f, "txtPNR_N", "2")
-                Eingeben(f, "cmbPunktcode", 1)
+                Eingeben(f, "cmbPunktcode", 2)
                 Drücken(f, "cmdMessung_W")
                 Warten(3000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+                Dim Orientierung As New List(Of String)
+                Dim OK As New Action(Of Form)(Sub(d)
+                                                  Orientierung.Add(d.GetType.Name)
+                                                  Klicken(d, "cmdOK")
+                                              End Sub)
+                Dialoge.Antworten(OK)
+                Klicken(f, "cmdHinzu")
+                Eingeben(f, "txtPNR_N", "10")
+                Eingeben(f, "cmbPunktcode", 0)
+                Gerät.Hz = 150 : Gerät.Strecke = 50
+                Drücken(f, "cmdMessung_W")
+                Warten(3000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+                Dialoge.Antworten(OK)
+                Klicken(f, "cmdHinzu")
                 Warten(300)
-                Ausgeben(f, Gerät)
                 f.Close()
+                Assert.Equal({"frmPolarpunktberechnung_Orientierung"}, Orientierung)
+                Assert.Empty(Dialoge.Ausnahmen)
+                Assert.Contains("%R1Q,17017:2", Gerät.Anfragen)
+                Dim p10 As Punkt = Funktionen.Ermittle_Punkt_zu_PNR("10")
+                Assert.Equal(1050.0, p10.Lagen(0).Y, 3)
+                Assert.Equal(2000.0, p10.Lagen(0).X, 3)
             End Using
         Finally
             Dialoge.Beenden()
