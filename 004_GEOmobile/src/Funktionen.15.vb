@@ -474,6 +474,22 @@ Partial Public NotInheritable Class Funktionen
                 _Disto_initialisieren_läuft = True
             End If
 
+            ' Without a name the Disto type of the project settings is taken. A driver of that type
+            ' stays as it is; another one is closed first. "kein Disto" leaves no driver.
+            If Distoname Is Nothing Then Distoname = Globale_Objekte.Parameter.Distotyp
+            If Globale_Objekte.Disto IsNot Nothing Then
+                If Globale_Objekte.Disto.DistoName = Distoname Then Exit Try
+                Globale_Objekte.Disto.SchließeVerbindung()
+                Globale_Objekte.Disto = Nothing
+            End If
+            Globale_Objekte.Disto = DistoBasis.getDistotreiber(Distoname)
+            If Globale_Objekte.Disto IsNot Nothing Then
+                ' The link is opened in the background, so the menu does not wait for the device.
+                Dim Verbindung As New Threading.Thread(AddressOf Disto_initialisieren_Thread)
+                Verbindung.IsBackground = True
+                Verbindung.Start()
+            End If
+
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei der Initialisierung der Disto-Verbindung!")
         Finally

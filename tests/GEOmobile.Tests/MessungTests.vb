@@ -170,4 +170,18 @@ Public Class MessungTests
             Dialoge.Beenden()
         End Try
     End Sub
+    ' Job 75: the Disto type of the project settings is connected as the calculation menu does it
+    ' (Disto_initialisieren). "kein Disto" leaves no driver; the Bluetooth LE driver opens no link
+    ' (its InitialisiereVerbindung returns False), so the driver is dropped again.
+    <Fact>
+    Public Sub Disto_aus_Einstellungen_verbinden()
+        Projekt_öffnen()
+        Funktionen.Disto_initialisieren(Nothing)
+        Assert.Null(Globale_Objekte.Disto)
+        Globale_Objekte.Parameter.Distotyp = DistoBasis.getDistoname(DistoBasis.eDistotypen.Alrinor_BluetoothLE)
+        Funktionen.Disto_initialisieren(Nothing)
+        Warten(3000, Function() Globale_Objekte.Disto Is Nothing)
+        Assert.Null(Globale_Objekte.Disto)
+    End Sub
+
 End Class
