@@ -564,7 +564,7 @@ Public Class frmLinienerfassung
         _Aktualisierung_unterbinden = True
 
         'RAM-Linienerfassung zu grid? 
-        If Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row) IsNot Nothing Then
+        If cmdLinieLöschen.Enabled AndAlso Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row) IsNot Nothing Then
             With Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row)
 
                 cmdAGLinienfunktion.Text = [Linienerfassung].Linienfunktion_to_String(.Linienfunktion) 'Combobox ersetzt
@@ -996,7 +996,7 @@ Public Class frmLinienerfassung
             'GNSS-Parallele an Index zurückgeben 
             If Not IsNothing(_Berechnungspunkte_GNSS) AndAlso _Berechnungspunkte_GNSS.Count > 0 Then
                 'Aktuelle "Linienart" 
-                Dim aktLienart As [Linienerfassung] = Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row)
+                Dim aktLienart As [Linienerfassung] = If(Linie_selektiert(), Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row), Nothing)
                 If aktLienart IsNot Nothing Then 'sicherheitshalber 
                     'Suchen: von hinten nach vorne, erster Match auf "Parallele" oder "Punkt" 
                     For i As Integer = _Berechnungspunkte_GNSS.Count - 1 To 0 Step -1
@@ -1028,7 +1028,7 @@ Public Class frmLinienerfassung
             'Polare Parallele an Index zurückgeben 
             If Not IsNothing(_Berechnungspunkte_Polar) AndAlso _Berechnungspunkte_Polar.Count > 0 Then
                 'Aktuelle "Linienart" oder "Parallele" 
-                Dim aktLienart As [Linienerfassung] = Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row)
+                Dim aktLienart As [Linienerfassung] = If(Linie_selektiert(), Linienerfassung_zu_Row(Grid_Linienarten.SelectedCell.Row), Nothing)
                 If aktLienart IsNot Nothing Then 'sicherheitshalber 
                     'Suchen: von hinten nach vorne, erster Match auf "Parallele" oder "Punkt" 
                     For i As Integer = _Berechnungspunkte_Polar.Count - 1 To 0 Step -1

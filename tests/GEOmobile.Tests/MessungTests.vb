@@ -184,4 +184,46 @@ Public Class MessungTests
         Assert.Null(Globale_Objekte.Disto)
     End Sub
 
+    ''' <summary>Calls a private method of a program object (what a grid or pick list would trigger).</summary>
+    Private Shared Sub Aufrufen(objekt As Object, name As String, ParamArray args() As Object)
+        objekt.GetType.GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objekt, args)
+    End Sub
+
+    ' Job 26: in topography mode the polar screen's line dialog (frmLinienerfassung) takes a line
+    ' type from Linienarten.G8L; the ticked line goes to the point being measured and the line
+    ' types to the project.
+    <Fact>
+    Public Sub Linienerfassung_im_Polarpunkt()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Eingeben(f, "txtPNR_1", "1")
+            Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+            Eingeben(f, "cmbTopografieModus", 1)
+            Eingeben(f, "txtPNR_N", "20")
+            Dim gesehen As String = Nothing
+            Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                      gesehen = d.GetType.Name
+                                                      Aufrufen(d, "Linienart_hinzu", "Kante")
+                                                      Aufrufen(d, "Grid_Punkte_CheckBoxEdit", Nothing, Nothing)
+                                                      Klicken(d, "cmdOK")
+                                                  End Sub))
+            Klicken(f, "cmdAGDialog")
+            Warten(500, Function() gesehen IsNot Nothing)
+            Dim Linien = Feld(Of List(Of Linienerfassung))(f, "_Linienerfassungen")
+            f.Close()
+            Assert.Equal("frmLinienerfassung", gesehen)
+            Assert.Empty(Dialoge.Ausnahmen)
+            Assert.Equal("1-Kante", Assert.Single(Linien).Linienart)
+            Assert.Equal(Linienerfassung.eLinienfunktion.Linienpunkt, Linien(0).Linienfunktion)
+            Assert.Contains("1-Kante", Globale_Objekte.Parameter.Linienerfassung_Linienarten_in_DB)
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
 End Class
