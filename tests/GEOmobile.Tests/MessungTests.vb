@@ -226,4 +226,57 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Job 25: the instrument menu of the TPS 1200 (not telemetry-capable, so its special menu
+    ' ctrlTachymeterSpezialmenü_ALRINOR_TPS_1200), opened from the polar screen as a long press
+    ' does: the laser pointer command reaches the stand-in (GeoCOM EDM_Laserpointer 1004 with
+    ' 1 = on), and "Schließen" ends the menu.
+    <Fact>
+    Public Sub Tachymetermenü_steuert_Instrument()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("geocom_menue")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Dim Menü As UserControl = Nothing
+                Dim Bedienung As New Timer With {.Interval = 300}
+                AddHandler Bedienung.Tick, AddressOf New Menübedienung With {.Ende = Sub(m) Menü = m}.Tick
+                Bedienung.Start()
+                Funktionen.Zeige_TelemetrieTachymeter_Menü(f, False, Nothing)
+                Bedienung.Dispose()
+                f.Close()
+                Assert.IsType(Of ctrlTachymeterSpezialmenü_ALRINOR_TPS_1200)(Menü)
+                Assert.Empty(Dialoge.Ausnahmen)
+                Assert.Contains("%R1Q,1004:1", Gerät.Anfragen)
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+End Class
+
+''' <summary>Works the instrument menu once it is shown: laser pointer, then "Schließen".</summary>
+Friend Class Menübedienung
+    Public Ende As Action(Of UserControl)
+    Private _fertig As Boolean
+    Public Sub Tick(sender As Object, e As EventArgs)
+        If _fertig Then Return
+        Dim Menü As UserControl = Nothing
+        For Each w As Form In Application.OpenForms
+            If TypeOf w Is MideVo_Controls.NorbeTia_OverlayForm AndAlso w.Controls.Count > 0 Then Menü = TryCast(w.Controls(0), UserControl)
+        Next
+        If Menü Is Nothing Then Return
+        _fertig = True
+        Ende(Menü)
+        Dim Laser As Item = Programmstart.Element(Of Item)(Menü, "cmdLaserpointer")
+        Laser.OnClicked(Laser, New ItemEventArgs(Laser))
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(Menü, "cmdSchließen"), {EventArgs.Empty})
+    End Sub
+
 End Class
