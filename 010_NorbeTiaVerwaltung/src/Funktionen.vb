@@ -312,7 +312,7 @@ Public Class Funktionen
       Dim mySoftware() As String = OpenNETCF.Desktop.Communication.CERegistry.LocalMachine.OpenSubKey("Software\Microsoft\.NETCompactFramework").GetValueNames()
 
       If mySoftware.Length > 0 Then
-        For Each str In mySoftware
+        For Each str As String In mySoftware
           ' Matches any value name beginning with "3.5", whatever build number follows.
           If str.StartsWith("3.5") Then
             FrameworkInstalliert = True

@@ -145,8 +145,8 @@ Public Class RAPI_Wrapper
     ''' DevicePresent does not guarantee that order.
     ''' </summary>
     Public Sub New()
-        _Device_IP_Infos.Add(New Device_IP_Info("192.168.254.1", "\\192.168.254.1\SD card", "Alrinor CS20"))
-        _Device_IP_Infos.Add(New Device_IP_Info("192.168.254.3", "\\192.168.254.3\SD card", "Alrinor TS"))
+        _Device_IP_Infos.Add(New Device_IP_Info(My.Settings.Geraet_IP_CS20, "\\" & My.Settings.Geraet_IP_CS20 & "\SD card", "Alrinor CS20"))
+        _Device_IP_Infos.Add(New Device_IP_Info(My.Settings.Geraet_IP_TS, "\\" & My.Settings.Geraet_IP_TS & "\SD card", "Alrinor TS"))
     End Sub
 
 #Region "Eigenschaften"

@@ -10,7 +10,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub cmdUpdate_Download_Click(sender As Object, e As EventArgs)
+    Private Sub cmdUpdate_Download_Click(sender As Object, e As EventArgs) Handles cmdUpdate_Download.Click
         ' This local name is the updater file name. Message captions use Me.Programmname, the
         ' field.
         Dim Programmname As String = If(Tablet_Version, "NorbeTia Tablet Update.exe", "NorbeTia Update.exe")
@@ -97,7 +97,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdGeoidtabelle_Suchen_Click(sender As Object, e As EventArgs)
+    Private Sub cmdGeoidtabelle_Suchen_Click(sender As Object, e As EventArgs) Handles cmdGeoidtabelle_Suchen.Click
         Try
             Using opf As New OpenFileDialog
                 opf.CheckFileExists = True
@@ -118,7 +118,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdGeoidtabelle_Übertragen_Click(sender As Object, e As EventArgs)
+    Private Sub cmdGeoidtabelle_Übertragen_Click(sender As Object, e As EventArgs) Handles cmdGeoidtabelle_Übertragen.Click
         Dim th As Thread = Nothing
         Dim s As String
         Dim Position As String
@@ -194,7 +194,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdFernwartung_Click(sender As Object, e As EventArgs)
+    Private Sub cmdFernwartung_Click(sender As Object, e As EventArgs) Handles cmdFernwartung.Click
         Try
             ' Holding Shift starts AnyDesk elevated instead of TeamViewer.
             If My.Computer.Keyboard.ShiftKeyDown Then
@@ -233,7 +233,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdGerätebildschirm_Click(sender As Object, e As EventArgs)
+    Private Sub cmdGerätebildschirm_Click(sender As Object, e As EventArgs) Handles cmdGerätebildschirm.Click
         Dim Progr_Pfad_MyMobiler As String = Path.Combine(Application.StartupPath, "MyMobiler\MyMobiler.exe")
         If File.Exists(Progr_Pfad_MyMobiler) Then
             Process.Start(Progr_Pfad_MyMobiler, "-open")
@@ -243,34 +243,34 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub txtLizenzdatei_DragEnter(sender As Object, e As DragEventArgs)
+    Private Sub txtLizenzdatei_DragEnter(sender As Object, e As DragEventArgs) Handles txtLizenzdatei.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' Any file drop is accepted; only the first dropped file is used.
             e.Effect = DragDropEffects.All
         End If
     End Sub
 
-    Private Sub txtLizenzdatei_DragDrop(sender As Object, e As DragEventArgs)
+    Private Sub txtLizenzdatei_DragDrop(sender As Object, e As DragEventArgs) Handles txtLizenzdatei.DragDrop
         Dim aFiles() As String = e.Data.GetData(DataFormats.FileDrop)
         If aFiles IsNot Nothing AndAlso aFiles.Length > 0 Then
             txtLizenzdatei.Text = aFiles(0)
         End If
     End Sub
 
-    Private Sub txtGeoidundulationsdatei_DragEnter(sender As Object, e As DragEventArgs)
+    Private Sub txtGeoidundulationsdatei_DragEnter(sender As Object, e As DragEventArgs) Handles txtGeoidundulationsdatei.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.All
         End If
     End Sub
 
-    Private Sub txtGeoidundulationsdatei_DragDrop(sender As Object, e As DragEventArgs)
+    Private Sub txtGeoidundulationsdatei_DragDrop(sender As Object, e As DragEventArgs) Handles txtGeoidundulationsdatei.DragDrop
         Dim aFiles() As String = e.Data.GetData(DataFormats.FileDrop)
         If aFiles IsNot Nothing AndAlso aFiles.Length > 0 Then
             txtGeoidundulationsdatei.Text = aFiles(0)
         End If
     End Sub
 
-    Private Sub cmdWindowsMobile_TodayScreen_Verknüpfung_Click(sender As Object, e As EventArgs)
+    Private Sub cmdWindowsMobile_TodayScreen_Verknüpfung_Click(sender As Object, e As EventArgs) Handles cmdWindowsMobile_TodayScreen_Verknüpfung.Click
         ' An IP connection means no Windows Mobile device, where the cab cannot be installed.
         If Device.Verbindungsart = RAPI_Wrapper.eVerbindungsart.IP Then
             GsMessageBox.Show("Die Verknüpfung wird von diesem Gerät nicht unterstützt (nur für Windows Mobile)!", Device.DeviceName, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -325,7 +325,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub cmdSicherungsverzeichnis_Click(sender As Object, e As EventArgs)
+    Private Sub cmdSicherungsverzeichnis_Click(sender As Object, e As EventArgs) Handles cmdSicherungsverzeichnis.Click
         If FolderBrowserDialog1.ShowDialog = DialogResult.OK Then
             txtSicherungsverzeichnis.Text = FolderBrowserDialog1.SelectedPath
         End If

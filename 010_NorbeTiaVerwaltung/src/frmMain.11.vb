@@ -9,7 +9,7 @@ Imports OpenNETCF.Desktop.Communication
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Sub cmdDatenaustauschExport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdDatenaustauschExport_Click(sender As Object, e As EventArgs) Handles cmdDatenaustauschExport.Click
         Try
             ' Disabling the tab prevents a second click while DoEvents pumps messages during the
             ' operation.
@@ -156,7 +156,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub cmdDatenaustauschImport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdDatenaustauschImport_Click(sender As Object, e As EventArgs) Handles cmdDatenaustauschImport.Click
         Try
             Tab_Datenaustausch.Enabled = False
             Application.DoEvents()

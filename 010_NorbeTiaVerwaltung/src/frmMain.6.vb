@@ -43,7 +43,7 @@ Partial Public Class frmMain
     End If
   End Sub
 
-  Private Sub cmdHoleDateien_Click(sender As Object, e As EventArgs)
+  Private Sub cmdHoleDateien_Click(sender As Object, e As EventArgs) Handles cmdHoleDateien.Click
     ' Reloading discards unsaved edits, so the user must confirm first. Answering No leaves
     ' everything as it is.
     If Dirty AndAlso GsMessageBox.Show("Sie haben die Dateien bereits bearbeitet, jedoch noch nicht gespeichert." + vbNewLine +
@@ -98,7 +98,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "                               Dateien und Daten an NorbeTia übertragen und speichern"
-  Private Sub cmdOK_Click(sender As Object, e As EventArgs)
+  Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
 
     Dim INI_ok As Boolean = True
 
@@ -461,7 +461,7 @@ Partial Public Class frmMain
 
 #End Region
 
-  Private Sub DataGridView_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView_Exzentren.CellValueChanged
+  Private Sub DataGridView_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles DataGridView_LST.CellValueChanged, DataGridView_HST.CellValueChanged, DataGridView_SY.CellValueChanged, DataGridView_AH_RH.CellValueChanged, DataGridView_Exzentren.CellValueChanged, DataGridView_Prismen.CellValueChanged, DataGridView_ABM.CellValueChanged, DataGridView_DES.CellValueChanged, DataGridView_GST.CellValueChanged, DataGridView_KST.CellValueChanged, DataGridView_Bemerkungen.CellValueChanged, DataGridView_Meßstapel.CellValueChanged, DataGridView_AUTOgraf.CellValueChanged
 
     ' Any cell change marks the data as unsaved. The reload prompt relies on this.
     Dirty = True
@@ -541,19 +541,19 @@ Partial Public Class frmMain
 
 #Region "                               PNR prozentualer Zuschlag behandeln"
 
-  Private Sub txtAbsteckung_PNR_Zuschlag_KeyPress(sender As Object, e As KeyPressEventArgs)
+  Private Sub txtAbsteckung_PNR_Zuschlag_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtAbsteckung_PNR_Zuschlag.KeyPress
     ' Key handling for this field is left to the shared helper.
     PNR_Eingabefeld_verarbeite_Tastendruck(e.KeyChar, txtAbsteckung_PNR_Zuschlag.Text, e.Handled, True, False)
   End Sub
 
-  Private Sub txtAbsteckung_PNR_Zuschlag_LostFocus(sender As Object, e As EventArgs)
+  Private Sub txtAbsteckung_PNR_Zuschlag_LostFocus(sender As Object, e As EventArgs) Handles txtAbsteckung_PNR_Zuschlag.LostFocus
     ' An empty field becomes "0", so the markup is never left blank.
     If txtAbsteckung_PNR_Zuschlag.Text.Trim = String.Empty Then txtAbsteckung_PNR_Zuschlag.Text = "0"
   End Sub
 
 #End Region
 
-  Private Sub txtHilfspunkte_GST_LostFocus(sender As Object, e As EventArgs)
+  Private Sub txtHilfspunkte_GST_LostFocus(sender As Object, e As EventArgs) Handles txtHilfspunkte_GST.LostFocus
     'UNZULÄSSIGES Eingabefeld überprüfen!
     txtHilfspunkte_GST.Text = txtHilfspunkte_GST.Text.Trim
     ' IsNumeric alone would accept "2.5", "2,5", "-3" or "+3". These are rejected explicitly, so

@@ -13,7 +13,7 @@ Partial Public Class frmMain
 
 
 #Region "Allgemein"
-    Private Sub chkAddPPM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbFotos_Projekt.ValueChanged, tbFotos_Messung.ValueChanged, chkAbsteckung_PNR_ZuschlagAbfragen.CheckedChanged, cmbGPS_DefaultGST.SelectedIndexChanged, chkAuswertung_Standpunkt_ohne_Ziele.CheckedChanged, txtGPS_Antennenhöhe_Fix.ValueChanged, chkGPS_Antennenhöhe_Fix.CheckedChanged, chkGPS_Mittelung_ZeitlicherAbstand.CheckedChanged, chkGPS_Mittelung_VRS.CheckedChanged, txtGPS_Mittelung_ZeitlicherAbstand.ValueChanged, cmbKompasskorrektur.SelectedIndexChanged, cmbGrafik_Schnittstelle.SelectedIndexChanged, cmbAbsteckungPunktcode.SelectedIndexChanged, chkGPS_Messung_schlechte_Epochen_verwerfen.CheckedChanged
+    Private Sub chkAddPPM_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbFotos_Projekt.ValueChanged, tbFotos_Messung.ValueChanged, chkAbsteckung_PNR_ZuschlagAbfragen.CheckedChanged, cmbGPS_DefaultGST.SelectedIndexChanged, chkAuswertung_Standpunkt_ohne_Ziele.CheckedChanged, txtGPS_Antennenhöhe_Fix.ValueChanged, chkGPS_Antennenhöhe_Fix.CheckedChanged, chkGPS_Mittelung_ZeitlicherAbstand.CheckedChanged, chkGPS_Mittelung_VRS.CheckedChanged, txtGPS_Mittelung_ZeitlicherAbstand.ValueChanged, cmbKompasskorrektur.SelectedIndexChanged, cmbGrafik_Schnittstelle.SelectedIndexChanged, cmbAbsteckungPunktcode.SelectedIndexChanged, chkGPS_Messung_schlechte_Epochen_verwerfen.CheckedChanged, txtPunktMaximalgröße.ValueChanged, chkPNRFelder_GST_anzeigen.CheckedChanged, chkPunktliste_GST_anzeigen.CheckedChanged, chkProjekteSichern.CheckedChanged
         If sender Is txtPunktMaximalgröße Then
             txtTextMaximalgröße.Value = txtPunktMaximalgröße.Value
         ElseIf sender Is chkPNRFelder_GST_anzeigen Then
@@ -40,7 +40,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Update Installieren"
-    Private Sub cmdInstallieren_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdInstallieren_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdInstallieren.Click
         Update_bzw_Neuinstallation_durchführen(True)
     End Sub
 
@@ -196,7 +196,7 @@ Partial Public Class frmMain
                     If ist_Neueinrichtung Then
                         '###############################################################################################################
 
-                        Suche_GEOINT_Installationen_auf_dem_Gerät()
+                        _GEOINT_Installationen = Suche_GEOINT_Installationen_auf_dem_Gerät()
 
                         '###############################################################################################################
 
@@ -526,7 +526,7 @@ Partial Public Class frmMain
     ''' The timer is stopped during the tick so the image toggle cannot overlap. Each tick
     ''' alternates the image between shown and blank, which makes it blink.
     ''' </summary>
-    Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
         Timer2.Enabled = False
 
         If IsNothing(picDevice.Image) Then
@@ -636,13 +636,11 @@ Partial Public Class frmMain
         Update_bzw_Neuinstallation_durchführen(False)
     End Sub
 
-    Private WithEvents _lvInstallationen_Buttons As List(Of Update_Button)
-
-    Private Sub lvInstallationen_DrawColumnHeader(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewColumnHeaderEventArgs)
+    Private Sub lvInstallationen_DrawColumnHeader(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewColumnHeaderEventArgs) Handles lvInstallationen.DrawColumnHeader
         e.DrawDefault = True
     End Sub
 
-    Private Sub lvInstallationen_DrawItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewItemEventArgs)
+    Private Sub lvInstallationen_DrawItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewItemEventArgs) Handles lvInstallationen.DrawItem
         ' One button is created per row, the first time that row is drawn. It is placed over
         ' column 2 and carries its row index in Tag.
         If _lvInstallationen_Buttons.Count < e.ItemIndex + 1 Then
@@ -662,11 +660,11 @@ Partial Public Class frmMain
         e.DrawDefault = True
     End Sub
 
-    Private Sub lvInstallationen_DrawSubItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewSubItemEventArgs)
+    Private Sub lvInstallationen_DrawSubItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawListViewSubItemEventArgs) Handles lvInstallationen.DrawSubItem
         e.DrawDefault = True
     End Sub
 
-    Private Sub lvInstallationen_ItemSelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs)
+    Private Sub lvInstallationen_ItemSelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles lvInstallationen.ItemSelectionChanged
         ' Selection is cleared at once, so rows never stay selected.
         lvInstallationen.SelectedItems.Clear()
     End Sub
@@ -707,7 +705,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub cmbGEOINTInstallation_Einrichtung_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmbGEOINTInstallation_Einrichtung_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbGEOINTInstallation_Einrichtung.SelectedIndexChanged
         Try
             ' Unsaved changes are offered for saving via cmdOK before another installation's files
             ' are loaded.

@@ -17,7 +17,7 @@ Partial Public Class frmMain
     ''' softlock*.gid already made on the device. Every other connection runs softlock.exe on the
     ''' device and waits for its output.
     ''' </summary>
-    Private Sub cmdSoftlock_Click(sender As Object, e As EventArgs)
+    Private Sub cmdSoftlock_Click(sender As Object, e As EventArgs) Handles cmdSoftlock.Click
         If Tablet_Version() Then
             Dim prozess As New Process
             prozess.StartInfo.FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "Softlock.exe")
@@ -164,7 +164,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub cmdLizenzDateiSuchen_Click(sender As Object, e As EventArgs)
+    Private Sub cmdLizenzDateiSuchen_Click(sender As Object, e As EventArgs) Handles cmdLizenzDateiSuchen.Click
         Try
             Using Datei As New OpenFileDialog
                 With Datei
@@ -185,13 +185,13 @@ Partial Public Class frmMain
 
         End Try
     End Sub
-    Private Sub cmdLizenzAktualisieren_Click(sender As Object, e As EventArgs)
+    Private Sub cmdLizenzAktualisieren_Click(sender As Object, e As EventArgs) Handles cmdLizenzAktualisieren.Click
         Try
             ' The tablet build copies into its own program folder, so it goes on even when no
             ' device installation is known.
             If _GEOINT_Installationen.Count = 0 AndAlso Not Tablet_Version() Then Exit Sub
             If Not IO.File.Exists(txtLizenzdatei.Text) Then
-                GSmessagebox.GsMessageBox.Show("Die Lizenzdatei wurde nicht gefunden! Bitte Pfadangabe prüfen.", Programmname, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                GsMessageBox.Show("Die Lizenzdatei wurde nicht gefunden! Bitte Pfadangabe prüfen.", Programmname, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
 
@@ -264,7 +264,7 @@ Partial Public Class frmMain
         BringToFront()
         Activate()
     End Sub
-    Private Sub cmdCompactFrameworkInstallieren_Click(sender As Object, e As EventArgs)
+    Private Sub cmdCompactFrameworkInstallieren_Click(sender As Object, e As EventArgs) Handles cmdCompactFrameworkInstallieren.Click
         ' Over an IP connection the framework is not installed from here.
         If Device.Verbindungsart = RAPI_Wrapper.eVerbindungsart.IP Then
             GsMessageBox.Show("Das .NET - Framework ist auf diesem Gerät bereits vorinstalliert, eine Neuinstallation über das Verwaltungsprogramm ist nicht möglich.", Device.DeviceName, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -303,7 +303,7 @@ Partial Public Class frmMain
             Call Parallel.For(0, 2, Sub(Zusatz_Info)
                                         If Fehler_kopieren = False Then
                                             Try
-                                                Device.CopyFileToDevice(benötigte_CAB_Datei, IO.Path.Combine(Zusatz_Info.ToString, Datei.Name))
+                                                Device.CopyFileToDevice(benötigte_CAB_Datei, Datei.Name)
                                             Catch ex As Exception
                                                 Fehler_kopieren = True
                                             End Try
@@ -335,7 +335,7 @@ Partial Public Class frmMain
             GsMessageBox.Show("Das .NET - Compact Framework 3.5 wird nun installiert. Bitte prüfen Sie am Bildschirm des Gerätes, ob ggf. weitere Schritte erforderlich sind.", Programmname, MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
-    Private Sub cmdCompactFramework_Meldungen_Installieren_Click(sender As Object, e As EventArgs)
+    Private Sub cmdCompactFramework_Meldungen_Installieren_Click(sender As Object, e As EventArgs) Handles cmdCompactFramework_Meldungen_Installieren.Click
         If Device.Verbindungsart = RAPI_Wrapper.eVerbindungsart.IP Then
             GsMessageBox.Show("Das .NET - Framework ist auf diesem Gerät bereits vorinstalliert, eine Neuinstallation über das Verwaltungsprogramm ist nicht möglich.", Device.DeviceName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
@@ -386,7 +386,7 @@ Partial Public Class frmMain
     ''' The handler keeps the two radio buttons mutually exclusive for whichever one raised it. The
     ''' today-screen shortcut is offered only for Windows Mobile.
     ''' </summary>
-    Private Sub rbWinCE_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rbWinCE_CheckedChanged(sender As Object, e As EventArgs) Handles rbWinCE.CheckedChanged, rbWinMobile.CheckedChanged
 
         If sender Is Me.rbWinCE Then
             rbWinMobile.Checked = Not rbWinCE.Checked
@@ -397,7 +397,7 @@ Partial Public Class frmMain
         cmdWindowsMobile_TodayScreen_Verknüpfung.Enabled = rbWinMobile.Checked
 
     End Sub
-    Private Sub TabControl1_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub TabControl1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.SelectedIndexChanged
         Call AUTOgraf_Linienarten_in_Bemerkungen_vorschlagen()
 
         ' The combobox is refilled every time that tab is selected, so it reflects the current
@@ -431,7 +431,7 @@ Partial Public Class frmMain
     ''' The grid reuses its edit box between cells. The handler is removed before it is added so it
     ''' is never attached twice.
     ''' </summary>
-    Private Sub DataGridView_Prismen_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles DataGridView_Exzentren.EditingControlShowing
+    Private Sub DataGridView_Prismen_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles DataGridView_Exzentren.EditingControlShowing, DataGridView_Prismen.EditingControlShowing, DataGridView_AH_RH.EditingControlShowing
         If TypeOf (e.Control) Is TextBox Then
             DataGridView_EditBox = CType(e.Control, TextBox)
             DataGridView_Keypress = sender
@@ -492,7 +492,7 @@ Partial Public Class frmMain
     ''' The editing controls are captured only the first time. The grid reuses its editing controls,
     ''' so the WithEvents handlers stay attached across cells.
     ''' </summary>
-    Private Sub DataGridView_AUTOgraf_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+    Private Sub DataGridView_AUTOgraf_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs) Handles DataGridView_AUTOgraf.EditingControlShowing
         ' Merely starting an edit marks the line types as edited, even if no value changes.
         _AUTOgraf_Linienarten_wurden_bearbeitet = True
         If _DGV_AUTOgraf_Combobox Is Nothing AndAlso TypeOf (e.Control) Is DataGridViewComboBoxEditingControl Then
@@ -503,13 +503,13 @@ Partial Public Class frmMain
             _DGV_AUTOgraf_Textbox = DirectCast(e.Control, DataGridViewTextBoxEditingControl)
         End If
     End Sub
-    Private Sub DataGridView_AUTOgraf_RowsRemoved(sender As Object, e As DataGridViewRowsRemovedEventArgs)
+    Private Sub DataGridView_AUTOgraf_RowsRemoved(sender As Object, e As DataGridViewRowsRemovedEventArgs) Handles DataGridView_AUTOgraf.RowsRemoved
         _AUTOgraf_Linienarten_wurden_bearbeitet = True
     End Sub
     Private Sub _DGV_AUTOgraf_Combobox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles _DGV_AUTOgraf_Combobox.SelectedIndexChanged
         Call LinienartenVorschau_Aktualisieren(_DGV_AUTOgraf_Combobox.SelectedItem)
     End Sub
-    Private Sub DataGridView_AUTOgraf_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs)
+    Private Sub DataGridView_AUTOgraf_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs) Handles DataGridView_AUTOgraf.RowsAdded
         Try
             _AUTOgraf_Linienarten_wurden_bearbeitet = True
             ' Rows can arrive in batches. Only the placeholder new row gets a preview for an empty

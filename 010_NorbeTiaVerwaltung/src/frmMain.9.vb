@@ -11,7 +11,7 @@ Partial Public Class frmMain
 
 
     Private Sub DataGridView_SelectionChanged(sender As Object, e As EventArgs) Handles _
-        DataGridView_Exzentren.SelectionChanged
+        DataGridView_LST.SelectionChanged, DataGridView_HST.SelectionChanged, DataGridView_SY.SelectionChanged, DataGridView_AH_RH.SelectionChanged, DataGridView_Exzentren.SelectionChanged, DataGridView_Prismen.SelectionChanged, DataGridView_ABM.SelectionChanged, DataGridView_DES.SelectionChanged, DataGridView_GST.SelectionChanged, DataGridView_KST.SelectionChanged, DataGridView_Bemerkungen.SelectionChanged, DataGridView_Meßstapel.SelectionChanged, DataGridView_AUTOgraf.SelectionChanged
         Dim _continue As Boolean
         ' The buttons act on the grid of the visible tab only. An event from any other grid, or
         ' while a tab without a grid is shown, disables all three buttons.
@@ -75,16 +75,16 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub cmdLöschen_Click(sender As Object, e As EventArgs)
+    Private Sub cmdLöschen_Click(sender As Object, e As EventArgs) Handles cmdLöschen.Click
         Dim _KeyHandled As Boolean = False
         DataGrid_Selektion_Löschen(_KeyHandled, True)
     End Sub
 
-    Private Sub cmdRunter_Click(sender As Object, e As EventArgs)
+    Private Sub cmdRunter_Click(sender As Object, e As EventArgs) Handles cmdRunter.Click
         DataGrid_Selektion_Verschieben_Runter()
     End Sub
 
-    Private Sub cmdHoch_Click(sender As Object, e As EventArgs)
+    Private Sub cmdHoch_Click(sender As Object, e As EventArgs) Handles cmdHoch.Click
         DataGrid_Selektion_Verschieben_Hoch()
     End Sub
 
@@ -246,7 +246,7 @@ Partial Public Class frmMain
 
     Private WithEvents _frmÄnderungsliste As frmÄnderungsliste
 
-    Private Sub cmdÄnderungsliste_Click(sender As Object, e As EventArgs)
+    Private Sub cmdÄnderungsliste_Click(sender As Object, e As EventArgs) Handles cmdÄnderungsliste.Click
         Try
             ' Only one change-log window exists. It is reused while open and recreated after
             ' closing, because FormClosed disposes it and clears the field.
@@ -296,7 +296,7 @@ Partial Public Class frmMain
         End With
     End Sub
 
-    Private Sub cmdImport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdImport_Click(sender As Object, e As EventArgs) Handles cmdImport.Click
         ' Declared outside the Try so the error message can name the file.
         Dim _Datei As String = String.Empty
         Try
@@ -353,7 +353,7 @@ Partial Public Class frmMain
             ' The list is cleared first, so the import replaces it (the user confirmed
             ' overwriting). Any extension other than the four below leaves the list empty and
             ' still marks it dirty.
-            DataGridView_SY.Rows.Clear()
+            BS_SY.Clear()
             Dim _FInf As New FileInfo(Importdatei)
             Select Case _FInf.Extension.ToLower.Trim
                 Case ".txt", ".csv", ".par"
@@ -543,7 +543,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub cmdExport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdExport_Click(sender As Object, e As EventArgs) Handles cmdExport.Click
         Dim _Datei As String = String.Empty
         Try
             Using _SFD As New SaveFileDialog

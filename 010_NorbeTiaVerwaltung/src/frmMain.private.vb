@@ -95,7 +95,7 @@ Partial Public Class frmMain
         End Select
     End Sub
 
-    Private Sub cmd_Farbe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmd_Farbe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGST_Farbe_1.Click, cmdGST_Farbe_2.Click, cmdGST_Farbe_3.Click, cmdGST_Farbe_4.Click, cmdGST_Farbe_5.Click, cmdDES_Farbe_1.Click, cmdDES_Farbe_2.Click, cmdDES_Farbe_3.Click, cmdDES_Farbe_4.Click, cmdDES_Farbe_5.Click
         ColorDialog1.Color = DirectCast(sender, UIButton).BackColor
         If ColorDialog1.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
             ' Dirty is only set when the colour actually changes; cancelling or picking the same
@@ -120,7 +120,7 @@ Partial Public Class frmMain
     End Property
 #End Region
 
-    Private Sub cmdHandbuch_Click(sender As System.Object, e As EventArgs)
+    Private Sub cmdHandbuch_Click(sender As System.Object, e As EventArgs) Handles cmdHandbuch.Click
         Process.Start("https://www.ixritra.example/cms/downloads/norbetia/")
     End Sub
 
@@ -206,7 +206,7 @@ Partial Public Class frmMain
         cmb.SelectedIndex = 0
     End Sub
 
-    Private Sub cmdLinienarten_G8L_importieren_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdLinienarten_G8L_importieren_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLinienarten_G8L_importieren.Click
         Dim Linienartendatei As String = ""
         Try
             Using FileOpen As New OpenFileDialog
@@ -557,7 +557,7 @@ Partial Public Class frmMain
         Return TabellenNamen.Distinct.ToList
     End Function
 
-    Private Sub picLogo_Click(sender As Object, e As EventArgs)
+    Private Sub picLogo_Click(sender As Object, e As EventArgs) Handles picLogo.Click
         If System.Diagnostics.Debugger.IsAttached Then
             ' Runs only with a debugger attached. As a background thread, the marquee does not
             ' keep the process alive; the 5‑second sleep blocks the UI thread meanwhile.
