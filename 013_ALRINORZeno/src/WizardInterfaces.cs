@@ -45,5 +45,9 @@ namespace ALRINOR.Zeno
     /// <summary>A page that runs a process (connecting, configuring) and reports its end.</summary>
     interface IProcessStatusWizardPage : IWizardPage
     {
+        void StartProcess();
+        void StopProcess();
+        void ResetStatus();
+        void DetachStatusEvents();
     }
 }

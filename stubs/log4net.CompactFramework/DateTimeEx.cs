@@ -1,3 +1,4 @@
+// Stand-in for log4net.Core.DateTimeEx of log4net's Compact Framework build (the served desktop log4net has none).
 using System;
 
 namespace log4net.Core
@@ -6,7 +7,7 @@ namespace log4net.Core
     /// Stand-in for DateTimeEx of the Compact Framework build of log4net (the served desktop
     /// build has none): the current local time that the port logs stamp their traffic with.
     /// </summary>
-    internal static class DateTimeEx
+    public static class DateTimeEx
     {
         public static DateTime Now { get { return DateTime.Now; } }
     }

@@ -148,6 +148,12 @@ namespace ALRINOR.Zeno.GNSS
         public static void Startup(IntPtr hwndDesktop, int nFlags)
         {
             Directory.CreateDirectory(SettingsPath);
+            // Everything is read anew from the settings folder.
+            s_profileManager = null;
+            s_nmeaPortManager = null;
+            s_serverManager = null;
+            s_stationManager = null;
+            s_btManager = null;
             s_settings = new GNSSSettings(SettingsPath);
             try { s_settings.Load(); }
             catch (Exception ex) { log.Warn("GNSS settings not loaded: " + ex.Message); }
@@ -222,18 +228,24 @@ namespace ALRINOR.Zeno.GNSS
                     if (!gnssDrv.IsConnectedAntennaSupported(port, out strAntenna)) continue;
 
                     log.Info("Antenna " + strAntenna + " found on " + strPort);
-                    Settings.Devices.GNSSSettings.SetSurveyDeviceDriver(drv);
-                    drv.Device.Port = port;
-                    Settings.Devices.GNSSSettings.UpdatePort(port);
-                    s_device = drv.Device as IGNSSDevice;
-                    INMEAMessagingSystem nmea = s_device as INMEAMessagingSystem;
-                    if (nmea != null) nmea.LoggingPorts = NMEAOutputPortManager.LoggingPorts;
-                    s_device.Connect();
-                    Settings.Save();
+                    UseAntenna(drv, port);
                     return true;
                 }
             }
             return false;
+        }
+
+        /// <summary>Makes the driver the last used one, its device (on the port) the engine's device, and connects it.</summary>
+        internal static void UseAntenna(ISurveyDeviceDriver drv, IVirtualPort port)
+        {
+            Settings.Devices.GNSSSettings.SetSurveyDeviceDriver(drv);
+            drv.Device.Port = port;
+            Settings.Devices.GNSSSettings.UpdatePort(port);
+            s_device = drv.Device as IGNSSDevice;
+            INMEAMessagingSystem nmea = s_device as INMEAMessagingSystem;
+            if (nmea != null) nmea.LoggingPorts = NMEAOutputPortManager.LoggingPorts;
+            s_device.Connect();
+            Settings.Save();
         }
 
         /// <summary>

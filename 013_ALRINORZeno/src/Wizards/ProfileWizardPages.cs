@@ -75,6 +75,7 @@ namespace ALRINOR.Zeno.Wizards.NewProfile
                 default:
                     profile.Device = new SBASDevice();
                     if (settings != null) settings.SourceConnectionType = RealtimeSourceConnectionType.INTERNALGPS;
+                    CompleteProfile();
                     break;
             }
             return true;
@@ -365,6 +366,7 @@ namespace ALRINOR.Zeno.Wizards.RTKCorrection
             IRealtimeSourceConnection source = Profile.Device.SourceConnection;
             if (source is InternetConnection) ((InternetConnection)source).RealtimeCorrectionSettings.DataFormat = eFormat;
             else if (source is DialUpConnection) ((DialUpConnection)source).RealtimeCorrectionSettings.DataFormat = eFormat;
+            CompleteProfile();
             return true;
         }
     }

@@ -59,6 +59,16 @@ namespace ALRINOR.Zeno.Wizards
 
         protected IRealtimeProfile Profile { get { return Find<IRealtimeProfile>(); } }
 
+        /// <summary>Last page of a profile wizard: the profile is saved and becomes the first (current) one.</summary>
+        protected void CompleteProfile()
+        {
+            IRealtimeProfile profile = Profile;
+            profile.Save();
+            RealtimeProfileManager mgr = GNSSMeasurementEngine.ProfileManager;
+            if (mgr.QueryProfile(profile.ID) == null) mgr.InsertProfile(0, profile);
+            mgr.CurrentProfile = profile;
+        }
+
         protected static bool Require(string strValue, string strMessage)
         {
             if (!string.IsNullOrEmpty(strValue)) return true;
