@@ -40,3 +40,17 @@ int ioctl(int fd, unsigned long request, ...)
     }
     return result;
 }
+
+/* Output handed to a pty is already at the far end: a flush of the output queue (tcflush TCOFLUSH,
+ * SerialPort.DiscardOutBuffer) would drop bytes the device has not read yet, which a real line would have
+ * sent by then. It succeeds without dropping them. */
+#include <termios.h>
+int tcflush(int fd, int queue)
+{
+    static int (*real_tcflush)(int, int);
+    if (queue == TCOFLUSH)
+        return 0;
+    if (!real_tcflush)
+        real_tcflush = (int (*)(int, int))dlsym(RTLD_NEXT, "tcflush");
+    return real_tcflush(fd, queue);
+}

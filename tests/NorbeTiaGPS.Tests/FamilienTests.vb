@@ -1,0 +1,375 @@
+Imports GnssReceiver
+Imports NorbeTia.GPS
+Imports Xunit
+
+<Collection("Antenne")>
+Public Class NmeaFamilieTests
+
+    ' Job 67, plain NMEA over a serial line: the external tool delivers the stand-in's position.
+    <Fact>
+    Public Sub Externes_Tool_seriell()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_externes_Tool
+            Using r As Receiver = Über_Pty(a, New Dialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Prüfe_Position(Epoche(a), r)
+                Assert.True(a.KANN_GST)
+                a.Antenne_trennen()
+                Assert.False(a.Antenne_verbunden)
+            End Using
+        End Using
+    End Sub
+
+    ' Plain NMEA over the Bluetooth stand-in (Emlid Reach RS2).
+    <Fact>
+    Public Sub Emlid_Bluetooth()
+        Dim a As New GPS_Emlid_Reach_RS2
+        Using r As Receiver = Über_Bluetooth(a, New Dialect())
+            Assert.True(a.Antenne_verbinden())
+            Prüfe_Position(Epoche(a), r)
+            a.Antenne_trennen()
+        End Using
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class SouthFamilieTests
+
+    ' SOUTH commands (Stonex S9) over a serial line: the receiver's own modem logs in to the caster
+    ' with the profile's data and gets the corrections; the driver delivers the position.
+    <Fact>
+    Public Sub Stonex_S9_seriell_mit_Empfängermodem()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Stonex_S9
+            Using r As Receiver = Über_Pty(a, New SouthDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(a.Echtzeitkorrekturen_verbunden)
+                Assert.Contains("SOUTH,IPSET,127.0.0.1," & c.Port & ",VRS,", r.Commands)
+                Korrekturen_senden(c)
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class GetSetLogFamilieTests
+
+    ' GET/SET/LOG (Stonex S9 III) over Bluetooth with the controller's NTRIP link: the caster's
+    ' corrections reach the receiver in the CC 33 frame with length and CRC32.
+    <Fact>
+    Public Sub Stonex_S9_III_Bluetooth_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_Stonex_S9_III
+        Using r As Receiver = Über_Bluetooth(a, New GnssDialect())
+            Assert.True(a.Antenne_verbinden())
+            Assert.True(a.Echtzeitkorrekturen_verbunden)
+            Dim Rahmen As New List(Of Byte) From {&HCC, &H33, 0, 0, 1, 0, CByte(Korrektur.Length), 0}
+            Rahmen.AddRange(Korrektur)
+            Rahmen.AddRange(BitConverter.GetBytes(NorbeTia.Basis.CRC32.CalculateBlockCRC32(Korrektur)))
+            Assert.True(Angekommen(Function() r.Received, Rahmen.ToArray()))
+            Prüfe_Position(Epoche(a), r)
+            Assert.Equal(0.8F, a.AkkuStatus)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    ' GeoMax Zenith35 over a serial line: the receiver's own modem gets the corrections.
+    <Fact>
+    Public Sub Zenith35_seriell_mit_Empfängermodem()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_GeoMax_Zenith35
+            Using r As Receiver = Über_Pty(a, New GnssDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class SicFamilieTests
+
+    ' #sic commands (South Galaxy G1) over a serial line: the receiver's own modem gets the corrections.
+    <Fact>
+    Public Sub Galaxy_G1_seriell_mit_Empfängermodem()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_South_Galaxy_G1
+            Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+    ' Galaxy G1 Plus over Bluetooth with the controller's NTRIP link: corrections are passed on as they come.
+    <Fact>
+    Public Sub Galaxy_G1_Plus_Bluetooth_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_South_Galaxy_G1_Plus
+        Using r As Receiver = Über_Bluetooth(a, New SicDialect())
+            Assert.True(a.Antenne_verbinden())
+            Assert.True(Angekommen(Function() r.Received, Korrektur))
+            Prüfe_Position(Epoche(a), r)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    ' South S82 (2013) over a serial line.
+    <Fact>
+    Public Sub S82_2013_seriell()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_South_S82_2013
+            Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class OwiFamilieTests
+
+    ' OWI commands ($PLEIQ/$PLEIS, Alrinor GS14) over a serial line: the receiver's own modem gets the corrections.
+    <Fact>
+    Public Sub GS14_seriell_mit_Empfängermodem()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Alrinor_GS14
+            Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class Wiedergabe_Tests
+
+    ' NMEA replay: the dummy antenna plays gps.txt from the program folder in a loop.
+    <Fact>
+    Public Sub Antennendummy_spielt_gps_txt()
+        Dim Datei As String = IO.Path.Combine(Globale_Objekte.ProgrammPfad, "gps.txt")
+        IO.File.WriteAllLines(Datei, {"12:00:01 $GPGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*6D",
+            "$GPGSA,A,3,04,05,,09,12,,,24,,,,,2.5,1.3,2.1*39", "$GPGST,185015.000,0.243,0.394,0.167,178.959,0.030,0.040,0.050*6D", "Ende"})
+        Try
+            Dim a As New GPS_Antennendummy
+            Globale_Objekte.GPS_Antenne = a
+            Assert.True(a.Antenne_verbinden())
+            Assert.True(a.KANN_GST AndAlso Not a.KANN_GSV)
+            Dim e As GPS_Epoche = Epoche(a)
+            Assert.Equal(48.1173, Funktionen.Breite_ToDouble(e.GGA.Daten_GGA.Breite), 4)
+            Assert.Equal(0.05, Funktionen.Genauigkeit_Lage(New List(Of GPS_Datensatz) From {e.GST}), 3)
+            a.Antenne_trennen()
+        Finally
+            IO.File.Delete(Datei)
+        End Try
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class GreisFamilieTests
+
+    ' GREIS (Sokkia GCX3) over Bluetooth with the controller's NTRIP link: corrections reach the
+    ' receiver framed as ">>LLLc…" with the 8-bit checksum.
+    <Fact>
+    Public Sub GCX3_Bluetooth_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_SOKKIA_GCX3
+        Using r As Receiver = Über_Bluetooth(a, New GreisDialect())
+            Assert.True(a.Antenne_verbinden())
+            Dim Kopf As Byte() = Text.Encoding.ASCII.GetBytes(">>" & (Korrektur.Length + 3).ToString("X3") & "c")
+            Assert.True(Angekommen(Function() r.Received, Kopf.Concat(Korrektur).ToArray()))
+            Prüfe_Position(Epoche(a), r)
+            Assert.Equal(0.8F, a.AkkuStatus1)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class AltusFamilieTests
+
+    ' Altus APS-NR2 over Bluetooth with the controller's NTRIP link: corrections pass unframed.
+    <Fact>
+    Public Sub APS_NR2_Bluetooth_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_Altus_APS_NR2
+        Using r As Receiver = Über_Bluetooth(a, New AltusDialect() With {.Prompt = "BT01>"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.True(Angekommen(Function() r.Received, Korrektur))
+            Prüfe_Position(Epoche(a), r)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    ' Altus APS3 V2 over a serial line: its G24 modem (AT commands) makes the data call to the caster
+    ' of the profile, then the receiver streams NMEA again.
+    <Fact>
+    Public Sub APS3_V2_seriell_mit_Modem()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Altus_APS3_V2
+            Using r As Receiver = Über_Pty(a, New AltusDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(a.Echtzeitkorrekturen_verbunden)
+                Assert.Contains("AT+MIPODM=1,8000,""127.0.0.1""," & c.Port & ",0", r.Commands)
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class TrimbleFamilieTests
+
+    ' Trimble SDK (mock GNSS driver): the RTK survey logs in to the caster and gets its corrections,
+    ' the driver turns the SDK's observations into NMEA with the mock receiver's position.
+    <Fact>
+    Public Sub Trimble_MOCK_mit_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Trimble.Ssi.Mock.MockGnssReceiver.Latitude = 50.1234567
+        Dim a As New GPS_Trimble_MOCK
+        Globale_Objekte.GPS_Antenne = a
+        Assert.True(a.Antenne_verbinden())
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While Trimble.Ssi.Mock.MockGnssReceiver.CorrectionBytes = 0 AndAlso sw.ElapsedMilliseconds < 10000
+            Threading.Thread.Sleep(100)
+        End While
+        Assert.True(Trimble.Ssi.Mock.MockGnssReceiver.CorrectionBytes > 0)
+        Dim e As GPS_Epoche = Epoche(a)
+        Assert.Equal(50.1234567, Funktionen.Breite_ToDouble(e.GGA.Daten_GGA.Breite), 6)
+        Assert.Equal(545.4, e.GGA.Daten_GGA.Höhe_über_bzw_unter_Meeresspiegel, 3)
+        Assert.Equal(0.8F, a.AkkuStatus1, 3)
+        a.Antenne_trennen()
+        c.Stop()
+    End Sub
+
+End Class
+
+<Collection("Antenne")>
+Public Class InternesModulTests
+
+    ' Links a fixed port name of the driver (COM2, COM5 …) in the working folder to a pty end.
+    Private Shared Function Verknüpfe(ByVal Port As String, ByVal Ziel As String) As String
+        Dim Link As String = IO.Path.Combine(Environment.CurrentDirectory, Port)
+        If IO.File.Exists(Link) Then IO.File.Delete(Link)
+        Process.Start(New ProcessStartInfo("ln", "-s " & Ziel & " " & Link.Replace("\", "\\")) With {.UseShellExecute = False}).WaitForExit()
+        Return Link
+    End Function
+
+    ' The controller's internal GNSS module: on a device it does not know the driver opens COM2.
+    <Fact>
+    Public Sub Internes_Modul_an_COM2()
+        Using pty As New PtyPaar()
+            Dim Link As String = Verknüpfe("COM2", pty.A)
+            Try
+                Dim a As New GPS_internes_Modul
+                Using r As Receiver = Über_Pty(a, New Dialect(), pty)
+                    Assert.True(a.Antenne_verbinden())
+                    Prüfe_Position(Epoche(a), r)
+                    a.Antenne_trennen()
+                End Using
+            Finally
+                IO.File.Delete(Link)
+            End Try
+        End Using
+    End Sub
+
+    ' South X6: NMEA from its module on COM5; the driver's own NTRIP client writes the caster's
+    ' corrections to the module's correction input on COM4.
+    <Fact>
+    Public Sub South_X6_mit_NTRIP_an_COM4()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar(), pty4 As New PtyPaar()
+            Dim Link5 As String = Verknüpfe("COM5", pty.A), Link4 As String = Verknüpfe("COM4", pty4.A)
+            Try
+                Dim a As New GPS_South_X6
+                Using r As Receiver = Über_Pty(a, New Dialect(), pty), Eingang As Receiver = Receiver.OnPty(pty4.B, New Dialect())
+                    Eingang.Streaming = False
+                    Assert.True(a.Antenne_verbinden())
+                    Assert.True(a.Echtzeitkorrekturen_verbunden)
+                    Assert.True(Angekommen(Function() Eingang.Received, Korrektur))
+                    Prüfe_Position(Epoche(a), r)
+                    a.Antenne_trennen()
+                End Using
+            Finally
+                IO.File.Delete(Link5)
+                IO.File.Delete(Link4)
+            End Try
+        End Using
+        c.Stop()
+    End Sub
+
+    ' Alrinor GG02/03 through the Zeno engine (013): the engine starts and finds the antenna stand-in
+    ' on its default port COM1; the driver then opens COM9 for the engine's NMEA output.
+    <Fact>
+    Public Sub GG02_03_über_Zeno_Engine()
+        Dim Antenne As New ZenoReceiver.Receiver()
+        Using pty As New PtyPaar(), pty9 As New PtyPaar()
+            Antenne.Start(pty.B)
+            Dim Links As String() = {Verknüpfe("COM1", pty.A), Verknüpfe("COM9", pty9.B)}
+            Dim a As New GPS_Alrinor_GG02_03
+            Globale_Objekte.GPS_Antenne = a
+            Try
+                Assert.True(a.Antenne_verbinden())
+                Assert.True(a.Treiber_initialisiert)
+                Assert.True(a.Antenne_verbunden)
+                a.Antenne_trennen()
+                Assert.False(a.Antenne_verbunden)
+            Finally
+                a.Treiber_Deinitialisieren()
+                Antenne.Stop()
+                For Each l As String In Links
+                    IO.File.Delete(l)
+                Next
+            End Try
+        End Using
+    End Sub
+
+End Class
