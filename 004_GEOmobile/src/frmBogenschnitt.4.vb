@@ -40,7 +40,7 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
 #Region "Controls"
 #End Region
 
-    Private Sub Auswahlhilfe_geschlossen()
+    Private Sub Auswahlhilfe_geschlossen() Handles Auswahlhilfe.Fenster_geschlossen
         ' Values are copied only on OK, but focus is restored whether or not the dialog was
         ' confirmed.
         If Auswahlhilfe.DialogResult = Windows.Forms.DialogResult.OK Then

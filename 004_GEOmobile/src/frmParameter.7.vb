@@ -112,7 +112,7 @@ Partial Public Class frmParameter
     ''' This writes the shown values into the project LST that matches the selection. Without a
     ''' match the list is unchanged.
     ''' </summary>
-    Private Sub Aktualisiere_Projekt_Lagestatus()
+    Private Sub Aktualisiere_Projekt_Lagestatus() Handles cmbVorschrift.Changed, cmbFehlergrenze.Changed, txtmittlGelHöhe.Changed, txtmittlRechtswert.Changed
         If _anzeige_wird_aufgebaut Then Return
         If cmbLST.SelectedIndex >= 0 Then
             If _Lagestaten_Projekt.Count > 0 Then
@@ -135,7 +135,7 @@ Partial Public Class frmParameter
         Berechnen()
     End Sub
 
-    Private Sub Aktualisiere_Projekt_Höhenstatus()
+    Private Sub Aktualisiere_Projekt_Höhenstatus() Handles cmbUndulationstabelle.Changed
         If _anzeige_wird_aufgebaut Then Return
         If cmbHST.SelectedIndex >= 0 Then
             If _Höhenstaten_Projekt.Count > 0 Then
@@ -156,7 +156,7 @@ Partial Public Class frmParameter
         End If
     End Sub
 
-    Private Sub cmbVorschrift_Changed()
+    Private Sub cmbVorschrift_Changed() Handles cmbVorschrift.Changed
         ' For Abbildungsvorschrift index 2, mean easting and terrain height are forced to 0 and
         ' the factor to 1. The related fields are disabled.
         If cmbVorschrift.SelectedIndex = 2 Then

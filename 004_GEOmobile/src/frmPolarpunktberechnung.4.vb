@@ -10,7 +10,7 @@ Partial Public Class frmPolarpunktberechnung
 #Region "Private Methoden"
 
 
-    Private Sub frmPolarpunktberechnung_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmPolarpunktberechnung_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         ' The measurement timer is stopped first so it cannot fire while points are being saved
         ' and the form is reset.

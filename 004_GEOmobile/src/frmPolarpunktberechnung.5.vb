@@ -45,7 +45,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' Tastaturbelegung.Bereinige_Keycode, so a device key mapped to one of them acts the same
     ''' as the real key.
     ''' </summary>
-    Private Sub frmPolarpunktberechnung_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmPolarpunktberechnung_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         ' While the selection help is open, this handler ignores every key, so the form reacts
         ' to none of them.

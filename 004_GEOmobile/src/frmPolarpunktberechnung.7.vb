@@ -12,7 +12,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' shortcuts, +/-, point number input, decimal point. A key not ended by Exit Sub can still be
     ''' acted on by later sections, so changing one section can change what a key does further down.
     ''' </summary>
-    Private Sub frmPolarpunktberechnung_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub frmPolarpunktberechnung_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Try
             ' While the selection help is shown, keys are left entirely to it.
             If _Auswahlhilfe_angezeigt Then Exit Sub

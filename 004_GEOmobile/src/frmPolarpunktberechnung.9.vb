@@ -81,7 +81,7 @@ Partial Public Class frmPolarpunktberechnung
     ''' Releasing any key hides the ALT labels if they were shown. The flag is then cleared in every
     ''' case.
     ''' </summary>
-    Private Sub frmPolarpunktberechnung_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs)
+    Private Sub frmPolarpunktberechnung_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
         If _KeyDown_ALT_gedrückt = True Then
             Messbuttons_ALT_Funktion_anzeigen(False)
         End If
@@ -108,7 +108,7 @@ Partial Public Class frmPolarpunktberechnung
 
 #Region " Berechnung "
 
-    Private Sub frmPolarpunktberechnung_Load(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmPolarpunktberechnung_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Dim Orientierung_verloren As Boolean
 
         Try

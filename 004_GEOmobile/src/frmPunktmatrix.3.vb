@@ -167,6 +167,11 @@ Partial Public Class frmPunktmatrix
         picGrafik.CtrlPunktmatrix1.Zentriere_Mittelpunkt_der_Grafik()
     End Sub
 
+    Private Sub frmPunktmatrix_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Skalieren(Me, 0, 0)
+        Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
+    End Sub
+
     Private Sub frmPunktmatrix_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Try
             ' Set while activation handling must be skipped; Closing sets it back to False for the

@@ -157,7 +157,7 @@ Partial Public Class frmTastatur
             cmdOK_Click(cmdOK, New EventArgs)
         End If
     End Sub
-    Private Sub CustomKeyboard1_KeyboardKeyDown(ByVal sender As Object, ByVal e As Resco.Controls.Keyboard.KeyPressedEventArgs)
+    Private Sub CustomKeyboard1_KeyboardKeyDown(ByVal sender As Object, ByVal e As Resco.Controls.Keyboard.KeyPressedEventArgs) Handles CustomKeyboard_1.KeyboardKeyDown
         Fokus_Eingabefeld()
     End Sub
 

@@ -23,7 +23,7 @@ Partial Class frmTransformation
         _ctrlStrecken.BringToFront()
     End Sub
 
-    Private Sub _ctrlStrecken_Fenster_geschlossen()
+    Private Sub _ctrlStrecken_Fenster_geschlossen() Handles _ctrlStrecken.Fenster_geschlossen
         _ctrlStrecken_angezeigt = False
         DetailView1.Enabled = True                                   'Detailview reaktivieren
         Grid_Ergebnisse.Enabled = True                               'Grid_Ergebnisse  reaktivieren
