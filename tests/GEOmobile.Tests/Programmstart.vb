@@ -95,9 +95,9 @@ Public Module Programmstart
 
 End Module
 
-''' <summary>Answers the modal windows (message boxes, ShowDialog forms) while a test runs: a timer on the
-''' test's thread records each open modal window and answers it with the next queued answer (a button
-''' caption to press, or an Action(Of Form)); with none queued it closes the window (cancel).</summary>
+''' <summary>Answers the dialogs (message boxes, ShowDialog forms, overlay dialogs such as the Inputbox)
+''' while a test runs: a timer on the test's thread records each open dialog and answers it with the next
+''' queued answer (a button caption to press, or an Action(Of Form)); with none queued it cancels it.</summary>
 Public Module Dialoge
 
     ''' <summary>Message text (Resco message box) or window title of each modal window seen.</summary>
@@ -109,7 +109,7 @@ Public Module Dialoge
     Public ReadOnly Ausnahmen As New List(Of Exception)
     Private _ausnahmen_verbunden As Boolean
     Private ReadOnly _antworten As New Queue(Of Object)
-    Private ReadOnly _beantwortet As New HashSet(Of Form)
+    Private ReadOnly _beantwortet As New Dictionary(Of Form, Integer)
     Private WithEvents _uhr As Timer
 
     ''' <summary>Starts answering on the calling thread; clears what was seen and queued.</summary>
@@ -136,24 +136,64 @@ Public Module Dialoge
     End Sub
 
     Private Sub _uhr_Tick(sender As Object, e As EventArgs) Handles _uhr.Tick
+        ' The topmost dialog: the last modal window, or overlay form holding a control with a
+        ' DialogResult (Inputbox, pick lists: the program waits for it in a DoEvents loop).
         Dim f As Form = Nothing
         For Each offen As Form In Application.OpenForms
-            If offen.Modal AndAlso offen.Visible AndAlso Not _beantwortet.Contains(offen) Then f = offen
+            If offen.Visible AndAlso (offen.Modal OrElse Dialoginhalt(offen) IsNot Nothing) Then f = offen
         Next
         If f Is Nothing Then Return
-        _beantwortet.Add(f)
-        Dim meldung As Control = f.Controls("Text")
-        Texte.Add(If(meldung IsNot Nothing, meldung.Text, f.Text))
-        Fenster.Add(f.GetType().Name)
+        Dim zähler As Integer
+        If _beantwortet.TryGetValue(f, zähler) Then
+            ' Answered but still open (e.g. its Closing refused): after about 1.5 s it gets the
+            ' next answer, or is cancelled again.
+            _beantwortet(f) = zähler + 1
+            If (zähler + 1) Mod 10 <> 0 Then Return
+        Else
+            _beantwortet.Add(f, 0)
+            Dim inhalt As Control = If(f.Modal, f.Controls("Text"), Dialoginhalt(f))
+            Texte.Add(If(inhalt IsNot Nothing, Erster_Text(inhalt), f.Text))
+            Fenster.Add(If(f.Modal, f, inhalt).GetType().Name)
+        End If
         Dim antwort As Object = If(_antworten.Count > 0, _antworten.Dequeue(), Nothing)
         If TypeOf antwort Is Action(Of Form) Then
             DirectCast(antwort, Action(Of Form))(f)
         ElseIf TypeOf antwort Is String Then
             Drücken(f, DirectCast(antwort, String))
-        Else
+        ElseIf f.Modal Then
             f.Close()
+        Else
+            Ergebnis_setzen(Dialoginhalt(f), DialogResult.Cancel)
         End If
     End Sub
+
+    ''' <summary>The control on a Resco overlay form that reports a DialogResult, or Nothing.</summary>
+    Public Function Dialoginhalt(f As Form) As Control
+        If f.Modal OrElse Not TypeOf f Is Resco.Controls.MessageBox.OverlayForm Then Return Nothing
+        For Each inhalt As Control In f.Controls
+            If inhalt.GetType().GetField("DialogResult") IsNot Nothing OrElse inhalt.GetType().GetProperty("DialogResult") IsNot Nothing Then Return inhalt
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Sets the DialogResult of an overlay dialog's control (field or writable property).</summary>
+    Public Sub Ergebnis_setzen(inhalt As Control, ergebnis As DialogResult)
+        Dim feld As FieldInfo = inhalt.GetType().GetField("DialogResult")
+        If feld IsNot Nothing Then
+            feld.SetValue(inhalt, ergebnis)
+        Else
+            inhalt.GetType().GetProperty("DialogResult").SetValue(inhalt, ergebnis)
+        End If
+    End Sub
+
+    Private Function Erster_Text(c As Control) As String
+        If c.Text <> "" Then Return c.Text
+        For Each k As Control In c.Controls
+            Dim t As String = Erster_Text(k)
+            If t <> "" Then Return t
+        Next
+        Return ""
+    End Function
 
     ''' <summary>Clicks the control of the window whose text is the given caption.</summary>
     Public Sub Drücken(f As Control, beschriftung As String)
