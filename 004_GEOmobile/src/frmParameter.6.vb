@@ -53,6 +53,7 @@ Partial Public Class frmParameter
         ' the Compact Framework. The list follows the enum order.
         Dim Tachymetertypen() As [Enum] = OpenNETCF.Enum2.GetValues(GetType(Tachymeter_Basis.eTachymetertypen))
         For Typ_Index As Integer = 0 To Tachymetertypen.Length - 1
+            If Tachymeter_Basis.getTachymetername(CType(Tachymetertypen(Typ_Index), Tachymeter_Basis.eTachymetertypen)) = "" OrElse Array.IndexOf(DirectCast(cmbTachymetertyp.Items, Object()), Tachymeter_Basis.getTachymetername(CType(Tachymetertypen(Typ_Index), Tachymeter_Basis.eTachymetertypen))) >= 0 Then Continue For ' Enum2 also lists aliases
             cmbTachymetertyp.Add(Tachymeter_Basis.getTachymetername(CType(Tachymetertypen(Typ_Index), Tachymeter_Basis.eTachymetertypen)))
         Next
 

@@ -290,6 +290,12 @@ Partial Class frmParameter
         Me.DetailView1.Items.Add(Me.cmdDisto_Bluetooth)
         Me.DetailView1.Items.Add(Me.cmdDisto_als_Standard)
         Me.DetailView1.Items.Add(Me.Item38)
+        ' Landscape geometry as the other 320x240 settings screens (frmParameter_Bluetooth): the list fills
+        ' the form, the buttons lie over its lower right corner.
+        Me.DetailView1.Size = New System.Drawing.Size(320, 240)
+        Me.cmdOK.Location = New System.Drawing.Point(133, 208) : Me.cmdOK.Size = New System.Drawing.Size(89, 29) : Me.cmdOK.Text = "OK"
+        Me.cmdAbbrechen.Location = New System.Drawing.Point(228, 208) : Me.cmdAbbrechen.Size = New System.Drawing.Size(89, 29) : Me.cmdAbbrechen.Text = "Abbrechen"
+        Me.ClientSize = New System.Drawing.Size(320, 240)
         Me.Controls.Add(Me.DetailView1)
         Me.Controls.Add(Me.cmdOK)
         Me.Controls.Add(Me.cmdAbbrechen)
