@@ -18,6 +18,23 @@ Public Class StartTests
         Assert.Null(Globale_Objekte.myfrmMain)
     End Sub
 
+    ' A licence file whose signature does not match is refused with its message, and Main ends.
+    <Fact>
+    Public Sub Start_mit_falsch_signierter_Lizenz_endet_mit_Meldung()
+        Dim datei As String = IO.Path.Combine(Globale_Objekte.ProgrammPfad, "geoint.gslic")
+        IO.File.WriteAllText(datei, "Lizenz=" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("<Lizenz><Büroname>X</Büroname></Lizenz>")) & vbLf &
+                                    "Signatur=" & Convert.ToBase64String(New Byte(127) {}))
+        Dialoge.Starten()
+        Try
+            Programmstart.Main("start")
+        Finally
+            Dialoge.Beenden()
+            IO.File.Delete(datei)
+        End Try
+        Assert.StartsWith("Die Lizenz konnte nicht verifiziert werden!", Assert.Single(Dialoge.Texte))
+        Assert.Null(Globale_Objekte.myfrmMain)
+    End Sub
+
     ' Behind the check frmMain opens with its menu: both pages are listed, and choosing an entry
     ' (double click, as frmMain.4.vb CtrlMenü1_Menüpunkt_gewählt takes it) opens its screen.
     <Fact>
