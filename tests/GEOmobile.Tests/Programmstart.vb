@@ -1,5 +1,5 @@
 ' Test-only helpers for 004 (never part of the program): Programmstart does what NorbeTia.Main does
-' around the licence check and opens frmMain; Dialoge answers the modal windows the program shows.
+' around the licence check and opens frmMain; Dialoge answers the dialogs the program shows.
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports GEO_mobile
