@@ -553,7 +553,8 @@ Public Class Funktionen
     Try
       Show_Progress_Marquee_aktiv = False
       Do Until ProgressThread.IsAlive = False
-        Threading.Thread.Sleep(100)
+        ' Set again on every pass: a thread that only starts now sets the flag to True first.
+        Show_Progress_Marquee_aktiv = False
         Application.DoEvents()
       Loop
     Catch ex As Exception

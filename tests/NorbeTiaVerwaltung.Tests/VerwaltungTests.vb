@@ -19,6 +19,9 @@ Public Class VerwaltungTests
     Private ReadOnly _Ordner As String = Path.Combine(Path.GetTempPath(), "nt010_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly _Parameter As String = Path.Combine(_Ordner, "geraet", "Program Files", "GEO mobile", "Parameter")
     Private _Form As frmMain
+    ''' <summary>The installation source and the version file beside the program, where the program looks for them.</summary>
+    Private ReadOnly _Mobil As String = Path.Combine(Application.StartupPath, "mobil")
+    Private ReadOnly _Version As String = Path.Combine(Application.StartupPath, "Ver_2.0")
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
@@ -40,6 +43,8 @@ Public Class VerwaltungTests
     Public Sub Dispose() Implements IDisposable.Dispose
         _Form.Dispose()
         Directory.Delete(_Ordner, True)
+        If Directory.Exists(_Mobil) Then Directory.Delete(_Mobil, True)
+        File.Delete(_Version)
     End Sub
 
     Private Function Aufruf(Name As String, ParamArray Args() As Object) As Object
@@ -76,6 +81,14 @@ Public Class VerwaltungTests
                                Next
                            End Sub
         t.Start()
+    End Sub
+
+    ''' <summary>A small 'mobil' folder: the program, and a Parameter folder with one file the device lacks and one it has.</summary>
+    Private Sub Installationsdateien_anlegen()
+        Directory.CreateDirectory(Path.Combine(_Mobil, "Parameter"))
+        File.WriteAllText(Path.Combine(_Mobil, "GEO mobile.exe"), "neu")
+        File.WriteAllText(Path.Combine(_Mobil, "Parameter", "geoint.ini"), "[GEOINT]")
+        File.WriteAllText(Path.Combine(_Mobil, "Parameter", "LST.xml"), "<ArrayOfStandardWert />")
     End Sub
 
     <Fact>
@@ -236,6 +249,71 @@ Public Class VerwaltungTests
     Public Sub Job46_Compact_Framework_ohne_Installationsdateien_melden()
         Aufruf("cmdCompactFrameworkInstallieren_Click", Nothing, EventArgs.Empty)
         Assert.Contains("mit den benötigten Installationsdateien wurde nicht gefunden!", LetzteMeldung())
+    End Sub
+
+    <Fact>
+    Public Sub Job35_Installation_im_Standardpfad_behaelt_vorhandene_Parameter()
+        Installationsdateien_anlegen()
+        Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows", "Desktop"))
+        Ctl(Of Janus.Windows.EditControls.UICheckBox)("chkInstallStandardpfad").Checked = True
+        Aufruf("Update_bzw_Neuinstallation_durchführen", True)
+        Assert.Equal("neu", File.ReadAllText(Path.Combine(_Parameter, "..", "GEO mobile.exe")))
+        Assert.True(File.Exists(Path.Combine(_Parameter, "LST.xml")))
+        Assert.Contains("Erdradius = 6380", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
+        Assert.Contains("Start.exe", File.ReadAllText(Path.Combine(_Ordner, "geraet", "Windows", "Desktop", "NorbeTia.lnk")))
+        Assert.Equal("NorbeTia wurde erfolgreich auf dem Gerät installiert.", LetzteMeldung())
+    End Sub
+
+    <Fact>
+    Public Sub Job36_Update_ohne_Lizenzserver_laesst_die_Lizenz_auf_dem_Geraet()
+        Installationsdateien_anlegen()
+        File.WriteAllText(_Version, "")
+        File.WriteAllText(Path.Combine(_Parameter, "..", "Ver_1.0"), "")
+        Dim Lizenz As String = Datei("geraet/Program Files/GEO mobile/geoint.gslic", "Lizenz=" & vbCrLf & "Signatur=")
+        _Form.UpdateButton_Click(0)
+        Assert.Equal("neu", File.ReadAllText(Path.Combine(_Parameter, "..", "GEO mobile.exe")))
+        Assert.Equal({"Ver_2.0"}, Directory.GetFiles(Path.Combine(_Parameter, ".."), "Ver_*").Select(Function(f) Path.GetFileName(f)).ToArray())
+        Assert.Equal("NorbeTia wurde erfolgreich auf Version 2.0 aktualisiert.", LetzteMeldung())
+        ' The refresh with an office name: the server (127.0.0.1:9) refuses, the update stays allowed.
+        Dim Args As Object() = {"\program files\geo mobile\", "Büro", False, True}
+        Aufruf("Aktualisiere_Lizenz_Onlineabfrage", Args)
+        Assert.True(CBool(Args(2)))
+        Assert.Equal("Lizenz=" & vbCrLf & "Signatur=", File.ReadAllText(Lizenz))
+    End Sub
+
+    <Fact>
+    Public Sub Job37_Einstellungen_vom_Geraet_laden_und_fehlendes_Geraet_melden()
+        File.WriteAllText(Path.Combine(_Parameter, "geoint.ini"), "[GEOINT]" & vbCrLf & "Erdradius = 6390" & vbCrLf)
+        File.WriteAllText(Path.Combine(_Parameter, "SY.xml"), File.ReadAllText(Path.Combine(_Parameter, "SY.xml")).Replace("Baum", "Eiche"))
+        Aufruf("cmdHoleDateien_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(6390D, Ctl(Of NumericUpDown)("txtErdradius").Value)
+        Assert.Equal("Eiche", Ctl(Of DataGridView)("DataGridView_SY").Rows(0).Cells("Bezeichner").Value)
+        ' Without a device nothing can be read: the program says so and shows the standard values.
+        Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
+        Aufruf("cmdHoleDateien_Click", Nothing, EventArgs.Empty)
+        Assert.Contains(GsMessageBox.Meldungen, Function(m) m.StartsWith("In der gewählten NorbeTia-Installation wurden keine Einstellungsdateien gefunden."))
+    End Sub
+
+    <Fact>
+    Public Sub Job38_Einstellungen_auf_dem_Geraet_speichern_und_fehlendes_Geraet_melden()
+        Ctl(Of NumericUpDown)("txtErdradius").Value = 6390
+        File.Delete(Path.Combine(_Parameter, "Linienarten.G8L"))
+        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Assert.Contains("Erdradius = 6390", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
+        Assert.Contains("Zaun", File.ReadAllText(Path.Combine(_Parameter, "Linienarten.G8L")))
+        ' Without a device the copies do nothing (no connection kind): nothing is written, nothing reported.
+        Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
+        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Assert.False(Directory.Exists(Path.Combine(_Ordner, "geraet")))
+        Assert.Empty(GsMessageBox.Meldungen)
+    End Sub
+
+    <Fact>
+    Public Sub Job49_fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
+        Aufruf("cmdUpdate_Download_Click", Nothing, EventArgs.Empty)
+        Assert.StartsWith("Update kann nicht durchgeführt werden: 'NorbeTia Update.exe' nicht gefunden!", LetzteMeldung())
+        Aufruf("cmdGerätebildschirm_Click", Nothing, EventArgs.Empty)
+        Assert.Equal("Externes Programm 'MyMobiler' konnte nicht gefunden werden!", LetzteMeldung())
     End Sub
 
 End Class
