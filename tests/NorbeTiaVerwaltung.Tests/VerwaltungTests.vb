@@ -42,6 +42,8 @@ Public Class VerwaltungTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _Form.Dispose()
+        ' Its fonts are finalized here, not at process exit: there libgdiplus freed one twice (abort in GdipDeleteFont) and the test host hung.
+        GC.Collect() : GC.WaitForPendingFinalizers()
         Directory.Delete(_Ordner, True)
         If Directory.Exists(_Mobil) Then Directory.Delete(_Mobil, True)
         File.Delete(_Version)
