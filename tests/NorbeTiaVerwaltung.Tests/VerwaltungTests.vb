@@ -22,6 +22,7 @@ Public Class VerwaltungTests
     ''' <summary>The installation source and the version file beside the program, where the program looks for them.</summary>
     Private ReadOnly _Mobil As String = Path.Combine(Application.StartupPath, "mobil")
     Private ReadOnly _Version As String = Path.Combine(Application.StartupPath, "Ver_2.0")
+    Private ReadOnly _CF As String = Path.Combine(Application.StartupPath, "CompactFramework")
 
     Public Sub New()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
@@ -47,6 +48,7 @@ Public Class VerwaltungTests
         Directory.Delete(_Ordner, True)
         If Directory.Exists(_Mobil) Then Directory.Delete(_Mobil, True)
         File.Delete(_Version)
+        If Directory.Exists(_CF) Then Directory.Delete(_CF, True)
     End Sub
 
     Private Function Aufruf(Name As String, ParamArray Args() As Object) As Object
@@ -245,6 +247,16 @@ Public Class VerwaltungTests
         Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Directory.CreateDirectory(Path.Combine(_Ordner, "Desktop")).FullName)
         Aufruf("cmdSoftlock_Click", Nothing, EventArgs.Empty)
         Assert.Equal("4711", File.ReadAllText(Path.Combine(_Ordner, "Desktop", "softlock_4711.gid")).Trim())
+    End Sub
+
+    <Fact>
+    Public Sub Job46_Compact_Framework_auf_dem_Geraet_installieren()
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(_CF).FullName, "NETCFv35.wce.armv4.CAB"), "cab")
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
+        Aufruf("cmdCompactFrameworkInstallieren_Click", Nothing, EventArgs.Empty)
+        Assert.Equal("cab", File.ReadAllText(Path.Combine(_Ordner, "geraet", "NETCFv35.wce.armv4.CAB")))
+        Assert.Contains("\Windows\wceload.exe NETCFv35.wce.armv4.CAB", File.ReadAllText(Path.Combine(_Ordner, "geraet", "Windows", "prozesse.log")))
+        Assert.StartsWith("Das .NET - Compact Framework 3.5 wird nun installiert.", LetzteMeldung())
     End Sub
 
     <Fact>
