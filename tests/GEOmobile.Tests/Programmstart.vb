@@ -139,8 +139,6 @@ Public Module Dialoge
         ' The topmost dialog: the last modal window, or overlay form holding a control with a
         ' DialogResult (Inputbox, pick lists: the program waits for it in a DoEvents loop).
         Dim f As Form = Nothing
-        ' A window shown again (the program keeps some dialogs and shows them once more) is answered again.
-        _beantwortet.RemoveWhere(Function(x) Not x.Visible)
         For Each offen As Form In Application.OpenForms
             If offen.Visible AndAlso (offen.Modal OrElse Dialoginhalt(offen) IsNot Nothing) Then f = offen
         Next
