@@ -286,6 +286,15 @@ Partial Public Class frmGPS_Messung
         Me.cmbTopografieModus = New ItemCombobox_MideVo
         Me.itmAntennentyp = New Resco.Controls.DetailView.Item
         Me.cmdFoto = New MideVo_Controls.ImageButton_MideVo
+        ' The images of the lists are not in the sources: blank placeholders, as many as the code
+        ' indexes (fix states, link states, arrows, stakeout modes, north arrow steps, 0 to 32 satellites).
+        For Each Liste As KeyValuePair(Of System.Windows.Forms.ImageList, Integer) In New Dictionary(Of System.Windows.Forms.ImageList, Integer) From {
+                {Me.ImageList_FixStatus, 4}, {Me.ImageList_FixStatus64, 4}, {Me.ImageList_Verbindung, 4}, {Me.ImageList_Verbindung32, 4},
+                {Me.ImageList_Pfeile, 4}, {Me.ImageList_Absteckmodi, 5}, {Me.ImageList_Pfeil_Nord, 25}, {Me.ImageList_Sat_S, 33}, {Me.ImageList_Sat_S64, 33}}
+            For i As Integer = 1 To Liste.Value
+                Liste.Key.Images.Add(New Bitmap(16, 16))
+            Next
+        Next
         Me.DetailView1.Items.Add(Me.HeaderVerbindung2)
         Me.DetailView1.Items.Add(Me.Item8)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Verbindung)

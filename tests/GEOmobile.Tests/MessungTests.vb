@@ -259,6 +259,43 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ''' <summary>A socat pty pair: the program opens A, the stand-in B (started here, ended by its id).</summary>
+    Private Shared Function Pty_Paar(name As String) As Process
+        Dim a As String = Pty(name & "_a"), b As String = Pty(name & "_b")
+        Dim socat As Process = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", a, b)) With {.UseShellExecute = False})
+        Warten(5000, Function() IO.File.Exists(a) AndAlso IO.File.Exists(b))
+        Return socat
+    End Function
+
+    ' Job 15: the receiver chosen in the settings (plain NMEA on a serial port) is connected in
+    ' frmGPS_Messung; the screen shows the stand-in's fix and satellites.
+    <Fact>
+    Public Sub GNSS_Punkt_messen()
+        Dialoge.Starten()
+        Dim socat As Process = Nothing
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            socat = Pty_Paar("gnss")
+            Using r As GnssReceiver.Receiver = GnssReceiver.Receiver.OnPty(Pty("gnss_b"), New GnssReceiver.Dialect())
+                If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
+                Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("externe NMEA-Daten", Pty("gnss_a"))
+                Dim f As New frmGPS_Messung
+                Globale_Objekte.myfrmGPSMessung = f
+                f.Show()
+                Warten(500)
+                Dim v As Item = Feld(Of Item)(f, "cmdGPS_Antenne_verbinden")
+                v.OnClicked(v, New ItemEventArgs(v))
+                Warten(3000)
+                Ausgeben(f)
+                o.WriteLine("OUT verbunden " & Globale_Objekte.GPS_Antenne.Antenne_verbunden)
+                f.Close()
+            End Using
+        Finally
+            Dialoge.Beenden()
+            If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>Works the instrument menu once it is shown: laser pointer, then "Schließen".</summary>
