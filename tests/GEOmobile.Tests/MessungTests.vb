@@ -268,7 +268,9 @@ Public Class MessungTests
     End Function
 
     ' Job 15: the receiver chosen in the settings (plain NMEA on a serial port) is connected in
-    ' frmGPS_Messung; the screen shows the stand-in's fix and satellites.
+    ' frmGPS_Messung; the screen shows the stand-in's accuracy (position sigmas 0.012 and 0.016 m:
+    ' sqrt(0.012² + 0.016²) = 0.020 m) and PDOP 1.6 (the DOP the project checks). Measuring a point needs the GNSS module of
+    ' the licence, which no licence here has: the screen refuses and stores no point.
     <Fact>
     Public Sub GNSS_Punkt_messen()
         Dialoge.Starten()
@@ -285,10 +287,22 @@ Public Class MessungTests
                 Warten(500)
                 Dim v As Item = Feld(Of Item)(f, "cmdGPS_Antenne_verbinden")
                 v.OnClicked(v, New ItemEventArgs(v))
+                Warten(1500)
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                Eingeben(f, "txtPNR_N", "30")
+                Drücken(f, "cmdMessung_StartStop")
                 Warten(3000)
-                Ausgeben(f)
-                o.WriteLine("OUT verbunden " & Globale_Objekte.GPS_Antenne.Antenne_verbunden)
+                If Feld(Of Boolean)(f, "Messung_läuft") Then Drücken(f, "cmdMessung_StartStop")
+                Warten(1500)
+                Dim verbunden As Boolean = Globale_Objekte.GPS_Antenne.Antenne_verbunden
+                Dim KQ As String = Feld(Of Item)(f, "txtKQ_2D_3D").Text, DOP As String = Feld(Of Item)(f, "txtDOP").Text
                 f.Close()
+                Assert.True(verbunden)
+                Assert.Equal("0,020", KQ)
+                Assert.Equal("1,6", DOP)
+                Assert.Contains(Dialoge.Texte, Function(s) s.StartsWith("Für das Modul 'GPS-Erfassung' liegt keine Lizenz vor!"))
+                Assert.Null(Funktionen.Ermittle_Punkt_zu_PNR("30"))
+                Assert.Empty(Dialoge.Ausnahmen)
             End Using
         Finally
             Dialoge.Beenden()
