@@ -259,6 +259,35 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Error path of job 14: the instrument set in the settings does not answer (nothing on its
+    ' serial line): the driver reports that the line cannot be opened and no values are taken.
+    <Fact>
+    Public Sub Polarpunkt_ohne_Instrument()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("kein_geraet")
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Eingeben(f, "txtPNR_1", "1")
+            Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+            Eingeben(f, "txtPNR_N", "5")
+            Drücken(f, "cmdMessung_W")
+            Warten(20000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+            Dim Strecke As Object = Feld(Of Item)(f, "txtS").Value, Richtung As Object = Feld(Of Item)(f, "txtR").Value
+            f.Close()
+            Assert.StartsWith("Fehler beim Öffnen der Schnittstelle (seriell)!", Dialoge.Texte(0))
+            Assert.Equal(0.0, CDbl(Strecke))
+            Assert.Equal(0.0, CDbl(Richtung))
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     ''' <summary>A socat pty pair: the program opens A, the stand-in B (started here, ended by its id).</summary>
     Private Shared Function Pty_Paar(name As String) As Process
         Dim a As String = Pty(name & "_a"), b As String = Pty(name & "_b")
