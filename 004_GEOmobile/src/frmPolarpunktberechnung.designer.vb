@@ -294,6 +294,12 @@ Partial Class frmPolarpunktberechnung
         Me.cmbOA.StringData = New String() {"", "LageFP", "GrenzPkt", "SicherPkt", "SonstVP", "BesGebP", "BesBWP", "BesTopP"}
         Me.cmbMittel_Auswahl.StringData = New String() {"Mittel bilden", "alten Punkt halten", "neuen Punkt einführen", "Y/X (alt) / Z (neu)", "Y/X (neu) / Z (alt)"}
         Me.cmbTopografieModus.StringData = New String() {"Einzelpunkte", "Topografie"}
+        ' The images of the lists are not in the sources: blank placeholders, as many as the code
+        ' indexes (four stakeout arrows, one special-function mark).
+        For i As Integer = 1 To 4
+            Me.ImageList_Pfeile.Images.Add(New Bitmap(16, 16))
+        Next
+        Me.ImageList_Messbutton_Spezialfunktionen.Images.Add(New Bitmap(16, 16))
         Me.pnlAchsabsteckung_Messwerte.Visible = False
         Me.pnlGeradeWinkelMessung.Visible = False
         Me.DetailView1.Items.Add(Me.ItemPageBreak1)

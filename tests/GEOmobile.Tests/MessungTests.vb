@@ -122,7 +122,7 @@ Public Class MessungTests
 
     ' Station 1 (Y 1000, X 2000), orientation on 2 (due north, 100 m); the stand-in reads Hz 50 gon
     ' to 2, so the orientation is 350 gon; new point 10 at Hz 150, V 100, S 50: bearing 100 gon,
-    ' Y 1050, X 2000.
+    ' Y 1050, X 2000. Staking out 10 with the stand-in at 49.9 m: along 0.100 m, across 0.
     <Fact>
     Public Sub Polarpunkt_messen()
         Dialoge.Starten()
@@ -155,16 +155,26 @@ Public Class MessungTests
                 Gerät.Hz = 150 : Gerät.Strecke = 50
                 Drücken(f, "cmdMessung_W")
                 Warten(3000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
-                Dialoge.Antworten(OK)
                 Klicken(f, "cmdHinzu")
                 Warten(300)
+                Dim p10 As Lage = Funktionen.Ermittle_Punkt_zu_PNR("10").Lagen(0)
+                ' Stake out 10 again: the stand-in now reads 49.9 m at Hz 150.
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 2
+                Warten(200)
+                Eingeben(f, "txtPNR_Absteckung", "10")
+                Gerät.Strecke = 49.9
+                Drücken(f, "cmdAbsteckung_R")
+                Warten(3000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+                Warten(300)
+                Dim dQ As String = Feld(Of Item)(f, "HeaderAbsteckungDQ").Text, dL As String = Feld(Of Item)(f, "HeaderAbsteckungDL").Text
                 f.Close()
                 Assert.Equal({"frmPolarpunktberechnung_Orientierung"}, Orientierung)
+                Assert.Equal("0,000", dQ)
+                Assert.Equal("0,100", dL)
                 Assert.Empty(Dialoge.Ausnahmen)
                 Assert.Contains("%R1Q,17017:2", Gerät.Anfragen)
-                Dim p10 As Punkt = Funktionen.Ermittle_Punkt_zu_PNR("10")
-                Assert.Equal(1050.0, p10.Lagen(0).Y, 3)
-                Assert.Equal(2000.0, p10.Lagen(0).X, 3)
+                Assert.Equal(1050.0, p10.Y, 3)
+                Assert.Equal(2000.0, p10.X, 3)
             End Using
         Finally
             Dialoge.Beenden()
