@@ -298,6 +298,43 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Manual entry (job 14, ctrlSRZ): with no instrument set ("manuelle Eingabe") the measuring
+    ' button asks for distance, direction and zenith angle; the typed values become the point's
+    ' measurement.
+    <Fact>
+    Public Sub Polarpunkt_manuelle_Eingabe()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Eingeben(f, "txtPNR_1", "1")
+            Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+            Eingeben(f, "txtPNR_N", "7")
+            Dim Eingabe As String = Nothing
+            Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                      Dim srz As Control = d.Controls(0)
+                                                      Eingabe = srz.GetType.Name
+                                                      Feld(Of Control)(srz, "txtStrecke").Text = "12.345"
+                                                      Feld(Of Control)(srz, "txtRichtung").Text = "234.5678"
+                                                      Feld(Of Control)(srz, "txtZenit").Text = "101.0000"
+                                                      Klicken(srz, "cmdOK")
+                                                  End Sub))
+            Drücken(f, "cmdMessung_W")
+            Warten(3000, Function() Eingabe IsNot Nothing AndAlso Not Feld(Of Boolean)(f, "Messung_läuft"))
+            Warten(300)
+            Dim Strecke As Double = CDbl(Feld(Of Item)(f, "txtS").Value), Richtung As Double = CDbl(Feld(Of Item)(f, "txtR").Value), Zenit As Double = CDbl(Feld(Of Item)(f, "txtZ").Value)
+            f.Close()
+            Assert.Equal("ctrlSRZ", Eingabe)
+            Assert.Equal({12.345, 234.5678, 101.0}, {Strecke, Richtung, Zenit})
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     ''' <summary>A socat pty pair: the program opens A, the stand-in B (started here, ended by its id).</summary>
     Private Shared Function Pty_Paar(name As String) As Process
         Dim a As String = Pty(name & "_a"), b As String = Pty(name & "_b")
