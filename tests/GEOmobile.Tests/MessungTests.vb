@@ -346,7 +346,8 @@ Public Class MessungTests
     ' Job 15: the receiver chosen in the settings (plain NMEA on a serial port) is connected in
     ' frmGPS_Messung; the screen shows the stand-in's accuracy (position sigmas 0.012 and 0.016 m:
     ' sqrt(0.012² + 0.016²) = 0.020 m) and PDOP 1.6 (the DOP the project checks). Measuring a point needs the GNSS module of
-    ' the licence, which no licence here has: the screen refuses and stores no point.
+    ' the licence, which no licence here has: the screen refuses RTK corrections (caster stand-in)
+    ' and the measurement, and stores no point.
     <Fact>
     Public Sub GNSS_Punkt_messen()
         Dialoge.Starten()
@@ -371,12 +372,28 @@ Public Class MessungTests
                 If Feld(Of Boolean)(f, "Messung_läuft") Then Drücken(f, "cmdMessung_StartStop")
                 Warten(1500)
                 Dim verbunden As Boolean = Globale_Objekte.GPS_Antenne.Antenne_verbunden
+                ' RTK corrections with the profiles as the RTK settings store them, pointing at the caster
+                ' stand-in: the GNSS licence module is needed for them too, so no link is made.
+                Dim c As New NtripCaster.Caster("127.0.0.1", 0) With {.User = "nutzer", .Password = "geheim"}
+                c.MountPoints.Add("VRS")
+                c.Start()
+                Globale_Objekte.GPS_RTK_Profil = New Global.NorbeTia.GPS.RTK_Profil With {.IP_Adresse = "127.0.0.1", .Port = CStr(c.Port), .Mountpoint = "VRS",
+                    .Benutzername = "nutzer", .Kennwort = "geheim", .Korrektursignal = Global.NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal.RTCM_V3}
+                Globale_Objekte.GPS_Internetprofil = New Global.NorbeTia.GPS.Internetprofil With {.APN = "internet", .Profilname = "SIM"}
+                Dim k As Item = Feld(Of Item)(f, "cmdGPS_Korrekturdaten_verbinden")
+                k.OnClicked(k, New ItemEventArgs(k))
+                Warten(500)
+                c.Stop()
+                Dim RTK_verbunden As Boolean = Globale_Objekte.GPS_Antenne.Echtzeitkorrekturen_verbunden
+                Dim RTK_Meldungen As Integer = Dialoge.Texte.Count
                 Dim KQ As String = Feld(Of Item)(f, "txtKQ_2D_3D").Text, DOP As String = Feld(Of Item)(f, "txtDOP").Text
                 f.Close()
                 Assert.True(verbunden)
                 Assert.Equal("0,020", KQ)
                 Assert.Equal("1,6", DOP)
-                Assert.Contains(Dialoge.Texte, Function(s) s.StartsWith("Für das Modul 'GPS-Erfassung' liegt keine Lizenz vor!"))
+                Assert.False(RTK_verbunden)
+                Assert.Equal(1, RTK_Meldungen)
+                Assert.All(Dialoge.Texte, Sub(s) Assert.StartsWith("Für das Modul 'GPS-Erfassung' liegt keine Lizenz vor!", s))
                 Assert.Null(Funktionen.Ermittle_Punkt_zu_PNR("30"))
                 Assert.Empty(Dialoge.Ausnahmen)
             End Using
