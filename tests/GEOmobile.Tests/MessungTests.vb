@@ -3,15 +3,9 @@ Imports GEO_mobile
 Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
 Imports Xunit
-Imports Xunit.Abstractions
 
 ''' <summary>Jobs 14, 25, 26, 75 (and 15): measuring screens against the stand-in devices.</summary>
 Public Class MessungTests
-    Private ReadOnly o As ITestOutputHelper
-    Public Sub New(o As ITestOutputHelper)
-        Me.o = o
-    End Sub
-
     Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
         Dim sw = Diagnostics.Stopwatch.StartNew
         While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
@@ -104,20 +98,6 @@ Public Class MessungTests
     Private Shared Sub Klicken(f As Object, name As String)
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Feld(Of Control)(f, name), {EventArgs.Empty})
         Application.DoEvents()
-    End Sub
-
-    Private Sub Ausgeben(f As Object, Optional Gerät As Tachymeter = Nothing)
-        For Each s In Dialoge.Texte : o.WriteLine("MSG: " & s) : Next
-        For Each s In Dialoge.Ausnahmen : o.WriteLine("EX: " & s.ToString) : Next
-        If Gerät IsNot Nothing Then
-            For Each s In Gerät.Anfragen : o.WriteLine("REQ: " & s) : Next
-        End If
-        For Each fi In f.GetType.GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly)
-            Dim it = TryCast(fi.GetValue(f), Item)
-            If it IsNot Nothing AndAlso it.Visible AndAlso (it.Text & "" & it.Label & "" & CStr(If(TypeOf it.Value Is String OrElse TypeOf it.Value Is Double, it.Value, ""))) <> "" Then
-                o.WriteLine("OUT " & fi.Name & ": " & it.Label & " = " & it.Text & " / " & CStr(it.Value))
-            End If
-        Next
     End Sub
 
     ' Station 1 (Y 1000, X 2000), orientation on 2 (due north, 100 m); the stand-in reads Hz 50 gon
