@@ -36,14 +36,22 @@ Public Class TrimbleTests
         MockInstrument.HorizontalAngle = NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(10.0)
         MockInstrument.SlopeDistance = 50.0
         Dim Treiber As New Trimble_MOCK
-        Assert.True(Treiber.Trackingmodus_einschalten())
-        Assert.Equal(10.0, Treiber.Trackingmodus_R, 9)
-        Assert.Equal((50.0 - 0.0344) * 1.000004, Treiber.Trackingmodus_S, 9)
-        Assert.True(Treiber.Trackingmodus_ausschalten())
-        Assert.False(Treiber.Trackingmodus_aktiv)
-        Assert.Equal(0, Treiber.Laserpointer_An_Aus(True))
-        Assert.True(Treiber.Laserpointer_Status())
-        Treiber.SchnittstellenManager_schließen()
+        Try
+            Assert.True(Treiber.Trackingmodus_einschalten())
+            ' The tracked observations arrive on the instrument's own thread.
+            Dim bis As Date = Now.AddSeconds(5)
+            While Math.Abs(Treiber.Trackingmodus_R - 10.0) > 0.000000001 AndAlso Now < bis
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Equal(10.0, Treiber.Trackingmodus_R, 9)
+            Assert.Equal((50.0 - 0.0344) * 1.000004, Treiber.Trackingmodus_S, 9)
+            Assert.True(Treiber.Trackingmodus_ausschalten())
+            Assert.False(Treiber.Trackingmodus_aktiv)
+            Assert.Equal(0, Treiber.Laserpointer_An_Aus(True))
+            Assert.True(Treiber.Laserpointer_Status())
+        Finally
+            Treiber.SchnittstellenManager_schließen()
+        End Try
     End Sub
 
     ' No target in view: the search and the measurement fail, the SDK's message is shown.
