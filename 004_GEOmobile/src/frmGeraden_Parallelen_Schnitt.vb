@@ -48,15 +48,15 @@ Partial Class frmGeraden_Parallelen_Schnitt
     ''' These arrays are declared without bounds and stay Nothing until they are assigned. Indexing
     ''' them or reading Length before that throws.
     ''' </summary>
-    Private _Punkt() As Punkt
-    Private _Punkt_Lagen() As Lage
-    Private _Punkt_Höhen() As Höhe
+    Private _Punkt(3) As Punkt
+    Private _Punkt_Lagen(3) As Lage
+    Private _Punkt_Höhen(3) As Höhe
 
     ''' <summary>
     ''' This list is Nothing until it is created, so it has to be instantiated before Add or Count
     ''' is used.
     ''' </summary>
-    Private _Neupunkte As List(Of Neupunkt)
+    Private _Neupunkte As New List(Of Neupunkt)
     Private _Berechnung As Global.NorbeTia.Formeln.Formeln.Geradenschnitt
     Private _PP1 As Global.NorbeTia.Formeln.Ortho
     Private _PP2 As Global.NorbeTia.Formeln.Ortho

@@ -82,7 +82,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
     ''' The list is declared without New, so it stays Nothing until it is created; nothing may be
     ''' added to it before that.
     ''' </summary>
-    Dim _Neupunkte As List(Of Neupunkt)
+    Dim _Neupunkte As New List(Of Neupunkt)
     Dim _Verarbeite_Tastendruck As Boolean
     Dim _Zuletzt_Selektiertes_Control As Object
     ''' <summary>

@@ -13,3 +13,7 @@ void SendMessage(void *hwnd, int msg, int wparam, int lparam) { (void)hwnd; (voi
 void SendMessageW(void *hwnd, int msg, int wparam, int lparam) { SendMessage(hwnd, msg, wparam, lparam); }
 /* GetDesktopWindow (Zeno GNSS engine start-up): Mono's Windows Forms has no native desktop window, so no handle. */
 void *GetDesktopWindow(void) { return (void *)0; }
+/* Hardware-key hot keys (004 RegisterHKeys, called from every form's Load): no window receives WM_HOTKEY under
+   Mono's Windows Forms, so nothing is registered and the calls report failure, as Windows does for a key it cannot take. */
+int RegisterHotKey(void *hwnd, int id, int modifiers, int key) { (void)hwnd; (void)id; (void)modifiers; (void)key; return 0; }
+int UnregisterFunc1(int modifiers, int id) { (void)modifiers; (void)id; return 0; }
