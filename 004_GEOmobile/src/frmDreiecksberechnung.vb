@@ -1,91 +1,94 @@
 ''' <summary>
 ''' Triangle calculation (Dreiecksberechnung): from the three sides, or from two sides a, b and
-''' the angle γ between them, the missing side, the three angles (gon) and the area. Numbers are
-''' read and shown in the German format.
+''' the angle γ between them, the missing side, the three angles (gon) and the area. The triangle
+''' is laid into local coordinates and computed with the Formeln classes: the third corner as arc
+''' intersection (KreisBogenschnitt) or polar point, the angles from the bearings, the area with
+''' the area calculation (Flächenberechnung).
 ''' </summary>
 Public Class frmDreiecksberechnung
     Inherits MideVo_Controls.Form
 
-    Private txtA As New TextBox
-    Private txtB As New TextBox
-    Private txtC As New TextBox
-    Private txtGamma As New TextBox
-    Private WithEvents cmdBerechnen As New Button
-    Private WithEvents cmdSchließen As New Button
-    Private lblErgebnis As New Label
-
     Public Sub New()
         MyBase.New()
-        Me.Text = "Dreiecksberechnung"
-        Dim Tabelle As New TableLayoutPanel
-        Tabelle.Dock = DockStyle.Fill
-        Tabelle.ColumnCount = 2
-        Dim Felder() As Control = {txtA, txtB, txtC, txtGamma}
-        Dim Namen() As String = {"Seite a", "Seite b", "Seite c", "Winkel γ [gon]"}
-        For i As Integer = 0 To Felder.Length - 1
-            Dim L As New Label
-            L.Text = Namen(i)
-            L.AutoSize = True
-            Tabelle.Controls.Add(L)
-            Tabelle.Controls.Add(Felder(i))
-        Next
-        cmdBerechnen.Text = "Berechnen"
-        cmdSchließen.Text = "Schließen"
-        lblErgebnis.AutoSize = True
-        Tabelle.Controls.Add(cmdBerechnen)
-        Tabelle.Controls.Add(cmdSchließen)
-        Tabelle.Controls.Add(lblErgebnis)
-        Tabelle.SetColumnSpan(lblErgebnis, 2)
-        Me.Controls.Add(Tabelle)
-        Me.AcceptButton = cmdBerechnen
+        InitializeComponent()
     End Sub
 
-    Private Shared Function Wert(ByVal T As TextBox) As Double
+    Private Sub frmDreiecksberechnung_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Me.KeyPreview = True 'Taste SHIFT + ESC für Form schließen benötigt dies
+        Call Funktionen.Skalieren(Me, 0, 0)
+        Call Funktionen.Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
+        Call Funktionen.TABLET_numerische_Tastatur_anzeigen()
+        Me.DetailView1.SelectedItem = txtSeite_a
+    End Sub
+
+    Private Sub frmDreiecksberechnung_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        If e.KeyCode = Keys.Escape Then e.Handled = True : Me.Close()
+    End Sub
+
+    ''' <summary>The value of a field, NaN where it is empty or not above 0.</summary>
+    Private Shared Function Wert(ByVal Feld As Resco.Controls.DetailView.Item) As Double
         Dim d As Double
-        If Double.TryParse(T.Text.Trim, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, d) AndAlso d > 0 Then Return d
+        If Double.TryParse(Feld.Text.Trim, d) AndAlso d > 0 Then Return d
         Return Double.NaN
     End Function
 
-    Private Shared Function Gon(ByVal Bogen As Double) As Double
-        Return Bogen * 200 / Math.PI
-    End Function
-
     ''' <summary>
-    ''' Fills the missing side from a, b and γ when c is empty, checks the triangle inequality and
-    ''' shows the angles (law of cosines) and the area (Heron).
+    ''' c stays empty with a, b and γ given: C is the origin, A lies at b in direction 0, B at a in
+    ''' direction γ, and c is the distance A-B. With three sides A is the origin, B lies at c in
+    ''' direction 0 and C is the arc intersection of b around A and a around B.
     ''' </summary>
     Private Sub Berechnen()
-        Dim a As Double = Wert(txtA), b As Double = Wert(txtB), c As Double = Wert(txtC)
-        If Double.IsNaN(c) AndAlso Not Double.IsNaN(a) AndAlso Not Double.IsNaN(b) AndAlso Not Double.IsNaN(Wert(txtGamma)) Then
-            Dim g As Double = Wert(txtGamma) * Math.PI / 200
-            c = Math.Sqrt(a * a + b * b - 2 * a * b * Math.Cos(g))
-            txtC.Text = c.ToString("0.000")
-        End If
-        If Double.IsNaN(a) OrElse Double.IsNaN(b) OrElse Double.IsNaN(c) Then
-            lblErgebnis.Text = "Bitte drei Seiten oder a, b und γ angeben."
+        lbWinkel.Value = "" : lbFläche.Value = ""
+        Dim a As Double = Wert(txtSeite_a), b As Double = Wert(txtSeite_b), c As Double = Wert(txtSeite_c)
+        If Double.IsNaN(a) OrElse Double.IsNaN(b) OrElse (Double.IsNaN(c) AndAlso Double.IsNaN(Wert(txtWinkel_Gamma))) Then
+            Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Bitte geben Sie drei Seiten oder die Seiten a, b und den Winkel γ an!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
             Exit Sub
         End If
-        If a + b <= c OrElse a + c <= b OrElse b + c <= a Then
-            lblErgebnis.Text = "Aus diesen Seiten lässt sich kein Dreieck bilden."
-            Exit Sub
+        Dim PA, PB, PC As Global.NorbeTia.Formeln.Ortho
+        If Double.IsNaN(c) Then
+            Dim Polar_A As New Global.NorbeTia.Formeln.Polar With {.Strecke = b, .Richtung = 0}
+            Dim Polar_B As New Global.NorbeTia.Formeln.Polar With {.Strecke = a, .Richtung = Global.NorbeTia.Basis.Funktionen.Gradmaß_zu_Bogenmaß(Wert(txtWinkel_Gamma))}
+            PC = New Global.NorbeTia.Formeln.Ortho(0, 0, 0)
+            PA = New Global.NorbeTia.Formeln.Ortho(Polar_A, True)
+            PB = New Global.NorbeTia.Formeln.Ortho(Polar_B, True)
+            c = PA.Delta(PB).StreckeOert
+            txtSeite_c.Value = CDec(Math.Round(c, 4))
+        Else
+            PA = New Global.NorbeTia.Formeln.Ortho(0, 0, 0)
+            PB = New Global.NorbeTia.Formeln.Ortho(0, c, 0)
+            Dim Bogenschnitt As New Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt
+            Bogenschnitt.MP1 = PA : Bogenschnitt.MP2 = PB
+            Bogenschnitt.R1 = b : Bogenschnitt.R2 = a
+            Bogenschnitt.Init()
+            Bogenschnitt.Rechnen()
+            If Bogenschnitt.Status = Global.NorbeTia.Formeln.Formeln.KreisBogenschnitt.InitCodes.KeinSchnittMöglich OrElse Bogenschnitt.Werte Is Nothing Then
+                Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Aus diesen Seiten lässt sich kein Dreieck bilden!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+                Exit Sub
+            End If
+            PC = Bogenschnitt.Werte
         End If
-        Dim Alpha As Double = Math.Acos((b * b + c * c - a * a) / (2 * b * c))
-        Dim Beta As Double = Math.Acos((a * a + c * c - b * b) / (2 * a * c))
-        Dim Gamma As Double = Math.PI - Alpha - Beta
-        Dim s As Double = (a + b + c) / 2
-        Dim Fläche As Double = Math.Sqrt(s * (s - a) * (s - b) * (s - c))
-        txtGamma.Text = Gon(Gamma).ToString("0.0000")
-        lblErgebnis.Text = "α = " & Gon(Alpha).ToString("0.0000") & " gon, β = " & Gon(Beta).ToString("0.0000") &
-                           " gon, γ = " & Gon(Gamma).ToString("0.0000") & " gon" & Environment.NewLine &
-                           "Fläche = " & Fläche.ToString("0.000") & " m²"
+        Dim Alpha As Double = Innenwinkel(PA, PB, PC), Beta As Double = Innenwinkel(PB, PC, PA), Gamma As Double = Innenwinkel(PC, PA, PB)
+        txtWinkel_Gamma.Value = CDec(Math.Round(Gamma, 4))
+        lbWinkel.Value = Alpha.ToString("0.0000") & " / " & Beta.ToString("0.0000") & " / " & Gamma.ToString("0.0000")
+        Dim Fläche As New Global.NorbeTia.Formeln.Formeln.Flächenberechnung(3)
+        Dim Ecken() As Global.NorbeTia.Formeln.Ortho = {PA, PB, PC}
+        For i As Integer = 0 To 2
+            Fläche.Eckpunkte(i) = New Global.NorbeTia.Formeln.Formeln.EckpunktFLFormeln
+            Fläche.Eckpunkte(i).Punkt = New Global.NorbeTia.Formeln.Ortho(Ecken(i))
+        Next
+        Fläche.FlächeRechnen()
+        lbFläche.Value = Math.Abs(Fläche.Fläche).ToString("0.000") & " m²"
     End Sub
 
-    Private Sub cmdBerechnen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdBerechnen.Click
+    ''' <summary>Angle in gon at Scheitel between the bearings to the two other corners.</summary>
+    Private Shared Function Innenwinkel(ByVal Scheitel As Global.NorbeTia.Formeln.Ortho, ByVal P1 As Global.NorbeTia.Formeln.Ortho, ByVal P2 As Global.NorbeTia.Formeln.Ortho) As Double
+        Dim w As Double = Math.Abs(Scheitel.Delta(P1).Richtung - Scheitel.Delta(P2).Richtung)
+        If w > Math.PI Then w = 2 * Math.PI - w
+        Return Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(w)
+    End Function
+
+    Private Sub cmdOK_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdOK.Clicked
         Berechnen()
-    End Sub
-
-    Private Sub cmdSchließen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSchließen.Click
-        Me.Close()
     End Sub
 
 End Class

@@ -7,15 +7,6 @@
 Public Class frmFlächenberechnung
     Inherits MideVo_Controls.Form
 
-    Private WithEvents lstEckpunkte As New ListBox
-    Private WithEvents txtPNR As New TextBox
-    Private WithEvents cmdHinzu As New Button
-    Private WithEvents cmdGrafik As New Button
-    Private WithEvents cmdEntfernen As New Button
-    Private WithEvents cmdBerechnen As New Button
-    Private WithEvents cmdSchließen As New Button
-    Private lblErgebnis As New Label
-
     Private _Eckpunkte As New List(Of Punkt)
     Private _Berechnung_zum_Bearbeiten As Berechnung = Nothing
     Private _Default_LST As String = ""
@@ -25,29 +16,22 @@ Public Class frmFlächenberechnung
 
     Public Sub New()
         MyBase.New()
-        Me.Text = "Flächenberechnung"
-        Me.KeyPreview = True
+        InitializeComponent()
         _Default_LST = Globale_Objekte.Parameter.LST
         _Default_HST = Globale_Objekte.Parameter.HST
-        cmdHinzu.Text = "PNR hinzu"
-        cmdGrafik.Text = "Grafik"
-        cmdEntfernen.Text = "Entfernen"
-        cmdBerechnen.Text = "Berechnen"
-        cmdSchließen.Text = "Schließen"
-        lblErgebnis.AutoSize = True
-        lstEckpunkte.Dock = DockStyle.Fill
-        Dim Eingabe As New FlowLayoutPanel
-        Eingabe.Dock = DockStyle.Top
-        Eingabe.AutoSize = True
-        Eingabe.Controls.AddRange(New Control() {txtPNR, cmdHinzu, cmdGrafik, cmdEntfernen})
-        Dim Leiste As New FlowLayoutPanel
-        Leiste.Dock = DockStyle.Bottom
-        Leiste.AutoSize = True
-        Leiste.Controls.AddRange(New Control() {cmdBerechnen, cmdSchließen, lblErgebnis})
-        Me.Controls.Add(lstEckpunkte)
-        Me.Controls.Add(Eingabe)
-        Me.Controls.Add(Leiste)
-        Me.AcceptButton = cmdHinzu
+    End Sub
+
+    Private Sub frmFlächenberechnung_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        Me.KeyPreview = True 'Taste SHIFT + ESC für Form schließen benötigt dies
+        Call Funktionen.Skalieren(Me, 0, 0)
+        Call Funktionen.Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
+        Call Funktionen.TABLET_numerische_Tastatur_anzeigen()
+        Liste_anzeigen()
+        Me.DetailView1.SelectedItem = txtPNR
+    End Sub
+
+    Private Sub frmFlächenberechnung_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        If e.KeyCode = Keys.Escape Then e.Handled = True : Me.Close()
     End Sub
 
     ''' <summary>
@@ -71,7 +55,7 @@ Public Class frmFlächenberechnung
         If Automatik Then
             Berechnen()
             If _Infos_ausgeben AndAlso Not Double.IsNaN(_Fläche) Then
-                Dim i As Integer = Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Flächenberechnung" & Environment.NewLine & Environment.NewLine & lblErgebnis.Text,
+                Dim i As Integer = Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Flächenberechnung" & Environment.NewLine & Environment.NewLine & lbFläche.Value,
                                                                                  0, New String() {frmMesswerte_Editieren.msgtxt_Button_OK, frmMesswerte_Editieren.msgtxt_Button_OK_ohne_weitere_Abfragen}, -1)
                 If i <> 0 Then _Infos_ausgeben = False
             End If
@@ -99,20 +83,21 @@ Public Class frmFlächenberechnung
     End Sub
 
     Private Sub Liste_anzeigen()
-        lstEckpunkte.Items.Clear()
+        Dim PNR As New List(Of String)
         For Each P As Punkt In _Eckpunkte
-            lstEckpunkte.Items.Add(P.Punktnummer)
+            PNR.Add(P.Punktnummer)
         Next
+        lbEckpunkte.Value = String.Join(" - ", PNR.ToArray)
         _Fläche = Double.NaN
-        lblErgebnis.Text = ""
+        lbFläche.Value = ""
     End Sub
 
     ''' <summary>Area of the listed corners from their current positions; NaN below three corners.</summary>
     Private Sub Berechnen()
         _Fläche = Double.NaN
-        lblErgebnis.Text = ""
+        lbFläche.Value = ""
         If _Eckpunkte.Count < 3 Then
-            lblErgebnis.Text = "mindestens 3 Eckpunkte angeben"
+            lbFläche.Value = "Bitte geben Sie mindestens 3 Eckpunkte an!"
             Exit Sub
         End If
         Dim FB As New Global.NorbeTia.Formeln.Formeln.Flächenberechnung(_Eckpunkte.Count)
@@ -121,7 +106,7 @@ Public Class frmFlächenberechnung
             Dim Höhe As Höhe = Nothing
             Funktionen.Punkt_Standard_Lage_und_Höhe_ermitteln_nur_aktuell(_Eckpunkte(i), Lage, Höhe, _Default_LST, _Default_HST, True, True, False)
             If Lage Is Nothing Then
-                lblErgebnis.Text = "Punkt " & _Eckpunkte(i).Punktnummer & " hat keine Lage"
+                lbFläche.Value = "Punkt " & _Eckpunkte(i).Punktnummer & " hat keine Lage"
                 Exit Sub
             End If
             FB.Eckpunkte(i) = New Global.NorbeTia.Formeln.Formeln.EckpunktFLFormeln
@@ -129,7 +114,7 @@ Public Class frmFlächenberechnung
         Next
         FB.FlächeRechnen()
         _Fläche = FB.Fläche
-        lblErgebnis.Text = "Fläche: " & FB.Fläche.ToString("0.00") & " m²"
+        lbFläche.Value = FB.Fläche.ToString("0.00") & " m²"
     End Sub
 
     Private Sub Berechnung_Speichern()
@@ -153,38 +138,43 @@ Public Class frmFlächenberechnung
         Next
     End Sub
 
-    Private Sub cmdHinzu_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdHinzu.Click
-        If txtPNR.Text.Trim = "" Then Exit Sub
-        Dim P As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(txtPNR.Text.Trim, -1)
+    ''' <summary>
+    ''' A number typed into the corner field is looked up and appended when the field is left.
+    ''' </summary>
+    Private Sub txtPNR_LostFocus(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtPNR.LostFocus
+        Dim PNR As String = txtPNR.Text.Trim
+        If PNR = "" OrElse PNR = "0" Then Exit Sub
+        txtPNR.Value = ""
+        Dim P As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(PNR, -1)
         If P Is Nothing Then
-            Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Punkt " & txtPNR.Text.Trim & " nicht gefunden!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Punkt " & PNR & " nicht vorhanden!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
             Exit Sub
         End If
         _Eckpunkte.Add(P)
-        txtPNR.Text = ""
         Liste_anzeigen()
     End Sub
 
-    Private Sub cmdGrafik_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdGrafik.Click
+    Private Sub cmdGrafik_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdGrafik.Clicked
         For Each G As frmPunktmatrix.Gewählter_Punkt In Funktionen.Punkte_aus_Grafik_wählen(100, New String() {"Eckpunkt"}, True, True)
             If G IsNot Nothing AndAlso G.bn IsNot Nothing Then _Eckpunkte.Add(G.bn)
         Next
         Liste_anzeigen()
     End Sub
 
-    Private Sub cmdEntfernen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdEntfernen.Click
-        If lstEckpunkte.SelectedIndex < 0 Then Exit Sub
-        _Eckpunkte.RemoveAt(lstEckpunkte.SelectedIndex)
+    Private Sub cmdEntfernen_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdEntfernen.Clicked
+        If _Eckpunkte.Count = 0 Then Exit Sub
+        _Eckpunkte.RemoveAt(_Eckpunkte.Count - 1)
         Liste_anzeigen()
     End Sub
 
-    Private Sub cmdBerechnen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdBerechnen.Click
+    ''' <summary>Computes the area and saves the calculation; the corner list stays for a change.</summary>
+    Private Sub cmdOK_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdOK.Clicked
         Berechnen()
-        If Not Double.IsNaN(_Fläche) Then Berechnung_Speichern()
-    End Sub
-
-    Private Sub cmdSchließen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSchließen.Click
-        Me.Close()
+        If Double.IsNaN(_Fläche) Then
+            Funktionen.Messagebox_mit_Standardbuttons_anzeigen(lbFläche.Value, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+        Else
+            Berechnung_Speichern()
+        End If
     End Sub
 
 End Class
