@@ -39,7 +39,7 @@ Public Class Ortho
 
 		Y = Strecke * Sin(Polar.Richtung)
 		X = Strecke * Cos(Polar.Richtung)
-		Z = Polar.Deltah
+		If Polar.Zenit <> 0 Then Z = Polar.Deltah
 	End Sub
 
 	Public Function Klonen() As Ortho
