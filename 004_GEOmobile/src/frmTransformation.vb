@@ -131,7 +131,7 @@ Partial Class frmTransformation
     Private _GridPaßpunkte_Start_Location_Y As Integer
 
     Private _PNR_Validierung_ohne_ggf_Hinweis As Boolean
-    Private _Paßpunkte As Polarpunktberechnung_MideVo.TrafoVar
+    Private _Paßpunkte As New Polarpunktberechnung_MideVo.TrafoVar
 
     Private _Trafo_nur_Ergebnisse_anzeigen As Boolean 'Alle Bedienelemente verstecken und die Ergebnisse anzeigen
 
