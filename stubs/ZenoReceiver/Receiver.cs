@@ -157,6 +157,7 @@ namespace ZenoReceiver
                     else if (log == "GPGGA") Reply(Gga(now));
                     else if (log == "GPGSA") Reply(Sentence("GPGSA,A,3,02,05,12,15,24,25,29,,,,,,1.8,0.9,1.5"));
                     else if (log == "GPRMC") Reply(Rmc(now));
+                    else if (log == "GPGGQ") Reply(Ggq(now));
                 }
             }
         }
@@ -166,6 +167,14 @@ namespace ZenoReceiver
             return Sentence(string.Format(Inv, "GPGGA,{0:HHmmss.ff},{1},{2},{3},{4},{5},08,0.9,{6:0.000},M,47.120,M,{7},{8}",
                 t, Deg(Latitude, 2), Latitude < 0 ? "S" : "N", Deg(Longitude, 3), Longitude < 0 ? "W" : "E",
                 RtkFixed ? 4 : 1, Height, RtkFixed ? "1.0" : "", RtkFixed ? "0000" : ""));
+        }
+
+        /// <summary>Position with its 3D coordinate quality (the BESTPOS deviations): 3 RTK fixed, 1 navigated.</summary>
+        private string Ggq(DateTime t)
+        {
+            return Sentence(string.Format(Inv, "GPGGQ,{0:HHmmss.ff},{0:MMddyy},{1},{2},{3},{4},{5},08,{6:0.000},{7:0.000},M",
+                t, Deg(Latitude, 2), Latitude < 0 ? "S" : "N", Deg(Longitude, 3), Longitude < 0 ? "W" : "E",
+                RtkFixed ? 3 : 1, (RtkFixed ? 0.01 : 1.5) * Math.Sqrt(6), Height));
         }
 
         private string Rmc(DateTime t)

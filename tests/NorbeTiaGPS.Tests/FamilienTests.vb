@@ -298,7 +298,7 @@ Public Class InternesModulTests
     Private Shared Function Verknüpfe(ByVal Port As String, ByVal Ziel As String) As String
         Dim Link As String = IO.Path.Combine(Environment.CurrentDirectory, Port)
         If IO.File.Exists(Link) Then IO.File.Delete(Link)
-        Process.Start(New ProcessStartInfo("ln", "-s " & Ziel & " " & Link.Replace("\", "\\")) With {.UseShellExecute = False}).WaitForExit()
+        Process.Start(New ProcessStartInfo("ln", "-sf " & Ziel & " " & Link.Replace("\", "\\")) With {.UseShellExecute = False}).WaitForExit()
         Return Link
     End Function
 
@@ -347,26 +347,34 @@ Public Class InternesModulTests
     End Sub
 
     ' Alrinor GG02/03 through the Zeno engine (013): the engine starts and finds the antenna stand-in
-    ' on its default port COM1; the driver then opens COM9 for the engine's NMEA output.
+    ' on its default port COM1; the driver then reads the engine's NMEA output (GGA, GSA, GGQ) on COM9.
     <Fact>
     Public Sub GG02_03_über_Zeno_Engine()
         Dim Antenne As New ZenoReceiver.Receiver()
         Using pty As New PtyPaar(), pty9 As New PtyPaar()
             Antenne.Start(pty.B)
-            Dim Links As String() = {Verknüpfe("COM1", pty.A), Verknüpfe("COM9", pty9.B)}
+            ' The controller's virtual port pair: the engine writes to $device\com64, the driver reads COM9.
+            Dim Links As String() = {Verknüpfe("COM1", pty.A), Verknüpfe("COM9", pty9.B), Verknüpfe("$device\com64", pty9.A)}
             Dim a As New GPS_Alrinor_GG02_03
             Globale_Objekte.GPS_Antenne = a
             Try
                 Assert.True(a.Antenne_verbinden())
                 Assert.True(a.Treiber_initialisiert)
                 Assert.True(a.Antenne_verbunden)
+                Dim e As GPS_Epoche = Epoche(a)
+                Assert.NotNull(e)
+                Assert.Equal(Antenne.Latitude, Funktionen.Breite_ToDouble(e.GGA.Daten_GGA.Breite), 6)
+                Assert.Equal(Antenne.Longitude, Funktionen.Länge_ToDouble(e.GGA.Daten_GGA.Länge), 6)
+                Assert.Equal(Antenne.Height, e.GGA.Daten_GGA.Höhe_über_bzw_unter_Meeresspiegel, 3)
+                Assert.Equal(0.9, Funktionen.DOP(New List(Of GPS_Datensatz)(e.GSA), Funktionen.unterstützte_DOP_Werte.HDOP), 1)
+                Assert.Equal(1.5 * Math.Sqrt(6), e.GGQ.Daten_GGQ.Koordinatenqualität_in_Meter, 3)
                 a.Antenne_trennen()
                 Assert.False(a.Antenne_verbunden)
             Finally
                 a.Treiber_Deinitialisieren()
                 Antenne.Stop()
-                For Each l As String In Links
-                    IO.File.Delete(l)
+                For Each l As String In Links ' rm: IO.File under MONO_IOMAP misses a name with a backslash
+                    Process.Start(New ProcessStartInfo("rm", "-f " & l.Replace("\", "\\")) With {.UseShellExecute = False}).WaitForExit()
                 Next
             End Try
         End Using

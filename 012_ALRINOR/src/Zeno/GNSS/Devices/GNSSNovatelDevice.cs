@@ -54,7 +54,7 @@ namespace ALRINOR.Zeno.GNSS.Devices
         {
             m_eSensorType = eSensorType;
             m_arrSupportedAntennas = arrSupportedAntennas;
-            foreach (NMEAMessageType eType in new NMEAMessageType[] { NMEAMessageType.GGA, NMEAMessageType.GSA, NMEAMessageType.GSV, NMEAMessageType.RMC })
+            foreach (NMEAMessageType eType in new NMEAMessageType[] { NMEAMessageType.GGA, NMEAMessageType.GSA, NMEAMessageType.GSV, NMEAMessageType.RMC, NMEAMessageType.GGQ })
                 m_dicLoggingRates[eType] = 1.0;
             EstimatedPositionAccuracy = double.NaN;
         }
@@ -229,11 +229,13 @@ namespace ALRINOR.Zeno.GNSS.Devices
         private void OnNMEASentence(string strLine)
         {
             INMEAMessage msg = NMEAMessage.CreateObject(strLine);
-            if (msg == null) return;
+            // GGQ has no message class: it is only relayed, known by its sentence name.
+            NMEAMessageType eType = msg != null ? msg.MessageType : NMEAMessageType.Unknown;
+            if (msg == null && strLine.Length > 6) Enum.TryParse(strLine.Substring(3, 3), true, out eType);
 
             // Relay the sentences that are being logged to the NMEA output ports.
             bool bLogging;
-            if (m_dicLogging.TryGetValue(msg.MessageType, out bLogging) && bLogging)
+            if (m_dicLogging.TryGetValue(eType, out bLogging) && bLogging)
             {
                 foreach (INMEALoggingPort port in m_lstLoggingPorts)
                 {
@@ -244,6 +246,7 @@ namespace ALRINOR.Zeno.GNSS.Devices
                     }
                 }
             }
+            if (msg == null) return;
 
             if (msg is IGGAMessage)
             {
