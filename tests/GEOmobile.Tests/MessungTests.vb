@@ -6,6 +6,24 @@ Imports Xunit
 
 ''' <summary>Jobs 14, 25, 26, 75 (and 15): measuring screens against the stand-in devices.</summary>
 Public Class MessungTests
+    Implements IDisposable
+
+    ''' <summary>After each test: the devices' links closed and the screens and project let go, so
+    ''' the next test (of any class) starts as the program does.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Globale_Objekte.Tachymetertreiber IsNot Nothing Then Globale_Objekte.Tachymetertreiber.SchnittstellenManager_schließen()
+        Globale_Objekte.Tachymetertreiber = Nothing
+        If Globale_Objekte.GPS_Antenne IsNot Nothing AndAlso Globale_Objekte.GPS_Antenne.Antenne_verbunden Then Globale_Objekte.GPS_Antenne.Antenne_trennen(False)
+        Globale_Objekte.GPS_Antenne = Nothing
+        Globale_Objekte.myfrmPolarPunktBerechnung = Nothing
+        Globale_Objekte.myfrmGPSMessung = Nothing
+        If Globale_Objekte.myfrmMain Is Nothing AndAlso Globale_Objekte.myfrmParameter IsNot Nothing Then
+            Globale_Objekte.myfrmParameter.Dispose()
+            Globale_Objekte.myfrmParameter = Nothing
+        End If
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        Globale_Objekte.Parameter.Reset()
+    End Sub
     Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
         Dim sw = Diagnostics.Stopwatch.StartNew
         While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
