@@ -12,7 +12,9 @@ Public Class BerechnungTests
 
     Private Shared Function Projekt_öffnen(name As String) As frmMain
         For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
-        Globale_Objekte.Projektname = ""
+        ' as in a new process: no project name, no project settings read yet
+        Globale_Objekte.Projektname = "" : Globale_Objekte.Forms_laden_abgeschlossen = False
+        Globale_Objekte.Parameter = New Globale_Objekte.Projekt_Parameter
         Dim f As frmMain = Programmstart.frmMain_öffnen()
         f.Setze_Datenbanknamen(IO.Path.Combine(Globale_Objekte.DatenPfad, name & ".db"))
         Assert.True(f.Datenbank_Öffnen())
@@ -199,10 +201,10 @@ Public Class BerechnungTests
         Dim w As New Dictionary(Of String, String), par As New Dictionary(Of String, String)
         Rechnen("Ber17", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Ein("txtPNR_4", "4"), Fokus("cmdSeiteWechseln"),
                                      Lesen(w, "lbSchnittwinkel"), Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "10"), Fokus("txtSY"), Knopf("cmdHinzu")))
+        Assert.Equal("150,000 250,000", Gespeichert("10"))
         Rechnen("Ber17p", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Ein("txtPNR_3", "4"), Ein("txtPNR_4", "3"), Fokus("cmdSeiteWechseln"),
                                       Lesen(par, "lbSchnittgüte")))
         Assert.Equal("100,0000", w("lbSchnittwinkel"))
-        Assert.Equal("150,000 250,000", Gespeichert("10"))
         Assert.Equal("0,0000", par("lbSchnittgüte"))
     End Sub
 
@@ -210,9 +212,9 @@ Public Class BerechnungTests
     <Fact>
     Public Sub Gerade_Kreis_Schnitt()
         Rechnen("Ber18", 6, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Ein("txtPNR_3", "4"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
-                                     Ein("txtRadius", "125"), Ein("txtPNR_N", "11"), Fokus("txtSY"), Knopf("cmdHinzu"),
-                                     Ein("txtPNR_1", "99"), Fokus("txtPNR_2")))
+                                     Ein("txtRadius", "125"), Ein("txtPNR_N", "11"), Fokus("txtSY"), Knopf("cmdHinzu")))
         Assert.Equal("100,000 275,000", Gespeichert("11"))
+        Rechnen("Ber18f", 6, Schritte(Ein("txtPNR_1", "99"), Fokus("txtPNR_2")))
         Assert.Contains(Dialoge.Texte, Function(t) t.Contains("99"))
     End Sub
 

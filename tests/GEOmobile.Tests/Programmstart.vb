@@ -137,6 +137,8 @@ Public Module Dialoge
 
     Private Sub _uhr_Tick(sender As Object, e As EventArgs) Handles _uhr.Tick
         Dim f As Form = Nothing
+        ' a window shown again later (the program reuses some, e.g. myfrmPunktBearbeitung) is answered again
+        _beantwortet.RemoveWhere(Function(x) Not x.Visible)
         For Each offen As Form In Application.OpenForms
             If offen.Modal AndAlso offen.Visible AndAlso Not _beantwortet.Contains(offen) Then f = offen
         Next
