@@ -52,6 +52,7 @@ Partial Class frmDreiecksberechnung
         Me.HeaderTitel.LabelAlignment = System.Windows.Forms.HorizontalAlignment.Center
         Me.HeaderTitel.LabelBackColor = System.Drawing.Color.FromArgb(CType(CType(234, Byte), Integer), CType(CType(186, Byte), Integer), CType(CType(139, Byte), Integer))
         Me.HeaderTitel.LabelFont = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Bold)
+        Me.HeaderTitel.LabelWidth = 320
         Me.HeaderTitel.Style = Resco.Controls.DetailView.RescoItemStyle.Outlook
         Me.HeaderTitel.Name = "HeaderTitel"
         '

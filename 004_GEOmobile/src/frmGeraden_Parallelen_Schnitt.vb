@@ -45,16 +45,14 @@ Partial Class frmGeraden_Parallelen_Schnitt
     Private _XY_Maximale_Anzahl_Zeichen As Integer
 
     ''' <summary>
-    ''' These arrays are declared without bounds and stay Nothing until they are assigned. Indexing
-    ''' them or reading Length before that throws.
+    ''' One slot per point 1 to 4, indexes 0 to 3.
     ''' </summary>
     Private _Punkt(3) As Punkt
     Private _Punkt_Lagen(3) As Lage
     Private _Punkt_Höhen(3) As Höhe
 
     ''' <summary>
-    ''' This list is Nothing until it is created, so it has to be instantiated before Add or Count
-    ''' is used.
+    ''' The new points of the calculation; Leeren keeps one entry at index 0.
     ''' </summary>
     Private _Neupunkte As New List(Of Neupunkt)
     Private _Berechnung As Global.NorbeTia.Formeln.Formeln.Geradenschnitt

@@ -79,8 +79,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
     Dim _Punkt_E_Lage As Lage
     Dim _Punkt_E_Höhe As Höhe
     ''' <summary>
-    ''' The list is declared without New, so it stays Nothing until it is created; nothing may be
-    ''' added to it before that.
+    ''' The new points of the calculation; Leeren keeps one entry at index 0.
     ''' </summary>
     Dim _Neupunkte As New List(Of Neupunkt)
     Dim _Verarbeite_Tastendruck As Boolean
