@@ -1,0 +1,302 @@
+Imports GEO_mobile
+Imports System.Windows.Forms
+Imports System.Data.SQLite
+Imports Xunit
+
+' Administration page (frmMain.4.vb CtrlMenü1_Menüpunkt_gewählt, "NorbeTia - Verwaltung"), behind the
+' licence check as Programmstart opens frmMain.
+Public Class VerwaltungTests
+
+    Private Shared Function Daten(name As String) As String
+        Return IO.Path.Combine(Globale_Objekte.DatenPfad, name)
+    End Function
+
+    ' Clicks a button of a form (its Click handler, as the button raises it).
+    Private Shared Sub Knopf(f As Object, name As String)
+        f.GetType().GetMethod(name & "_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ' The answer to a ShowDialog form: its button clicked once the form has been shown (a dialog
+    ' whose Load pumps messages is seen by the answering timer while it still loads).
+    Private Shared Function Mit(name As String) As Action(Of Form)
+        Return Gezeigt(Sub(fenster) Knopf(fenster, name))
+    End Function
+
+    Private Shared Function Gezeigt(aktion As Action(Of Form)) As Action(Of Form)
+        Return Sub(fenster)
+                   Dim da As Boolean = False, ticks As Integer = 0
+                   AddHandler fenster.Shown, Sub() da = True
+                   Dim uhr As New Timer With {.Interval = 100}
+                   AddHandler uhr.Tick, Sub()
+                                            ticks += 1
+                                            If Not da AndAlso ticks < 20 Then Return
+                                            uhr.Dispose()
+                                            aktion(fenster)
+                                        End Sub
+                   uhr.Start()
+               End Sub
+    End Function
+
+    ' A form the program keeps and shows again (Dialoge answers each window once): its button
+    ' clicked when it is shown next.
+    Private Shared Sub Wieder_gezeigt(fenster As Form, name As String)
+        Dim uhr As New Timer With {.Interval = 200}
+        AddHandler uhr.Tick, Sub()
+                                 If Not fenster.Visible Then Return
+                                 uhr.Dispose()
+                                 Knopf(fenster, name)
+                             End Sub
+        uhr.Start()
+    End Sub
+
+    ' frmMain opened as Main does, as in a new process (a test before may have loaded the forms and
+    ' left a project name).
+    Private Shared Function Öffnen(Optional arbeitsdateien_lassen As Boolean = False) As frmMain
+        If Not arbeitsdateien_lassen Then
+            For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "*_tmp.db*") : IO.File.Delete(d) : Next
+        End If
+        Globale_Objekte.Forms_laden_abgeschlossen = False
+        Globale_Objekte.Projektname = ""
+        Return Programmstart.frmMain_öffnen()
+    End Function
+
+    ' The menu entry of the administration page chosen as a user does (double click).
+    Private Shared Sub Menü(f As frmMain, index As Integer)
+        Dim m As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
+        Do Until Programmstart.Element(Of Control)(m, "cmdTitel").Text.Contains("Verwaltung")
+            m.Menü_wechseln(True)
+        Loop
+        Dim liste = Programmstart.Element(Of Resco.Controls.AdvancedList.AdvancedList)(m, "AdvancedList1")
+        liste.SelectedRow = liste.DataRows(index)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(liste, {EventArgs.Empty})
+    End Sub
+
+    ' The project's row chosen in the project list.
+    Private Shared Sub Wählen(f As frmMain, projekt As String)
+        Dim grid = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridProjekte")
+        For i As Integer = 0 To grid.Rows.Count - 1
+            If grid.Rows(i)(1).ToString() = projekt Then grid.ActivateCell(i, 0) : Return
+        Next
+        Throw New InvalidOperationException(projekt)
+    End Sub
+
+    ' A project database made by the program (new, opened, exit writes it back).
+    Private Shared Sub Projekt_anlegen(name As String)
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
+        Dim f As frmMain = Öffnen()
+        Eingaben.Eingeben(name)
+        Dialoge.Antworten(Mit("cmdOK"))
+        Knopf(f, "cmdProjekt_neu")
+        Beenden(f)
+    End Sub
+
+    ' Menu "Beenden": confirmed, the working copy is written back.
+    Private Shared Sub Beenden(f As frmMain)
+        Dialoge.Antworten("OK")
+        Menü(f, 9)
+        Programmstart.frmMain_schließen()
+    End Sub
+
+    Private Shared Function Tabellen(datei As String) As List(Of String)
+        Dim l As New List(Of String)
+        Using c As New SQLiteConnection("Data Source=" & datei & ";Version=3;")
+            c.Open()
+            Using cmd As New SQLiteCommand("SELECT name FROM sqlite_master WHERE type='table'", c)
+                Using r = cmd.ExecuteReader()
+                    While r.Read() : l.Add(r.GetString(0)) : End While
+                End Using
+            End Using
+        End Using
+        Return l
+    End Function
+
+    ' 1 + 11: a new project gets its schema and is opened as the working copy <name>_tmp.db; exit
+    ' writes it back and removes the working copy.
+    <Fact>
+    Public Sub Projekt_neu_öffnen_und_beenden()
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu1*") : IO.File.Delete(d) : Next
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Öffnen()
+            Eingaben.Eingeben("Neu1")
+            Dialoge.Antworten(Mit("cmdOK"))
+            Knopf(f, "cmdProjekt_neu")
+            Assert.Equal("Neu1", Globale_Objekte.Projektname)
+            Assert.True(IO.File.Exists(Daten("Neu1_tmp.db")))
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains("NorbeTia beenden?", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("Neu1_tmp.db")))
+        Assert.Contains("PUNKTE", Tabellen(Daten("Neu1.db")))
+    End Sub
+
+    ' 1: a name with characters a file name cannot hold is refused, the input is asked again.
+    <Fact>
+    Public Sub Projekt_neu_ungültiger_Name()
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Öffnen()
+            Eingaben.Eingeben("a/b", Nothing)
+            Knopf(f, "cmdProjekt_neu")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains("Der Projektname enthält ungültige Zeichen - bitte korrigieren!", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("a/b.db")))
+    End Sub
+
+    ' 1: rename and info of a closed project, then delete it.
+    <Fact>
+    Public Sub Projekt_umbenennen_Info_löschen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Alt2")
+            For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu2*") : IO.File.Delete(d) : Next
+            Dim f As frmMain = Öffnen()
+            Wählen(f, "Alt2")
+            Eingaben.Eingeben("Neu2")
+            Knopf(f, "cmdProjekt_umbenennen")
+            Assert.True(IO.File.Exists(Daten("Neu2.db")))
+            Assert.False(IO.File.Exists(Daten("Alt2.db")))
+            Wählen(f, "Neu2")
+            Knopf(f, "cmdProjekt_Info")
+            Dialoge.Antworten("Löschen", "Löschen")
+            Knopf(f, "cmdProjekt_löschen")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("NEU2") AndAlso t.Contains("Punkte: 0") AndAlso t.Contains("Meßstapel: 1"))
+        Assert.False(IO.File.Exists(Daten("Neu2.db")))
+    End Sub
+
+    ' 1: a working copy left over from a crash is found at start and written back (Save).
+    <Fact>
+    Public Sub Arbeitsdatei_wiederherstellen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Rest3")
+            IO.File.Copy(Daten("Rest3.db"), Daten("Rest3_tmp.db"))
+            Using c As New SQLiteConnection("Data Source=" & Daten("Rest3_tmp.db") & ";Version=3;")
+                c.Open()
+                Using cmd As New SQLiteCommand("CREATE TABLE MARKE (X INTEGER)", c) : cmd.ExecuteNonQuery() : End Using
+            End Using
+            Dim f As frmMain = Öffnen(True)
+            Assert.True(Programmstart.Element(Of Control)(f, "lbArbeitsdatei").Visible)
+            Knopf(f, "cmdSpeichern")
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.False(IO.File.Exists(Daten("Rest3_tmp.db")))
+        Assert.Contains("MARKE", Tabellen(Daten("Rest3.db")))
+    End Sub
+
+    ' The first value of a query on a closed project database.
+    Private Shared Function Wert(datei As String, sql As String) As Object
+        Using c As New SQLiteConnection("Data Source=" & datei & ";Version=3;")
+            c.Open()
+            Using cmd As New SQLiteCommand(sql, c)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ' A project opened from the list (its parameters confirmed).
+    Private Shared Function Projekt_öffnen(name As String) As frmMain
+        Dim f As frmMain = Öffnen()
+        Wählen(f, name)
+        Dialoge.Antworten(Mit("cmdOK"))
+        Knopf(f, "cmdProjekt_öffnen")
+        Return f
+    End Function
+
+    ' 2: batches: a further one is refused while the last one is still empty; the batch gets a name.
+    <Fact>
+    Public Sub Stapel_hinzu_benennen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Stapel4")
+            Dim f As frmMain = Projekt_öffnen("Stapel4")
+            Dialoge.Antworten(Gezeigt(Sub(st As Form)
+                                          Knopf(st, "cmdStapelHinzu")
+                                          Eingaben.Eingeben("Nordseite")
+                                          Knopf(st, "cmdStapelUmbenennen")
+                                          Knopf(st, "cmdAuftragsnr_OK")
+                                      End Sub))
+            Menü(f, 1)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Im aktuellen Meßstapel sind noch keine Berechnungen vorhanden!"))
+        Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & Integer.MinValue))
+    End Sub
+
+    ' 11: exit and discard asks twice, then drops the working copy and keeps the project as it was.
+    <Fact>
+    Public Sub Beenden_und_verwerfen()
+        Dim vorher As Date
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Verw5")
+            vorher = IO.File.GetLastWriteTime(Daten("Verw5.db"))
+            Dim f As frmMain = Projekt_öffnen("Verw5")
+            Globale_Objekte.SQL_Datenbankzugriff.setParameter("Marke", "1")
+            Dialoge.Antworten("OK", "OK")
+            Menü(f, 10)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains("Wirklich beenden und verwerfen?", Dialoge.Texte)
+        Assert.False(IO.File.Exists(Daten("Verw5_tmp.db")))
+        Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'Marke'"))
+    End Sub
+
+    ' 5: a GEO8 point file in Import\ taken into the project (menu "Projekt importieren", type
+    ' "Projekt aus GEO8 (Datei)"); a file that is not GEO8 brings nothing.
+    <Theory>
+    <InlineData("Geo8a", "v4~1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1~1002|:|4500010.000|:|5600000.456|:|101.000|:||:||:||:|1|:||:||:||:|1~L|:|1001|:|1002|:|1|:|0", 2L)>
+    <InlineData("Geo8b", "Dies ist keine GEO8-Datei", 0L)>
+    Public Sub Import_GEO8_Datei(name As String, inhalt As String, punkte As Long)
+        IO.File.WriteAllText(IO.Path.Combine(Globale_Objekte.ImportPfad, name & ".pkt"), inhalt.Replace("~", vbCrLf))
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen(name)
+            Dim f As frmMain = Projekt_öffnen(name)
+            Dialoge.Antworten(Gezeigt(Sub(d As Form)
+                                          Dim typ = Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(d, "cmbDatenaustauschTyp")
+                                          typ.SelectedIndex = 1
+                                          Dim grid = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(d, "GridDateien")
+                                          For r As Integer = 0 To grid.Rows.Count - 1
+                                              If grid.Rows(r)(0).ToString().StartsWith(name) Then grid.ActivateCell(r, 0)
+                                          Next
+                                          ' after the import: its report, the note on the new LST, and the
+                                          ' project settings it opens for that LST
+                                          If punkte > 0 Then Dialoge.Antworten(Nothing, Nothing) : Wieder_gezeigt(Globale_Objekte.myfrmParameter, "cmdAbbrechen")
+                                          Knopf(d, "cmdOK")
+                                          If d.Visible Then d.Close()
+                                      End Sub))
+            Menü(f, 4)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            IO.File.AppendAllText("/tmp/d13b.log", "=== " & String.Join(Environment.NewLine & "- ", Dialoge.Fenster.Zip(Dialoge.Texte, Function(a, b) a & ": " & b)) & Environment.NewLine & String.Join(Environment.NewLine, Dialoge.Ausnahmen) & Environment.NewLine)
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal(punkte, Wert(Daten(name & ".db"), "SELECT COUNT(*) FROM PUNKTE"))
+        If punkte > 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Importvorgang beendet!"))
+        If punkte = 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("In der Datei wurden keine von NorbeTia verwertbaren Daten gefunden!"))
+    End Sub
+
+End Class
