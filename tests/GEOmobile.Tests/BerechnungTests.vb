@@ -73,6 +73,7 @@ Public Class BerechnungTests
     Private Shared Function Schritte(ParamArray s() As Action(Of Form)) As Action(Of Form)
         Return Sub(fenster)
                    Dim gezeigt As Boolean = False, i As Integer = -1, ticks As Integer = 0
+                   Dialoge.Gesteuert.Add(fenster)
                    AddHandler fenster.Shown, Sub() gezeigt = True
                    Dim uhr As New Timer With {.Interval = 100}
                    AddHandler uhr.Tick, Sub()
@@ -86,6 +87,7 @@ Public Class BerechnungTests
                                             End Try
                                             uhr.Dispose()
                                             If fenster.Visible Then fenster.Close()
+                                            Dialoge.Gesteuert.Remove(fenster)
                                         End Sub
                    uhr.Start()
                End Sub

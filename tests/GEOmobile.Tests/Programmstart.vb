@@ -110,6 +110,8 @@ Public Module Dialoge
     Private _ausnahmen_verbunden As Boolean
     Private ReadOnly _antworten As New Queue(Of Object)
     Private ReadOnly _beantwortet As New Dictionary(Of Form, Integer)
+    ''' <summary>Windows a test drives step by step: not answered again while they stay open.</summary>
+    Public ReadOnly Gesteuert As New HashSet(Of Form)
     Private WithEvents _uhr As Timer
 
     ''' <summary>Starts answering on the calling thread; clears what was seen and queued.</summary>
@@ -139,12 +141,10 @@ Public Module Dialoge
         ' The topmost dialog: the last modal window, or overlay form holding a control with a
         ' DialogResult (Inputbox, pick lists: the program waits for it in a DoEvents loop).
         Dim f As Form = Nothing
-        ' a window shown again later (the program reuses some, e.g. myfrmPunktBearbeitung) is answered again
-        _beantwortet.RemoveWhere(Function(x) Not x.Visible)
         For Each offen As Form In Application.OpenForms
             If offen.Visible AndAlso (offen.Modal OrElse Dialoginhalt(offen) IsNot Nothing) Then f = offen
         Next
-        If f Is Nothing Then Return
+        If f Is Nothing OrElse Gesteuert.Contains(f) Then Return
         Dim zähler As Integer
         If _beantwortet.TryGetValue(f, zähler) Then
             ' Answered but still open (e.g. its Closing refused): after about 1.5 s it gets the
