@@ -1,4 +1,4 @@
-Imports System.Windows.Forms
+﻿Imports System.Windows.Forms
 Imports GEO_mobile
 Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
@@ -396,6 +396,66 @@ Public Class MessungTests
                 Assert.Empty(Dialoge.Ausnahmen)
             End Using
         Finally
+            Dialoge.Beenden()
+            If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
+        End Try
+    End Sub
+
+    ' Job 15 with the GNSS module a valid licence carries (set in the in-memory licence only): the
+    ' stand-in's epochs (48.1173 N, 11.5166667 E) are averaged and the point is stored; by hand
+    ' (GRS80, UTM zone 32, Krüger series) E 687299.578, N 5332401.245, so Y 32687299.578 (zone in
+    ' front). Height: GGA height + undulation, 545.4 + 46.9 = 592.3 m for the first n1 epochs,
+    ' 592.32 m for the rest (averaged). Then the receiver stops sending: after 6 s a new start is
+    ' refused.
+    <Fact>
+    Public Sub GNSS_Punkt_messen_gemittelt()
+        Dialoge.Starten()
+        Dim socat As Process = Nothing
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
+            Globale_Objekte.Parameter.GPS_Messung_beenden = False
+            socat = Pty_Paar("gnss_m")
+            Using r As GnssReceiver.Receiver = GnssReceiver.Receiver.OnPty(Pty("gnss_m_b"), New GnssReceiver.Dialect())
+                If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
+                Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("externe NMEA-Daten", Pty("gnss_m_a"))
+                Dim f As New frmGPS_Messung
+                Globale_Objekte.myfrmGPSMessung = f
+                f.Show()
+                Warten(500)
+                Dim v As Item = Feld(Of Item)(f, "cmdGPS_Antenne_verbinden")
+                v.OnClicked(v, New ItemEventArgs(v))
+                Warten(1500)
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                Eingeben(f, "txtPNR_N", "30")
+                Drücken(f, "cmdMessung_StartStop")
+                Dim GGA = Feld(Of List(Of Global.NorbeTia.GPS.GPS_Datensatz))(f, "_Messung_GGA")
+                Warten(5000, Function() GGA.Count >= 2)
+                r.Streaming = False
+                Warten(700)
+                Dim n1 As Integer = GGA.Count
+                r.Height = 545.42 : r.Streaming = True
+                Warten(5000, Function() GGA.Count >= n1 + 2)
+                Drücken(f, "cmdMessung_StartStop")
+                Dim n As Integer = GGA.Count
+                Klicken(f, "cmdHinzu")
+                Warten(300)
+                r.Streaming = False
+                Warten(7000)
+                Drücken(f, "cmdMessung_StartStop")
+                Dim läuft As Boolean = Feld(Of Boolean)(f, "Messung_läuft")
+                f.Close()
+                Dim p As Punkt = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing).Find(Function(q) q.Punktnummer = "30")
+                Assert.Equal(32687299.578, p.Lagen(0).Y, 0.002)
+                Assert.Equal(5332401.245, p.Lagen(0).X, 0.002)
+                Assert.InRange(n1, 1, n - 1)
+                Assert.Equal((n1 * 592.3 + (n - n1) * 592.32) / n, p.Höhen(0).ci, 0.0006)
+                Assert.False(läuft)
+                Assert.StartsWith("Keine aktuellen GPS-Daten vorhanden!", Assert.Single(Dialoge.Texte))
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.keine_Lizenz
             Dialoge.Beenden()
             If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
         End Try
