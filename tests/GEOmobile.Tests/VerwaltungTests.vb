@@ -13,8 +13,19 @@ Public Class VerwaltungTests
 
     ' Clicks a button of a form (its Click handler, as the button raises it).
     Private Shared Sub Knopf(f As Object, name As String)
-        f.GetType().GetMethod(name & "_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
+        Dim m = f.GetType().GetMethod(name & "_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If m Is Nothing Then Throw New InvalidOperationException(name & "? " & f.GetType().Name & ": " & DirectCast(f, Control).Controls("Text")?.Text)
+        m.Invoke(f, {Nothing, EventArgs.Empty})
     End Sub
+
+    ' The answer to the program's input box: the text typed in, then OK.
+    Private Shared Function Eingabe(text As String) As Action(Of Form)
+        Return Sub(fenster)
+                   Dim box As Control = Dialoge.Dialoginhalt(fenster)
+                   Programmstart.Element(Of Control)(box, "TextBox1").Text = text
+                   Knopf(box, "cmdOK")
+               End Sub
+    End Function
 
     ' The answer to a ShowDialog form: its button clicked once the form has been shown (a dialog
     ' whose Load pumps messages is seen by the answering timer while it still loads).
@@ -29,7 +40,7 @@ Public Class VerwaltungTests
                    Dim uhr As New Timer With {.Interval = 100}
                    AddHandler uhr.Tick, Sub()
                                             ticks += 1
-                                            If Not da AndAlso ticks < 20 Then Return
+                                            If Not da AndAlso ticks < 5 Then Return
                                             uhr.Dispose()
                                             aktion(fenster)
                                         End Sub
@@ -86,8 +97,7 @@ Public Class VerwaltungTests
     Private Shared Sub Projekt_anlegen(name As String)
         For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
         Dim f As frmMain = Öffnen()
-        Eingaben.Eingeben(name)
-        Dialoge.Antworten(Mit("cmdOK"))
+        Dialoge.Antworten(Eingabe(name), Mit("cmdOK"))
         Knopf(f, "cmdProjekt_neu")
         Beenden(f)
     End Sub
@@ -120,8 +130,7 @@ Public Class VerwaltungTests
         Dialoge.Starten()
         Try
             Dim f As frmMain = Öffnen()
-            Eingaben.Eingeben("Neu1")
-            Dialoge.Antworten(Mit("cmdOK"))
+            Dialoge.Antworten(Eingabe("Neu1"), Mit("cmdOK"))
             Knopf(f, "cmdProjekt_neu")
             Assert.Equal("Neu1", Globale_Objekte.Projektname)
             Assert.True(IO.File.Exists(Daten("Neu1_tmp.db")))
@@ -141,7 +150,7 @@ Public Class VerwaltungTests
         Dialoge.Starten()
         Try
             Dim f As frmMain = Öffnen()
-            Eingaben.Eingeben("a/b", Nothing)
+            Dialoge.Antworten(Eingabe("a/b"), Nothing, Nothing)
             Knopf(f, "cmdProjekt_neu")
         Finally
             Dialoge.Beenden()
@@ -160,7 +169,7 @@ Public Class VerwaltungTests
             For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu2*") : IO.File.Delete(d) : Next
             Dim f As frmMain = Öffnen()
             Wählen(f, "Alt2")
-            Eingaben.Eingeben("Neu2")
+            Dialoge.Antworten(Eingabe("Neu2"))
             Knopf(f, "cmdProjekt_umbenennen")
             Assert.True(IO.File.Exists(Daten("Neu2.db")))
             Assert.False(IO.File.Exists(Daten("Alt2.db")))
@@ -226,7 +235,7 @@ Public Class VerwaltungTests
             Dim f As frmMain = Projekt_öffnen("Stapel4")
             Dialoge.Antworten(Gezeigt(Sub(st As Form)
                                           Knopf(st, "cmdStapelHinzu")
-                                          Eingaben.Eingeben("Nordseite")
+                                          Dialoge.Antworten(Eingabe("Nordseite"))
                                           Knopf(st, "cmdStapelUmbenennen")
                                           Knopf(st, "cmdAuftragsnr_OK")
                                       End Sub))
