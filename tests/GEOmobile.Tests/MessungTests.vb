@@ -461,6 +461,54 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' RTK (job 15): a South Galaxy G1 chosen in the settings on a serial line, with the RTK and
+    ' internet profiles pointing at the caster stand-in: connecting the receiver in the GNSS
+    ' screen makes the receiver's modem log in to the caster, and the caster's RTCM frames reach it.
+    <Fact>
+    Public Sub GNSS_RTK_über_Caster()
+        Dialoge.Starten()
+        Dim socat As Process = Nothing
+        Dim c As New NtripCaster.Caster("127.0.0.1", 0) With {.User = "nutzer", .Password = "geheim"}
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
+            c.MountPoints.Add("VRS")
+            c.Start()
+            Globale_Objekte.GPS_RTK_Profil = New Global.NorbeTia.GPS.RTK_Profil With {.IP_Adresse = "127.0.0.1", .Port = CStr(c.Port), .Mountpoint = "VRS",
+                .Benutzername = "nutzer", .Kennwort = "geheim", .Korrektursignal = Global.NorbeTia.GPS.GPS_Antenne_Einstellungen.eKorrekturSignal.RTCM_V3}
+            Globale_Objekte.GPS_Internetprofil = New Global.NorbeTia.GPS.Internetprofil With {.APN = "internet", .Profilname = "SIM"}
+            socat = Pty_Paar("gnss_rtk")
+            Using r As GnssReceiver.Receiver = GnssReceiver.Receiver.OnPty(Pty("gnss_rtk_b"), New GnssReceiver.SicDialect())
+                If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
+                Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("SOUTH GALAXY G1", Pty("gnss_rtk_a"))
+                Dim f As New frmGPS_Messung
+                Globale_Objekte.myfrmGPSMessung = f
+                f.Show()
+                Warten(500)
+                Dim v As Item = Feld(Of Item)(f, "cmdGPS_Antenne_verbinden")
+                v.OnClicked(v, New ItemEventArgs(v))
+                Dim RTCM As Byte() = {&HD3, 0, 2, &H3E, &HD0, 1, 2, 3}
+                For i = 1 To 10
+                    c.SendCorrections("VRS", RTCM)
+                    Warten(300)
+                Next
+                Dim verbunden As Boolean = Globale_Objekte.GPS_Antenne.Echtzeitkorrekturen_verbunden
+                Dim Status As String = Feld(Of Item)(f, "HeaderGPS_Korrekturdaten_Status").Text
+                f.Close()
+                Globale_Objekte.GPS_Antenne.Antenne_trennen(False)
+                Assert.True(verbunden)
+                Assert.StartsWith("verbunden", Status)
+                Assert.Contains(BitConverter.ToString(RTCM), BitConverter.ToString(r.ModemCorrections))
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            c.Stop()
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.keine_Lizenz
+            Dialoge.Beenden()
+            If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>Works the instrument menu once it is shown: laser pointer, then "Schließen".</summary>
