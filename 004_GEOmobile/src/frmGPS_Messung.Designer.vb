@@ -290,7 +290,7 @@ Partial Public Class frmGPS_Messung
         ' indexes (fix states, link states, arrows, stakeout modes, north arrow steps, 0 to 32 satellites).
         For Each Liste As KeyValuePair(Of System.Windows.Forms.ImageList, Integer) In New Dictionary(Of System.Windows.Forms.ImageList, Integer) From {
                 {Me.ImageList_FixStatus, 4}, {Me.ImageList_FixStatus64, 4}, {Me.ImageList_Verbindung, 4}, {Me.ImageList_Verbindung32, 4},
-                {Me.ImageList_Pfeile, 4}, {Me.ImageList_Absteckmodi, 5}, {Me.ImageList_Pfeil_Nord, 25}, {Me.ImageList_Sat_S, 33}, {Me.ImageList_Sat_S64, 33}}
+                {Me.ImageList_Pfeile, 4}, {Me.ImageList_Absteckmodi, 5}, {Me.ImageList_Pfeil_Nord, 25}, {Me.ImageList_Sat_S, 33}, {Me.ImageList_Sat_S64, 33}, {Me.ImageList_Punktverschub, 8}}
             For i As Integer = 1 To Liste.Value
                 Liste.Key.Images.Add(New Bitmap(16, 16))
             Next

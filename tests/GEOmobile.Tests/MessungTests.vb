@@ -509,6 +509,60 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Point shift (job 15): old point 30 lies 0.100 m east of where the stand-in puts it; measured
+    ' again by GNSS under the same number, the screen shows the differences, and the point shift
+    ' dialog (point ticked) gives a shift of 0.100 m.
+    <Fact>
+    Public Sub GNSS_Punktverschub()
+        Dialoge.Starten()
+        Dim socat As Process = Nothing
+        Try
+            Projekt_öffnen()
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = "30"})
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = 32687299.678, .X = 5332401.246, .Lagestatus = "-00", .ist_Alt_Lage = True}, id)
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
+            Globale_Objekte.Parameter.GPS_Messung_beenden = False
+            socat = Pty_Paar("gnss_pv")
+            Using r As GnssReceiver.Receiver = GnssReceiver.Receiver.OnPty(Pty("gnss_pv_b"), New GnssReceiver.Dialect())
+                If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
+                Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("externe NMEA-Daten", Pty("gnss_pv_a"))
+                Dim f As New frmGPS_Messung
+                Globale_Objekte.myfrmGPSMessung = f
+                f.Show()
+                Warten(500)
+                Dim v As Item = Feld(Of Item)(f, "cmdGPS_Antenne_verbinden")
+                v.OnClicked(v, New ItemEventArgs(v))
+                Warten(1500)
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                Eingeben(f, "txtPNR_N", "30")
+                Drücken(f, "cmdMessung_StartStop")
+                Warten(2500)
+                Drücken(f, "cmdMessung_StartStop")
+                Klicken(f, "cmdHinzu")
+                Warten(300)
+                Dim gesehen As String = Nothing
+                Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                          gesehen = d.GetType.Name
+                                                          Dim g As Resco.Controls.SmartGrid.SmartGrid = Feld(Of Resco.Controls.SmartGrid.SmartGrid)(d, "Grid_Punkte")
+                                                          g.Rows(0)(0) = "True"
+                                                          Klicken(d, "cmdOK")
+                                                      End Sub))
+                Klicken(f, "cmdPunktverschub")
+                Dim Text As String = Feld(Of Control)(f, "cmdPunktverschub").Text
+                f.Close()
+                Assert.StartsWith("Differenzen zu PNR 30", Dialoge.Texte(0))
+                Assert.Equal("frmGPS_Messung_Punktverschub", gesehen)
+                Assert.Equal("Verschub = 0,100", Text)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.keine_Lizenz
+            Dialoge.Beenden()
+            If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>Works the instrument menu once it is shown: laser pointer, then "Schließen".</summary>
