@@ -31,7 +31,7 @@ Public Module Programmstart
             _verbunden = True
         End If
         ' As in a new process: no project open, forms not loaded, no exit requested
-        Globale_Objekte.Forms_laden_abgeschlossen = False : Globale_Objekte.Projektname = ""
+        Globale_Objekte.Forms_laden_abgeschlossen = False : Globale_Objekte.Projektname = "" : Globale_Objekte.MeßstapelIndex = 0
         Globale_Objekte.Beenden_ohne_Nachfrage = False : Globale_Objekte.Beenden_Änderungen_Verwerfen = False
         ' What a passed check leaves behind: a licence object (here one with no module licensed)
         If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
