@@ -22,14 +22,7 @@ Public Module Programmstart
     ''' <summary>Main's steps before the licence check, then its steps after it ("start" argument, event
     ''' joins, SQLite in ProgrammPfad); opens frmMain as Main does, but non-modally, and returns it.</summary>
     Public Function frmMain_öffnen() As frmMain
-        If Not _verbunden Then
-            For Each schritt As String In {"Test_neue_Funktionen", "Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
-                _NorbeTia.GetMethod(schritt, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
-            Next
-            Funktionen.Initialisiere_Resco_Messagebox()
-            Ereignisse_verbinden()
-            _verbunden = True
-        End If
+        Verbinden()
         ' As in a new process: no project open, forms not loaded, no exit requested
         Globale_Objekte.Forms_laden_abgeschlossen = False : Globale_Objekte.Projektname = "" : Globale_Objekte.MeßstapelIndex = 0
         Globale_Objekte.Beenden_ohne_Nachfrage = False : Globale_Objekte.Beenden_Änderungen_Verwerfen = False
@@ -51,6 +44,18 @@ Public Module Programmstart
         Application.DoEvents()
         Return Globale_Objekte.myfrmMain
     End Function
+
+    ''' <summary>Main's steps before the licence check and its event joins, once per process (joined
+    ''' twice, every message box of 005 would be shown twice).</summary>
+    Public Sub Verbinden()
+        If _verbunden Then Return
+        For Each schritt As String In {"Test_neue_Funktionen", "Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
+            _NorbeTia.GetMethod(schritt, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        Next
+        Funktionen.Initialisiere_Resco_Messagebox()
+        Ereignisse_verbinden()
+        _verbunden = True
+    End Sub
 
     ''' <summary>What Main does when frmMain has closed.</summary>
     Public Sub frmMain_schließen()
