@@ -1,0 +1,137 @@
+Imports GEO_mobile
+Imports System.Windows.Forms
+Imports System.Xml.Linq
+Imports Xunit
+
+' Data exchange (jobs 5-7): the automatic GEO8 request/response files and frmDatenaustausch as the
+' menu of the administration page opens it, behind the licence check as Programmstart opens frmMain.
+Public Class AustauschTests
+
+    Private Shared Function Pfad(ordner As String, name As String) As String
+        Return IO.Path.Combine(ordner, name)
+    End Function
+
+    Private Shared Sub Knopf(f As Object, name As String)
+        f.GetType().GetMethod(name & "_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ' A ShowDialog form acted on once it has been shown.
+    Private Shared Function Gezeigt(aktion As Action(Of Form)) As Action(Of Form)
+        Return Sub(fenster)
+                   Dim uhr As New Timer With {.Interval = 300}
+                   AddHandler uhr.Tick, Sub()
+                                            uhr.Dispose()
+                                            aktion(fenster)
+                                        End Sub
+                   uhr.Start()
+               End Sub
+    End Function
+
+    Private Shared Function Öffnen() As frmMain
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "*_tmp.db*") : IO.File.Delete(d) : Next
+        Return Programmstart.frmMain_öffnen()
+    End Function
+
+    Private Shared Sub Warten(bis_nicht As String)
+        Dim ende As Date = Date.Now.AddSeconds(60)
+        Do While IO.File.Exists(bis_nicht) AndAlso Date.Now < ende
+            Application.DoEvents() : Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    ' The menu entry of the administration page chosen as a user does (double click).
+    Private Shared Sub Menü(f As frmMain, index As Integer)
+        Dim m As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
+        Do Until Programmstart.Element(Of Control)(m, "cmdTitel").Text.Contains("Verwaltung")
+            m.Menü_wechseln(True)
+        Loop
+        Dim liste = Programmstart.Element(Of Resco.Controls.AdvancedList.AdvancedList)(m, "AdvancedList1")
+        liste.SelectedRow = liste.DataRows(index)
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(liste, {EventArgs.Empty})
+    End Sub
+
+    ' A project with two points made by the automatic GEO8 import, opened from the list, with one
+    ' calculation in batch 1. Returns frmMain with the project open.
+    Private Shared Function Projekt(name As String) As frmMain
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
+        Dim f As frmMain = Öffnen()
+        IO.File.WriteAllLines(Pfad(Globale_Objekte.ImportPfad, name & ".pkt"), {"v4", "1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1", "1002|:|4500010.000|:|5600020.000|:|101.000|:||:||:||:|1|:||:||:||:|1"})
+        IO.File.WriteAllText(Pfad(Globale_Objekte.ImportPfad, name & ".s"), "")
+        Warten(Pfad(Globale_Objekte.ImportPfad, name & ".s"))
+        Programmstart.frmMain_schließen()
+        f = Öffnen()
+        Dim grid = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridProjekte")
+        For i As Integer = 0 To grid.Rows.Count - 1
+            If grid.Rows(i)(1).ToString() = name Then grid.ActivateCell(i, 0)
+        Next
+        Dialoge.Antworten(Gezeigt(Sub(p) Knopf(p, "cmdOK")))
+        Knopf(f, "cmdProjekt_öffnen")
+        Assert.Equal(name, Globale_Objekte.Projektname)
+        Assert.True(New Berechnung("1", Berechnung.Typdefinitionen.Richtungswinkel_und_Entfernung).Speichern())
+        Return f
+    End Function
+
+    Private Shared Sub Beenden(f As frmMain)
+        Dialoge.Antworten("OK")
+        Menü(f, 9)
+        Programmstart.frmMain_schließen()
+    End Sub
+
+    ' 7: GEO8 asks for the projects of the last day (request.gi), gets them with their batches
+    ' (response.gi), chooses one project and asks for its data (request_2.gi): the answer lists the
+    ' _PRJ.xml and _M01.xml files written to Export\. Each request is removed.
+    <Fact>
+    Public Sub GEO8_Anfrage_Antwort()
+        Dim request As String = Pfad(Globale_Objekte.ProgrammPfad, "request.gi"), request2 As String = Pfad(Globale_Objekte.ProgrammPfad, "request_2.gi")
+        Dim response As String = Pfad(Globale_Objekte.ProgrammPfad, "response.gi")
+        Dim liste As XDocument, dateien As XDocument
+        Dialoge.Starten()
+        Try
+            Beenden(Projekt("Aus13"))
+            Öffnen()
+            IO.File.Delete(response)
+            Global.NorbeTia.Basis.Funktionen.SerialisiereObjekt_XML(New Funktionen.XML_Austausch_Geo8_Schritt1 With {.Anzahl_Tage = 1}, request)
+            Warten(request)
+            Assert.False(IO.File.Exists(request))
+            liste = XDocument.Load(response)
+            ' GEO8 keeps only this project chosen and sends the list back
+            Dim id As String = liste.Root.Elements("PROJEKTE").First(Function(p) p.Element("BEZEICHNUNG").Value = "Aus13").Element("ID").Value
+            For Each e In liste.Root.Elements("PROJEKTE").Where(Function(p) p.Element("ID").Value <> id).Concat(liste.Root.Elements("MESSSTAPEL").Where(Function(m) m.Element("ID_PROJEKT").Value <> id))
+                e.Element("GEWAEHLT").Value = "false"
+            Next
+            liste.Save(request2)
+            Warten(request2)
+            Assert.False(IO.File.Exists(request2))
+            dateien = XDocument.Load(response)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Dim stapel = liste.Root.Elements("MESSSTAPEL").Where(Function(m) m.Element("ID_PROJEKT").Value = liste.Root.Elements("PROJEKTE").First(Function(p) p.Element("BEZEICHNUNG").Value = "Aus13").Element("ID").Value)
+        Assert.Equal({"M01|true"}, stapel.Select(Function(m) m.Element("BEZEICHNUNG").Value & "|" & m.Element("GEWAEHLT").Value))
+        Dim namen = dateien.Root.Elements().Select(Function(d) IO.Path.GetFileName(d.Value)).ToArray()
+        Assert.Equal({"Aus13_PRJ.xml", "Aus13_M01.xml"}, namen)
+        Dim prj As String = IO.File.ReadAllText(Pfad(Globale_Objekte.ExportPfad, "Aus13_PRJ.xml"))
+        Assert.Contains("1001", prj)
+        Assert.Contains("1002", prj)
+    End Sub
+
+    ' 7: a request that cannot be read is removed and gets no response.
+    <Fact>
+    Public Sub GEO8_Anfrage_unlesbar()
+        Dim request As String = Pfad(Globale_Objekte.ProgrammPfad, "request.gi"), response As String = Pfad(Globale_Objekte.ProgrammPfad, "response.gi")
+        Dialoge.Starten()
+        Try
+            Öffnen()
+            IO.File.Delete(response)
+            IO.File.WriteAllText(request, "keine Anfrage")
+            Warten(request)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.False(IO.File.Exists(request))
+        Assert.False(IO.File.Exists(response))
+    End Sub
+
+End Class
