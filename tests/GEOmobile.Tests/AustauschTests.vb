@@ -134,4 +134,68 @@ Public Class AustauschTests
         Assert.False(IO.File.Exists(response))
     End Sub
 
+    ' The exchange form as the menu opens it (entry 4 import, 5 export), with the file the form
+    ' remembers from an earlier run and the format chosen; the button pressed once it is shown.
+    Private Shared Sub Austausch(f As frmMain, export As Boolean, typ As Integer, datei As String)
+        Funktionen.RegWrite_MIDEVO("Datenaustausch", "Datei_" & If(export, "Export", "Import"), datei)
+        Dialoge.Antworten(Gezeigt(Sub(d)
+                                      Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(d, "cmbDatenaustauschTyp").SelectedIndex = typ
+                                      Knopf(d, "cmdOK")
+                                      If d.Visible Then d.Close()
+                                  End Sub))
+        Menü(f, If(export, 5, 4))
+    End Sub
+
+    ' 6: the project's points written to the remembered CSV (Trimble) or JXL file; with no file
+    ' remembered the export asks for one.
+    <Theory>
+    <InlineData(3, "Exp13.csv", "1001,4500000.123,5600000.456,100.500,|1002,4500010.000,5600020.000,101.000,")>
+    <InlineData(4, "Exp13.jxl", "<Name>1001</Name>|<North>5600000.456</North>|<East>4500010.000</East>")>
+    <InlineData(3, "", "Bitte einen Namen für die Exportdatei angeben!")>
+    Public Sub Export_Datei(typ As Integer, name As String, erwartet As String)
+        Dim datei As String = If(name = "", "", Pfad(Globale_Objekte.ExportPfad, name))
+        If datei <> "" Then IO.File.Delete(datei)
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Projekt("Exp13")
+            Austausch(f, True, typ, datei)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        If datei = "" Then Assert.Contains(erwartet, Dialoge.Texte) : Return
+        Dim inhalt As String = IO.File.ReadAllText(datei)
+        For Each zeile In erwartet.Split("|"c) : Assert.Contains(zeile, inhalt) : Next
+    End Sub
+
+    ' 5: points read from the remembered CSV file into the project (PUNKTE, LAGEN); a remembered
+    ' file that no longer exists is refused.
+    <Theory>
+    <InlineData("Imp13.csv", "2001,4500100.000,5600100.500,99.5,BP~x,y~2002,4500110,5600110", "1001|1002|2001:4500100:5600100,5|2002:4500110:5600110", "")>
+    <InlineData("Fehlt13.csv", Nothing, "1001|1002", "Bitte eine vorhandene Importdatei angeben!")>
+    Public Sub Import_CSV(name As String, inhalt As String, erwartet As String, meldung As String)
+        Dim datei As String = Pfad(Globale_Objekte.ImportPfad, name)
+        IO.File.Delete(datei)
+        If inhalt IsNot Nothing Then IO.File.WriteAllText(datei, inhalt.Replace("~", vbCrLf))
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Projekt("Imp13")
+            Austausch(f, False, 2, datei)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        If meldung <> "" Then Assert.Contains(meldung, Dialoge.Texte)
+        Dim punkte As New List(Of String)
+        Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Pfad(Globale_Objekte.DatenPfad, "Imp13.db") & ";Version=3;")
+            c.Open()
+            Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT P.PNR, L.Y, L.X FROM PUNKTE P LEFT JOIN LAGEN L ON L.PUNKT_ID = P.ID ORDER BY P.PNR", c), r = cmd.ExecuteReader()
+                While r.Read() : punkte.Add(r.GetString(0) & If(r.GetString(0).StartsWith("2"), ":" & r.GetDouble(1) & ":" & r.GetDouble(2), "")) : End While
+            End Using
+        End Using
+        Assert.Equal(erwartet.Split("|"c), punkte)
+    End Sub
+
 End Class
