@@ -169,6 +169,18 @@ Public Class AustauschTests
         For Each zeile In erwartet.Split("|"c) : Assert.Contains(zeile, inhalt) : Next
     End Sub
 
+    ' Point numbers of a closed project, with Y:X for the imported ones (2xxx).
+    Private Shared Function Punkte(projekt As String) As List(Of String)
+        Dim l As New List(Of String)
+        Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Pfad(Globale_Objekte.DatenPfad, projekt & ".db") & ";Version=3;")
+            c.Open()
+            Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT P.PNR, L.Y, L.X FROM PUNKTE P LEFT JOIN LAGEN L ON L.PUNKT_ID = P.ID ORDER BY P.PNR", c), r = cmd.ExecuteReader()
+                While r.Read() : l.Add(r.GetString(0) & If(r.GetString(0).StartsWith("2"), ":" & r.GetDouble(1) & ":" & r.GetDouble(2), "")) : End While
+            End Using
+        End Using
+        Return l
+    End Function
+
     ' 5: points read from the remembered CSV file into the project (PUNKTE, LAGEN); a remembered
     ' file that no longer exists is refused.
     <Theory>
@@ -188,14 +200,129 @@ Public Class AustauschTests
             Programmstart.frmMain_schließen()
         End Try
         If meldung <> "" Then Assert.Contains(meldung, Dialoge.Texte)
-        Dim punkte As New List(Of String)
-        Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Pfad(Globale_Objekte.DatenPfad, "Imp13.db") & ";Version=3;")
-            c.Open()
-            Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT P.PNR, L.Y, L.X FROM PUNKTE P LEFT JOIN LAGEN L ON L.PUNKT_ID = P.ID ORDER BY P.PNR", c), r = cmd.ExecuteReader()
-                While r.Read() : punkte.Add(r.GetString(0) & If(r.GetString(0).StartsWith("2"), ":" & r.GetDouble(1) & ":" & r.GetDouble(2), "")) : End While
-            End Using
+        Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
+    End Sub
+
+    ' GEO8 at the other end of the serial line: a socat pty pair whose program end is "COM7" in the
+    ' working folder (the form lists COM1..COM32 with COM_alle_Ports_auflisten; Mono opens a port
+    ' name as a path). Reads the CR-ended fields the program sends, or sends fields once the
+    ' program has opened the port (its Öffnen empties the input first).
+    Private NotInheritable Class GEO8_seriell
+        Implements IDisposable
+        Private ReadOnly _a As String = IO.Path.Combine(Environment.CurrentDirectory, "COM7")
+        Private ReadOnly _b As String = IO.Path.Combine(IO.Path.GetTempPath(), "geo8_" & Process.GetCurrentProcess().Id)
+        Private ReadOnly _socat As Process
+        Public ReadOnly Felder As New List(Of String)
+        Private _t As Threading.Thread
+
+        Public Sub New()
+            IO.File.Delete(_a) : IO.File.Delete(_b)
+            _socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", _a, _b)) With {.UseShellExecute = False})
+            Do Until IO.File.Exists(_a) AndAlso IO.File.Exists(_b) : Threading.Thread.Sleep(20) : Loop
+            GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.COM_alle_Ports_auflisten, "1")
+            Funktionen.RegWrite_MIDEVO("Datenaustausch", "COM_Port", "COM7")
+        End Sub
+
+        Private Sub Starten(arbeit As Action)
+            _t = New Threading.Thread(Sub()
+                                          Try : arbeit() : Catch ex As IO.IOException : End Try
+                                      End Sub) With {.IsBackground = True}
+            _t.Start()
+        End Sub
+
+        ' The count, then the fields of each record (7 a point, 1 a polar measurement).
+        Public Sub Empfangen(je_Satz As Integer)
+            Starten(Sub()
+                        Using ein As New IO.FileStream(_b, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite, 1)
+                            Dim feld As String = "", b As Integer
+                            Do Until Felder.Count > 0 AndAlso Felder.Count = 1 + je_Satz * CInt(Felder(0))
+                                b = ein.ReadByte()
+                                If b < 0 Then Exit Do
+                                If b = 13 Then Felder.Add(feld) : feld = "" Else feld &= ChrW(b)
+                            Loop
+                        End Using
+                    End Sub)
+        End Sub
+
+        Public Sub Senden(daten As String)
+            Starten(Sub()
+                        Do Until Globale_Objekte.Schnittstelle_Seriell.Offen : Threading.Thread.Sleep(20) : Loop
+                        Using aus As New IO.FileStream(_b, IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.ReadWrite, 1)
+                            Dim bytes = Text.Encoding.ASCII.GetBytes(daten.Replace("~", vbCr))
+                            aus.Write(bytes, 0, bytes.Length)
+                        End Using
+                    End Sub)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If _t IsNot Nothing Then _t.Join(5000)
+            GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.COM_alle_Ports_auflisten, "0")
+            If Not _socat.HasExited Then _socat.Kill()
+            _socat.WaitForExit(2000)
+        End Sub
+    End Class
+
+    ' A polar measurement in batch 1 as the total station screen stores it: the station (1001,
+    ' instrument height 1.5) and one target (3001).
+    Private Shared Sub Polare_Messung()
+        Dim b As New Berechnung("1", Berechnung.Typdefinitionen.Ziele_erfassen)
+        b.Speichern()
+        Dim st As New Berechnungsschritt(b.ID, Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen_Ausgangswerte)
+        For Each w In {"PNR1=1001", "Instrumentenhöhe=1,5", "Bemerkung=", "Beobachter=Test"} : st.setze_Wert([Enum].Parse(GetType(Berechnungsschritt.mögliche_Eigenschaften), w.Split("="c)(0)), w.Split("="c)(1)) : Next
+        st.Speichern()
+        Dim z As New Berechnungsschritt(b.ID, Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen)
+        For Each w In {"PNR1=3001", "Strecke=25,5", "Richtung=100", "Zenit=100", "SY_Symbolcode=", "Bemerkung=", "Punktcode_Index=1", "Reflektorhöhe=1,3", "Linie=", "Seitlich="} : z.setze_Wert([Enum].Parse(GetType(Berechnungsschritt.mögliche_Eigenschaften), w.Split("="c)(0)), w.Split("="c)(1)) : Next
+        z.Speichern()
+    End Sub
+
+    ' 6: to GEO8 over the serial line, each field ended by CR: "Punkte an GEO8 (seriell)" sends the
+    ' count, then number, Y, X, Z, code, LST and accuracy of each point; "polare Meßwerte" sends the
+    ' count, then one fixed-width record a measurement of the batch. With no measurement in the
+    ' batch nothing is sent.
+    <Theory>
+    <InlineData(0, 7, True, "|2|1001|4500000.123|5600000.456|100.5||{0}||1002|4500010|5600020|101||{0}||")>
+    <InlineData(1, 1, True, "|{1}           3001.0   25.500 100.0000 100.0000         6                            1.300 1  0.000  0.000|")>
+    <InlineData(1, 1, False, "Keine Meßwerte für den Export vorhanden!")>
+    Public Sub Export_GEO8_seriell(typ As Integer, je_Satz As Integer, polar As Boolean, erwartet As String)
+        Using geo8 As New GEO8_seriell()
+            geo8.Empfangen(je_Satz)
+            Dialoge.Starten()
+            Try
+                Dim f As frmMain = Projekt("Ser13")
+                If polar Then Polare_Messung()
+                erwartet = String.Format(erwartet, Globale_Objekte.Parameter.LST, ChrW(2))
+                Austausch(f, True, typ, "")
+                Beenden(f)
+            Finally
+                Dialoge.Beenden()
+                Programmstart.frmMain_schließen()
+            End Try
+            If Not polar Then Assert.Contains(erwartet, Dialoge.Texte) : Return
+            geo8.Dispose()
+            Assert.Contains(erwartet, "|" & String.Join("|", geo8.Felder) & "|")
         End Using
-        Assert.Equal(erwartet.Split("|"c), punkte)
+    End Sub
+
+    ' 5: points from GEO8 over the serial line (import "Punkte aus GEO8 (seriell)"); a count that
+    ' is no number is refused.
+    <Theory>
+    <InlineData("1~2001~4500100.5~5600100~99.5~BP~{0}~~", "1001|1002|2001:4500100,5:5600100", "")>
+    <InlineData("keine~", "1001|1002", "Keine Punktanzahl durch GEO8 erhalten.")>
+    Public Sub Import_GEO8_seriell(daten As String, erwartet As String, meldung As String)
+        Using geo8 As New GEO8_seriell()
+            Dialoge.Starten()
+            Try
+                Dim f As frmMain = Projekt("Imp13")
+                geo8.Senden(String.Format(daten, Globale_Objekte.Parameter.LST))
+                Austausch(f, False, 0, "")
+                Beenden(f)
+            Finally
+                Dialoge.Beenden()
+                Programmstart.frmMain_schließen()
+            End Try
+        End Using
+        If meldung <> "" Then Assert.True(Dialoge.Texte.Any(Function(t) t.Contains(meldung)), String.Join("#", Dialoge.Texte))
+        Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
     End Sub
 
 End Class
