@@ -25,7 +25,7 @@ Partial Public Class frmMesswerte_Editieren
         End If
     End Sub
 
-    Private Sub chkAktiv_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAktiv.CheckStateChanged
+    Private Sub chkAktiv_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAktiv.CheckedChanged
         Dim Neuer_Aktiv_Status As Boolean
         Dim Berechnung_zu_aktualisieren As Berechnung
 
