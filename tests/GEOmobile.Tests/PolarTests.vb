@@ -1,0 +1,172 @@
+Imports System.Windows.Forms
+Imports GEO_mobile
+Imports NorbeTia.StandIn
+Imports Resco.Controls.DetailView
+Imports Xunit
+
+''' <summary>Jobs 14 (axis stake-out, eccentric points) and 25 (telemetry menu) against the stand-in total station.</summary>
+Public Class PolarTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Globale_Objekte.Tachymetertreiber IsNot Nothing Then Globale_Objekte.Tachymetertreiber.SchnittstellenManager_schließen()
+        Globale_Objekte.Tachymetertreiber = Nothing
+        Globale_Objekte.myfrmPolarPunktBerechnung = Nothing
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        Globale_Objekte.Parameter.Reset()
+    End Sub
+
+    Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
+        Dim sw = Diagnostics.Stopwatch.StartNew
+        While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Shared _vorbereitet As Boolean
+    ''' <summary>Main's steps around the licence check, then a new project holding the points (PNR, Y, X), batch 1.</summary>
+    Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
+        If Not _vorbereitet Then
+            Dim nt As Type = GetType(frmMain).Assembly.GetType("GEO_mobile.NorbeTia")
+            For Each schritt As String In {"Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
+                nt.GetMethod(schritt, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+            Next
+            Funktionen.Initialisiere_Resco_Messagebox()
+            AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
+            AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
+            If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
+            Funktionen_Auswahlhilfe.Lade_XMLs()
+            _vorbereitet = True
+        End If
+        Dim db = IO.Path.Combine(IO.Path.GetTempPath, "polar15_" & Process.GetCurrentProcess.Id & ".db")
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        If IO.File.Exists(db) Then IO.File.Delete(db)
+        Globale_Objekte.SQL_Datenbank.Init_Datenbank(db)
+        Globale_Objekte.Parameter.Reset()
+        Globale_Objekte.Parameter.Lagestati = New List(Of Lagestatus) From {New Lagestatus With {.LST = "-00", .Wert = "-00", .Abbildungsvorschrift = Lagestatus.Abbildungsvorschriften.lokal, .Fehlergrenze = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(Fehlergrenzen.mögliche_Fehlergrenzen.NRW_96)}}
+        Globale_Objekte.Parameter.Lagestati_Speichern()
+        Globale_Objekte.Parameter.LST = "-00"
+        For Each p In punkte
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = CStr(p(0))})
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = CDbl(p(1)), .X = CDbl(p(2)), .Lagestatus = "-00"}, id)
+        Next
+        Globale_Objekte.MeßstapelIndex = 1
+        Call New Berechnung("1", Berechnung.Typdefinitionen.Dateibeginn).Speichern()
+        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+        Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
+        Globale_Objekte.Tachymetertreiber = Nothing
+    End Sub
+
+    Private Shared Function Pty(name As String) As String
+        Return IO.Path.Combine(IO.Path.GetTempPath, name & "_" & Process.GetCurrentProcess.Id)
+    End Function
+
+    Private Shared Function Feld(Of T)(f As Object, name As String) As T
+        Return Programmstart.Element(Of T)(f, name)
+    End Function
+
+    ''' <summary>Selects the item, enters the value and leaves the item, as the user's tab key does.</summary>
+    Private Shared Sub Eingeben(f As Object, name As String, wert As Object)
+        Dim item As Item = Feld(Of Item)(f, name)
+        Dim dv As DetailView = item.Parent
+        dv.SelectedItem = item
+        If TypeOf item Is ItemComboBox Then DirectCast(item, ItemComboBox).SelectedIndex = CInt(wert) Else item.Value = wert
+        dv.SelectedItem = Nothing
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub Aufrufen(c As Control, methode As String, a As Object)
+        GetType(Control).GetMethod(methode, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {a})
+    End Sub
+
+    ''' <summary>A short press of a button (MouseDown, MouseUp 100 ms later).</summary>
+    Private Shared Sub Drücken(f As Object, name As String)
+        Dim b As Control = Feld(Of Control)(f, name)
+        Dim a As New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)
+        Dim los As New Timer With {.Interval = 100}
+        AddHandler los.Tick, Sub()
+                                 los.Stop()
+                                 Aufrufen(b, "OnMouseUp", a)
+                             End Sub
+        los.Start()
+        Aufrufen(b, "OnMouseDown", a)
+        Warten(150)
+        los.Dispose()
+    End Sub
+
+    Private Shared Sub Klicken(f As Object, name As String)
+        Aufrufen(Feld(Of Control)(f, name), "OnClick", EventArgs.Empty)
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub Messen(f As Object)
+        Drücken(f, "cmdMessung_W")
+        Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+        Warten(300)
+    End Sub
+
+    ' Job 14. Station 1 (Y 1000, X 2000), orientation on 2 (due north): the stand-in reads Hz 50,
+    ' so the orientation is 350 gon. Eccentric point 11 at Hz 150 (bearing 100), S 50, V 100 with
+    ' 0.5 m along the line and 1 m to the right: Y 1000 + 50.5, X 2000 - 1.
+    ' Axis 3 (1100, 1970) -> 4 (1100, 2070), target 2.00 right at 30.25 along; the stand-in puts
+    ' the prism at Hz 150, S 101.9 = Y 1101.9, X 2000: along 30.000, right 1.900, so the prism
+    ' must go 0.250 forward and 0.100 to the right. OK with no end point set is refused.
+    <Fact>
+    Public Sub Achsabsteckung_und_Exzentrum()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000}, {"2", 1000, 2100}, {"3", 1100, 1970}, {"4", 1100, 2070})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("polar_achse")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM) With {.Hz = 50, .V = 100, .Strecke = 100}
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Eingeben(f, "txtPNR_1", "1")
+                Dim dv As DetailView = Feld(Of DetailView)(f, "DetailView1")
+                dv.CurrentPageIndex = 1
+                Warten(200)
+                Eingeben(f, "txtPNR_N", "2")
+                Eingeben(f, "cmbPunktcode", 2)
+                Messen(f)
+                Dialoge.Antworten(New Action(Of Form)(Sub(d) Klicken(d, "cmdOK")))
+                Klicken(f, "cmdHinzu")
+                Eingeben(f, "txtPNR_N", "11")
+                Eingeben(f, "cmbPunktcode", 0)
+                Gerät.Hz = 150 : Gerät.Strecke = 50
+                Messen(f)
+                Eingeben(f, "txtLEH", 0.5)
+                Eingeben(f, "txtSE", 1.0)
+                Klicken(f, "cmdHinzu")
+                Warten(300)
+                Dim p11 As Lage = Funktionen.Ermittle_Punkt_zu_PNR("11").Lagen(0)
+                dv.CurrentPageIndex = 3
+                Warten(200)
+                Eingeben(f, "txtSG_Punkt_A", "3")
+                Klicken(f, "cmdSG_OK")
+                Warten(400)
+                Dim Meldungen As New List(Of String)(Dialoge.Texte)
+                Eingeben(f, "txtSG_Punkt_E", "4")
+                Eingeben(f, "txtSG_Sollwert_Y", 2.0)
+                Eingeben(f, "txtSG_Sollwert_X", 30.25)
+                Klicken(f, "cmdSG_OK")
+                Eingeben(f, "txtPNR_N", "12")
+                Gerät.Strecke = 101.9
+                Messen(f)
+                Dim Anzeige = From n In {"Header_pnl_SG_X", "Header_pnl_SG_Y", "Header_pnl_SG_dX", "Header_pnl_SG_dY"} Select Feld(Of Item)(f, n).Text
+                Dim Werte As String() = Anzeige.ToArray
+                f.Close()
+                Assert.Equal(1050.5, p11.Y, 3)
+                Assert.Equal(1999.0, p11.X, 3)
+                Assert.StartsWith("Bitte legen Sie den Endpunkt der Referenzgeraden fest.", Meldungen.Last)
+                Assert.Equal({"30,000", "1,900", "0,250", "0,100"}, Werte)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+End Class
