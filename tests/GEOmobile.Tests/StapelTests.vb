@@ -20,6 +20,25 @@ Public Class StapelTests
         Return Sub(f) GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(If(name = "", f, Programmstart.Element(Of Control)(f, name)), {New KeyEventArgs(k)})
     End Function
 
+    ' Clicks the named control of a form or user control (its OnClick, as a tap raises it).
+    Private Shared Sub Drück(c As Object, name As String)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(c, name), {EventArgs.Empty})
+    End Sub
+    ' A control the program shows in its own overlay window: acted on once it is there.
+    Private Shared Sub Sobald(Of T As Control)(aktion As Action(Of T))
+        Dim uhr As New Timer With {.Interval = 150}
+        AddHandler uhr.Tick, Sub()
+                                 For Each fenster As Form In Application.OpenForms
+                                     Dim c As T = fenster.Controls.OfType(Of T).FirstOrDefault()
+                                     If c Is Nothing OrElse Not c.Visible Then Continue For
+                                     uhr.Dispose()
+                                     aktion(c)
+                                     Return
+                                 Next
+                             End Sub
+        uhr.Start()
+    End Sub
+
     ' The entry of a menu page chosen as a user does (double click); returns when its screen closed.
     Private Shared Sub Menü(f As frmMain, seite As String, index As Integer)
         Dim m As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
@@ -64,6 +83,98 @@ Public Class StapelTests
         Assert.Equal({"Geraden/Parallelenschnitt 1 - 4", "0 150,000 250,000", "0 ", "1 150,000 250,000"}, w)
         Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Schnitt, Geraden") AndAlso t.Contains("Schnittwinkel: 100,0000"))
         Assert.Equal({"1", "4"}, {r("txtPNR_1"), r("txtPNR_4")})
+    End Sub
+
+    ' 28: F4 in a field of the arc intersection's new point shows the pick list of the catalogue
+    ' Parameter\GST.xml; Escape leaves the field as it was; the row chosen lands in the field and,
+    ' with the point, in LAGEN.GST; it is remembered to be listed first next time.
+    <Fact>
+    Public Sub Auswahlhilfe_aus_Katalog()
+        Dim zeilen As New List(Of String), felder As New List(Of String)
+        Dim liste = Function(f As Form) Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(Programmstart.Element(Of Control)(f, "Auswahlhilfe"), "SmartGrid1")
+        Dim f4 As Action(Of Form) = Sub(f)
+                                        A("Fokus", "txtGST")(f)
+                                        Taste("", Keys.F4)(f)
+                                    End Sub
+        Dialoge.Starten(Schritte(A("Ein", "txtPNR_1", "1"), A("Ein", "txtPNR_2", "2"), A("Fokus", "cmdSeiteWechseln"), A("Klick", "cmdSeiteWechseln"),
+                                 A("Ein", "txtRadius1", "100"), A("Ein", "txtRadius2", "100"), A("Ein", "txtPNR_N", "12"), f4,
+                                 Sub(f) zeilen.AddRange(liste(f).Rows.Cast(Of Resco.Controls.SmartGrid.Row).Select(Function(z) z.StringData(1))),
+                                 Sub(f) GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(f, "Auswahlhilfe"), {New KeyPressEventArgs(ChrW(27))}),
+                                 Sub(f) felder.Add(Programmstart.Element(Of Resco.Controls.DetailView.Item)(f, "txtGST").Text), f4,
+                                 Sub(f)
+                                     liste(f).ActivateCell(1, 1)
+                                     Drück(Programmstart.Element(Of Control)(f, "Auswahlhilfe"), "cmdOK")
+                                     felder.Add(Programmstart.Element(Of Resco.Controls.DetailView.Item)(f, "txtGST").Text)
+                                 End Sub, A("Fokus", "txtSY"), A("Knopf", "cmdHinzu")))
+        Dim gst As Object = Nothing
+        Funktionen.RegWrite_MIDEVO("Auswahlhilfe_Recent", "GST", "")
+        Try
+            Menü(B(Of frmMain)("Projekt_öffnen", "Ausw28"), "Berechnung", 7)
+            Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT L.GST FROM PUNKTE P JOIN LAGEN L ON L.PUNKT_ID = P.ID WHERE P.PNR = '12'", Globale_Objekte.SQL_Datenbank.SQL_Connection)
+                gst = cmd.ExecuteScalar()
+            End Using
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal({"2100", "2200", "2300"}, zeilen)
+        Assert.Equal({"", "2200"}, felder)
+        Assert.Equal("2200", CStr(gst))
+        Assert.Equal({"2200"}, Funktionen.Auswahlhilfe_zuletzt_gewählte_Werte(Funktionen_Auswahlhilfe.Typ.Genauigkeitsstufe))
+    End Sub
+
+    ' 29: the on-screen keyboard (scroll-lock key in the symbol field of the arc intersection) types
+    ' into its own input field; OK takes the text into the field, Abbrechen leaves it as it was.
+    <Fact>
+    Public Sub Bildschirmtastatur()
+        Dim felder As New List(Of String)
+        Dim tippen = Function(knopf As String) Schritte(Sub(k)
+                                                            Dim kb = Programmstart.Element(Of Resco.Controls.Keyboard.CustomKeyboard)(k, "CustomKeyboard_1")
+                                                            kb.PressKey(kb.KeyboardLayouts(kb.ActiveLayoutIndex).KeyDescriptors.First(Function(d) d.KeyText = "A"))
+                                                            felder.Add(Programmstart.Element(Of Resco.Controls.DetailView.Item)(k, "txtEingabe").Text)
+                                                        End Sub, Sub(k) Drück(k, knopf))
+        Dim feld As Action(Of Form) = Sub(f) felder.Add(Programmstart.Element(Of Resco.Controls.DetailView.Item)(f, "txtSY").Text)
+        Dialoge.Starten(Schritte(A("Ein", "txtPNR_1", "1"), A("Ein", "txtPNR_2", "2"), A("Fokus", "cmdSeiteWechseln"), A("Klick", "cmdSeiteWechseln"),
+                                 A("Fokus", "txtSY"), Taste("DetailView1", Keys.Scroll), feld, A("Fokus", "txtSY"), Taste("DetailView1", Keys.Scroll), feld),
+                        tippen("cmdAbbrechen"), tippen("cmdOK"))
+        Try
+            Menü(B(Of frmMain)("Projekt_öffnen", "Tast29"), "Berechnung", 7)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal({"A", "", "A", "A"}, felder)
+    End Sub
+
+    ' 8: help texts: the help button of the program info opens the help list of Parameter\Hilfetexte;
+    ' "Anzeigen" on a group shows nothing, on a text it shows that text.
+    <Fact>
+    Public Sub Hilfetexte()
+        Dim text As String = Nothing, knoten As Integer
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = B(Of frmMain)("Projekt_öffnen", "Hilfe8")
+            Sobald(Of ctrlProgrammInfo)(Sub(info) Drück(info, "cmdHilfe"))
+            Dialoge.Antworten(Schritte(Sub(h)
+                                           Dim baum = Programmstart.Element(Of TreeView)(h, "TreeView1")
+                                           knoten = baum.Nodes.Count
+                                           Sobald(Of ctrlRTF_Anzeige)(Sub(c)
+                                                                          text = Programmstart.Element(Of Control)(c, "RichTextBox1").Text
+                                                                          Drück(c, "cmdOK")
+                                                                      End Sub)
+                                           Drück(h, "cmdAnzeigen")
+                                           baum.SelectedNode = baum.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Messwerte").Nodes(0)
+                                           Drück(h, "cmdAnzeigen")
+                                       End Sub))
+            Menü(f, "Verwaltung", 6)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal("Messwerte editieren", text.Trim())
     End Sub
 
 End Class
