@@ -67,6 +67,7 @@ Public Class AustauschTests
         Dialoge.Antworten(Gezeigt(Sub(p) Knopf(p, "cmdOK")))
         Knopf(f, "cmdProjekt_öffnen")
         Assert.Equal(name, Globale_Objekte.Projektname)
+        Assert.Equal(2, Globale_Objekte.Punkte.Count)
         Assert.True(New Berechnung("1", Berechnung.Typdefinitionen.Richtungswinkel_und_Entfernung).Speichern())
         Return f
     End Function
@@ -250,6 +251,9 @@ Public Class AustauschTests
                         Using aus As New IO.FileStream(_b, IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.ReadWrite, 1)
                             Dim bytes = Text.Encoding.ASCII.GetBytes(daten.Replace("~", vbCr))
                             aus.Write(bytes, 0, bytes.Length)
+                            aus.Flush()
+                            ' kept open until the program has read and closed its end
+                            Do While Globale_Objekte.Schnittstelle_Seriell.Offen : Threading.Thread.Sleep(20) : Loop
                         End Using
                     End Sub)
         End Sub

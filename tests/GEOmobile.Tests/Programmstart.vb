@@ -56,6 +56,11 @@ Public Module Programmstart
     Public Sub frmMain_schließen()
         If Globale_Objekte.myfrmMain Is Nothing Then Return
         Funktionen.Vollbildmodus_deaktivieren()
+        ' Its timers have no container (as the device's designer makes them), so Dispose leaves
+        ' them ticking; they stop here as they do when the process ends.
+        For Each feld As FieldInfo In GetType(frmMain).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance)
+            If feld.FieldType Is GetType(Timer) Then DirectCast(feld.GetValue(Globale_Objekte.myfrmMain), Timer).Stop()
+        Next
         Globale_Objekte.myfrmMain.Dispose()
         Globale_Objekte.myfrmMain = Nothing
     End Sub
