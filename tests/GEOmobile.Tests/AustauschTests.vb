@@ -204,14 +204,17 @@ Public Class AustauschTests
         Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
     End Sub
 
-    ' GEO8 at the other end of the serial line: a socat pty pair whose program end is "COM7" in the
+    ' GEO8 at the other end of the serial line: a socat pty pair whose program end is "COMn" in the
     ' working folder (the form lists COM1..COM32 with COM_alle_Ports_auflisten; Mono opens a port
     ' name as a path). Reads the CR-ended fields the program sends, or sends fields once the
     ' program has opened the port (its Öffnen empties the input first).
     Private NotInheritable Class GEO8_seriell
         Implements IDisposable
-        Private ReadOnly _a As String = IO.Path.Combine(Environment.CurrentDirectory, "COM7")
-        Private ReadOnly _b As String = IO.Path.Combine(IO.Path.GetTempPath(), "geo8_" & Process.GetCurrentProcess().Id)
+        ' a port of its own each time (COM7, COM8, ...): a socat ending late cannot take its link
+        Private Shared _nummer As Integer = 6
+        Private ReadOnly _port As String = "COM" & (7 + (Threading.Interlocked.Increment(_nummer) - 7) Mod 26)
+        Private ReadOnly _a As String = IO.Path.Combine(Environment.CurrentDirectory, _port)
+        Private ReadOnly _b As String = IO.Path.Combine(IO.Path.GetTempPath(), "geo8_" & Guid.NewGuid().ToString("N"))
         Private ReadOnly _socat As Process
         Public ReadOnly Felder As New List(Of String)
         Private _t As Threading.Thread
@@ -221,7 +224,7 @@ Public Class AustauschTests
             _socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", _a, _b)) With {.UseShellExecute = False})
             Do Until IO.File.Exists(_a) AndAlso IO.File.Exists(_b) : Threading.Thread.Sleep(20) : Loop
             GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.COM_alle_Ports_auflisten, "1")
-            Funktionen.RegWrite_MIDEVO("Datenaustausch", "COM_Port", "COM7")
+            Funktionen.RegWrite_MIDEVO("Datenaustausch", "COM_Port", _port)
         End Sub
 
         Private Sub Starten(arbeit As Action)
@@ -263,6 +266,7 @@ Public Class AustauschTests
             GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.COM_alle_Ports_auflisten, "0")
             If Not _socat.HasExited Then _socat.Kill()
             _socat.WaitForExit(2000)
+            IO.File.Delete(_a) : IO.File.Delete(_b)
         End Sub
     End Class
 
