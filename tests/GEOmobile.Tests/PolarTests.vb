@@ -1,4 +1,4 @@
-Imports System.Windows.Forms
+﻿Imports System.Windows.Forms
 Imports GEO_mobile
 Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
@@ -168,5 +168,61 @@ Public Class PolarTests
             Dialoge.Beenden()
         End Try
     End Sub
+
+    ''' <summary>Opens the instrument menu as F6 does (Zeige_TelemetrieTachymeter_Menü waits in a loop of
+    ''' its own); once the menu shows, a timer works it: the given item is clicked, then "Schließen".</summary>
+    Private Shared Function Menü_bedienen(f As Form, Knopf As String) As UserControl
+        Dim Menü As UserControl = Nothing
+        Dim Uhr As New Timer With {.Interval = 300}
+        AddHandler Uhr.Tick, Sub()
+                                 If Menü IsNot Nothing Then Return
+                                 For Each w As Form In Application.OpenForms
+                                     If TypeOf w Is MideVo_Controls.NorbeTia_OverlayForm AndAlso w.Controls.Count > 0 Then Menü = TryCast(w.Controls(0), UserControl)
+                                 Next
+                                 If Menü Is Nothing Then Return
+                                 Dim k As Item = Feld(Of Item)(Menü, Knopf)
+                                 k.OnClicked(k, New ItemEventArgs(k))
+                                 Klicken(Menü, "cmdSchließen")
+                             End Sub
+        Uhr.Start()
+        Funktionen.Zeige_TelemetrieTachymeter_Menü(f, False, Nothing)
+        Uhr.Dispose()
+        Return Menü
+    End Function
+
+    ' Job 25: the robotic Sokkia IX set in the settings; its telemetry menu (F6) opens on the page
+    ' it was left on (lock, ATR, track light: there the level does not poll the instrument). The
+    ' track-light button sends the light's function (*/PF 1,3) and switches it on (*GLON0).
+    <Fact>
+    Public Sub Telemetriemenü_Tracklight()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("sokkia_menue")
+            Using Gerät As New Tachymeter(Protokoll.Sokkia)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Seite.SetValue(Nothing, 1)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdTracklight")
+                Dim Licht As String = Feld(Of Item)(Menü, "HeaderTracklight2").Text
+                f.Close()
+                Assert.IsType(Of ctrlTelemetrieTachymeterMenü_SOKKIA)(Menü)
+                Assert.Equal("EIN", Licht)
+                Dim i As Integer = Gerät.Anfragen.IndexOf("*/PF 1,3")
+                Assert.Equal("*GLON0", Gerät.Anfragen(i + 1))
+                Assert.Empty(Dialoge.Texte)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    Private Shared ReadOnly Seite As Reflection.FieldInfo = GetType(Funktionen).GetField("_TelemetrieTachymeter_Menü_zuletzt_angezeigte_Seite", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
 
 End Class
