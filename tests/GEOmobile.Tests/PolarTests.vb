@@ -223,6 +223,35 @@ Public Class PolarTests
         End Try
     End Sub
 
+    ' Error path of job 25: the Sokkia set in the settings is not on its line. The menu still
+    ' opens; its lock button (prism search) reports the failed search with the driver's code -1
+    ' (line not open) and the lock stays off.
+    <Fact>
+    Public Sub Telemetriemenü_ohne_Instrument()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("kein_sokkia")
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Seite.SetValue(Nothing, 1)
+            Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+            Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+            f.Close()
+            Assert.IsType(Of ctrlTelemetrieTachymeterMenü_SOKKIA)(Menü)
+            Assert.False(Eingeloggt)
+            Assert.StartsWith("Fehler beim Öffnen der Schnittstelle (seriell)!", Dialoge.Texte(0))
+            Assert.Contains("Prisma nicht gefunden / Fehler: -1", Dialoge.Texte)
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     Private Shared ReadOnly Seite As Reflection.FieldInfo = GetType(Funktionen).GetField("_TelemetrieTachymeter_Menü_zuletzt_angezeigte_Seite", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
 
 End Class
