@@ -100,8 +100,8 @@ Public NotInheritable Class Schnittstelle_Seriell
             If Endzeichen > -1 Then
                 Daten = _Schnittstelle.ReadTo(Chr(Endzeichen).ToString)
             Else
-                Daten = _Schnittstelle.ReadExisting()
-                If Flush_Buffer_falls_kein_Endzeichen_angegeben = True Then FlushBuffer()
+                If _Schnittstelle.BytesToRead > 0 Then Daten = _Schnittstelle.ReadExisting()
+                If Flush_Buffer_falls_kein_Endzeichen_angegeben = True AndAlso Daten <> "" Then FlushBuffer()
             End If
         Catch ex As Exception
             _Timeout_aufgetreten = True

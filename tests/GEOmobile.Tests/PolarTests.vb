@@ -223,6 +223,37 @@ Public Class PolarTests
         End Try
     End Sub
 
+    ' Job 25, lock: the lock button searches the prism and, as it forces automatic log-in for the
+    ' search, logs in: the stand-in gets *SJ3 with log-in 0, then with log-in 1 (it answers ACK,
+    ' then OK 300 ms later, as an instrument does once it has found the prism).
+    <Fact>
+    Public Sub Telemetriemenü_Prisma_einloggen()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("sokkia_lock")
+            Using Gerät As New Tachymeter(Protokoll.Sokkia)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Seite.SetValue(Nothing, 1)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+                f.Close()
+                Assert.True(Eingeloggt)
+                Assert.Equal({"*SJ3 0,0,9999,,,,", "*SJ3 0,1,9999,,,,"}, Gerät.Anfragen.Where(Function(a) a.StartsWith("*SJ3")))
+                Assert.Empty(Dialoge.Texte)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     ' Error path of job 25: the Sokkia set in the settings is not on its line. The menu still
     ' opens; its lock button (prism search) reports the failed search with the driver's code -1
     ' (line not open) and the lock stays off.
