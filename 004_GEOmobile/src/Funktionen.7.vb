@@ -86,7 +86,7 @@ Partial Public NotInheritable Class Funktionen
 
                 Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
 
-                    Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                    Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_extFunk, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_RadioHandle, Tachymeter_Basis.eTachymetertypen.Alrinor_TS_onboard
                         Hauptcontrol = New ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
 
                     Case Tachymeter_Basis.eTachymetertypen.Selvatro_PS
@@ -147,7 +147,7 @@ Partial Public NotInheritable Class Funktionen
 
                     Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
 
-                        Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                        Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_extFunk, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_RadioHandle, Tachymeter_Basis.eTachymetertypen.Alrinor_TS_onboard
                             Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)
 
                             If Fokus_auf_Aktivseite_gesetzt = False Then
@@ -284,7 +284,7 @@ Partial Public NotInheritable Class Funktionen
             Select Case Globale_Objekte.Tachymetertreiber.Tachymetertyp
                 ' Only the Alrinor controls carry the ATR option. It is taken over whether the menu
                 ' was cancelled or closed after a found prism.
-                Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA
+                Case Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_1200_Serie, Tachymeter_Basis.eTachymetertypen.Alrinor_TCR, Tachymeter_Basis.eTachymetertypen.Alrinor_TCA, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_extFunk, Tachymeter_Basis.eTachymetertypen.Alrinor_TPS_TS_RadioHandle, Tachymeter_Basis.eTachymetertypen.Alrinor_TS_onboard
                     Dim myTelemetrieMenü As ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS = CType(Hauptcontrol, ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)
                     Globale_Objekte.Tachymetertreiber.ATR_automatisch_einschalten = myTelemetrieMenü.ATR_automatisch_Status
             End Select

@@ -190,35 +190,32 @@ Public Class PolarTests
         Return Menü
     End Function
 
-    ' Job 25: the robotic Sokkia IX set in the settings; its telemetry menu (F6) opens on the page
-    ' it was left on (lock, ATR, track light: there the level does not poll the instrument). The
-    ' track-light button sends the light's function (*/PF 1,3) and switches it on (*GLON0).
+    ' Job 25: an Alrinor with telemetry (TPS/TS+ext. Funk) set in the settings; F6 shows its
+    ' telemetry menu, whose lock button locks on the prism: GeoCOM AUT_LockIn (9013) reaches the
+    ' stand-in and the menu shows the lock.
     <Fact>
-    Public Sub Telemetriemenü_Tracklight()
+    Public Sub Telemetriemenü_Alrinor_einloggen()
         Dialoge.Starten()
         Try
             Projekt_öffnen({"1", 1000, 2000})
-            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
-            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("sokkia_menue")
-            Using Gerät As New Tachymeter(Protokoll.Sokkia)
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_TS_extFunk.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("alrinor_menue")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM)
                 Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
                 Dim f As New frmPolarpunktberechnung
                 Globale_Objekte.myfrmPolarPunktBerechnung = f
                 f.Show()
                 Warten(300)
-                Seite.SetValue(Nothing, 1)
-                Dim Menü As UserControl = Menü_bedienen(f, "cmdTracklight")
-                Dim Licht As String = Feld(Of Item)(Menü, "HeaderTracklight2").Text
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
                 f.Close()
-                Assert.IsType(Of ctrlTelemetrieTachymeterMenü_SOKKIA)(Menü)
-                Assert.Equal("EIN", Licht)
-                Dim i As Integer = Gerät.Anfragen.IndexOf("*/PF 1,3")
-                Assert.Equal("*GLON0", Gerät.Anfragen(i + 1))
+                Assert.IsType(Of ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)(Menü)
+                Assert.True(Eingeloggt)
+                Assert.Contains("%R1Q,9013:", Gerät.Anfragen)
                 Assert.Empty(Dialoge.Texte)
                 Assert.Empty(Dialoge.Ausnahmen)
             End Using
         Finally
-            Seite.SetValue(Nothing, 0)
             Dialoge.Beenden()
         End Try
     End Sub
