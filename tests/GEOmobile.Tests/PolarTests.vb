@@ -171,7 +171,7 @@ Public Class PolarTests
 
     ''' <summary>Opens the instrument menu as F6 does (Zeige_TelemetrieTachymeter_Menü waits in a loop of
     ''' its own); once the menu shows, a timer works it: the given item is clicked, then "Schließen".</summary>
-    Private Shared Function Menü_bedienen(f As Form, Knopf As String) As UserControl
+    Private Shared Function Menü_bedienen(f As Form, Knopf As String, Optional vorher As Action = Nothing) As UserControl
         Dim Menü As UserControl = Nothing
         Dim Uhr As New Timer With {.Interval = 300}
         AddHandler Uhr.Tick, Sub()
@@ -180,6 +180,7 @@ Public Class PolarTests
                                      If TypeOf w Is MideVo_Controls.NorbeTia_OverlayForm AndAlso w.Controls.Count > 0 Then Menü = TryCast(w.Controls(0), UserControl)
                                  Next
                                  If Menü Is Nothing Then Return
+                                 If vorher IsNot Nothing Then vorher()
                                  Dim k As Item = Feld(Of Item)(Menü, Knopf)
                                  k.OnClicked(k, New ItemEventArgs(k))
                                  Klicken(Menü, "cmdSchließen")
@@ -276,6 +277,33 @@ Public Class PolarTests
             Assert.Empty(Dialoge.Ausnahmen)
         Finally
             Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    ' Error path of job 25: the Alrinor stops answering while its menu is open (the stand-in goes
+    ' off the line); the lock reports the failed log-in with the driver's code and stays off.
+    <Fact>
+    Public Sub Telemetriemenü_Instrument_antwortet_nicht_mehr()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_TS_extFunk.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("alrinor_stumm")
+            Dim Gerät As New Tachymeter(Protokoll.GeoCOM)
+            Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus", AddressOf Gerät.Dispose)
+            Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+            f.Close()
+            Assert.False(Eingeloggt)
+            Assert.DoesNotContain("%R1Q,9013:", Gerät.Anfragen)
+            Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Prisma nicht gefunden / Fehler: "))
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
             Dialoge.Beenden()
         End Try
     End Sub
