@@ -290,19 +290,20 @@ Public Class PolarTests
             Projekt_öffnen({"1", 1000, 2000})
             Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_TS_extFunk.Tachymetername
             Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("alrinor_stumm")
-            Dim Gerät As New Tachymeter(Protokoll.GeoCOM)
-            Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
-            Dim f As New frmPolarpunktberechnung
-            Globale_Objekte.myfrmPolarPunktBerechnung = f
-            f.Show()
-            Warten(300)
-            Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus", AddressOf Gerät.Dispose)
-            Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
-            f.Close()
-            Assert.False(Eingeloggt)
-            Assert.DoesNotContain("%R1Q,9013:", Gerät.Anfragen)
-            Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Prisma nicht gefunden / Fehler: "))
-            Assert.Empty(Dialoge.Ausnahmen)
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus", AddressOf Gerät.Dispose)
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+                f.Close()
+                Assert.False(Eingeloggt)
+                Assert.DoesNotContain("%R1Q,9013:", Gerät.Anfragen)
+                Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Prisma nicht gefunden / Fehler: "))
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
         Finally
             Dialoge.Beenden()
         End Try
