@@ -1,4 +1,4 @@
-Imports System.Windows.Forms
+﻿Imports System.Windows.Forms
 Imports GEO_mobile
 Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
@@ -162,5 +162,147 @@ Public Class PolarTests
             Dialoge.Beenden()
         End Try
     End Sub
+
+    ''' <summary>Opens the instrument menu as F6 does (Zeige_TelemetrieTachymeter_Menü waits in a loop of
+    ''' its own); once the menu shows, a timer works it: the given item is clicked, then "Schließen".</summary>
+    Private Shared Function Menü_bedienen(f As Form, Knopf As String, Optional vorher As Action = Nothing) As UserControl
+        Dim Menü As UserControl = Nothing
+        Dim Uhr As New Timer With {.Interval = 300}
+        AddHandler Uhr.Tick, Sub()
+                                 If Menü IsNot Nothing Then Return
+                                 For Each w As Form In Application.OpenForms
+                                     If TypeOf w Is MideVo_Controls.NorbeTia_OverlayForm AndAlso w.Controls.Count > 0 Then Menü = TryCast(w.Controls(0), UserControl)
+                                 Next
+                                 If Menü Is Nothing Then Return
+                                 If vorher IsNot Nothing Then vorher()
+                                 Dim k As Item = Feld(Of Item)(Menü, Knopf)
+                                 k.OnClicked(k, New ItemEventArgs(k))
+                                 Klicken(Menü, "cmdSchließen")
+                             End Sub
+        Uhr.Start()
+        Funktionen.Zeige_TelemetrieTachymeter_Menü(f, False, Nothing)
+        Uhr.Dispose()
+        Return Menü
+    End Function
+
+    ' Job 25: an Alrinor with telemetry (TPS/TS+ext. Funk) set in the settings; F6 shows its
+    ' telemetry menu, whose lock button locks on the prism: GeoCOM AUT_LockIn (9013) reaches the
+    ' stand-in and the menu shows the lock.
+    <Fact>
+    Public Sub Telemetriemenü_Alrinor_einloggen()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_TS_extFunk.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("alrinor_menue")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+                f.Close()
+                Assert.IsType(Of ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS)(Menü)
+                Assert.True(Eingeloggt)
+                Assert.Contains("%R1Q,9013:", Gerät.Anfragen)
+                Assert.Empty(Dialoge.Texte)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    ' Job 25, lock: the lock button searches the prism and, as it forces automatic log-in for the
+    ' search, logs in: the stand-in gets *SJ3 with log-in 0, then with log-in 1 (it answers ACK,
+    ' then OK 300 ms later, as an instrument does once it has found the prism).
+    <Fact>
+    Public Sub Telemetriemenü_Prisma_einloggen()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("sokkia_lock")
+            Using Gerät As New Tachymeter(Protokoll.Sokkia)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Seite.SetValue(Nothing, 1)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+                f.Close()
+                Assert.True(Eingeloggt)
+                Assert.Equal({"*SJ3 0,0,9999,,,,", "*SJ3 0,1,9999,,,,"}, Gerät.Anfragen.Where(Function(a) a.StartsWith("*SJ3")))
+                Assert.Empty(Dialoge.Texte)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    ' Error path of job 25: the Sokkia set in the settings is not on its line. The menu still
+    ' opens; its lock button (prism search) reports the failed search with the driver's code -1
+    ' (line not open) and the lock stays off.
+    <Fact>
+    Public Sub Telemetriemenü_ohne_Instrument()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Sokkia_IX_Robotik.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("kein_sokkia")
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Seite.SetValue(Nothing, 1)
+            Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus")
+            Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+            f.Close()
+            Assert.IsType(Of ctrlTelemetrieTachymeterMenü_SOKKIA)(Menü)
+            Assert.False(Eingeloggt)
+            Assert.StartsWith("Fehler beim Öffnen der Schnittstelle (seriell)!", Dialoge.Texte(0))
+            Assert.Contains("Prisma nicht gefunden / Fehler: -1", Dialoge.Texte)
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            Seite.SetValue(Nothing, 0)
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    ' Error path of job 25: the Alrinor stops answering while its menu is open (the stand-in goes
+    ' off the line); the lock reports the failed log-in with the driver's code and stays off.
+    <Fact>
+    Public Sub Telemetriemenü_Instrument_antwortet_nicht_mehr()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_TS_extFunk.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("alrinor_stumm")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM)
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Dim Menü As UserControl = Menü_bedienen(f, "cmdLockStatus", AddressOf Gerät.Dispose)
+                Dim Eingeloggt As Boolean = Feld(Of Boolean)(Menü, "_Lockstatus_ein")
+                f.Close()
+                Assert.False(Eingeloggt)
+                Assert.DoesNotContain("%R1Q,9013:", Gerät.Anfragen)
+                Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Prisma nicht gefunden / Fehler: "))
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    Private Shared ReadOnly Seite As Reflection.FieldInfo = GetType(Funktionen).GetField("_TelemetrieTachymeter_Menü_zuletzt_angezeigte_Seite", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
 
 End Class
