@@ -1,0 +1,304 @@
+Imports System.Windows.Forms
+Imports GEO_mobile
+Imports Resco.Controls.DetailView
+Imports Xunit
+
+''' <summary>Job 15 in frmGPS_Messung against the stand-in receiver ("externe NMEA-Daten" on a serial
+''' line): reference heights, arc intersection, stake-out, geoid table, transformation sets. The
+''' stand-in sends 48.1173 N, 11.5166667 E: by hand (GRS80, UTM 32) Y 32687299.578, X 5332401.245;
+''' GGA height + undulation 545.4 + 46.9 = 592.3 m.</summary>
+Public Class GNSSTests
+    Implements IDisposable
+
+    Private _socat As Process, _gerät As GnssReceiver.Receiver, _f As frmGPS_Messung
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _f IsNot Nothing Then _f.Close()
+        If Globale_Objekte.GPS_Antenne IsNot Nothing AndAlso Globale_Objekte.GPS_Antenne.Antenne_verbunden Then Globale_Objekte.GPS_Antenne.Antenne_trennen(False)
+        Globale_Objekte.GPS_Antenne = Nothing
+        Globale_Objekte.myfrmGPSMessung = Nothing
+        If _gerät IsNot Nothing Then _gerät.Dispose()
+        If _socat IsNot Nothing AndAlso Not _socat.HasExited Then _socat.Kill()
+        Dialoge.Beenden()
+        Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.keine_Lizenz
+        Globale_Objekte.Lizenz.Modul_Geoid = Softlock.Lizenz.Modulstatus.keine_Lizenz
+        Globale_Objekte.Transformationssatz_für_GPS = Nothing
+        Geoid_Höhen_SQLite.Geoid_DB_schließen()
+        Globale_Objekte.Parameter.Höhenstati.Clear()
+        If Globale_Objekte.myfrmMain Is Nothing AndAlso Globale_Objekte.myfrmParameter IsNot Nothing Then
+            Globale_Objekte.myfrmParameter.Dispose()
+            Globale_Objekte.myfrmParameter = Nothing
+        End If
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        Globale_Objekte.Parameter.Reset()
+    End Sub
+
+    Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
+        Dim sw = Diagnostics.Stopwatch.StartNew
+        While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Shared _vorbereitet As Boolean
+    ''' <summary>Main's steps around the licence check and frmMain's Load (as MessungTests), then a new
+    ''' project as frmMain opens one: local position status, batch 1, the given points (PNR, Y, X).</summary>
+    Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
+        If Not _vorbereitet Then
+            Dim nt As Type = GetType(frmMain).Assembly.GetType("GEO_mobile.NorbeTia")
+            For Each schritt As String In {"Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
+                nt.GetMethod(schritt, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+            Next
+            Funktionen.Initialisiere_Resco_Messagebox()
+            AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
+            AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
+            AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf Funktionen.Hinweis_mit_Timeout_anzeigen
+            If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
+            Funktionen_Auswahlhilfe.Lade_XMLs()
+            _vorbereitet = True
+        End If
+        Dim db = IO.Path.Combine(IO.Path.GetTempPath, "gnss15_" & Process.GetCurrentProcess.Id & ".db")
+        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
+        If IO.File.Exists(db) Then IO.File.Delete(db)
+        Globale_Objekte.SQL_Datenbank.Init_Datenbank(db)
+        Globale_Objekte.Parameter.Reset()
+        Globale_Objekte.Parameter.Lagestati = New List(Of Lagestatus) From {New Lagestatus With {.LST = "-00", .Wert = "-00", .Abbildungsvorschrift = Lagestatus.Abbildungsvorschriften.lokal, .Fehlergrenze = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(Fehlergrenzen.mögliche_Fehlergrenzen.NRW_96)}}
+        Globale_Objekte.Parameter.Lagestati_Speichern()
+        Globale_Objekte.Parameter.LST = "-00"
+        For Each p In punkte
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = CStr(p(0))})
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = CDbl(p(1)), .X = CDbl(p(2)), .Lagestatus = "-00"}, id)
+        Next
+        Globale_Objekte.MeßstapelIndex = 1
+        Call New Berechnung("1", Berechnung.Typdefinitionen.Dateibeginn).Speichern()
+        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+        Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
+        Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
+        Globale_Objekte.Parameter.GPS_Messung_beenden = False
+    End Sub
+
+    Private Shared _nr As Integer
+    Private Shared Function Pty(name As String) As String
+        Return IO.Path.Combine(IO.Path.GetTempPath, name & "_" & Process.GetCurrentProcess.Id)
+    End Function
+
+    ''' <summary>The receiver on a socat pty pair, chosen in the settings as a user does; the GNSS
+    ''' screen opened and connected to it.</summary>
+    Private Sub GNSS_öffnen()
+        _nr += 1
+        Dim a As String = Pty("gnss15_a" & _nr), b As String = Pty("gnss15_b" & _nr)
+        _socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", a, b)) With {.UseShellExecute = False})
+        Warten(5000, Function() IO.File.Exists(a) AndAlso IO.File.Exists(b))
+        _gerät = GnssReceiver.Receiver.OnPty(b, New GnssReceiver.Dialect())
+        If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
+        Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("externe NMEA-Daten", a)
+        _f = New frmGPS_Messung
+        Globale_Objekte.myfrmGPSMessung = _f
+        _f.Show()
+        Warten(500)
+        Item_klicken(_f, "cmdGPS_Antenne_verbinden")
+        Warten(1500)
+    End Sub
+
+    Private Shared Function Feld(Of T)(f As Object, name As String) As T
+        Return Programmstart.Element(Of T)(f, name)
+    End Function
+
+    ''' <summary>Selects the item, enters the value and leaves the item (as the tab key does).</summary>
+    Private Shared Sub Eingeben(f As Object, name As String, wert As Object)
+        Dim item As Item = Feld(Of Item)(f, name)
+        Dim dv As DetailView = item.Parent
+        dv.SelectedItem = item
+        item.Value = wert
+        dv.SelectedItem = Nothing
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Types the text into the item's editor and leaves it, as a user does (raises Changed).</summary>
+    Private Shared Sub Tippen(f As Object, name As String, text As String)
+        Dim item As Item = Feld(Of Item)(f, name)
+        Dim dv As DetailView = item.Parent
+        dv.SelectedItem = item
+        Feld(Of TextBox)(dv, "TextEditor").Text = text
+        dv.SelectedItem = Nothing
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub Item_klicken(f As Object, name As String)
+        Dim i As Item = Feld(Of Item)(f, name)
+        i.OnClicked(i, New ItemEventArgs(i))
+    End Sub
+
+    Private Shared Sub Klicken(f As Object, name As String)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Feld(Of Control)(f, name), {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>A short press (MouseDown, MouseUp 100 ms later) of the start/stop button.</summary>
+    Private Shared Sub Drücken(f As Object, name As String)
+        Dim b As Control = Feld(Of Control)(f, name)
+        Dim a As New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)
+        Dim los As New Timer With {.Interval = 100}
+        AddHandler los.Tick, Sub()
+                                 los.Stop()
+                                 GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {a})
+                             End Sub
+        los.Start()
+        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {a})
+        Warten(150)
+        los.Dispose()
+    End Sub
+
+    ''' <summary>Measures a point of that number for about 2.5 s (a reference height if given).</summary>
+    Private Sub Messen(pnr As String, Optional Sollhöhe As Double = 0)
+        Feld(Of DetailView)(_f, "DetailView1").CurrentPageIndex = 1
+        Eingeben(_f, "txtPNR_N", pnr)
+        Eingeben(_f, "txtSH", Sollhöhe)
+        Drücken(_f, "cmdMessung_StartStop")
+        Warten(2500)
+        Drücken(_f, "cmdMessung_StartStop")
+    End Sub
+
+    Private Sub Hinzu()
+        Klicken(_f, "cmdHinzu")
+        Warten(300)
+    End Sub
+
+    Private Shared Function Punkt(pnr As String) As Punkt
+        Return Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing).Find(Function(q) q.Punktnummer = pnr)
+    End Function
+
+    ' Reference height: point 30 is measured with its known height 590.3 m; the screen shows the
+    ' height shift dialog (592.3 - 590.3 = 2.000 m), and point 31 measured next is stored with
+    ' 592.3 - 2.000 = 590.3 m.
+    <Fact>
+    Public Sub GNSS_Referenzhöhe()
+        Dialoge.Starten()
+        Projekt_öffnen()
+        GNSS_öffnen()
+        Dim gesehen As String = Nothing
+        Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                  gesehen = d.GetType.Name & ": " & Feld(Of Item)(d, "itmGemittelte_Höhendifferenz").Text
+                                                  Klicken(d, "cmdOK")
+                                              End Sub))
+        Messen("30", 590.3)
+        Hinzu()
+        Messen("31")
+        Hinzu()
+        Assert.Equal("frmGPS_Messung_Referenzhöhen: 2,000 m", gesehen)
+        Assert.Equal(590.3, Punkt("30").Höhen(0).ci, 3)
+        Assert.Equal(590.3, Punkt("31").Höhen(0).ci, 3)
+        Assert.Empty(Dialoge.Ausnahmen)
+    End Sub
+
+    ' Arc intersection: P1 measured at the stand-in's position, P2 at 48.1174 N (by hand Y 32687299.214,
+    ' X 5332412.359, 11.120 m away). Arcs of 4 and 5 m do not meet; arcs of 8 m round P1 and 10 m
+    ' round P2 meet right of P1->P2 at Y 32687306.407, X 5332405.412, cutting at 84 gon; point 30 is
+    ' stored there.
+    <Fact>
+    Public Sub GNSS_Bogenschnitt()
+        Dialoge.Starten()
+        Projekt_öffnen()
+        GNSS_öffnen()
+        Messen("30")
+        _gerät.Latitude = 48.1174
+        Warten(600)
+        ' The dialog is driven step by step from a timer while the screen waits for it.
+        Dim Winkel As New List(Of String), schritt As Integer, c As Control = Nothing
+        Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                  Dialoge.Gesteuert.Add(d)
+                                                  c = d.Controls(0)
+                                              End Sub))
+        Dim uhr As New Timer With {.Interval = 500}
+        AddHandler uhr.Tick, Sub()
+                                 If c Is Nothing Then Return
+                                 schritt += 1
+                                 If schritt = 1 OrElse schritt = 7 Then Item_klicken(c, "cmdMessen_P2")
+                                 If schritt = 9 OrElse schritt = 10 Then
+                                     Tippen(c, "txtStreckeS1", If(schritt = 9, "4", "8"))
+                                     Tippen(c, "txtStreckeS2", If(schritt = 9, "5", "10"))
+                                     Winkel.Add(Feld(Of Item)(c, "itmSchnittwinkel").Text)
+                                 End If
+                                 If schritt = 11 Then
+                                     uhr.Stop()
+                                     Klicken(c, "cmdOK")
+                                 End If
+                             End Sub
+        uhr.Start()
+        Klicken(_f, "cmdBogenschnitt")
+        uhr.Dispose()
+        Hinzu()
+        Dim p As Lage = Punkt("30").Lagen(0)
+        Assert.Equal({"kein Schnitt möglich!", "84 Gon"}, Winkel)
+        Assert.Equal(32687306.407, p.Y, 0.003)
+        Assert.Equal(5332405.412, p.X, 0.003)
+        Assert.Empty(Dialoge.Ausnahmen)
+    End Sub
+
+    ' Stake-out (north mode): an unknown target is reported; target 40 lies 3 m east and 4 m
+    ' south of the stand-in's position, so the screen shows 3.000 across and 4.000 along.
+    <Fact>
+    Public Sub GNSS_Absteckung()
+        Dialoge.Starten()
+        Projekt_öffnen({"40", 32687302.578, 5332397.245})
+        GNSS_öffnen()
+        Feld(Of DetailView)(_f, "DetailView1").CurrentPageIndex = 2
+        Eingeben(_f, "txtPNR_Absteckung", "99")
+        Dim fehlt As String = Feld(Of Item)(_f, "HeaderAbstPkt_Y").Label
+        Eingeben(_f, "txtPNR_Absteckung", "40")
+        Warten(1000)
+        Assert.Equal("nicht vorhanden!", fehlt)
+        Assert.Equal(3.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDQ").Text), 0.002)
+        Assert.Equal(4.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDL").Text), 0.002)
+        Assert.Empty(Dialoge.Ausnahmen)
+    End Sub
+
+    ' Geoid heights from Parameter\Geoid_Beispiel.db (grid 1' x 1.5', N = 47 + 0.06 m a row and
+    ' 0.04 m a column from 48.1 N / 11.5 E): at the stand-in (rows 1.038, columns 0.667) by hand
+    ' N = 47 + 0.06228 + 0.02667 = 47.089 m, so the height status naming the table stores
+    ' 592.3 - 47.089 = 545.211 m. Without the geoid module of the licence the table stays shut.
+    <Fact>
+    Public Sub GNSS_Geoidhöhe()
+        Dialoge.Starten()
+        Projekt_öffnen()
+        Globale_Objekte.Parameter.Höhenstati = New List(Of Höhenstatus) From {New Höhenstatus With {.HST = "100", .Undulationstabelle = "Geoid_Beispiel"}}
+        Globale_Objekte.Parameter.Höhenstati_Speichern()
+        Globale_Objekte.Parameter.HST = "100"
+        Dim ohne_Lizenz As Boolean = Geoid_Höhen_SQLite.Geoid_DB_öffnen(Nothing)
+        Globale_Objekte.Lizenz.Modul_Geoid = Softlock.Lizenz.Modulstatus.Vollversion
+        GNSS_öffnen()
+        Messen("30")
+        Hinzu()
+        Assert.False(ohne_Lizenz)
+        Assert.Equal(545.211, Punkt("30").Höhen(0).ci, 3)
+        Assert.Empty(Dialoge.Ausnahmen)
+    End Sub
+
+    ' Transformation set chosen for the project (as frmParameter does): Y' = tp1 + tpo X + tpa Y,
+    ' X' = tp2 + tpa X - tpo Y, Z' = Z + shift. With tpo 0.6, tpa 0.8, tp1 -29349000, tp2 15346500,
+    ' shift 0.5, by hand Y' = 280.409, X' = 41.250, Z' = 592.8. A set whose file is missing is not used.
+    <Fact>
+    Public Sub GNSS_Transformationssatz()
+        Dialoge.Starten()
+        Projekt_öffnen()
+        Call New Transformationssatz With {.tp1 = -29349000, .tp2 = 15346500, .tpo = 0.6, .tpa = 0.8, .Hoehenverschub = 0.5}.Speichern("GNSS15")
+        Try
+            Funktionen.Transformationssatz_für_Projekt_initialisieren("fehlt")
+            Dim fehlt As Transformationssatz = Globale_Objekte.Transformationssatz_für_GPS
+            Globale_Objekte.Parameter.GPS_Transformationssatz = "GNSS15"
+            Funktionen.Transformationssatz_für_Projekt_initialisieren(Globale_Objekte.Parameter.GPS_Transformationssatz)
+            GNSS_öffnen()
+            Messen("30")
+            Hinzu()
+            Dim p As Punkt = Punkt("30")
+            Assert.Null(fehlt)
+            Assert.Equal(280.409, p.Lagen(0).Y, 0.003)
+            Assert.Equal(41.250, p.Lagen(0).X, 0.003)
+            Assert.Equal(592.8, p.Höhen(0).ci, 3)
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            IO.File.Delete(IO.Path.Combine(Globale_Objekte.TransformationsSätzePfad, "GNSS15.trs"))
+        End Try
+    End Sub
+
+End Class
