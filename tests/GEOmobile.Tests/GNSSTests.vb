@@ -219,10 +219,9 @@ Public Class GNSSTests
                                      Tippen(c, "txtStreckeS2", If(schritt = 9, "5", "10"))
                                      Winkel.Add(Feld(Of Item)(c, "itmSchnittwinkel").Text)
                                  End If
-                                 If schritt = 11 Then
-                                     uhr.Stop()
-                                     Klicken(c, "cmdOK")
-                                 End If
+                                 If schritt = 11 Then Klicken(c, "cmdOK")
+                                 ' Not accepted (a message instead): cancelled, so the test fails rather than waits.
+                                 If schritt = 30 Then Dialoge.Ergebnis_setzen(c, DialogResult.Cancel)
                              End Sub
         uhr.Start()
         Klicken(_f, "cmdBogenschnitt")
