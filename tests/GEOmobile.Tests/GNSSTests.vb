@@ -45,14 +45,7 @@ Public Class GNSSTests
     ''' project as frmMain opens one: local position status, batch 1, the given points (PNR, Y, X).</summary>
     Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
         If Not _vorbereitet Then
-            Dim nt As Type = GetType(frmMain).Assembly.GetType("GEO_mobile.NorbeTia")
-            For Each schritt As String In {"Gerätespezifische_Tastatur_und_Einstellungen_initialisieren", "Skalierung_initialisieren"}
-                nt.GetMethod(schritt, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
-            Next
-            Funktionen.Initialisiere_Resco_Messagebox()
-            AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
-            AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
-            AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf Funktionen.Hinweis_mit_Timeout_anzeigen
+            Programmstart.Verbinden()
             If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
             Funktionen_Auswahlhilfe.Lade_XMLs()
             _vorbereitet = True
