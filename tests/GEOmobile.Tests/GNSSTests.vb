@@ -33,48 +33,14 @@ Public Class GNSSTests
         Globale_Objekte.Parameter.Reset()
     End Sub
 
-    Private Shared Sub Warten(ms As Integer, Optional bis As Func(Of Boolean) = Nothing)
-        Dim sw = Diagnostics.Stopwatch.StartNew
-        While sw.ElapsedMilliseconds < ms AndAlso (bis Is Nothing OrElse Not bis())
-            Application.DoEvents() : Threading.Thread.Sleep(20)
-        End While
-    End Sub
-
-    Private Shared _vorbereitet As Boolean
-    ''' <summary>Main's steps around the licence check and frmMain's Load (as MessungTests), then a new
-    ''' project as frmMain opens one: local position status, batch 1, the given points (PNR, Y, X).</summary>
+    ''' <summary>A new project as frmMain opens one (Messaufbau), with the GPS module licensed.</summary>
     Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
-        If Not _vorbereitet Then
-            Programmstart.Verbinden()
-            If Globale_Objekte.Lizenz Is Nothing Then Globale_Objekte.Lizenz = New Softlock.Lizenz
-            Funktionen_Auswahlhilfe.Lade_XMLs()
-            _vorbereitet = True
-        End If
-        Dim db = IO.Path.Combine(IO.Path.GetTempPath, "gnss15_" & Process.GetCurrentProcess.Id & ".db")
-        Globale_Objekte.SQL_Datenbank.Schließe_Verbindungen(True)
-        If IO.File.Exists(db) Then IO.File.Delete(db)
-        Globale_Objekte.SQL_Datenbank.Init_Datenbank(db)
-        Globale_Objekte.Parameter.Reset()
-        Globale_Objekte.Parameter.Lagestati = New List(Of Lagestatus) From {New Lagestatus With {.LST = "-00", .Wert = "-00", .Abbildungsvorschrift = Lagestatus.Abbildungsvorschriften.lokal, .Fehlergrenze = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(Fehlergrenzen.mögliche_Fehlergrenzen.NRW_96)}}
-        Globale_Objekte.Parameter.Lagestati_Speichern()
-        Globale_Objekte.Parameter.LST = "-00"
-        For Each p In punkte
-            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = CStr(p(0))})
-            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = CDbl(p(1)), .X = CDbl(p(2)), .Lagestatus = "-00"}, id)
-        Next
-        Globale_Objekte.MeßstapelIndex = 1
-        Call New Berechnung("1", Berechnung.Typdefinitionen.Dateibeginn).Speichern()
-        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
-        Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
+        Messaufbau.Projekt_öffnen(punkte)
         Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
         Globale_Objekte.Parameter.GPS_Messung_beenden = False
     End Sub
 
     Private Shared _nr As Integer
-    Private Shared Function Pty(name As String) As String
-        Return IO.Path.Combine(IO.Path.GetTempPath, name & "_" & Process.GetCurrentProcess.Id)
-    End Function
-
     ''' <summary>The receiver on a socat pty pair, chosen in the settings as a user does; the GNSS
     ''' screen opened and connected to it.</summary>
     Private Sub GNSS_öffnen()
@@ -91,20 +57,6 @@ Public Class GNSSTests
         Warten(500)
         Item_klicken(_f, "cmdGPS_Antenne_verbinden")
         Warten(1500)
-    End Sub
-
-    Private Shared Function Feld(Of T)(f As Object, name As String) As T
-        Return Programmstart.Element(Of T)(f, name)
-    End Function
-
-    ''' <summary>Selects the item, enters the value and leaves the item (as the tab key does).</summary>
-    Private Shared Sub Eingeben(f As Object, name As String, wert As Object)
-        Dim item As Item = Feld(Of Item)(f, name)
-        Dim dv As DetailView = item.Parent
-        dv.SelectedItem = item
-        item.Value = wert
-        dv.SelectedItem = Nothing
-        Application.DoEvents()
     End Sub
 
     ''' <summary>Types the text into the item's editor and leaves it, as a user does (raises Changed).</summary>
