@@ -52,10 +52,13 @@ namespace OpenNETCF.Desktop.Communication
 
         public void CopyFileToDevice(string localFileName, string remoteFileName) { CopyFileToDevice(localFileName, remoteFileName, false); }
 
+        // One device link carries one transfer at a time (010 starts two copies of a CAB in parallel).
+        private static readonly object _Leitung = new object();
+
         public void CopyFileToDevice(string localFileName, string remoteFileName, bool overwrite)
         {
             Prüfe();
-            File.Copy(localFileName, Geraet.Lokal(remoteFileName), overwrite);
+            lock (_Leitung) File.Copy(localFileName, Geraet.Lokal(remoteFileName), overwrite);
         }
 
         public void CopyFileFromDevice(string localFileName, string remoteFileName) { CopyFileFromDevice(localFileName, remoteFileName, false); }
