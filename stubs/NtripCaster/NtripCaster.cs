@@ -88,7 +88,7 @@ namespace NtripCaster
             try
             {
                 string request = ReadRequest(stream);
-                string[] first = request.Split(new[] { "\r\n" }, StringSplitOptions.None)[0].Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
+                string[] first = request.Split('\n')[0].Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                 string mount = first.Length > 1 ? first[1].TrimStart('/') : "";
                 if (!MountPoints.Contains(mount))
                 {
@@ -97,7 +97,7 @@ namespace NtripCaster
                     return;
                 }
                 string expected = "Authorization: Basic " + Convert.ToBase64String(Encoding.UTF8.GetBytes(User + ":" + Password));
-                if (request.IndexOf(expected + "\r\n", StringComparison.Ordinal) < 0)
+                if (request.IndexOf(expected + "\n", StringComparison.Ordinal) < 0)
                 {
                     Write(stream, "HTTP/1.0 401 Unauthorized\r\n\r\n");
                     tcp.Close();
@@ -121,17 +121,18 @@ namespace NtripCaster
             return sb.Append("ENDSOURCETABLE\r\n").ToString();
         }
 
-        // Reads the request up to the blank line that ends its header.
+        // Reads the request up to the blank line that ends its header; lines may end with CR LF or LF
+        // alone (a controller under Mono writes Environment.NewLine), and come back ending with LF.
         private static string ReadRequest(NetworkStream stream)
         {
             StringBuilder sb = new StringBuilder();
-            while (!sb.ToString().Contains("\r\n\r\n"))
+            while (!sb.ToString().Replace("\r\n", "\n").Contains("\n\n"))
             {
                 int b = stream.ReadByte();
                 if (b < 0) break;
                 sb.Append((char)b);
             }
-            return sb.ToString();
+            return sb.ToString().Replace("\r\n", "\n");
         }
 
         private void RecordGga(NetworkStream stream)

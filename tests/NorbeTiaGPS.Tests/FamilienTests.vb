@@ -244,7 +244,7 @@ Public Class AltusFamilieTests
     End Sub
 
     ' Altus APS3 V2 over a serial line: its G24 modem (AT commands) makes the data call to the caster
-    ' of the profile, then the receiver streams NMEA again.
+    ' of the profile and gets its corrections, then the receiver streams NMEA again.
     <Fact>
     Public Sub APS3_V2_seriell_mit_Modem()
         Dim c As NtripCaster.Caster = Caster_starten()
@@ -254,6 +254,8 @@ Public Class AltusFamilieTests
                 Assert.True(a.Antenne_verbinden())
                 Assert.True(a.Echtzeitkorrekturen_verbunden)
                 Assert.Contains("AT+MIPODM=1,8000,""127.0.0.1""," & c.Port & ",0", r.Commands)
+                Korrekturen_senden(c)
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
             End Using
