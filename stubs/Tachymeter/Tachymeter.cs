@@ -41,13 +41,24 @@ namespace NorbeTia.StandIn
         /// <summary>Slope distance in metres, prism constant and ppm already applied.</summary>
         public double Strecke { get; set; } = 25.432;
         public double Ppm { get; set; } = 12;
-        public double Prismenkonstante { get; set; } = -0.0175;
-        public string Prismenname { get; set; } = "Alrinor Mini Prism";
+        /// <summary>The instrument's prisms by GeoCOM type (0, 1, …): name and constant in metres.</summary>
+        public List<(string Name, double Konstante)> Prismen { get; } = new List<(string, double)>
+            { ("Alrinor Circ Prism", 0), ("Alrinor Mini Prism", -0.0175), ("Alrinor Refl Tape", 0.0344), ("Alrinor 360 Prism", 0.0231) };
+        /// <summary>Type of the selected prism (GeoCOM BAP_SetPrismType sets it).</summary>
+        public int Prismentyp { get; set; } = 1;
+        /// <summary>Constant of the selected prism.</summary>
+        public double Prismenkonstante
+        {
+            get => Prismen[Prismentyp].Konstante;
+            set => Prismen[Prismentyp] = (Prismen[Prismentyp].Name, value);
+        }
         /// <summary>Cross and length inclination in radians.</summary>
         public double Querneigung { get; set; } = 0.00002;
         public double Längsneigung { get; set; } = -0.00001;
         /// <summary>Locked on the prism (GeoCOM AUT_LockIn sets it, turning clears it).</summary>
         public bool Eingeloggt { get; set; }
+        /// <summary>ATR switched on (GeoCOM AUT_SetATRStatus sets it).</summary>
+        public bool Atr { get; set; }
         /// <summary>GSI blocks with 16 digits ("*" prefix) or with 8 digits.</summary>
         public bool Gsi16 { get; set; } = true;
         /// <summary>Selvatro frames end with ETX only (CTS) instead of ETX CR LF.</summary>
@@ -206,11 +217,18 @@ namespace NorbeTia.StandIn
                 case "9013": Eingeloggt = true; return Ok();       // AUT_LockIn
                 case "2151": return Ok(F(Ppm));
                 case "2029": return Ok("0.658," + F(1013.25) + ",20,20"); // TMC_GetAtmCorr
-                case "17009": return Ok("1");                     // BAP_GetPrismType
-                case "17023": return Ok("\"" + Prismenname + "\"," + F(Prismenkonstante) + ",0");
+                case "17009": return Ok(Prismentyp.ToString(Inv)); // BAP_GetPrismType
+                case "17008":                                     // BAP_SetPrismType
+                    if (int.Parse(arg[0], Inv) >= Prismen.Count) return "%R1P,0,0:1";
+                    Prismentyp = int.Parse(arg[0], Inv); return Ok();
+                case "17023":                                     // BAP_GetPrismDef: no such type gives GRC_IVPARAM
+                    int typ = int.Parse(arg[0], Inv);
+                    return typ < Prismen.Count ? Ok("\"" + Prismen[typ].Name + "\"," + F(Prismen[typ].Konstante) + ",0") : "%R1P,0,0:1";
                 case "6021": return Ok(Eingeloggt ? "1" : "0");   // MOT_ReadLockStatus
                 case "5039": return Ok("85,1,1");                 // CSV_CheckPower
-                case "18006": case "18008": case "1058": case "5042": case "2026": return Ok("0");
+                case "18005": Atr = arg[0] == "1"; return Ok();   // AUT_SetATRStatus
+                case "18006": return Ok(Atr ? "1" : "0");         // AUT_GetATRStatus
+                case "18008": case "1058": case "5042": case "2026": return Ok("0");
                 default: return Ok();
             }
         }

@@ -42,7 +42,23 @@ Public Class GeoCOMTests
         End Using
     End Sub
 
-    ' TS driver (Stonex R9): turn to a point and read the angles back, search and lock, tilt.
+    ' The prism list holds the instrument's prisms in the order of their types, named and with
+    ' their constants; the types it does not have are left out.
+    <Fact>
+    Public Sub Prismenliste_in_der_Reihenfolge_des_Instruments()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.GeoCOM)
+            Gerät.StartTcp()
+            Dim Treiber As New Alrinor_TPS_1200
+            Dim Liste As List(Of Parameter.Prisma_aus_XML) = Treiber.Prismenliste()
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal({"0", "1", "2", "3"}, Liste.Select(Function(p) p.ID))
+            Assert.Equal({"Alrinor Rundprisma", "Alrinor Miniprisma", "Alrinor Refl. Folie", "Alrinor 360° Prisma"}, Liste.Select(Function(p) p.Additionskonstante))
+            Assert.Equal({0, -0.0175, 0.0344, 0.0231}, Liste.Select(Function(p) CDbl(p.Bezeichnung)))
+        End Using
+    End Sub
+
+    ' TS driver (Stonex R9): turn to a point and read the angles back, search and lock, ATR, tilt.
     <Fact>
     Public Sub TS_dreht_sucht_und_liest_Neigung()
         Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
@@ -55,6 +71,10 @@ Public Class GeoCOMTests
             Assert.False(Treiber.Lockstatus())
             Assert.Equal(0, Treiber.Prismensuche(""))
             Assert.True(Treiber.Lockstatus())
+            Assert.Equal(0, Treiber.ATR_Anzielhilfe_An_Aus(True))
+            Assert.True(Treiber.ATR_Anzielhilfe_Status())
+            Assert.Equal(0, Treiber.ATR_Anzielhilfe_An_Aus(False))
+            Assert.False(Treiber.ATR_Anzielhilfe_Status())
             Assert.True(Treiber.Neigungssensor_ermittle_Position(Quer, Längs))
             Treiber.SchnittstellenManager_schließen()
             Assert.Equal(50.25, Hz, 4)
