@@ -5,7 +5,7 @@
 //   Sokkia  Chr(17) / Chr(0) -> "<dist mm 8><V 7> <Hz 7>", other commands -> ACK
 //   Selvatro <cmd><BCC><ETX>[CR LF] -> ACK Chr(6)"006" and "?"/"<" records (GTS/CTS) or "Q" records (GPT/PS)
 //   Geodimeter "RGD"/"TG" -> "0\r\n<Hz>\r\n<V>\r\n<dist>\r\n>"
-//   Zeiss   "FMS"/"FW1" -> "A", "B" -> record with D/Hz/V at fixed columns
+//   Zeiss   "FMS"/"FW1" -> "A", "B" -> record with D/Hz/V at fixed columns; ELTA "SM0/ M0n;", "S14" -> record, "B", "Q"
 // Hz and V are set in gon, the slope distance in metres.
 using System;
 using System.Collections.Generic;
@@ -30,6 +30,8 @@ namespace NorbeTia.StandIn
         private Process _socat;
         private volatile bool _stop;
         private bool _zuletzt_nur_Winkel;
+        private bool _elta_nur_Winkel, _elta_Modus_neu;
+        private string _elta_Anzeige;
 
         public Tachymeter(Protokoll protokoll) { Protokoll = protokoll; }
 
@@ -336,10 +338,28 @@ namespace NorbeTia.StandIn
             return b.ToString();
         }
 
+        /// <summary>ELTA record: distance in columns 17-26, Hz 28-37, V 39-48; angles only: "Hz1" at 5, Hz 13-22, V 24-33.</summary>
+        private string Elta_Datensatz()
+        {
+            string W(double x, string f) => x.ToString(f, Inv).PadLeft(10);
+            return _elta_nur_Winkel ? "0001" + "Hz1 V1".PadRight(8) + W(Hz, "0.0000") + " " + W(V, "0.0000")
+                                    : "0001" + " D  Hz  V".PadRight(12) + W(Strecke, "0.000") + " " + W(Hz, "0.0000") + " " + W(V, "0.0000");
+        }
+
         private void Zeiss(string a, List<string> r)
         {
             if (a == "FMS" || a == "FW1") { r.Add("M\r\n"); r.Add("A\r\n"); }
-            else if (a == "B") r.Add((Fehlerantwort ?? Zeiss_Datensatz()) + "\r\n");
+            // ELTA: "SM0/ M01;" measures distance and angles, "SM0/ M02;" angles only; the S14 key right after it
+            // switches the display to that mode, the next one measures and sends the record; B sends it again, Q clears it.
+            else if (a.StartsWith("SM0/ M0")) { _elta_nur_Winkel = a.StartsWith("SM0/ M02"); _elta_Modus_neu = true; r.Add(a + "\r\n"); }
+            else if (a == "S14")
+            {
+                r.Add(a + "\r\n");
+                if (_elta_Modus_neu) _elta_Modus_neu = false;
+                else r.Add((_elta_Anzeige = Fehlerantwort ?? Elta_Datensatz()) + "\r\n");
+            }
+            else if (a == "Q") _elta_Anzeige = null;
+            else if (a == "B") r.Add((Fehlerantwort ?? _elta_Anzeige ?? Zeiss_Datensatz()) + "\r\n");
             else if (a.StartsWith("!Khz")) { Hz = double.Parse(a.Substring(4).Replace("|", " ").Trim().Split(' ')[0], Inv); r.Add("\r\n"); }
         }
 

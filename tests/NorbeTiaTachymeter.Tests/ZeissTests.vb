@@ -41,6 +41,24 @@ Public Class ZeissTests
         End Using
     End Sub
 
+    ' ELTA over the serial line (1200 baud, 7O2): mode, S14 twice, B fetches the record; in angle
+    ' mode the "Hz1" record gives the angles and no distance.
+    <Fact>
+    Public Sub ELTA_misst_seriell()
+        Dim Port As String = Pty("elta")
+        Einrichten(Parameter.Verbindung.eVerbindungsart.seriell, Port)
+        Using Gerät As New Tachymeter(Protokoll.Zeiss) With {.Hz = 312.0625, .V = 98.7654, .Strecke = 17.891}
+            Gerät.StartSeriell(Port)
+            Dim Treiber As New Zeiss_ELTA
+            Dim Hz, S, V As Double
+            Assert.True(Treiber.Messen(Parameter.Messmodus.IR_Standard_F, Hz, S, V))
+            Assert.Equal({312.0625, 17.891, 98.7654}, {Hz, S, V})
+            Assert.True(Treiber.Messen(Parameter.Messmodus.Winkel_W, Hz, S, V))
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal({312.0625, 0, 98.7654}, {Hz, S, V})
+        End Using
+    End Sub
+
     ' A record without measurement: RecELTA reports failure.
     <Fact>
     Public Sub Datensatz_ohne_Messwerte()
