@@ -1078,7 +1078,8 @@ Ende:
 
         Funktionen.WarteDialogPerformStep(1)
 
-        Dim Sourcetable As String = ""
+        ' The text that brought the head line may already hold the first entries: they belong to the table.
+        Dim Sourcetable As String = Lines
         If Lines.Contains("SOURCETABLE") Then
             ' Wenn Anfang gefunden gefunden, Auswerten bis Ende gefunden
             sw = New Stopwatch : sw.Start()

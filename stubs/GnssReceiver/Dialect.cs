@@ -133,7 +133,7 @@ namespace GnssReceiver
         }
     }
 
-    /// <summary>South Galaxy "#sic,,get|set|log|unlog,…"; answers "@SIC,,CMD,NAME,OK[,value]*hh".</summary>
+    /// <summary>South Galaxy "#sic,,get|set|log|unlog,…"; answers "@SIC,,CMD,NAME,OK[,value]*hh"; network.sourcetable is followed by the caster's table.</summary>
     public class SicDialect : AtDialect
     {
 
@@ -149,7 +149,11 @@ namespace GnssReceiver
             {
                 case "UNLOG": Log(name, false); break;
                 case "LOG": Log(name, true); break;
-                case "GET": return Reply("@SIC,,GET," + name + ",OK," + Value(name));
+                case "GET":
+                    string reply = Reply("@SIC,,GET," + name + ",OK," + Value(name));
+                    // The source table follows the reply: the modem fetches it from the caster set in network.addr/port.
+                    if (name != "NETWORK.SOURCETABLE") return reply;
+                    return reply + Receiver.NewLine + Receiver.SourceTable(Get("NETWORK.ADDR", ""), Int(Get("NETWORK.PORT", ""), 0));
                 case "SET":
                     Settings[name] = value;
                     if (name == "NETWORK.INIT")
@@ -174,7 +178,7 @@ namespace GnssReceiver
 namespace GnssReceiver
 {
     /// <summary>Alrinor OWI "$PLEIQ,…"/"$PLEIS,…" (with checksum): echoed as "$PLEIR,…"; NMEA kinds switch
-    /// with their rate field, BAT reports the battery in 0.1 V; after PRT (caster) and NET,102 (mount point and login)
+    /// with their rate field, BAT reports the battery in 0.1 V, NET 103 the caster's mount points; after PRT (caster) and NET,102 (mount point and login)
     /// the receiver's modem logs in to the caster.</summary>
     public class OwiDialect : Dialect
     {
@@ -201,6 +205,16 @@ namespace GnssReceiver
             {
                 string[] prt = Get("PRT,100", "").Split(',');
                 if (prt.Length > 4) Receiver.ModemConnect(prt[3], Int(prt[4], 0), p[6], p[8], p[7]);
+            }
+            // NET,0,200,103 asks for the mount points: the modem fetches the source table from the caster of PRT,100.
+            if (p[0] == "$PLEIQ" && cmd == "NET" && p.Length > 4 && p[4] == "103")
+            {
+                string[] prt = Get("PRT,100", "").Split(',');
+                var mounts = new List<string>();
+                if (prt.Length > 4)
+                    foreach (string z in Receiver.SourceTable(prt[3], Int(prt[4], 0)).Split('\n'))
+                        if (z.StartsWith("STR;")) mounts.Add(z.Split(';')[1]);
+                return Nmea.Sentence("PLEIR,NET,0,103," + string.Join(",", mounts));
             }
             if (cmd == "BAT") return Nmea.Sentence("PLEIR,BAT,OK," + BatteryPercent + ",-1,0,0,1,1");
             p[0] = "PLEIR";

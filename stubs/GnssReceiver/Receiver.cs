@@ -201,6 +201,21 @@ namespace GnssReceiver
             catch (Exception) { return false; }
         }
 
+        /// <summary>The caster's source table, fetched by the receiver's modem (an NTRIP request without a mount point).</summary>
+        public string SourceTable(string host, int port)
+        {
+            try
+            {
+                using (var c = new TcpClient(host, port))
+                {
+                    byte[] r = Encoding.ASCII.GetBytes("GET / HTTP/1.0\r\nUser-Agent: NTRIP GnssReceiver\r\n\r\n");
+                    c.GetStream().Write(r, 0, r.Length);
+                    return new StreamReader(c.GetStream(), Encoding.ASCII).ReadToEnd();
+                }
+            }
+            catch (Exception) { return ""; }
+        }
+
         /// <summary>The modem's transparent socket (a data call): what the controller sends goes to host:port;
         /// the first answer line comes back to the controller, the data after it are kept as corrections.</summary>
         public bool ModemOpen(string host, int port)

@@ -121,6 +121,23 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
+    ' G1 mount point list, as the settings screen asks for it: the receiver's modem fetches the
+    ' source table from the caster named for the list.
+    <Fact>
+    Public Sub Galaxy_G1_Mountpointliste()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        c.MountPoints.AddRange({"MAC", "FKP"})
+        Using pty As New PtyPaar()
+            Dim a As New GPS_South_Galaxy_G1
+            Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
+                a.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripIpAdresse = "127.0.0.1"
+                a.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripPort = CStr(c.Port)
+                Assert.Equal(c.MountPoints, a.Mountpointliste_ermitteln())
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
     ' Galaxy G1 Plus over Bluetooth with the controller's NTRIP link: corrections are passed on as they come.
     <Fact>
     Public Sub Galaxy_G1_Plus_Bluetooth_mit_Controller_NTRIP()
@@ -170,6 +187,21 @@ Public Class OwiFamilieTests
                 Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+    ' GS16 mount point list ($PLEIQ,NET,0,200,103): the receiver's modem fetches the source table
+    ' from the caster named for the list.
+    <Fact>
+    Public Sub GS16_Mountpointliste()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        c.MountPoints.AddRange({"MAC", "FKP"})
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Alrinor_GS16
+            Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
+                Assert.Equal(c.MountPoints, a.Mountpointliste_ermitteln())
             End Using
         End Using
         c.Stop()
