@@ -121,21 +121,10 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
-    ' G1 mount point list, as the settings screen asks for it: the receiver's modem fetches the
-    ' source table from the caster named for the list.
+    ' G1 mount point list ("#sic,,get,network.sourcetable").
     <Fact>
     Public Sub Galaxy_G1_Mountpointliste()
-        Dim c As NtripCaster.Caster = Caster_starten()
-        c.MountPoints.AddRange({"MAC", "FKP"})
-        Using pty As New PtyPaar()
-            Dim a As New GPS_South_Galaxy_G1
-            Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
-                a.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripIpAdresse = "127.0.0.1"
-                a.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripPort = CStr(c.Port)
-                Assert.Equal(c.MountPoints, a.Mountpointliste_ermitteln())
-            End Using
-        End Using
-        c.Stop()
+        Prüfe_Mountpointliste(New GPS_South_Galaxy_G1, New SicDialect())
     End Sub
 
     ' Galaxy G1 Plus over Bluetooth with the controller's NTRIP link: corrections are passed on as they come.
@@ -192,19 +181,10 @@ Public Class OwiFamilieTests
         c.Stop()
     End Sub
 
-    ' GS16 mount point list ($PLEIQ,NET,0,200,103): the receiver's modem fetches the source table
-    ' from the caster named for the list.
+    ' GS16 mount point list ("$PLEIQ,NET,0,200,103").
     <Fact>
     Public Sub GS16_Mountpointliste()
-        Dim c As NtripCaster.Caster = Caster_starten()
-        c.MountPoints.AddRange({"MAC", "FKP"})
-        Using pty As New PtyPaar()
-            Dim a As New GPS_Alrinor_GS16
-            Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
-                Assert.Equal(c.MountPoints, a.Mountpointliste_ermitteln())
-            End Using
-        End Using
-        c.Stop()
+        Prüfe_Mountpointliste(New GPS_Alrinor_GS16, New OwiDialect())
     End Sub
 
 End Class

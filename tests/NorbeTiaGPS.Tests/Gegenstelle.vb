@@ -107,6 +107,21 @@ Friend Module Ablauf
         Return c
     End Function
 
+    ''' <summary>
+    ''' Mount point list over a serial line, asked for as the settings screen does (caster named for
+    ''' the list): the receiver's modem fetches the source table, the list equals its mount points.
+    ''' </summary>
+    Public Sub Prüfe_Mountpointliste(ByVal Antenne As GPS_Antenne_Basis, ByVal Dialekt As Dialect)
+        Dim c As NtripCaster.Caster = Caster_starten()
+        c.MountPoints.AddRange({"MAC", "FKP"})
+        Using pty As New PtyPaar(), r As Receiver = Über_Pty(Antenne, Dialekt, pty)
+            Antenne.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripIpAdresse = "127.0.0.1"
+            Antenne.Einstellungen_ReadOnly.Mountpointliste_ermitteln_NtripPort = CStr(c.Port)
+            Xunit.Assert.Equal(c.MountPoints, Antenne.Mountpointliste_ermitteln())
+        End Using
+        c.Stop()
+    End Sub
+
     Public ReadOnly Korrektur As Byte() = {&HD3, &H0, &H13, &H3E, &HD0, &H0, &H3, &H8A, &H2D, &H6F, &H1C}
 
     ''' <summary>The caster sends Korrektur to its clients every 300 ms for a minute.</summary>
