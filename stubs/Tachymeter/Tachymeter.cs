@@ -5,7 +5,7 @@
 //   Sokkia  Chr(17) / Chr(0) -> "<dist mm 8><V 7> <Hz 7>", other commands -> ACK
 //   Selvatro <cmd><BCC><ETX>[CR LF] -> ACK Chr(6)"006" and "?"/"<" records (GTS/CTS) or "Q" records (GPT/PS)
 //   Geodimeter "RGD"/"TG" -> "0\r\n<Hz>\r\n<V>\r\n<dist>\r\n>"
-//   Zeiss   "FMS"/"FW1" -> "A", "B" -> record with D/Hz/V at fixed columns
+//   Zeiss   "FMS"/"FW1" -> "A", "B" -> record with D/Hz/V at fixed columns; ELTA "SM0/ M0n;", "S14" -> record, "B", "Q"
 // Hz and V are set in gon, the slope distance in metres.
 using System;
 using System.Collections.Generic;
@@ -30,6 +30,8 @@ namespace NorbeTia.StandIn
         private Process _socat;
         private volatile bool _stop;
         private bool _zuletzt_nur_Winkel;
+        private bool _elta_nur_Winkel, _elta_Modus_neu;
+        private string _elta_Anzeige;
 
         public Tachymeter(Protokoll protokoll) { Protokoll = protokoll; }
 
@@ -41,13 +43,24 @@ namespace NorbeTia.StandIn
         /// <summary>Slope distance in metres, prism constant and ppm already applied.</summary>
         public double Strecke { get; set; } = 25.432;
         public double Ppm { get; set; } = 12;
-        public double Prismenkonstante { get; set; } = -0.0175;
-        public string Prismenname { get; set; } = "Alrinor Mini Prism";
+        /// <summary>The instrument's prisms by GeoCOM type (0, 1, …): name and constant in metres.</summary>
+        public List<(string Name, double Konstante)> Prismen { get; } = new List<(string, double)>
+            { ("Alrinor Circ Prism", 0), ("Alrinor Mini Prism", -0.0175), ("Alrinor Refl Tape", 0.0344), ("Alrinor 360 Prism", 0.0231) };
+        /// <summary>Type of the selected prism (GeoCOM BAP_SetPrismType sets it).</summary>
+        public int Prismentyp { get; set; } = 1;
+        /// <summary>Constant of the selected prism.</summary>
+        public double Prismenkonstante
+        {
+            get => Prismen[Prismentyp].Konstante;
+            set => Prismen[Prismentyp] = (Prismen[Prismentyp].Name, value);
+        }
         /// <summary>Cross and length inclination in radians.</summary>
         public double Querneigung { get; set; } = 0.00002;
         public double Längsneigung { get; set; } = -0.00001;
         /// <summary>Locked on the prism (GeoCOM AUT_LockIn sets it, turning clears it).</summary>
         public bool Eingeloggt { get; set; }
+        /// <summary>ATR switched on (GeoCOM AUT_SetATRStatus sets it).</summary>
+        public bool Atr { get; set; }
         /// <summary>GSI blocks with 16 digits ("*" prefix) or with 8 digits.</summary>
         public bool Gsi16 { get; set; } = true;
         /// <summary>Selvatro frames end with ETX only (CTS) instead of ETX CR LF.</summary>
@@ -206,11 +219,18 @@ namespace NorbeTia.StandIn
                 case "9013": Eingeloggt = true; return Ok();       // AUT_LockIn
                 case "2151": return Ok(F(Ppm));
                 case "2029": return Ok("0.658," + F(1013.25) + ",20,20"); // TMC_GetAtmCorr
-                case "17009": return Ok("1");                     // BAP_GetPrismType
-                case "17023": return Ok("\"" + Prismenname + "\"," + F(Prismenkonstante) + ",0");
+                case "17009": return Ok(Prismentyp.ToString(Inv)); // BAP_GetPrismType
+                case "17008":                                     // BAP_SetPrismType
+                    if (int.Parse(arg[0], Inv) >= Prismen.Count) return "%R1P,0,0:1";
+                    Prismentyp = int.Parse(arg[0], Inv); return Ok();
+                case "17023":                                     // BAP_GetPrismDef: no such type gives GRC_IVPARAM
+                    int typ = int.Parse(arg[0], Inv);
+                    return typ < Prismen.Count ? Ok("\"" + Prismen[typ].Name + "\"," + F(Prismen[typ].Konstante) + ",0") : "%R1P,0,0:1";
                 case "6021": return Ok(Eingeloggt ? "1" : "0");   // MOT_ReadLockStatus
                 case "5039": return Ok("85,1,1");                 // CSV_CheckPower
-                case "18006": case "18008": case "1058": case "5042": case "2026": return Ok("0");
+                case "18005": Atr = arg[0] == "1"; return Ok();   // AUT_SetATRStatus
+                case "18006": return Ok(Atr ? "1" : "0");         // AUT_GetATRStatus
+                case "18008": case "1058": case "5042": case "2026": return Ok("0");
                 default: return Ok();
             }
         }
@@ -318,10 +338,28 @@ namespace NorbeTia.StandIn
             return b.ToString();
         }
 
+        /// <summary>ELTA record: distance in columns 17-26, Hz 28-37, V 39-48; angles only: "Hz1" at 5, Hz 13-22, V 24-33.</summary>
+        private string Elta_Datensatz()
+        {
+            string W(double x, string f) => x.ToString(f, Inv).PadLeft(10);
+            return _elta_nur_Winkel ? "0001" + "Hz1 V1".PadRight(8) + W(Hz, "0.0000") + " " + W(V, "0.0000")
+                                    : "0001" + " D  Hz  V".PadRight(12) + W(Strecke, "0.000") + " " + W(Hz, "0.0000") + " " + W(V, "0.0000");
+        }
+
         private void Zeiss(string a, List<string> r)
         {
             if (a == "FMS" || a == "FW1") { r.Add("M\r\n"); r.Add("A\r\n"); }
-            else if (a == "B") r.Add((Fehlerantwort ?? Zeiss_Datensatz()) + "\r\n");
+            // ELTA: "SM0/ M01;" measures distance and angles, "SM0/ M02;" angles only; the S14 key right after it
+            // switches the display to that mode, the next one measures and sends the record; B sends it again, Q clears it.
+            else if (a.StartsWith("SM0/ M0")) { _elta_nur_Winkel = a.StartsWith("SM0/ M02"); _elta_Modus_neu = true; r.Add(a + "\r\n"); }
+            else if (a == "S14")
+            {
+                r.Add(a + "\r\n");
+                if (_elta_Modus_neu) _elta_Modus_neu = false;
+                else r.Add((_elta_Anzeige = Fehlerantwort ?? Elta_Datensatz()) + "\r\n");
+            }
+            else if (a == "Q") _elta_Anzeige = null;
+            else if (a == "B") r.Add((Fehlerantwort ?? _elta_Anzeige ?? Zeiss_Datensatz()) + "\r\n");
             else if (a.StartsWith("!Khz")) { Hz = double.Parse(a.Substring(4).Replace("|", " ").Trim().Split(' ')[0], Inv); r.Add("\r\n"); }
         }
 

@@ -121,6 +121,12 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
+    ' G1 mount point list ("#sic,,get,network.sourcetable").
+    <Fact>
+    Public Sub Galaxy_G1_Mountpointliste()
+        Prüfe_Mountpointliste(New GPS_South_Galaxy_G1, New SicDialect())
+    End Sub
+
     ' Galaxy G1 Plus over Bluetooth with the controller's NTRIP link: corrections are passed on as they come.
     <Fact>
     Public Sub Galaxy_G1_Plus_Bluetooth_mit_Controller_NTRIP()
@@ -173,6 +179,12 @@ Public Class OwiFamilieTests
             End Using
         End Using
         c.Stop()
+    End Sub
+
+    ' GS16 mount point list ("$PLEIQ,NET,0,200,103").
+    <Fact>
+    Public Sub GS16_Mountpointliste()
+        Prüfe_Mountpointliste(New GPS_Alrinor_GS16, New OwiDialect())
     End Sub
 
 End Class
@@ -244,7 +256,7 @@ Public Class AltusFamilieTests
     End Sub
 
     ' Altus APS3 V2 over a serial line: its G24 modem (AT commands) makes the data call to the caster
-    ' of the profile, then the receiver streams NMEA again.
+    ' of the profile and gets its corrections, then the receiver streams NMEA again.
     <Fact>
     Public Sub APS3_V2_seriell_mit_Modem()
         Dim c As NtripCaster.Caster = Caster_starten()
@@ -254,6 +266,8 @@ Public Class AltusFamilieTests
                 Assert.True(a.Antenne_verbinden())
                 Assert.True(a.Echtzeitkorrekturen_verbunden)
                 Assert.Contains("AT+MIPODM=1,8000,""127.0.0.1""," & c.Port & ",0", r.Commands)
+                Korrekturen_senden(c)
+                Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
             End Using
