@@ -1078,7 +1078,7 @@ Ende:
 
         Funktionen.WarteDialogPerformStep(1)
 
-        ' The text that brought the head line may already hold the first entries: they belong to the table.
+        ' Was mit der Kopfzeile kam, gehört schon zur Tabelle
         Dim Sourcetable As String = Lines
         If Lines.Contains("SOURCETABLE") Then
             ' Wenn Anfang gefunden gefunden, Auswerten bis Ende gefunden
