@@ -5,62 +5,90 @@ Imports Xunit
 
 Public Class CS20DistoTests
 
-    Private Shared Sub Taste_loslassen(f As frmMain, Taste As Keys)
-        Dim m As Message = Message.Create(IntPtr.Zero, &H101, New IntPtr(CInt(Taste)), IntPtr.Zero)
-        f.KeyHook.PreFilterMessage(m)
-    End Sub
+    Private Const Einstellungsfenster As String = "--name ""CS20 Disto - Einstellungen"""
 
-    ' Job 32: F7 switches the laser on, F7 again measures; the stand-in's 12.3456 m plus the front
-    ' offset 0.1 m, rounded to 2 places, is typed into the focused window as "12,45".
-    <Fact>
-    Public Sub F7_zweimal_tippt_die_Messung_ein()
-        Environment.SetEnvironmentVariable("CS20DISTO_DISTANZ", "12.3456")
-        Environment.SetEnvironmentVariable("CS20DISTO_OFFSETS", "0.1;0.2;0.3")
-        Environment.SetEnvironmentVariable("CS20DISTO_FEHLER", Nothing)
-        Using f As New frmMain, ziel As New Form, tb As New TextBox
-            Einstellungen.Referenz = Einstellungen.eReferenz.Vorne
-            Einstellungen.Nachkommastellen = 2
-            ziel.Controls.Add(tb) : ziel.Show() : tb.Focus()
-            Taste_loslassen(f, Keys.F7)
-            Taste_loslassen(f, Keys.F7)
-            Application.DoEvents()
-            Assert.Equal("12,45", tb.Text)
+    Private Shared Function Starten(programm As String, argumente As String, ParamArray umgebung() As String) As Process
+        Dim info As New ProcessStartInfo(programm, argumente) With {.UseShellExecute = False, .RedirectStandardOutput = True,
+            .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory}
+        For i = 0 To umgebung.Length - 1 Step 2 : info.EnvironmentVariables(umgebung(i)) = umgebung(i + 1) : Next
+        Return Process.Start(info)
+    End Function
+
+    Private Shared Function Xdotool(argumente As String) As String
+        Using p = Starten("xdotool", argumente)
+            Dim ausgabe = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return ausgabe.Trim()
         End Using
+    End Function
+
+    Private Shared Function Warten(bedingung As Func(Of Boolean), Optional sekunden As Integer = 20) As Boolean
+        Dim ende = Now.AddSeconds(sekunden)
+        Do Until bedingung() OrElse Now > ende
+            Application.DoEvents() : Threading.Thread.Sleep(100)
+        Loop
+        Return bedingung()
+    End Function
+
+    ' Started as the README says, CS20Disto hides its window (first activation by the window manager)
+    ' and waits in the background: its window exists and stays unmapped for a second (a window just
+    ' made is unmapped for a moment too).
+    Private Shared Function CS20Disto_starten(Fehler As String) As Process
+        Dim p = Starten("mono", "CS20Disto.exe", "CS20DISTO_DISTANZ", "7.8912", "CS20DISTO_OFFSETS", "0;0.21;0.1",
+                        "CS20DISTO_FEHLER", Fehler, "LANG", "de_DE.UTF-8", "MONO_IOMAP", "all")
+        Dim versteckt = Function() Xdotool("search " & Einstellungsfenster) <> "" AndAlso Xdotool("search --onlyvisible " & Einstellungsfenster) = ""
+        Assert.True(Warten(Function() versteckt() AndAlso Not Warten(Function() Not versteckt(), 1)))
+        Return p
+    End Function
+
+    ' Keys pressed on the display with this process's text field focused: the user clicks into it and
+    ' presses F7 twice (laser on, measure); CS20Disto, another process, types the distance there.
+    Private Shared Sub Messen(tb As TextBox)
+        Dim punkt = tb.PointToScreen(New Drawing.Point(5, 5))
+        Xdotool("mousemove " & punkt.X & " " & punkt.Y & " click 1")
+        Assert.True(Warten(Function() tb.Focused))
+        tb.Text = ""
+        Xdotool("key --delay 300 F7 F7")
     End Sub
 
-    ' Job 33: F8 shows the settings; OK stores reference and decimals, Laden reads them back.
+    ' Jobs 32 and 33: the stand-in laser's 7.8912 m plus the back offset 0.21 m with 3 places is typed
+    ' as "8,101" into the focused field of another program; F8's settings (front, 2 places) are used by
+    ' the next measurement ("7,89"); a laser error (255) types nothing and is logged.
     <Fact>
-    Public Sub F8_Einstellungen_speichern_und_laden()
-        Using f As New frmMain
-            Taste_loslassen(f, Keys.F8)
-            Assert.True(f.Visible)
-            DirectCast(f.Controls.Find("rbMitte", True)(0), RadioButton).Checked = True
-            DirectCast(f.Controls.Find("rbNK1", True)(0), RadioButton).Checked = True
-            DirectCast(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
-            Assert.False(f.Visible)
-            Einstellungen.Referenz = Einstellungen.eReferenz.Hinten
-            Einstellungen.Nachkommastellen = 3
-            Einstellungen.Laden()
-            Assert.Equal(Einstellungen.eReferenz.Mitte, Einstellungen.Referenz)
-            Assert.Equal(1, Einstellungen.Nachkommastellen)
-        End Using
-    End Sub
-
-    ' The laser reports error 255: nothing is typed and the error log names the code.
-    <Fact>
-    Public Sub Laserfehler_schreibt_das_Fehlerlog()
+    Public Sub F7_misst_in_das_Feld_eines_anderen_Programms()
+        Einstellungen.Referenz = Einstellungen.eReferenz.Hinten
+        Einstellungen.Nachkommastellen = 3
+        Einstellungen.Speichern()
+        ' Mono writes the registry a few seconds after a change; CS20Disto reads it at its start.
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\IXRITRA\GEOINT_Mobile\Software\IXRITRA\GEOINT_Mobile").Flush()
         Dim log As String = Path.Combine(frmMain.ParameterPfad, "MideVo_Fehlerlog.txt")
         If File.Exists(log) Then File.Delete(log)
-        Environment.SetEnvironmentVariable("CS20DISTO_FEHLER", "255")
-        Try
-            Using f As New frmMain
-                Taste_loslassen(f, Keys.F7)
-                Taste_loslassen(f, Keys.F7)
-            End Using
-            Assert.Contains("Fehlercode 255: Signal too low or distance not in range", File.ReadAllText(log))
-        Finally
-            Environment.SetEnvironmentVariable("CS20DISTO_FEHLER", Nothing)
-        End Try
+        Dim fensterverwaltung = Starten("jwm", "")
+        Dim cs20 As Process = Nothing
+        Using ziel As New Form With {.Text = "Ziel"}, tb As New TextBox
+            Try
+                ziel.Controls.Add(tb)
+                ziel.Show()
+                cs20 = CS20Disto_starten("0")
+                Messen(tb)
+                Assert.True(Warten(Function() tb.Text = "8,101"), tb.Text)
+
+                Xdotool("key F8")
+                Xdotool("search --sync --onlyvisible " & Einstellungsfenster & " mousemove --window %1 30 62 click 1 mousemove --window %1 230 106 click 1 mousemove --window %1 187 206 click 1")
+                Messen(tb)
+                Assert.True(Warten(Function() tb.Text = "7,89"), tb.Text)
+
+                cs20.Kill() : cs20.WaitForExit()
+                cs20 = CS20Disto_starten("255")
+                Messen(tb)
+                Assert.True(Warten(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("Fehlercode 255: Signal too low or distance not in range")))
+                Warten(Function() False, 1)
+                Assert.Equal("", tb.Text)
+            Finally
+                If cs20 IsNot Nothing AndAlso Not cs20.HasExited Then cs20.Kill()
+                If Not fensterverwaltung.HasExited Then fensterverwaltung.Kill()
+            End Try
+        End Using
     End Sub
 
 End Class
