@@ -1313,6 +1313,8 @@ Public Class GPS_South_Galaxy_G1_Plus
 
             If Rückgabe.Contains("SOURCETABLE") Then
 
+                ' Was mit der Kopfzeile kam, gehört schon zur Tabelle
+                SourceTable = Rückgabe
                 Dim SWD2 As New Stopwatch
                 SWD2.Start()
                 While SWD2.ElapsedMilliseconds <= 30000

@@ -730,6 +730,8 @@ Abbrechen:
         If answer.Contains("SOURCETABLE") Then
             ' The table can take over a minute to arrive; reads every 500 ms for up to 60 s or
             ' until ENDSOURCETABLE. Without a SOURCETABLE reply an empty string is parsed.
+            ' Was mit der Kopfzeile kam, gehört schon zur Tabelle
+            sourcetable = answer
             uhr.Start()
             While uhr.ElapsedMilliseconds <= 60000
                 sourcetable &= Lese()

@@ -133,7 +133,7 @@ namespace GnssReceiver
         }
     }
 
-    /// <summary>South Galaxy "#sic,,get|set|log|unlog,…"; answers "@SIC,,CMD,NAME,OK[,value]*hh"; network.sourcetable is followed by the caster's table.</summary>
+    /// <summary>South Galaxy "#sic,,get|set|log|unlog,…"; answers "@SIC,,CMD,NAME,OK[,value]*hh"; network.sourcetable and transportation.ntrip.sourcetable are followed by the caster's table.</summary>
     public class SicDialect : AtDialect
     {
 
@@ -151,11 +151,15 @@ namespace GnssReceiver
                 case "LOG": Log(name, true); break;
                 case "GET":
                     string reply = Reply("@SIC,,GET," + name + ",OK," + Value(name));
-                    // The source table follows the reply: the modem fetches it from the caster set in network.addr/port.
-                    if (name != "NETWORK.SOURCETABLE") return reply;
+                    // The source table (network. or transportation.ntrip.sourcetable) follows the reply: the modem fetches it from the caster set in network.addr/port.
+                    if (!name.EndsWith(".SOURCETABLE")) return reply;
                     return reply + Receiver.NewLine + Receiver.SourceTable(Get("NETWORK.ADDR", ""), Int(Get("NETWORK.PORT", ""), 0));
                 case "SET":
                     Settings[name] = value;
+                    // allpara (…|ip|port|… from field 6) and transportation.ntrip.workpara (mode|ip|port|…) name the caster too.
+                    int k = name == "NETWORK.ALLPARA" ? 6 : name == "TRANSPORTATION.NTRIP.WORKPARA" ? 1 : -1;
+                    string[] w = value.Split('|');
+                    if (k > 0 && w.Length > k + 1) { Settings["NETWORK.ADDR"] = w[k]; Settings["NETWORK.PORT"] = w[k + 1]; }
                     if (name == "NETWORK.INIT")
                     {
                         // allpara: ||||MODEGPRS|MODENTRIP|ip|port|mount|user:pass|apn|…

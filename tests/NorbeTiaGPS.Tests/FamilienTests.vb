@@ -121,10 +121,11 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
-    ' G1 mount point list ("#sic,,get,network.sourcetable").
+    ' G1 and G1 Plus mount point lists ("#sic,,get,network.sourcetable", "…,transportation.ntrip.sourcetable").
     <Fact>
     Public Sub Galaxy_G1_Mountpointliste()
         Prüfe_Mountpointliste(New GPS_South_Galaxy_G1, New SicDialect())
+        Prüfe_Mountpointliste(New GPS_South_Galaxy_G1_Plus, New SicDialect())
     End Sub
 
     ' Galaxy G1 Plus over Bluetooth with the controller's NTRIP link: corrections are passed on as they come.
@@ -142,7 +143,7 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
-    ' South S82 (2013) over a serial line.
+    ' South S82 (2013) over a serial line; its mount point list comes from the caster it was connected to.
     <Fact>
     Public Sub S82_2013_seriell()
         Dim c As NtripCaster.Caster = Caster_starten()
@@ -154,6 +155,7 @@ Public Class SicFamilieTests
                 Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
+                Assert.Equal(c.MountPoints, a.Mountpointliste_ermitteln())
             End Using
         End Using
         c.Stop()
