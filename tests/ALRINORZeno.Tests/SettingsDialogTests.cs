@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Reflection;
 using System.Windows.Forms;
 using ALRINOR.Zeno;
@@ -23,6 +24,45 @@ namespace ALRINORZeno.Tests
             return null;
         }
 
+        /// <summary>Opens the dialog as GG02_03 does; once it has been up for a moment (as a user sees it), runs the action on it.</summary>
+        private static bool WithSettingsDialog(EngineRig rig, Action<Form> onShown)
+        {
+            bool seen = false;
+            int ticksShown = 0;
+            Timer timer = new Timer { Interval = 300 };
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    if (!(f is GNSSSettingsDialog) || !f.Visible || ++ticksShown < 3) continue;
+                    timer.Stop();
+                    seen = true;
+                    onShown(f);
+                    return;
+                }
+            };
+            timer.Start();
+            ((ISurveyEngineUI)rig.Engine).ShowSettingsDialog(IntPtr.Zero);
+            timer.Dispose();
+            return seen;
+        }
+
+        /// <summary>Shown named controls that overlap a sibling, stick out of their parent, or (labels, buttons, check boxes, tabs) have no text.</summary>
+        private static void LayoutFaults(Control parent, List<string> faults)
+        {
+            List<Control> shown = new List<Control>();
+            foreach (Control c in parent.Controls)
+                if (c.Visible && c.Name != "") shown.Add(c);
+            foreach (Control c in shown)
+            {
+                if (!parent.ClientRectangle.Contains(c.Bounds)) faults.Add(c.Name + " outside " + parent.Name);
+                if ((c is Label || c is ButtonBase || c is TabPage) && c.Text == "") faults.Add(c.Name + " without text");
+                foreach (Control other in shown)
+                    if (other != c && other.Bounds.IntersectsWith(c.Bounds)) faults.Add(c.Name + " overlaps " + other.Name);
+                LayoutFaults(c, faults);
+            }
+        }
+
         // Job: the settings dialog (as GG02_03's Verbindungseinstellungen_anzeigen opens it) saves a changed setting.
         [Fact]
         public void SettingsDialogOpensAndSavesTheChangedCutOffAngle()
@@ -33,26 +73,12 @@ namespace ALRINORZeno.Tests
                 rig.Engine.Device.Port = new ComPort(rig.Line.A);
                 rig.Engine.Device.Connect();
 
-                bool seen = false;
-                int ticksShown = 0;
-                Timer timer = new Timer { Interval = 300 };
-                timer.Tick += delegate
+                bool seen = WithSettingsDialog(rig, f =>
                 {
-                    foreach (Form f in Application.OpenForms)
-                    {
-                        // Acts like a user: only once the dialog has been up for a moment.
-                        if (!(f is GNSSSettingsDialog) || !f.Visible || ++ticksShown < 3) continue;
-                        timer.Stop();
-                        seen = true;
-                        object angle = typeof(GNSSSettingsDialog).GetField("m_elevationAngleCtrl", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
-                        angle.GetType().GetProperty("AngleValue").SetValue(angle, 17.5, null);
-                        ((Button)FindByName(f, "btnOk")).PerformClick();
-                        return;
-                    }
-                };
-                timer.Start();
-                ((ISurveyEngineUI)rig.Engine).ShowSettingsDialog(IntPtr.Zero);
-                timer.Dispose();
+                    object angle = typeof(GNSSSettingsDialog).GetField("m_elevationAngleCtrl", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
+                    angle.GetType().GetProperty("AngleValue").SetValue(angle, 17.5, null);
+                    ((Button)FindByName(f, "btnOk")).PerformClick();
+                });
 
                 Assert.True(seen);
                 Assert.Equal(17.5, rig.Receiver.CutOffAngle);
@@ -61,6 +87,42 @@ namespace ALRINORZeno.Tests
                 Assert.Equal(17.5, reloaded.General.CutOffAngle);
             }
         }
+
+        // Job: the dialog's layout and texts (its resources): on each tab of the survey product, every shown
+        // control lies apart from the others inside its parent, and labels, buttons, check boxes and tabs have a text.
+        [Fact]
+        public void SettingsDialogShowsEveryTabLaidOutAndTitled()
+        {
+            List<string> faults = new List<string>();
+            int tabsSeen = 0;
+            ProductType before = GNSSMeasurementEngine.ApplicationType;
+            GNSSMeasurementEngine.ApplicationType = ProductType.Survey;
+            try
+            {
+                using (EngineRig rig = new EngineRig())
+                {
+                    rig.Start();
+                    Assert.True(WithSettingsDialog(rig, f =>
+                    {
+                        TabControl tabs = (TabControl)FindByName(f, "tbcSettings");
+                        foreach (TabPage page in tabs.TabPages)
+                        {
+                            tabs.SelectedTab = page;
+                            LayoutFaults(f, faults);
+                            tabsSeen++;
+                        }
+                        f.Close();
+                    }));
+                }
+            }
+            finally
+            {
+                GNSSMeasurementEngine.ApplicationType = before;
+            }
+            Assert.Equal(5, tabsSeen);
+            Assert.Empty(faults);
+        }
+
         // Job: the wizards the settings dialog opens: a new SBAS profile made with the new-profile wizard is kept.
         [Fact]
         public void NewProfileWizardAddsTheProfile()
