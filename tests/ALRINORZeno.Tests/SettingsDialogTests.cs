@@ -89,12 +89,14 @@ namespace ALRINORZeno.Tests
         }
 
         // Job: the dialog's layout and texts (its resources): on each tab of the survey product, every shown
-        // control lies apart from the others inside its parent, and labels, buttons, check boxes and tabs have a text.
+        // control lies apart from the others inside its parent, and labels, buttons, check boxes and tabs have a text;
+        // on a fresh settings folder the realtime tab lists the SBAS profile the dialog creates.
         [Fact]
         public void SettingsDialogShowsEveryTabLaidOutAndTitled()
         {
             List<string> faults = new List<string>();
             int tabsSeen = 0;
+            string profilesListed = null;
             ProductType before = GNSSMeasurementEngine.ApplicationType;
             GNSSMeasurementEngine.ApplicationType = ProductType.Survey;
             try
@@ -111,6 +113,7 @@ namespace ALRINORZeno.Tests
                             LayoutFaults(f, faults);
                             tabsSeen++;
                         }
+                        foreach (ListViewItem item in ((ListView)FindByName(f, "lsvProfiles")).Items) profilesListed += item.Text + ";";
                         f.Close();
                     }));
                 }
@@ -121,6 +124,7 @@ namespace ALRINORZeno.Tests
             }
             Assert.Equal(5, tabsSeen);
             Assert.Empty(faults);
+            Assert.Equal("SBAS;", profilesListed);
         }
 
         // Job: the wizards the settings dialog opens: a new SBAS profile made with the new-profile wizard is kept.

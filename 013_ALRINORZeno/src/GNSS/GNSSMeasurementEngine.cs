@@ -327,6 +327,7 @@ namespace ALRINOR.Zeno.GNSS
             profile.Name = AppUtilities.SBASProfileName;
             profile.Device = new SBASDevice();
             profile.Save();
+            ProfileManager.AddProfile(profile);
         }
 
         public static void ShowAboutDialog()
