@@ -127,56 +127,57 @@ namespace ALRINORZeno.Tests
             Assert.Equal("SBAS;", profilesListed);
         }
 
-        // Job: the wizards the settings dialog opens: a new SBAS profile made with the new-profile wizard is kept.
+        // Job: the wizards the settings dialog opens: a new SBAS profile made with the new-profile wizard (its
+        // button on the realtime tab) is kept beside the SBAS profile of the fresh settings folder.
         [Fact]
         public void NewProfileWizardAddsTheProfile()
         {
-            using (EngineRig rig = new EngineRig())
+            ProductType before = GNSSMeasurementEngine.ApplicationType;
+            GNSSMeasurementEngine.ApplicationType = ProductType.Survey;
+            try
             {
-                rig.Start();
-                int state = 0, ticks = 0;
-                // The wizard runs modally inside the dialog's click handler: a timer of its own drives it.
-                Timer wizardTimer = new Timer { Interval = 300 };
-                wizardTimer.Tick += delegate
+                using (EngineRig rig = new EngineRig())
                 {
-                    foreach (Form f in Application.OpenForms)
+                    rig.Start();
+                    bool wizardSeen = false;
+                    // The wizard runs modally inside the button's click handler: a timer of its own drives it.
+                    Timer wizardTimer = new Timer { Interval = 300 };
+                    wizardTimer.Tick += delegate
                     {
-                        WizardDialog wizard = f as WizardDialog;
-                        if (wizard == null || !wizard.Visible) continue;
-                        wizardTimer.Stop();
-                        object page = wizard.CurrentPage;
-                        ((TextBox)page.GetType().GetField("tbxName", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).Text = "Satellites";
-                        ((ComboBox)page.GetType().GetField("cmbSource", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).SelectedIndex = 3;
-                        wizard.Next();
-                        return;
-                    }
-                };
-                Timer timer = new Timer { Interval = 300 };
-                timer.Tick += delegate
-                {
-                    foreach (Form f in Application.OpenForms)
+                        foreach (Form f in Application.OpenForms)
+                        {
+                            WizardDialog wizard = f as WizardDialog;
+                            if (wizard == null || !wizard.Visible) continue;
+                            wizardTimer.Stop();
+                            wizardSeen = true;
+                            object page = wizard.CurrentPage;
+                            ((TextBox)page.GetType().GetField("tbxName", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).Text = "Satellites";
+                            ((ComboBox)page.GetType().GetField("cmbSource", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).SelectedIndex = 3;
+                            wizard.Next();
+                            return;
+                        }
+                    };
+                    bool seen = WithSettingsDialog(rig, f =>
                     {
-                        if (!(f is GNSSSettingsDialog) || !f.Visible || ++ticks < 3) continue;
-                        timer.Stop();
-                        state = 1;
+                        ((TabControl)FindByName(f, "tbcSettings")).SelectedTab = (TabPage)FindByName(f, "tbpRealtime");
                         wizardTimer.Start();
-                        typeof(GNSSSettingsDialog).GetMethod("tpxNewProfile_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(f, new object[] { null, EventArgs.Empty });
-                        state = 2;
+                        // The picture button's click path, as a tap raises it.
+                        typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(FindByName(f, "tpxNewProfile"), new object[] { EventArgs.Empty });
                         ((Button)FindByName(f, "btnOk")).PerformClick();
-                        return;
-                    }
-                };
-                timer.Start();
-                ((ISurveyEngineUI)rig.Engine).ShowSettingsDialog(IntPtr.Zero);
-                timer.Dispose();
-                wizardTimer.Dispose();
+                    });
+                    wizardTimer.Dispose();
 
-                Assert.Equal(2, state);
-                RealtimeProfileManager profiles = GNSSMeasurementEngine.ProfileManager;
-                Assert.True(profiles.Count >= 1);
-                Assert.Equal("Satellites", profiles[0].Name);
-                Assert.IsType<SBASDevice>(profiles[0].Device);
-                Assert.True(EngineRig.WaitFor(() => System.IO.Directory.GetFiles(profiles.StoragePath, "*.xml").Length >= 1, 3000));
+                    Assert.True(seen && wizardSeen);
+                    RealtimeProfileManager profiles = GNSSMeasurementEngine.ProfileManager;
+                    Assert.Equal(2, profiles.Count);
+                    Assert.Equal("Satellites", profiles[0].Name);
+                    Assert.IsType<SBASDevice>(profiles[0].Device);
+                    Assert.True(EngineRig.WaitFor(() => System.IO.Directory.GetFiles(profiles.StoragePath, "*.xml").Length == 2, 3000));
+                }
+            }
+            finally
+            {
+                GNSSMeasurementEngine.ApplicationType = before;
             }
         }
     }
