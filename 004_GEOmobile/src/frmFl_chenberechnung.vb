@@ -113,8 +113,8 @@ Public Class frmFlächenberechnung
             FB.Eckpunkte(i).Punkt = New Global.NorbeTia.Formeln.Ortho(Lage.Y, Lage.X, 0)
         Next
         FB.FlächeRechnen()
-        _Fläche = FB.Fläche
-        lbFläche.Value = FB.Fläche.ToString("0.00") & " m²"
+        _Fläche = Math.Abs(FB.Fläche)
+        lbFläche.Value = _Fläche.ToString("0.00") & " m²"
     End Sub
 
     Private Sub Berechnung_Speichern()

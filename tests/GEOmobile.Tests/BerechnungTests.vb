@@ -10,7 +10,7 @@ Imports Xunit
 ' the points 1-3 lie 10/20 lower and 5 (140/230) lies only there.
 Public Class BerechnungTests
 
-    Private Shared Function Projekt_öffnen(name As String) As frmMain
+    Private Shared Function Projekt_öffnen(name As String, Optional mit_Punkten As Boolean = True) As frmMain
         For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, name & "*") : IO.File.Delete(d) : Next
         ' as in a new process: no project name, no project settings read yet
         Globale_Objekte.Projektname = "" : Globale_Objekte.Forms_laden_abgeschlossen = False
@@ -28,6 +28,7 @@ Public Class BerechnungTests
         Next
         Globale_Objekte.Parameter.Lagestati_Speichern() : Globale_Objekte.Parameter.Lagestati_Laden()
         Globale_Objekte.Parameter.LST = "-00" : Globale_Objekte.Parameter.HST = "100"
+        If Not mit_Punkten Then Return f
         Punkt("1", "-00", 100, 200, 10) : Punkt("2", "-00", 100, 300, 12) : Punkt("3", "-00", 200, 300) : Punkt("4", "-00", 200, 200) : Punkt("5", "-01", 140, 230)
         For Each p In {"1", "2", "3"}
             Dim pk As Punkt = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing).Find(Function(q) q.Punktnummer = p)
@@ -137,7 +138,7 @@ Public Class BerechnungTests
     End Function
     Private Shared Function Schritte_der_Berechnung(typ As Berechnung.Typdefinitionen) As List(Of String)
         Dim l As New List(Of String)
-        Using cmd As New SQLiteCommand("SELECT S.WERTE FROM BERECHNUNGEN B JOIN BERECHNUNGSSCHRITTE S ON S.BERECHNUNG_ID = B.ID WHERE B.TYP = @t ORDER BY S.ID", Globale_Objekte.SQL_Datenbank.SQL_Connection)
+        Using cmd As New SQLiteCommand("SELECT S.WERTE FROM BERECHNUNGEN B JOIN BERECHNUNGSSCHRITTE S ON S.BERECHNUNG_ID = B.ID WHERE B.TYP = @t AND S.GELOESCHT = 0 ORDER BY S.ID", Globale_Objekte.SQL_Datenbank.SQL_Connection)
             cmd.Parameters.AddWithValue("@t", CInt(typ))
             Using r = cmd.ExecuteReader()
                 While r.Read() : l.Add(r.GetString(0)) : End While
@@ -168,6 +169,21 @@ Public Class BerechnungTests
         Assert.Equal("300,000 400,000", Gespeichert("7"))
     End Sub
 
+    ' 12: on a project with no points the overview opens with an empty list, its Load runs through.
+    <Fact>
+    Public Sub Punktübersicht_ohne_Punkte()
+        Dim zeilen As Integer = -1
+        Dialoge.Starten(Schritte(Sub(f) zeilen = Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridPunkte").Rows.Count))
+        Try
+            Menü(Projekt_öffnen("Ber12leer", False), 0)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal(0, zeilen)
+    End Sub
+
     ' 13: line 1-2 measured 100 m; point 30 at 30 m, 20 m right: Y 120, X 230, H 10 + 0.3 * 2; stake-out of 3: 100 / 100.
     <Fact>
     Public Sub Orthogonale_Kleinpunkte()
@@ -183,18 +199,21 @@ Public Class BerechnungTests
         Assert.Contains(Schritte_der_Berechnung(Berechnung.Typdefinitionen.orthogonale_Kleinpunktberechnung), Function(s) s.Contains("P1=30") AndAlso s.Contains("LIN=30") AndAlso s.Contains("SEIT=20"))
     End Sub
 
-    ' 16: square 1-2-3-4 = 10000 m²; 9 is no point; with two corners left nothing is computed.
+    ' 16: square 1-2-3-4 = 10000 m², taken the other way round (1-4-3-2) the same; 9 is no point;
+    ' with two corners left nothing is computed; the changed corners are saved over the first.
     <Fact>
     Public Sub Flächenberechnung()
-        Dim w As New Dictionary(Of String, String)
+        Dim w As New Dictionary(Of String, String), w2 As New Dictionary(Of String, String)
         Dim steps As New List(Of Action(Of Form))
         For Each p In {"1", "2", "3", "4", "9"} : steps.Add(Ein("txtPNR", p)) : steps.Add(Fokus("cmdOK")) : Next
-        steps.AddRange({Klick("cmdOK"), Lesen(w, "lbEckpunkte", "lbFläche"), Klick("cmdEntfernen"), Klick("cmdEntfernen"), Klick("cmdOK")})
+        steps.AddRange({Klick("cmdOK"), Lesen(w, "lbEckpunkte", "lbFläche"), Klick("cmdEntfernen"), Klick("cmdEntfernen"), Klick("cmdOK"), Klick("cmdEntfernen")})
+        For Each p In {"4", "3", "2"} : steps.Add(Ein("txtPNR", p)) : steps.Add(Fokus("cmdOK")) : Next
+        steps.AddRange({Klick("cmdOK"), Lesen(w2, "lbEckpunkte", "lbFläche")})
         Rechnen("Ber16", 4, Schritte(steps.ToArray))
-        Assert.Equal("1 - 2 - 3 - 4", w("lbEckpunkte"))
-        Assert.Equal("10000,00 m²", w("lbFläche"))
+        Assert.Equal({"1 - 2 - 3 - 4", "10000,00 m²"}, {w("lbEckpunkte"), w("lbFläche")})
+        Assert.Equal({"1 - 4 - 3 - 2", "10000,00 m²"}, {w2("lbEckpunkte"), w2("lbFläche")})
         Assert.Equal({"Punkt 9 nicht vorhanden!", "Bitte geben Sie mindestens 3 Eckpunkte an!"}, Dialoge.Texte.Skip(1))
-        Assert.Equal({"P1=1", "P1=2", "P1=3", "P1=4"}, Schritte_der_Berechnung(Berechnung.Typdefinitionen.Flächenberechnung))
+        Assert.Equal({"P1=1", "P1=4", "P1=3", "P1=2"}, Schritte_der_Berechnung(Berechnung.Typdefinitionen.Flächenberechnung))
     End Sub
 
     ' 17: diagonals 1-3 and 2-4 cross at 150/250 at right angles; 1-2 and 4-3 are parallel (quality 0).
