@@ -527,7 +527,7 @@ tu_nix:
     If Fokus_Setzen Then
       Me.GridPunkte.Focus()
       ' Activating the selected cell again after Focus keeps the highlight and position visible.
-      If Me.GridPunkte.SelectedCell.RowIndex >= 0 Then
+      If Me.GridPunkte.SelectedCell IsNot Nothing AndAlso Me.GridPunkte.SelectedCell.RowIndex >= 0 Then
         Me.GridPunkte.ActivateCell(Me.GridPunkte.SelectedCell.RowIndex, Me.GridPunkte.SelectedCell.ColumnIndex)
       End If
     End If
