@@ -28,6 +28,8 @@ Partial Public Class ctrlPunktmatrix
                 Scroll_X = CInt(Panel.Scrolling_X)
                 Scroll_Y = CInt(Panel.Scrolling_Y)
             End If
+            ' The visible part of the canvas: only points inside it are drawn and can be picked.
+            DrawingRectangle = New Rectangle(Scroll_X, Scroll_Y, bmp.Width, bmp.Height)
 
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(Color.White)

@@ -75,7 +75,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         If bmp Is Nothing AndAlso Not Parent_Touchpanel() Is Nothing Then
             GC_Release(100, 25)
 
-            bmp = New Bitmap(Parent.Width, Parent.Height, PixelFormat.Format16bppRgb565)
+            bmp = New Bitmap(Parent.Width, Parent.Height, PixelFormat.Format32bppRgb)
 
             _picGrafik_start_width = Parent.Width
 

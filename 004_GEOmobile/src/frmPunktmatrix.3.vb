@@ -170,6 +170,8 @@ Partial Public Class frmPunktmatrix
     Private Sub frmPunktmatrix_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Skalieren(Me, 0, 0)
         Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
+        ' The matrix has its parent only now, so its drawing bitmap is made here.
+        picGrafik.CtrlPunktmatrix1.Aktualisiere_Größe()
     End Sub
 
     Private Sub frmPunktmatrix_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated

@@ -377,15 +377,38 @@ Public Class VerwaltungTests
         Assert.Equal("keine Lizenz", gps)
     End Sub
 
-    ' 9: map view (menu "Grafik"): the key "l" switches the lines off; the display setting is kept
-    ' in the project.
+    ' 9: map view (menu "Grafik"): the project's three points and the line 1-2 are drawn in the
+    ' window; the key "l" switches the lines off; the display setting is kept in the project.
     <Fact>
     Public Sub Grafik_Einstellung_gespeichert()
+        Dim gezeichnet As New List(Of Boolean)
         Dialoge.Starten()
         Try
             Projekt_anlegen("Karte9")
             Dim f As frmMain = Projekt_öffnen("Karte9")
+            For Each p In {"1 1000 2000", "2 1060 2000", "3 1030 2080"}.Select(Function(z) z.Split(" "c))
+                Dim pk As New Punkt With {.Punktnummer = p(0)}
+                pk.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST : pk.Lagen(0).Y = CDbl(p(1)) : pk.Lagen(0).X = CDbl(p(2))
+                Assert.True(pk.Speichern())
+            Next
+            Globale_Objekte.SQL_Datenbankzugriff.setLinie(New Linie_aus_Datenbank With {.PNR1 = "1", .PNR2 = "2"})
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
             Dialoge.Antworten(Gezeigt(Sub(k)
+                                          ' No window manager here: Activated, which lays out the points, raised as the window system would.
+                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
+                                          Dim bild = Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik")
+                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(bild, "CtrlPunktmatrix1")
+                                          m.Refresh()
+                                          ' The picture the matrix shows: drawn at each point and halfway along the line, white inside the triangle.
+                                          Dim b = Programmstart.Element(Of Drawing.Bitmap)(m, "bmp"), s = bild.Panel1.AutoScrollPosition
+                                          Dim farbig = Function(x As Double, y As Double) {-1, 0}.Any(Function(d) New Drawing.Rectangle(0, 0, b.Width, b.Height).Contains(CInt(x) - s.X + d, CInt(y) - s.Y + d) AndAlso
+                                                                                                                      b.GetPixel(CInt(x) - s.X + d, CInt(y) - s.Y + d).ToArgb <> Drawing.Color.White.ToArgb)
+                                          If b IsNot Nothing Then
+                                              gezeichnet.AddRange(m.Punkte.Select(Function(p) farbig(p.X, p.Y)))
+                                              gezeichnet.Add(farbig((m.Punkte(0).X + m.Punkte(1).X) / 2, (m.Punkte(0).Y + m.Punkte(1).Y) / 2))
+                                              gezeichnet.Add(farbig(m.Punkte(2).X, (m.Punkte(0).Y + m.Punkte(2).Y) / 2))
+                                          End If
                                           k.GetType().GetMethod("frmPunktmatrix_KeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {k, New KeyPressEventArgs("l"c)})
                                           k.Close()
                                       End Sub))
@@ -395,6 +418,7 @@ Public Class VerwaltungTests
             Dialoge.Beenden()
             Programmstart.frmMain_schließen()
         End Try
+        Assert.Equal({True, True, True, True, False}, gezeichnet)
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
     End Sub
 
