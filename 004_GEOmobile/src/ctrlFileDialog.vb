@@ -64,11 +64,18 @@ Public Class ctrlFileDialog
     End Sub
 
     Private Shared Function lese_Verzeichnisse(ByVal Parentpfad As String) As String()
-        Return System.IO.Directory.GetDirectories(Parentpfad)
+        ' Links to folders are left out (on Linux /proc/self/root leads back to "\" without end),
+        ' and a folder that cannot be read (/proc/1/fdinfo) shows no subfolders. Names are joined to
+        ' the parent as the device gives them ("\Temp\" and "Sub" give "\Temp\Sub").
+        Try
+            Return Array.FindAll(Array.ConvertAll(System.IO.Directory.GetDirectories(Parentpfad), Function(v) Parentpfad & System.IO.Path.GetFileName(v)), Function(v) (System.IO.File.GetAttributes(v) And System.IO.FileAttributes.ReparsePoint) = 0)
+        Catch ex As Exception
+            Return New String() {}
+        End Try
     End Function
 
     Private Shared Function lese_Dateien(ByVal Verzeichnis As String, Optional ByVal Filter As String = "*.*") As String()
-        Return System.IO.Directory.GetFiles(Verzeichnis, Filter)
+        Return Array.ConvertAll(System.IO.Directory.GetFiles(Verzeichnis, Filter), Function(d) Verzeichnis & System.IO.Path.GetFileName(d))
     End Function
 
     Public Sub Liste_Verzeichnisse()
@@ -128,6 +135,8 @@ Public Class ctrlFileDialog
 
         Try
             If _StartPfad <> "" AndAlso Me.Tree_Verzeichnisse.Nodes.Count > 0 Then
+                ' A Linux path ("/work/Export/") is split like the device's.
+                _StartPfad = _StartPfad.Replace("/", "\")
                 ' Stripping the root lets the first segment match a first-level node. Example:
                 ' "\Alrinor Geosystems\SmartWorx Viva\DBX" splits into three segments, matched level
                 ' by level ignoring case.

@@ -34,7 +34,10 @@ Public Class ctrlFolderBrowseDialog
 
 
     Private Function lese_Verzeichnisse(ByVal Parentpfad As String) As String()
-        Return System.IO.Directory.GetDirectories(Parentpfad)
+        ' Links to folders are left out: on Linux they lead back up the tree (/proc/self/root) and
+        ' the walk would not end. Each name is joined to the parent as given ("\" and "etc" give
+        ' "\etc", as the device gives "\Daten\Fotos" under "\Daten\"; Mono would give "\/etc").
+        Return Array.FindAll(Array.ConvertAll(System.IO.Directory.GetDirectories(Parentpfad), Function(v) Parentpfad & System.IO.Path.GetFileName(v)), Function(v) (System.IO.File.GetAttributes(v) And System.IO.FileAttributes.ReparsePoint) = 0)
     End Function
 
     Public Sub Liste_Verzeichnisse()
@@ -54,6 +57,8 @@ Public Class ctrlFolderBrowseDialog
         Try
             If _StartPfad <> "" AndAlso Tree_Verzeichnisse.Nodes.Count > 0 Then
 
+                ' A Linux path ("/work/Export/") is split like the device's.
+                _StartPfad = _StartPfad.Replace("/", "\")
                 ' Without this, Split would give an empty first segment that matches no folder;
                 ' "\Daten\Fotos" becomes {"Daten", "Fotos"}.
                 If _StartPfad.StartsWith("\") Then

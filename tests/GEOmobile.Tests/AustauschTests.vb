@@ -140,6 +140,7 @@ Public Class AustauschTests
     Private Shared Sub Austausch(f As frmMain, export As Boolean, typ As Integer, datei As String)
         Funktionen.RegWrite_MIDEVO("Datenaustausch", "Datei_" & If(export, "Export", "Import"), datei)
         Dialoge.Antworten(Gezeigt(Sub(d)
+                                      Dialoge.Gesteuert.Add(d)
                                       Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(d, "cmbDatenaustauschTyp").SelectedIndex = typ
                                       Knopf(d, "cmdOK")
                                       If d.Visible Then d.Close()
@@ -168,6 +169,47 @@ Public Class AustauschTests
         If datei = "" Then Assert.Contains(erwartet, Dialoge.Texte) : Return
         Dim inhalt As String = IO.File.ReadAllText(datei)
         For Each zeile In erwartet.Split("|"c) : Assert.Contains(zeile, inhalt) : Next
+    End Sub
+
+    ' 6 + 29: GEO8 export into a folder picked in the folder dialog, which lists the folders from
+    ' "\" and starts in the export folder: the user picks its subfolder, and the project file is
+    ' written there.
+    <Fact>
+    Public Sub Export_GEO8_in_gewählten_Ordner()
+        Dim ordner As String = Pfad(Globale_Objekte.ExportPfad, "Wahl29")
+        If IO.Directory.Exists(ordner) Then IO.Directory.Delete(ordner, True)
+        IO.Directory.CreateDirectory(ordner)
+        ' no folder remembered from an earlier run: the dialog starts in the export folder
+        Funktionen.RegWrite_MIDEVO("Datenaustausch", "Verzeichnis_Export", "")
+        Dim start As String = Nothing, leer As Integer = 0
+        ' The dialog once it has listed the folders (an empty tree is given 10 s, then cancelled).
+        Dim uhr As New Timer With {.Interval = 200}
+        AddHandler uhr.Tick, Sub()
+                                 For Each fenster As Form In Application.OpenForms
+                                     Dim d = fenster.Controls.OfType(Of ctrlFolderBrowseDialog).FirstOrDefault()
+                                     If d Is Nothing OrElse Not d.Enabled Then Continue For
+                                     Dim baum = Programmstart.Element(Of TreeView)(d, "Tree_Verzeichnisse")
+                                     If baum.Nodes.Count = 0 AndAlso Threading.Interlocked.Increment(leer) < 50 Then Continue For
+                                     uhr.Dispose()
+                                     start = CStr(baum.SelectedNode?.Tag)
+                                     Dim wahl = baum.SelectedNode?.Nodes.Cast(Of TreeNode).FirstOrDefault(Function(n) n.Text = "Wahl29")
+                                     If wahl IsNot Nothing Then baum.SelectedNode = wahl
+                                     GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(d, If(wahl Is Nothing, "cmdAbbrechen", "cmdOK")), {EventArgs.Empty})
+                                     Return
+                                 Next
+                             End Sub
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Projekt("Ord29")
+            uhr.Start()
+            Austausch(f, True, 2, "")
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal(Globale_Objekte.ExportPfad.Replace("/", "\"), start)
+        Assert.True(IO.File.Exists(Pfad(ordner, "Ord29_PELVOMEX.xml")))
     End Sub
 
     ' Point numbers of a closed project, with Y:X for the imported ones (2xxx).
