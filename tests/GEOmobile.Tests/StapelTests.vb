@@ -8,7 +8,8 @@ Imports Xunit
 Public Class StapelTests
 
     Private Shared Function B(Of T)(name As String, ParamArray a() As Object) As T
-        Return CType(GetType(BerechnungTests).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, a), T)
+        Dim m As MethodInfo = GetType(BerechnungTests).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static)
+        Return CType(m.Invoke(Nothing, a.Concat(m.GetParameters().Skip(a.Length).Select(Function(p) p.DefaultValue)).ToArray()), T)
     End Function
     Private Shared Function A(name As String, ParamArray w() As Object) As Action(Of Form)
         Return B(Of Action(Of Form))(name, w)
