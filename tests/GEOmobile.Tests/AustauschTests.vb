@@ -179,8 +179,6 @@ Public Class AustauschTests
         Dim ordner As String = Pfad(Globale_Objekte.ExportPfad, "Wahl29")
         If IO.Directory.Exists(ordner) Then IO.Directory.Delete(ordner, True)
         IO.Directory.CreateDirectory(ordner)
-        ' no folder remembered from an earlier run: the dialog starts in the export folder
-        Funktionen.RegWrite_MIDEVO("Datenaustausch", "Verzeichnis_Export", "")
         Dim start As String = Nothing, leer As Integer = 0
         ' The dialog once it has listed the folders (an empty tree is given 10 s, then cancelled).
         Dim uhr As New Timer With {.Interval = 200}
@@ -201,6 +199,8 @@ Public Class AustauschTests
         Dialoge.Starten()
         Try
             Dim f As frmMain = Projekt("Ord29")
+            ' no folder remembered from an earlier run: the dialog starts in the export folder
+            Funktionen.RegWrite_MIDEVO("Datenaustausch", "Verzeichnis_Export", "")
             uhr.Start()
             Austausch(f, True, 2, "")
             Beenden(f)
