@@ -773,6 +773,9 @@ namespace Resco.Controls.DetailView
         private readonly List<Rectangle> _tabs = new List<Rectangle>();
 
         private int TabHeight { get { return _pages.Count > 1 && PagingStyle != RescoPageStyle.None ? Math.Max(16, PagerHeight) : 0; } }
+        /// <summary>The band the items show in: below the page tabs, or above them when they are at the bottom.</summary>
+        private int ItemsTop { get { return PagesLocation == RescoPagesLocation.Bottom ? 0 : TabHeight; } }
+        private int ItemsBottom { get { return ClientSize.Height - (PagesLocation == RescoPagesLocation.Bottom ? TabHeight : 0); } }
 
         internal void PerformItemLayout()
         {
@@ -790,7 +793,7 @@ namespace Resco.Controls.DetailView
             if (_redrawSuspended > 0) return;
 
             _bounds.Clear(); _labelBounds.Clear(); _textBounds.Clear();
-            int top = PagesLocation == RescoPagesLocation.Bottom ? 0 : TabHeight;
+            int top = ItemsTop;
             int width = ClientSize.Width - (_vbarShown ? _vbar.Width : 0);
             int x = 0, y = top - _scroll, rowH = 0;
             foreach (var it in PageItems())
@@ -830,7 +833,7 @@ namespace Resco.Controls.DetailView
             if (_editor != null && _selected != null)
             {
                 Rectangle r;
-                if (_textBounds.TryGetValue(_selected, out r) && r.Bottom > TabHeight) _editor.Bounds = r; else HideEditor();
+                if (_textBounds.TryGetValue(_selected, out r) && r.Bottom > ItemsTop && r.Top < ItemsBottom) _editor.Bounds = r; else HideEditor();
             }
             Invalidate();
         }
@@ -839,8 +842,8 @@ namespace Resco.Controls.DetailView
         {
             Rectangle r;
             if (!_bounds.TryGetValue(item, out r)) return;
-            int top = TabHeight, bottom = ClientSize.Height;
-            if (r.Top < top) { _scroll += r.Top - top; PerformItemLayout(); }
+            int top = ItemsTop, bottom = ItemsBottom;
+            if (r.Top < top) { _scroll = Math.Max(0, _scroll + r.Top - top); PerformItemLayout(); }
             else if (r.Bottom > bottom) { _scroll += r.Bottom - bottom; PerformItemLayout(); }
         }
 
@@ -865,7 +868,7 @@ namespace Resco.Controls.DetailView
                 Rectangle lb, tb;
                 if (!it.Visible || !_labelBounds.TryGetValue(it, out lb)) continue;
                 _textBounds.TryGetValue(it, out tb);
-                if (_bounds[it].Bottom < TabHeight || _bounds[it].Top > ClientSize.Height) continue;
+                if (_bounds[it].Bottom < ItemsTop || _bounds[it].Top > ItemsBottom) continue;
                 it.Paint(g, lb, tb, it == _selected);
             }
             // page tabs
