@@ -16,6 +16,7 @@ Partial Class frmPolarpunktberechnung
 
     Public Sub New()
         InitializeComponent()
+        Funktionen.Skalieren(Me, 0, 0)
         ' The lists and arrays the dialog fills: points of the setup, two axis points, three
         ' line/angle measurements.
         _Polarpunkte = New List(Of Polarpunkt)
@@ -302,217 +303,265 @@ Partial Class frmPolarpunktberechnung
         Me.ImageList_Messbutton_Spezialfunktionen.Images.Add(New Bitmap(16, 16))
         Me.pnlAchsabsteckung_Messwerte.Visible = False
         Me.pnlGeradeWinkelMessung.Visible = False
+        ' Layout on the 320x240 landscape design that Skalieren scales to the screen: the detail view
+        ' fills the form, each page's buttons lie along its bottom (x 2 + 32 a place; the stakeout
+        ' buttons R, I, T take the places of the measuring buttons W, R, I, as Load expects), the
+        ' line-capture buttons in a row above them; the two panels as the code sizes them.
+        Me.DetailView1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.DetailView1.Bounds = New System.Drawing.Rectangle(0, 0, 320, 240)
+        Me.cmdLinksNeu.Bounds = New System.Drawing.Rectangle(2, 208, 29, 29) : Me.cmdLinksNeu.Text = "<"
+        Me.cmdRechtsNeu.Bounds = New System.Drawing.Rectangle(34, 208, 29, 29) : Me.cmdRechtsNeu.Text = ">"
+        Me.cmdLöschen.Bounds = New System.Drawing.Rectangle(66, 208, 29, 29) : Me.cmdLöschen.Text = "Lösch."
+        Me.cmdHinzu.Bounds = New System.Drawing.Rectangle(98, 208, 29, 29) : Me.cmdHinzu.Text = "Hinzu"
+        Me.cmdMessung_W.Bounds = New System.Drawing.Rectangle(130, 208, 29, 29) : Me.cmdMessung_W.Text = "W"
+        Me.cmdMessung_R.Bounds = New System.Drawing.Rectangle(162, 208, 29, 29) : Me.cmdMessung_R.Text = "R"
+        Me.cmdMessung_I.Bounds = New System.Drawing.Rectangle(194, 208, 29, 29) : Me.cmdMessung_I.Text = "I"
+        Me.cmdMessung_E.Bounds = New System.Drawing.Rectangle(226, 208, 29, 29) : Me.cmdMessung_E.Text = "E"
+        Me.cmdMessung_GW.Bounds = New System.Drawing.Rectangle(226, 208, 29, 29) : Me.cmdMessung_GW.Text = "GW"
+        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(290, 208, 29, 29) : Me.cmdFoto.Text = "Foto"
+        Me.cmdAGLinienarten.Bounds = New System.Drawing.Rectangle(2, 176, 93, 29)
+        Me.cmdAGLinienfunktion.Bounds = New System.Drawing.Rectangle(98, 176, 61, 29)
+        Me.cmdAGBogenfunktion.Bounds = New System.Drawing.Rectangle(162, 176, 61, 29)
+        Me.cmdAGDialog.Bounds = New System.Drawing.Rectangle(226, 176, 29, 29) : Me.cmdAGDialog.Text = "AG"
+        Me.cmdAbsteckung_Übernehmen.Bounds = New System.Drawing.Rectangle(2, 208, 61, 29) : Me.cmdAbsteckung_Übernehmen.Text = "Übernehmen"
+        Me.cmdAbsteckung_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 208, 61, 29) : Me.cmdAbsteckung_Abbrechen.Text = "Abbrechen"
+        Me.cmdAbsteckung_R.Bounds = New System.Drawing.Rectangle(130, 208, 29, 29) : Me.cmdAbsteckung_R.Text = "R"
+        Me.cmdAbsteckung_I.Bounds = New System.Drawing.Rectangle(162, 208, 29, 29) : Me.cmdAbsteckung_I.Text = "I"
+        Me.cmdAbsteckung_T.Bounds = New System.Drawing.Rectangle(194, 208, 29, 29) : Me.cmdAbsteckung_T.Text = "T"
+        Me.cmdSG_OK.Bounds = New System.Drawing.Rectangle(2, 208, 61, 29) : Me.cmdSG_OK.Text = "OK"
+        Me.cmdSG_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 208, 61, 29) : Me.cmdSG_Abbrechen.Text = "Abbrechen"
+        Me.cmdAchse_Hinzu.Bounds = New System.Drawing.Rectangle(130, 208, 29, 29) : Me.cmdAchse_Hinzu.Text = "Hinzu"
+        Me.cmdAchse_Löschen.Bounds = New System.Drawing.Rectangle(162, 208, 29, 29) : Me.cmdAchse_Löschen.Text = "Lösch."
+        Me.cmdAchse_Maße.Bounds = New System.Drawing.Rectangle(194, 208, 29, 29) : Me.cmdAchse_Maße.Text = "Maße"
+        Me.pnlAchsabsteckung_Messwerte.Bounds = New System.Drawing.Rectangle(10, 28, 300, 185)
+        Me.DetailView2.Bounds = New System.Drawing.Rectangle(0, 0, 300, 153)
+        Me.cmdAchsabsteckung_Meßwerte_OK.Bounds = New System.Drawing.Rectangle(2, 155, 61, 29) : Me.cmdAchsabsteckung_Meßwerte_OK.Text = "OK"
+        Me.cmdAchsabsteckung_Meßwerte_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 155, 61, 29) : Me.cmdAchsabsteckung_Meßwerte_Abbrechen.Text = "Abbrechen"
+        Me.cmdAchsabsteckung_Meßwerte_neu_Messen.Bounds = New System.Drawing.Rectangle(130, 155, 61, 29) : Me.cmdAchsabsteckung_Meßwerte_neu_Messen.Text = "neu messen"
+        Me.cmdAchsabsteckung_I.Bounds = New System.Drawing.Rectangle(194, 155, 29, 29) : Me.cmdAchsabsteckung_I.Text = "I"
+        Me.cmdAchsabsteckung_O.Bounds = New System.Drawing.Rectangle(226, 155, 29, 29) : Me.cmdAchsabsteckung_O.Text = "O"
+        Me.cmdAchsabsteckung_T.Bounds = New System.Drawing.Rectangle(258, 155, 29, 29) : Me.cmdAchsabsteckung_T.Text = "T"
+        Me.pnlGeradeWinkelMessung.Bounds = New System.Drawing.Rectangle(40, 5, 240, 230)
+        Me.DetailView3.Bounds = New System.Drawing.Rectangle(0, 0, 240, 165)
+        Me.TouchRadioButton_HP1.Bounds = New System.Drawing.Rectangle(2, 167, 61, 29) : Me.TouchRadioButton_HP1.Text = "HP1"
+        Me.TouchRadioButton_HP2.Bounds = New System.Drawing.Rectangle(66, 167, 61, 29) : Me.TouchRadioButton_HP2.Text = "HP2"
+        Me.TouchRadioButton_P.Bounds = New System.Drawing.Rectangle(130, 167, 61, 29) : Me.TouchRadioButton_P.Text = "P"
+        Me.cmdGW_OK.Bounds = New System.Drawing.Rectangle(2, 199, 61, 29) : Me.cmdGW_OK.Text = "OK"
+        Me.cmdGW_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 199, 61, 29) : Me.cmdGW_Abbrechen.Text = "Abbrechen"
+        Me.cmdGW_Messung_W.Bounds = New System.Drawing.Rectangle(130, 199, 29, 29) : Me.cmdGW_Messung_W.Text = "W"
+        Me.cmdGW_Messung_I.Bounds = New System.Drawing.Rectangle(162, 199, 29, 29) : Me.cmdGW_Messung_I.Text = "I"
+        Me.cmdGW_Messung_O.Bounds = New System.Drawing.Rectangle(194, 199, 29, 29) : Me.cmdGW_Messung_O.Text = "O"
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
+        Me.ClientSize = New System.Drawing.Size(320, 240)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.ControlBox = False
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
+        ' The items a job uses, page by page, with their captions (what the code sets at run time is left
+        ' out); the portrait fields stay hidden in the landscape design.
+        Me.ItemPageBreak1.Text = "Standpunkt"
+        Me.ItemPageBreak2.Text = "Neupunkte"
+        Me.ItemPageBreak4.Text = "Absteckung"
+        Me.ItemPageBreak3.Text = "Achsabsteckung"
+        Me.cmdPNR_1.Text = "StPkt"
+        Me.txtPNR_1.Label = "Standpunkt:"
+        Me.txtBeobachter.Label = "Beobachter:"
+        Me.txtBemerkungStandpunkt.Label = "Bemerkung:"
+        Me.chkMitHöhenberechnung.Label = "mit Höhen:"
+        Me.txtInstrumentenhöhe.Label = "Instr.-Höhe:"
+        Me.txtStandpunkthöhe.Label = "StPkt-Höhe:"
+        Me.chkFreieStationierung.Label = "freie Stat.:"
+        Me.chkFortgesetzteMessung.Label = "fortsetzen:"
+        Me.cmdSeiteWechseln.Text = "Neupunkte"
+        Me.cmbPunktcode.Label = "Punktcode:"
+        Me.cmdPNR_N.Text = "N.Pkt"
+        Me.txtPNR_N.Label = "N.Pkt:"
+        Me.txtS.Label = "Strecke:"
+        Me.txtR.Label = "Richtung:"
+        Me.txtZ.Label = "Zenit:"
+        Me.txtSE.Label = "Exz. seitl.:"
+        Me.txtSE_Hochformat.Label = "Exz. seitl.:"
+        Me.txtLEH_Hochformat.Visible = False
+        Me.txtSE_Hochformat.Visible = False
+        Me.txtBemerkungZielpunkt.Label = "Bemerkung:"
+        Me.txtSY.Label = "SY:"
+        Me.txtABM.Label = "ABM:"
+        Me.txtGST.Label = "GST:"
+        Me.txtDES.Label = "DES:"
+        Me.txtKST.Label = "KST:"
+        Me.cmbOA.Label = "OA:"
+        Me.cmbTopografieModus.Label = "Modus:"
+        Me.ItmAGLinienart.Label = "Linienart:"
+        Me.cmdNeuAuswerten.Text = "neu auswerten"
+        Me.cmdPNR_Absteckung.Text = "Abst.Pkt"
+        Me.txtPNR_Absteckung.Label = "Abst.Pkt:"
+        Me.txtAbsteckung_RH.Label = "Refl.-Höhe:"
+        Me.cmdAbsteckung_Anfahren.Text = "Anfahren"
+        Me.HeaderAbsteckungStrecke.Label = "Strecke:"
+        Me.HeaderAbsteckungRichtung.Label = "Richtung:"
+        Me.HeaderAbsteckungDQ.Label = "ΔQ:"
+        Me.HeaderAbsteckungDL.Label = "ΔL:"
+        Me.HeaderAbsteckungDZ.Label = "ΔZ"
+        Me.txtAbsteckung_SE.Label = "Exz. seitl.:"
+        Me.txtAbsteckung_SY.Label = "SY:"
+        Me.txtAbsteckung_Bemerkung.Label = "Bemerkung:"
+        Me.cmbAchse.Label = "Achse:"
+        Me.cmdSG_Punkt_A.Text = "A.Pkt"
+        Me.txtSG_Punkt_A.Label = "A.Pkt:"
+        Me.cmdSG_Punkt_E.Text = "E.Pkt"
+        Me.txtSG_Punkt_E.Label = "E.Pkt:"
+        Me.HeaderSG_Länge.Label = "Länge:"
+        Me.HeaderSG_Winkel.Label = "Winkel:"
+        Me.txtSG_Sollwert_Y.Label = "Soll quer:"
+        Me.txtSG_Sollwert_X.Label = "Soll längs:"
+        Me.txtSG_Sollwert_Z.Label = "Soll Z:"
+        Me.txtAchsabsteckung_LEH.Label = "Exz. längs:"
+        Me.txtAchsabsteckung_SE.Label = "Exz. seitl.:"
+        Me.HeaderSG_Strecke.Label = "Strecke:"
+        Me.HeaderSG_Richtung.Label = "Richtung:"
+        Me.Header_pnl_SG_X.Label = "X:"
+        Me.Header_pnl_SG_dX.Label = "ΔX:"
+        Me.Header_pnl_SG_dY.Label = "ΔY:"
+        Me.Header_pnl_SG_Z.Label = "Z:"
+        Me.Header_pnl_SG_dZ.Label = "ΔZ:"
+        Me.ItemPageBreak_GWS_P_Messen.Text = "P messen"
+        Me.ItemPageBreak_GWS_P_Abstand.Text = "P Abstand"
+        Me.Header_HP1_Messwerte.Label = "HP1:"
+        Me.Header_HP2_Messwerte.Label = "HP2:"
+        Me.Header_P_Messwerte.Label = "P:"
+        Me.Header_P_gerechnet.Label = "P ber.:"
+        Me.Header_GW_Länge.Label = "Länge:"
+        Me.Header_HP1_Messwerte2.Label = "HP1:"
+        Me.Header_HP2_Messwerte2.Label = "HP2:"
+        Me.cmbAbstand_P_HP1HP2.Label = "Abstand zu:"
+        Me.txtAbstand_P_HP1HP2.Label = "Abstand:"
+        Me.Header_P_gerechnet2.Label = "P ber.:"
+        Me.Header_P_Abstand2.Label = "Abstand:"
+        ' Each page of the view ends in a blank row as high as the button rows, so its last field scrolls clear of them.
+        Me.Item24.Height = 64 : Me.Item28.Height = 64 : Me.Item22.Height = 64 : Me.Item14.Height = 64
         Me.DetailView1.Items.Add(Me.ItemPageBreak1)
-        Me.DetailView1.Items.Add(Me.HeaderTitel)
-        Me.DetailView1.Items.Add(Me.HeaderTitel2)
-        Me.DetailView1.Items.Add(Me.Item4)
         Me.DetailView1.Items.Add(Me.cmdPNR_1)
+        Me.DetailView1.Items.Add(Me.txtPNR_1)
         Me.DetailView1.Items.Add(Me.Header1Pkt_Y)
         Me.DetailView1.Items.Add(Me.Header1Pkt_X)
-        Me.DetailView1.Items.Add(Me.Item32)
         Me.DetailView1.Items.Add(Me.txtBeobachter)
-        Me.DetailView1.Items.Add(Me.Item33)
         Me.DetailView1.Items.Add(Me.txtBemerkungStandpunkt)
-        Me.DetailView1.Items.Add(Me.Item10)
-        Me.DetailView1.Items.Add(Me.Item48)
         Me.DetailView1.Items.Add(Me.chkMitHöhenberechnung)
         Me.DetailView1.Items.Add(Me.txtInstrumentenhöhe)
-        Me.DetailView1.Items.Add(Me.Item40)
         Me.DetailView1.Items.Add(Me.txtStandpunkthöhe)
-        Me.DetailView1.Items.Add(Me.Item49)
-        Me.DetailView1.Items.Add(Me.Item38)
-        Me.DetailView1.Items.Add(Me.Item36)
-        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
         Me.DetailView1.Items.Add(Me.chkFreieStationierung)
-        Me.DetailView1.Items.Add(Me.Item1_XY)
-        Me.DetailView1.Items.Add(Me.Item23)
         Me.DetailView1.Items.Add(Me.chkFortgesetzteMessung)
+        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
         Me.DetailView1.Items.Add(Me.Item24)
-        Me.DetailView1.Items.Add(Me.txtPNR_1)
         Me.DetailView1.Items.Add(Me.ItemPageBreak2)
-        Me.DetailView1.Items.Add(Me.HeaderNeupunkte)
-        Me.DetailView1.Items.Add(Me.Item6)
+        Me.DetailView1.Items.Add(Me.HeaderMessung)
         Me.DetailView1.Items.Add(Me.cmbPunktcode)
-        Me.DetailView1.Items.Add(Me.Item50)
         Me.DetailView1.Items.Add(Me.cmdPNR_N)
-        Me.DetailView1.Items.Add(Me.Item44)
-        Me.DetailView1.Items.Add(Me.Item51)
+        Me.DetailView1.Items.Add(Me.txtPNR_N)
+        Me.DetailView1.Items.Add(Me.cmdNeupunktePosition)
         Me.DetailView1.Items.Add(Me.txtS)
-        Me.DetailView1.Items.Add(Me.Item52)
         Me.DetailView1.Items.Add(Me.txtR)
-        Me.DetailView1.Items.Add(Me.Item53)
         Me.DetailView1.Items.Add(Me.txtZ)
-        Me.DetailView1.Items.Add(Me.Item43)
-        Me.DetailView1.Items.Add(Me.Item7)
-        Me.DetailView1.Items.Add(Me.Item46)
-        Me.DetailView1.Items.Add(Me.Item47)
-        Me.DetailView1.Items.Add(Me.Item11)
         Me.DetailView1.Items.Add(Me.txtReflektorhöhe)
+        Me.DetailView1.Items.Add(Me.txtLEH)
+        Me.DetailView1.Items.Add(Me.txtSE)
+        Me.DetailView1.Items.Add(Me.txtLEH_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtSE_Hochformat)
         Me.DetailView1.Items.Add(Me.txtBemerkungZielpunkt)
+        Me.DetailView1.Items.Add(Me.txtSY)
         Me.DetailView1.Items.Add(Me.txtABM)
+        Me.DetailView1.Items.Add(Me.Item46)
         Me.DetailView1.Items.Add(Me.txtGST)
         Me.DetailView1.Items.Add(Me.txtDES)
         Me.DetailView1.Items.Add(Me.txtKST)
         Me.DetailView1.Items.Add(Me.cmbOA)
-        Me.DetailView1.Items.Add(Me.txtSE)
-        Me.DetailView1.Items.Add(Me.txtLEH)
-        Me.DetailView1.Items.Add(Me.Item2)
-        Me.DetailView1.Items.Add(Me.txtMittelung_PNR)
-        Me.DetailView1.Items.Add(Me.Item3)
-        Me.DetailView1.Items.Add(Me.txtMittelung_DY)
-        Me.DetailView1.Items.Add(Me.txtMittelung_DX)
-        Me.DetailView1.Items.Add(Me.txtMittelung_DZ)
-        Me.DetailView1.Items.Add(Me.Item1)
-        Me.DetailView1.Items.Add(Me.cmbMittel_Auswahl)
-        Me.DetailView1.Items.Add(Me.Item5)
-        Me.DetailView1.Items.Add(Me.Item8)
-        Me.DetailView1.Items.Add(Me.HeaderMessung)
-        Me.DetailView1.Items.Add(Me.Item35)
-        Me.DetailView1.Items.Add(Me.Item37)
-        Me.DetailView1.Items.Add(Me.ItemPicture_Dummy)
-        Me.DetailView1.Items.Add(Me.ItemPicture_Dummy2)
-        Me.DetailView1.Items.Add(Me.Item39)
-        Me.DetailView1.Items.Add(Me.Item41)
-        Me.DetailView1.Items.Add(Me.Item42)
-        Me.DetailView1.Items.Add(Me.Item45)
-        Me.DetailView1.Items.Add(Me.ItemAbst_XY)
-        Me.DetailView1.Items.Add(Me.ItemSGA_XY)
-        Me.DetailView1.Items.Add(Me.ItemSGE_XY)
-        Me.DetailView1.Items.Add(Me.txtSE_Hochformat)
-        Me.DetailView1.Items.Add(Me.txtLEH_Hochformat)
-        Me.DetailView1.Items.Add(Me.Item54)
-        Me.DetailView1.Items.Add(Me.Item55)
-        Me.DetailView1.Items.Add(Me.Item56)
-        Me.DetailView1.Items.Add(Me.Item57)
-        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
-        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
-        Me.DetailView1.Items.Add(Me.ItmAGLinienart)
         Me.DetailView1.Items.Add(Me.cmbTopografieModus)
-        Me.DetailView1.Items.Add(Me.txtSY)
-        Me.DetailView1.Items.Add(Me.Item29)
-        Me.DetailView1.Items.Add(Me.Item30)
-        Me.DetailView1.Items.Add(Me.Item31)
-        Me.DetailView1.Items.Add(Me.Item34)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
+        Me.DetailView1.Items.Add(Me.ItmAGLinienart)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
         Me.DetailView1.Items.Add(Me.cmdNeuAuswerten)
-        Me.DetailView1.Items.Add(Me.txtPNR_N)
-        Me.DetailView1.Items.Add(Me.cmdNeupunktePosition)
-        Me.DetailView1.Items.Add(Me.Item15)
         Me.DetailView1.Items.Add(Me.Item28)
         Me.DetailView1.Items.Add(Me.ItemPageBreak4)
+        Me.DetailView1.Items.Add(Me.HeaderMessungAbsteckmodus)
+        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
         Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
         Me.DetailView1.Items.Add(Me.HeaderAbstPkt_X)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckung)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungPosition)
-        Me.DetailView1.Items.Add(Me.Item19)
-        Me.DetailView1.Items.Add(Me.Item18)
-        Me.DetailView1.Items.Add(Me.Item16)
-        Me.DetailView1.Items.Add(Me.Item17)
-        Me.DetailView1.Items.Add(Me.Item20)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
+        Me.DetailView1.Items.Add(Me.cmdAbsteckung_Anfahren)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungStrecke)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungRichtung)
-        Me.DetailView1.Items.Add(Me.Item21)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQ)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDL)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZ)
-        Me.DetailView1.Items.Add(Me.Item22)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQ)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDLPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDL)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZPic)
+        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZ)
         Me.DetailView1.Items.Add(Me.txtAbsteckung_LEH)
         Me.DetailView1.Items.Add(Me.txtAbsteckung_SE)
         Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
         Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZPic)
-        Me.DetailView1.Items.Add(Me.cmdAbsteckung_Anfahren)
-        Me.DetailView1.Items.Add(Me.HeaderMessungAbsteckmodus)
-        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
-        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
-        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
+        Me.DetailView1.Items.Add(Me.Item22)
         Me.DetailView1.Items.Add(Me.ItemPageBreak3)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung2)
-        Me.DetailView1.Items.Add(Me.Item9)
+        Me.DetailView1.Items.Add(Me.cmbAchse)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
         Me.DetailView1.Items.Add(Me.HeaderAPkt_Y)
         Me.DetailView1.Items.Add(Me.HeaderAPkt_X)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
         Me.DetailView1.Items.Add(Me.HeaderEPkt_Y)
         Me.DetailView1.Items.Add(Me.HeaderEPkt_X)
-        Me.DetailView1.Items.Add(Me.Item12)
-        Me.DetailView1.Items.Add(Me.Item13)
         Me.DetailView1.Items.Add(Me.HeaderSG_Länge)
         Me.DetailView1.Items.Add(Me.HeaderSG_Winkel)
-        Me.DetailView1.Items.Add(Me.Item14)
-        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
-        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
         Me.DetailView1.Items.Add(Me.txtSG_Sollwert_Y)
         Me.DetailView1.Items.Add(Me.txtSG_Sollwert_X)
+        Me.DetailView1.Items.Add(Me.txtSG_Sollwert_Z)
         Me.DetailView1.Items.Add(Me.txtAchsabsteckung_LEH)
         Me.DetailView1.Items.Add(Me.txtAchsabsteckung_SE)
-        Me.DetailView1.Items.Add(Me.txtSG_Sollwert_Z)
-        Me.DetailView1.Items.Add(Me.cmbAchse)
         Me.DetailView1.Items.Add(Me.HeaderSG_Strecke)
         Me.DetailView1.Items.Add(Me.HeaderSG_Richtung)
-        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
-        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Z)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ_Pic)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_X_Pic_Dummy)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Z_Pic_Dummy)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_VerbesserungPic)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung2)
+        Me.DetailView1.Items.Add(Me.Item14)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_PNR)
-        Me.DetailView2.Items.Add(Me.Item26)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_MessungLäuft)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Y_Pic)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_Y)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_X)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_dY_Pic)
-        Me.DetailView2.Items.Add(Me.Item27)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_dY)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_dX_Pic)
         Me.DetailView2.Items.Add(Me.Header_pnl_SG_dX)
-        Me.DetailView2.Items.Add(Me.Item25)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Z)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ_Pic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_dZ)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_VerbesserungPic)
+        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Verbesserung2)
         Me.DetailView2.Items.Add(Me.ItemÜbernehmenFrage)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_Y_Pic)
-        Me.DetailView2.Items.Add(Me.Header_pnl_SG_MessungLäuft)
-        Me.DetailView3.Items.Add(Me.HeaderGW)
-        Me.DetailView3.Items.Add(Me.Item59)
-        Me.DetailView3.Items.Add(Me.Item58)
-        Me.DetailView3.Items.Add(Me.Item60)
-        Me.DetailView3.Items.Add(Me.Header_HP1_Messwerte)
-        Me.DetailView3.Items.Add(Me.Item61)
-        Me.DetailView3.Items.Add(Me.Header_HP2_Messwerte)
-        Me.DetailView3.Items.Add(Me.Item62)
-        Me.DetailView3.Items.Add(Me.Header_P_Messwerte)
-        Me.DetailView3.Items.Add(Me.Item63)
-        Me.DetailView3.Items.Add(Me.Header_GW_Messen)
-        Me.DetailView3.Items.Add(Me.Item64)
-        Me.DetailView3.Items.Add(Me.Header_P_gerechnet)
-        Me.DetailView3.Items.Add(Me.Item65)
-        Me.DetailView3.Items.Add(Me.Header_P_Abstand)
-        Me.DetailView3.Items.Add(Me.ItemPicture_MideVo1)
-        Me.DetailView3.Items.Add(Me.Header_GW_Länge)
         Me.DetailView3.Items.Add(Me.ItemPageBreak_GWS_P_Messen)
+        Me.DetailView3.Items.Add(Me.Header_HP1_Messwerte)
+        Me.DetailView3.Items.Add(Me.Header_HP2_Messwerte)
+        Me.DetailView3.Items.Add(Me.Header_P_Messwerte)
+        Me.DetailView3.Items.Add(Me.Header_P_gerechnet)
+        Me.DetailView3.Items.Add(Me.Header_P_Abstand)
+        Me.DetailView3.Items.Add(Me.Header_GW_Länge)
         Me.DetailView3.Items.Add(Me.ItemPageBreak_GWS_P_Abstand)
-        Me.DetailView3.Items.Add(Me.HeaderGW2)
-        Me.DetailView3.Items.Add(Me.Item66)
         Me.DetailView3.Items.Add(Me.Header_HP1_Messwerte2)
-        Me.DetailView3.Items.Add(Me.Item67)
         Me.DetailView3.Items.Add(Me.Header_HP2_Messwerte2)
-        Me.DetailView3.Items.Add(Me.Item69)
         Me.DetailView3.Items.Add(Me.cmbAbstand_P_HP1HP2)
         Me.DetailView3.Items.Add(Me.txtAbstand_P_HP1HP2)
-        Me.DetailView3.Items.Add(Me.Item70)
-        Me.DetailView3.Items.Add(Me.Header_GW_Messen2)
-        Me.DetailView3.Items.Add(Me.Item71)
         Me.DetailView3.Items.Add(Me.Header_P_gerechnet2)
-        Me.DetailView3.Items.Add(Me.Item72)
         Me.DetailView3.Items.Add(Me.Header_P_Abstand2)
-        Me.DetailView3.Items.Add(Me.ItemPicture_MideVo2)
-        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.DetailView2)
         Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_Abbrechen)
         Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_OK)
         Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_Meßwerte_neu_Messen)
-        Me.pnlGeradeWinkelMessung.Controls.Add(Me.DetailView3)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_T)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_I)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.cmdAchsabsteckung_O)
+        Me.pnlAchsabsteckung_Messwerte.Controls.Add(Me.DetailView2)
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Abbrechen)
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_OK)
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.cmdGW_Messung_I)
@@ -521,7 +570,7 @@ Partial Class frmPolarpunktberechnung
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_P)
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_HP2)
         Me.pnlGeradeWinkelMessung.Controls.Add(Me.TouchRadioButton_HP1)
-        Me.Controls.Add(Me.DetailView1)
+        Me.pnlGeradeWinkelMessung.Controls.Add(Me.DetailView3)
         Me.Controls.Add(Me.cmdMessung_W)
         Me.Controls.Add(Me.cmdMessung_R)
         Me.Controls.Add(Me.cmdMessung_I)
@@ -533,9 +582,6 @@ Partial Class frmPolarpunktberechnung
         Me.Controls.Add(Me.cmdSG_OK)
         Me.Controls.Add(Me.cmdSG_Abbrechen)
         Me.Controls.Add(Me.cmdAbsteckung_T)
-        Me.Controls.Add(Me.cmdAchsabsteckung_T)
-        Me.Controls.Add(Me.cmdAchsabsteckung_I)
-        Me.Controls.Add(Me.cmdAchsabsteckung_O)
         Me.Controls.Add(Me.cmdAchse_Hinzu)
         Me.Controls.Add(Me.cmdAchse_Löschen)
         Me.Controls.Add(Me.cmdAchse_Maße)
@@ -551,5 +597,25 @@ Partial Class frmPolarpunktberechnung
         Me.Controls.Add(Me.cmdFoto)
         Me.Controls.Add(Me.pnlGeradeWinkelMessung)
         Me.Controls.Add(Me.cmdMessung_GW)
+        Me.Controls.Add(Me.DetailView1)
+        ' Fonts as the sibling screens give them (Skalieren scales them); a page's buttons show with
+        ' their page (PageChanged), so the form opens on page 0 without them.
+        For Each Ansicht As DetailView_MideVo In New DetailView_MideVo() {Me.DetailView1, Me.DetailView2, Me.DetailView3}
+            For Each Item As Resco.Controls.DetailView.Item In Ansicht.Items
+                Item.LabelFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Bold)
+                Item.TextFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular)
+            If Item.GetType() Is GetType(Resco.Controls.DetailView.Item) Then Item.ItemBorder = Resco.Controls.DetailView.ItemBorder.None
+                If Item.GetType() Is GetType(Resco.Controls.DetailView.Item) Then Item.ItemBorder = Resco.Controls.DetailView.ItemBorder.None
+                If TypeOf Item Is ItemPicture_MideVo Then DirectCast(Item, ItemPicture_MideVo).Stretch_Image = False
+            Next
+        Next
+        For Each Fläche As Control In New Control() {Me, Me.pnlAchsabsteckung_Messwerte, Me.pnlGeradeWinkelMessung}
+            For Each Knopf As Control In Fläche.Controls
+                If Not TypeOf Knopf Is MideVo_Controls.ImageButton_MideVo Then Continue For
+                Knopf.Font = New System.Drawing.Font("Tahoma", 6.0!, System.Drawing.FontStyle.Regular)
+                DirectCast(Knopf, MideVo_Controls.ImageButton_MideVo).WordWrap = True
+                If Fläche Is Me Then Knopf.Visible = Knopf Is Me.cmdFoto
+            Next
+        Next
     End Sub
 End Class
