@@ -295,135 +295,119 @@ Partial Public Class frmGPS_Messung
                 Liste.Key.Images.Add(New Bitmap(16, 16))
             Next
         Next
+        ' The items a job uses, page by page in the order the code numbers the pages (0 connection,
+        ' 1 new points, 2 stakeout, 3 axis stakeout, 4 sky plot, 5 antenna test), with their captions
+        ' (what the code sets at run time is left out); the portrait fields stay hidden in landscape.
+        Me.ItemPageBreak_MideVo1.Text = "Verbind."
+        Me.ItemPageBreak2.Text = "Neupunkte"
+        Me.ItemPageBreak4.Text = "Absteck."
+        Me.ItemPageBreak_Achsabsteckung.Text = "Achsabst."
+        Me.ItemPageBreak_MideVo2.Text = "SkyPlot"
+        Me.ItemPageBreak_Antennentest.Text = "Ant.-Test"
+        Me.HeaderVerbindung2.Label = "Verbindungstest"
+        Me.cmdGPS_Antenne_verbinden.Text = "Antenne verbinden"
+        Me.HeaderGPS_Antenne_Status.Label = "Antenne:"
+        Me.cmdGPS_Korrekturdaten_verbinden.Text = "Korrekturdaten verbinden"
+        Me.HeaderGPS_Korrekturdaten_Status.Label = "Korrekturdaten:"
+        Me.cmbTransformationssatz.Label = "Transf.-Satz:"
+        Me.cmdTransformationssatz_Info.Text = "Info"
+        Me.cmdSeiteWechseln.Text = "Neupunkte"
+        Me.txtKQ_2D_3D_Hochformat.Visible = False
+        Me.txtDOP_Hochformat.Visible = False
+        Me.cmbPunktcode.Label = "Punktcode:"
+        ' The choices: point codes as Punktcode_in_Combobox maps them without the optional ones (Load adds
+        ' those), the others as in the polar screen.
+        Me.cmbPunktcode.StringData = New String() {"Neubestimmung", "Ignorieren"}
+        Me.cmbOA.StringData = New String() {"", "LageFP", "GrenzPkt", "SicherPkt", "SonstVP", "BesGebP", "BesBWP", "BesTopP"}
+        Me.cmbTopografieModus.StringData = New String() {"Einzelpunkte", "Topografie"}
+        Me.cmbPunktcode_Dummy.Label = "Punktcode:"
+        Me.cmdPNR_N.Text = "N.Pkt"
+        Me.txtPNR_N.Label = "N.Pkt:"
+        Me.txtAntennenhöhe.Label = "Ant.-Höhe:"
+        Me.txtSH.Label = "Sollhöhe:"
+        Me.txtBemerkungZielpunkt.Label = "Bemerkung:"
+        Me.txtKST.Label = "KST:"
+        Me.cmbOA.Label = "OA:"
+        Me.cmbTopografieModus.Label = "Modus:"
+        Me.itmAGLinienart.Label = "Linienart:"
+        Me.cmdPNR_Absteckung.Text = "Abst.Pkt"
+        Me.txtPNR_Absteckung.Label = "Abst.Pkt:"
+        Me.txtKQ_2D_3D_Absteckung_Hochformat.Visible = False
+        Me.txtDOP_Absteckung_Hochformat.Visible = False
+        Me.HeaderAbsteckungDQ.Label = "ΔQ:"
+        Me.HeaderAbsteckungDL.Label = "ΔL:"
+        Me.HeaderAbsteckungDZ.Label = "ΔZ"
+        Me.ItemAbsteckung_Ergebnis_dS.Label = "ΔS:"
+        Me.ItemAbsteckung_Ergebnis_dZ.Label = "ΔZ:"
+        Me.ItemAbsteckung_Ergebnis_dS_Hochformat.Visible = False
+        Me.ItemAbsteckung_Ergebnis_dZ_Hochformat.Visible = False
+        Me.txtAbsteckung_Antennenhöhe.Label = "Ant.-Höhe:"
+        Me.txtAbsteckung_RH.Label = "RH:"
+        Me.txtAbsteckung_Bemerkung.Label = "Bemerkung:"
+        Me.cmbAchse.Label = "Achse:"
+        Me.cmdSG_Punkt_A.Text = "A.Pkt"
+        Me.txtSG_Punkt_A.Label = "A.Pkt:"
+        Me.cmdSG_Punkt_E.Text = "E.Pkt"
+        Me.txtSG_Punkt_E.Label = "E.Pkt:"
+        Me.HeaderSG_Länge1.Label = "Länge:"
+        Me.HeaderSG_Länge_Hochformat.Visible = False
+        Me.cmdSG_Punkt_N.Text = "N.Pkt"
+        Me.txtSG_Punkt_N.Label = "N.Pkt:"
+        Me.txtKQ_2D_3D_Achsabsteckung_Hochformat.Visible = False
+        Me.txtDOP_Achsabsteckung_Hochformat.Visible = False
+        Me.HeaderAchsabsteckungDQ.Label = "ΔQ:"
+        Me.HeaderAchsabsteckungDL.Label = "ΔL:"
+        Me.HeaderAchsabsteckungDZ.Label = "ΔZA"
+        Me.txtAchsabsteckung_Antennenhöhe.Label = "Ant.-Höhe:"
+        Me.txtAchsabsteckung_Bemerkung.Label = "Bemerkung:"
+        Me.HeaderSkyPlot.Label = "Satelliten"
+        Me.txtKQ_2D_3D_Antennentest.Label = "KQ:"
+        Me.txtDOP_Antennentest.Label = "DOP:"
+        Me.cmdAntennentest.Text = "Antennentest starten"
+        Me.txtEpochen_Antennentest.Label = "Epochen:"
+        Me.itmDurchläufe_Antennentest.Label = "Durchläufe:"
+        ' Each page of the view ends in a blank row as high as the button rows, so its last field scrolls clear of them.
+        Me.Item8.Height = 64 : Me.Item50.Height = 64 : Me.Item19.Height = 64 : Me.Item40.Height = 64
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
+        Me.DetailView1.Items.Add(Me.HeaderVerbindung)
         Me.DetailView1.Items.Add(Me.HeaderVerbindung2)
-        Me.DetailView1.Items.Add(Me.Item8)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Verbindung)
         Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Verbindung)
         Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Verbindung)
+        Me.DetailView1.Items.Add(Me.itmAntennenverbindung)
         Me.DetailView1.Items.Add(Me.Item4)
         Me.DetailView1.Items.Add(Me.cmdGPS_Antenne_verbinden)
-        Me.DetailView1.Items.Add(Me.cmdGPS_Korrekturdaten_verbinden)
-        Me.DetailView1.Items.Add(Me.itmAntennenverbindung)
         Me.DetailView1.Items.Add(Me.HeaderGPS_Antenne_Status)
         Me.DetailView1.Items.Add(Me.Item13)
+        Me.DetailView1.Items.Add(Me.cmdGPS_Korrekturdaten_verbinden)
         Me.DetailView1.Items.Add(Me.HeaderGPS_Korrekturdaten_Status)
-        Me.DetailView1.Items.Add(Me.Item10)
-        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
-        Me.DetailView1.Items.Add(Me.txtPNR_N)
-        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Absteckung)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung)
-        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung)
-        Me.DetailView1.Items.Add(Me.Item17)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo2)
-        Me.DetailView1.Items.Add(Me.HeaderSkyPlot)
-        Me.DetailView1.Items.Add(Me.HeaderSkyPlot2)
-        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_SkyPlot)
-        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_SkyPlot)
-        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_SkyPlot)
-        Me.DetailView1.Items.Add(Me.txtSH)
-        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
-        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckung2)
         Me.DetailView1.Items.Add(Me.itmUndulationstabelle)
-        Me.DetailView1.Items.Add(Me.cmdNeupunktposition)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckung)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungPosition)
-        Me.DetailView1.Items.Add(Me.Item9)
-        Me.DetailView1.Items.Add(Me.Item5)
-        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
-        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
-        Me.DetailView1.Items.Add(Me.HeaderSG_Länge1)
-        Me.DetailView1.Items.Add(Me.HeaderSG_Länge2)
-        Me.DetailView1.Items.Add(Me.Item21)
-        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
-        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
-        Me.DetailView1.Items.Add(Me.Item25)
-        Me.DetailView1.Items.Add(Me.ItemTextBox_MideVo1)
-        Me.DetailView1.Items.Add(Me.Item20)
-        Me.DetailView1.Items.Add(Me.Item23)
-        Me.DetailView1.Items.Add(Me.Item27)
-        Me.DetailView1.Items.Add(Me.ItemNumeric_MideVo2)
-        Me.DetailView1.Items.Add(Me.Item35)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_PNR)
-        Me.DetailView1.Items.Add(Me.Item26)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_Y_Pic)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_Y)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_X)
-        Me.DetailView1.Items.Add(Me.Item15)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dY_Pic)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dY)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dX_Pic)
-        Me.DetailView1.Items.Add(Me.Header_pnl_SG_dX)
-        Me.DetailView1.Items.Add(Me.Item24)
-        Me.DetailView1.Items.Add(Me.ItemÜbernehmenFrage)
-        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.Item28)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQPic)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQ)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDLPic)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDL)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZ)
-        Me.DetailView1.Items.Add(Me.ItemPicture_MideVo1)
-        Me.DetailView1.Items.Add(Me.Item34)
-        Me.DetailView1.Items.Add(Me.ItemPicture_MideVo2)
-        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZPic)
-        Me.DetailView1.Items.Add(Me.Item36)
-        Me.DetailView1.Items.Add(Me.Item37)
-        Me.DetailView1.Items.Add(Me.Item38)
-        Me.DetailView1.Items.Add(Me.Item39)
-        Me.DetailView1.Items.Add(Me.Item40)
-        Me.DetailView1.Items.Add(Me.HeaderAPkt_Y)
-        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_N)
-        Me.DetailView1.Items.Add(Me.Item32)
-        Me.DetailView1.Items.Add(Me.txtSG_Punkt_N)
-        Me.DetailView1.Items.Add(Me.ItemLink_MideVo1)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Achsabsteckung)
-        Me.DetailView1.Items.Add(Me.Item41)
-        Me.DetailView1.Items.Add(Me.cmbPunktcode_Dummy)
-        Me.DetailView1.Items.Add(Me.txtAbsteckung_Antennenhöhe)
-        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
-        Me.DetailView1.Items.Add(Me.Item14)
-        Me.DetailView1.Items.Add(Me.Item22)
-        Me.DetailView1.Items.Add(Me.Item42)
-        Me.DetailView1.Items.Add(Me.Item44)
-        Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
-        Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
-        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
-        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_X)
-        Me.DetailView1.Items.Add(Me.Item48)
-        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Antennenhöhe)
-        Me.DetailView1.Items.Add(Me.Item45)
-        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_SY)
-        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Bemerkung)
-        Me.DetailView1.Items.Add(Me.Item12)
-        Me.DetailView1.Items.Add(Me.Item16)
-        Me.DetailView1.Items.Add(Me.Item30)
+        Me.DetailView1.Items.Add(Me.Item10)
+        Me.DetailView1.Items.Add(Me.cmbTransformationssatz)
+        Me.DetailView1.Items.Add(Me.cmdTransformationssatz_Info)
+        Me.DetailView1.Items.Add(Me.Item49)
+        Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
+        Me.DetailView1.Items.Add(Me.Item8)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus)
+        Me.DetailView1.Items.Add(Me.Item1)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D)
+        Me.DetailView1.Items.Add(Me.txtDOP)
         Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Hochformat)
         Me.DetailView1.Items.Add(Me.txtDOP_Hochformat)
-        Me.DetailView1.Items.Add(Me.ItemAbst_XY)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung_Hochformat)
-        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung_Hochformat)
-        Me.DetailView1.Items.Add(Me.HeaderSG_Länge_Hochformat)
-        Me.DetailView1.Items.Add(Me.Item33)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung_Hochformat)
-        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung_Hochformat)
-        Me.DetailView1.Items.Add(Me.Item49)
-        Me.DetailView1.Items.Add(Me.cmbTransformationssatz)
-        Me.DetailView1.Items.Add(Me.HeaderNeupunkte)
-        Me.DetailView1.Items.Add(Me.Item6)
+        Me.DetailView1.Items.Add(Me.Item11)
         Me.DetailView1.Items.Add(Me.cmbPunktcode)
-        Me.DetailView1.Items.Add(Me.txtAntennenhöhe)
-        Me.DetailView1.Items.Add(Me.Item50)
+        Me.DetailView1.Items.Add(Me.cmbPunktcode_Dummy)
         Me.DetailView1.Items.Add(Me.cmdPNR_N)
+        Me.DetailView1.Items.Add(Me.txtPNR_N)
+        Me.DetailView1.Items.Add(Me.cmdNeupunktposition)
+        Me.DetailView1.Items.Add(Me.txtAntennenhöhe)
+        Me.DetailView1.Items.Add(Me.txtSH)
         Me.DetailView1.Items.Add(Me.Item43)
         Me.DetailView1.Items.Add(Me.txtBemerkungZielpunkt)
-        Me.DetailView1.Items.Add(Me.Item7)
         Me.DetailView1.Items.Add(Me.txtSY)
         Me.DetailView1.Items.Add(Me.txtABM)
         Me.DetailView1.Items.Add(Me.Item46)
@@ -432,63 +416,140 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.Item47)
         Me.DetailView1.Items.Add(Me.txtKST)
         Me.DetailView1.Items.Add(Me.cmbOA)
-        Me.DetailView1.Items.Add(Me.Item11)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
-        Me.DetailView1.Items.Add(Me.HeaderAbsteckung)
+        Me.DetailView1.Items.Add(Me.cmbTopografieModus)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
+        Me.DetailView1.Items.Add(Me.itmAGLinienart)
+        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
+        Me.DetailView1.Items.Add(Me.Item50)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
+        Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
+        Me.DetailView1.Items.Add(Me.HeaderAbstPkt_X)
+        Me.DetailView1.Items.Add(Me.ItemAbst_XY)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungPosition)
-        Me.DetailView1.Items.Add(Me.Item19)
-        Me.DetailView1.Items.Add(Me.Item18)
-        Me.DetailView1.Items.Add(Me.Item29)
-        Me.DetailView1.Items.Add(Me.Item31)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Absteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Absteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtDOP_Absteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item14)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQPic)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDQ)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDLPic)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDL)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZPic)
         Me.DetailView1.Items.Add(Me.HeaderAbsteckungDZ)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
-        Me.DetailView1.Items.Add(Me.ItemPic_Fix)
-        Me.DetailView1.Items.Add(Me.Item1)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D)
-        Me.DetailView1.Items.Add(Me.Item2)
-        Me.DetailView1.Items.Add(Me.txtDOP)
-        Me.DetailView1.Items.Add(Me.Item3)
-        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe)
-        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus)
-        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus)
-        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Absteckung)
-        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Absteckung)
-        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Absteckung)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
-        Me.DetailView1.Items.Add(Me.HeaderVerbindung)
-        Me.DetailView1.Items.Add(Me.cmdTransformationssatz_Info)
+        Me.DetailView1.Items.Add(Me.Item18)
         Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dS)
         Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dZ)
         Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dS_Hochformat)
         Me.DetailView1.Items.Add(Me.ItemAbsteckung_Ergebnis_dZ_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item42)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_Antennenhöhe)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_RH)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
+        Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
+        Me.DetailView1.Items.Add(Me.Item19)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_Achsabsteckung)
         Me.DetailView1.Items.Add(Me.cmbAchse)
         Me.DetailView1.Items.Add(Me.Item51)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungPosition)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_A)
+        Me.DetailView1.Items.Add(Me.Item5)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_E)
+        Me.DetailView1.Items.Add(Me.Item21)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge1)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge2)
+        Me.DetailView1.Items.Add(Me.HeaderSG_Länge_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item25)
+        Me.DetailView1.Items.Add(Me.cmdSG_Punkt_N)
+        Me.DetailView1.Items.Add(Me.txtSG_Punkt_N)
+        Me.DetailView1.Items.Add(Me.ItemPic_Fix_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Achsabsteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.txtDOP_Achsabsteckung_Hochformat)
+        Me.DetailView1.Items.Add(Me.Item33)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQPic)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDQ)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDLPic)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDL)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZPic)
+        Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungDZ)
+        Me.DetailView1.Items.Add(Me.Item38)
+        Me.DetailView1.Items.Add(Me.Item39)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Antennenhöhe)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_SY)
+        Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Bemerkung)
+        Me.DetailView1.Items.Add(Me.Item30)
+        Me.DetailView1.Items.Add(Me.Item40)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo2)
+        Me.DetailView1.Items.Add(Me.HeaderSkyPlot)
+        Me.DetailView1.Items.Add(Me.HeaderSkyPlot2)
+        Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_SkyPlot)
+        Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_SkyPlot)
+        Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_SkyPlot)
         Me.DetailView1.Items.Add(Me.ItemPageBreak_Antennentest)
-        Me.DetailView1.Items.Add(Me.HeaderAntennentest)
+        Me.DetailView1.Items.Add(Me.cmdAntennentest)
+        Me.DetailView1.Items.Add(Me.txtEpochen_Antennentest)
+        Me.DetailView1.Items.Add(Me.itmDurchläufe_Antennentest)
+        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Antennentest)
+        Me.DetailView1.Items.Add(Me.txtDOP_Antennentest)
         Me.DetailView1.Items.Add(Me.HeaderAntennentest2)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Antennentest)
         Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_Antennentest)
         Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Antennentest)
         Me.DetailView1.Items.Add(Me.ItemPic_Fix_Antennentest)
-        Me.DetailView1.Items.Add(Me.txtKQ_2D_3D_Antennentest)
-        Me.DetailView1.Items.Add(Me.txtDOP_Antennentest)
-        Me.DetailView1.Items.Add(Me.Item52)
         Me.DetailView1.Items.Add(Me.Item53)
-        Me.DetailView1.Items.Add(Me.cmdAntennentest)
-        Me.DetailView1.Items.Add(Me.itmEpochen_Antennentest)
-        Me.DetailView1.Items.Add(Me.txtEpochen_Antennentest)
-        Me.DetailView1.Items.Add(Me.itmDurchläufe_Antennentest)
-        Me.DetailView1.Items.Add(Me.Item54)
-        Me.DetailView1.Items.Add(Me.ItemAGLinienartOben)
-        Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
-        Me.DetailView1.Items.Add(Me.itmAGLinienart)
-        Me.DetailView1.Items.Add(Me.cmbTopografieModus)
-        Me.DetailView1.Items.Add(Me.itmAntennentyp)
+        ' Layout on the 320x240 landscape design that Skalieren scales to the screen: the detail view
+        ' fills the form with its pages at the bottom (the sky plot ends above them), each page's
+        ' buttons lie in a row above the pages (x 2 + 32 a place), the line-capture buttons above them.
+        Me.DetailView1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.DetailView1.Bounds = New System.Drawing.Rectangle(0, 0, 320, 240)
+        Me.DetailView1.PagesLocation = Resco.Controls.DetailView.RescoPagesLocation.Bottom
+        Me.cmdLinksNeu.Bounds = New System.Drawing.Rectangle(2, 188, 29, 29) : Me.cmdLinksNeu.Text = "<"
+        Me.cmdRechtsNeu.Bounds = New System.Drawing.Rectangle(34, 188, 29, 29) : Me.cmdRechtsNeu.Text = ">"
+        Me.cmdLöschen.Bounds = New System.Drawing.Rectangle(66, 188, 29, 29) : Me.cmdLöschen.Text = "Lösch."
+        Me.cmdHinzu.Bounds = New System.Drawing.Rectangle(98, 188, 29, 29) : Me.cmdHinzu.Text = "Hinzu"
+        Me.lbTrenner1.Bounds = New System.Drawing.Rectangle(128, 188, 1, 29) : Me.lbTrenner1.BackColor = System.Drawing.Color.Black
+        Me.cmdMessung_StartStop.Bounds = New System.Drawing.Rectangle(130, 188, 61, 29)
+        Me.lbTrenner2.Bounds = New System.Drawing.Rectangle(192, 188, 1, 29) : Me.lbTrenner2.BackColor = System.Drawing.Color.Black
+        Me.cmdBogenschnitt.Bounds = New System.Drawing.Rectangle(194, 188, 29, 29) : Me.cmdBogenschnitt.Text = "Bogen"
+        Me.cmdXYZ.Bounds = New System.Drawing.Rectangle(226, 188, 29, 29) : Me.cmdXYZ.Text = "XYZ"
+        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(290, 188, 29, 29) : Me.cmdFoto.Text = "Foto"
+        Me.cmdAGLinienarten.Bounds = New System.Drawing.Rectangle(2, 156, 93, 29)
+        Me.cmdAGLinienfunktion.Bounds = New System.Drawing.Rectangle(98, 156, 61, 29)
+        Me.cmdAGBogenfunktion.Bounds = New System.Drawing.Rectangle(162, 156, 61, 29)
+        Me.cmdAGDialog.Bounds = New System.Drawing.Rectangle(226, 156, 29, 29) : Me.cmdAGDialog.Text = "AG"
+        Me.cmdAbsteckung_Übernehmen.Bounds = New System.Drawing.Rectangle(2, 188, 61, 29) : Me.cmdAbsteckung_Übernehmen.Text = "Übernehmen"
+        Me.cmdAbsteckung_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 188, 61, 29) : Me.cmdAbsteckung_Abbrechen.Text = "Abbrechen"
+        Me.cmdMessung_StartStop_Absteckung.Bounds = New System.Drawing.Rectangle(130, 188, 61, 29)
+        Me.cmdAbsteckmodus.Bounds = New System.Drawing.Rectangle(194, 188, 29, 29) : Me.cmdAbsteckmodus.Text = "Modus"
+        Me.cmdPunktverschub.Bounds = New System.Drawing.Rectangle(226, 188, 61, 29)
+        Me.cmdSG_Übernehmen.Bounds = New System.Drawing.Rectangle(2, 188, 61, 29) : Me.cmdSG_Übernehmen.Text = "Übernehmen"
+        Me.cmdSG_Abbrechen.Bounds = New System.Drawing.Rectangle(66, 188, 61, 29) : Me.cmdSG_Abbrechen.Text = "Abbrechen"
+        Me.cmdMessung_StartStop_SG.Bounds = New System.Drawing.Rectangle(130, 188, 61, 29) : Me.cmdMessung_StartStop_SG.Text = "Messung starten"
+        Me.cmdAchse_Hinzu.Bounds = New System.Drawing.Rectangle(194, 188, 29, 29) : Me.cmdAchse_Hinzu.Text = "Hinzu"
+        Me.cmdAchse_Löschen.Bounds = New System.Drawing.Rectangle(226, 188, 29, 29) : Me.cmdAchse_Löschen.Text = "Lösch."
+        Me.cmdAchse_Maße.Bounds = New System.Drawing.Rectangle(258, 188, 29, 29) : Me.cmdAchse_Maße.Text = "Maße"
+        Me.Antenne_Batteriestatus.Bounds = New System.Drawing.Rectangle(2, 184, 100, 34)
+        Me.ListBox_Antennentest.Bounds = New System.Drawing.Rectangle(0, 82, 320, 136)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
+        Me.ClientSize = New System.Drawing.Size(320, 240)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.ControlBox = False
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Controls.Add(Me.cmdXYZ)
         Me.Controls.Add(Me.lbTrenner1)
         Me.Controls.Add(Me.lbTrenner2)
@@ -503,7 +564,6 @@ Partial Public Class frmGPS_Messung
         Me.Controls.Add(Me.cmdRechtsNeu)
         Me.Controls.Add(Me.cmdLinksNeu)
         Me.Controls.Add(Me.cmdMessung_StartStop)
-        Me.Controls.Add(Me.DetailView1)
         Me.Controls.Add(Me.cmdMessung_StartStop_Absteckung)
         Me.Controls.Add(Me.cmdAbsteckung_Übernehmen)
         Me.Controls.Add(Me.cmdAbsteckung_Abbrechen)
@@ -518,5 +578,21 @@ Partial Public Class frmGPS_Messung
         Me.Controls.Add(Me.cmdAGLinienfunktion)
         Me.Controls.Add(Me.cmdAGBogenfunktion)
         Me.Controls.Add(Me.cmdFoto)
+        Me.Controls.Add(Me.DetailView1)
+        ' Fonts as the sibling screens give them (Skalieren scales them); a page's buttons, separators,
+        ' sky plot and test list show with their page (PageChanged), so the form opens on page 0 without them.
+        For Each Item As Resco.Controls.DetailView.Item In Me.DetailView1.Items
+            Item.LabelFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Bold)
+            Item.TextFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular)
+            If Item.GetType() Is GetType(Resco.Controls.DetailView.Item) Then Item.ItemBorder = Resco.Controls.DetailView.ItemBorder.None
+            If TypeOf Item Is ItemPicture_MideVo Then DirectCast(Item, ItemPicture_MideVo).Stretch_Image = False
+        Next
+        For Each Knopf As Control In Me.Controls
+            If TypeOf Knopf Is MideVo_Controls.ImageButton_MideVo Then
+                Knopf.Font = New System.Drawing.Font("Tahoma", 6.0!, System.Drawing.FontStyle.Regular)
+                DirectCast(Knopf, MideVo_Controls.ImageButton_MideVo).WordWrap = True
+            End If
+            If Knopf IsNot Me.DetailView1 AndAlso Knopf IsNot Me.Antenne_Batteriestatus Then Knopf.Visible = Knopf Is Me.cmdFoto
+        Next
     End Sub
 End Class
