@@ -138,6 +138,7 @@ Partial Public NotInheritable Class Funktionen
         Cursor_Default() ' sonst war die OK-Fläche nicht reactive - es koennte jedoch auch durch Hintergrundprozesse das Cursor-Handling gestört worden sein
         _Hinweis_mit_Timeout = New ctrlHinweis_mit_Timeout
         _Hinweis_mit_Timeout_OverlayForm = New MideVo_Controls.NorbeTia_OverlayForm
+        _Hinweis_mit_Timeout_geschlossen = False
         ' KeyPreview lets the overlay's key handlers see keys before the child control does.
         _Hinweis_mit_Timeout_OverlayForm.KeyPreview = True
         _Hinweis_mit_Timeout_abgebrochen = False
@@ -190,6 +191,33 @@ Partial Public NotInheritable Class Funktionen
     Private Shared Sub Hinweis_mit_Timeout_OverlayForm_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles _Hinweis_mit_Timeout_OverlayForm.KeyPress
         e.Handled = True
         _Hinweis_mit_Timeout_abgebrochen = True
+    End Sub
+
+    Private Shared WithEvents _Statusmeldung_Uhr As System.Windows.Forms.Timer
+    Private Shared _Statusmeldung_Hinweis As ctrlHinweis_mit_Timeout
+
+    ''' <summary>
+    ''' Status text of a device driver (005 EventStatusMeldung: "Prisma suchen...", "Bitte ALL-Taste
+    ''' drücken" …): shown as a notice that does not stop the driver, for 2 s or until the next one;
+    ''' an empty text closes it. Drivers report from their measuring thread, so it is shown on the
+    ''' windows' thread.
+    ''' </summary>
+    Public Shared Sub StatusMeldung(ByVal txt As String)
+        If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
+            Application.OpenForms(0).BeginInvoke(New Action(Of String)(AddressOf StatusMeldung), txt)
+        ElseIf txt = String.Empty Then
+            If _Hinweis_mit_Timeout Is _Statusmeldung_Hinweis Then Hinweis_mit_Timeout_schließen()
+        Else
+            Hinweis_mit_Timeout_anzeigen(txt, 0, ctrlHinweis_mit_Timeout.Icon.Info, True, True)
+            _Statusmeldung_Hinweis = _Hinweis_mit_Timeout
+            If _Statusmeldung_Uhr Is Nothing Then _Statusmeldung_Uhr = New System.Windows.Forms.Timer With {.Interval = 2000}
+            _Statusmeldung_Uhr.Stop() : _Statusmeldung_Uhr.Start()
+        End If
+    End Sub
+
+    Private Shared Sub Statusmeldung_Uhr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Statusmeldung_Uhr.Tick
+        _Statusmeldung_Uhr.Stop()
+        If _Hinweis_mit_Timeout Is _Statusmeldung_Hinweis Then Hinweis_mit_Timeout_schließen()
     End Sub
 #End Region
 

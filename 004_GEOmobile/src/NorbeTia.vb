@@ -130,6 +130,7 @@ Module NorbeTia
         AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerlogDateiSchreiben, AddressOf GEO_mobile.Funktionen.Fehler_Log_Datei_schreiben
         AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweis_mit_Timeout_schließen, AddressOf GEO_mobile.Funktionen.Hinweis_mit_Timeout_schließen
         AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf GEO_mobile.Funktionen.Hinweis_mit_Timeout_anzeigen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventStatusMeldung, AddressOf GEO_mobile.Funktionen.StatusMeldung
         AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf GEO_mobile.Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
         AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox_mit_Auswahlliste_anzeigen, AddressOf GEO_mobile.Funktionen.Messagebox_mit_Auswahlliste_anzeigen_mit_ByRef_Rückgabe
 

@@ -89,6 +89,7 @@ Public Module Programmstart
         AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerlogDateiSchreiben, AddressOf Funktionen.Fehler_Log_Datei_schreiben
         AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweis_mit_Timeout_schließen, AddressOf Funktionen.Hinweis_mit_Timeout_schließen
         AddHandler Global.NorbeTia.Basis.Funktionen.EventHinweisMitTimeoutAnzeigen, AddressOf Funktionen.Hinweis_mit_Timeout_anzeigen
+        AddHandler Global.NorbeTia.Basis.Funktionen.EventStatusMeldung, AddressOf Funktionen.StatusMeldung
         AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox, AddressOf Funktionen.Messagebox_mit_Standardbuttons_anzeigen_mit_ByRef_Rückgabe
         AddHandler Global.NorbeTia.Basis.Funktionen.EventMessagebox_mit_Auswahlliste_anzeigen, AddressOf Funktionen.Messagebox_mit_Auswahlliste_anzeigen_mit_ByRef_Rückgabe
         AddHandler Global.NorbeTia.Basis.Funktionen.EventWarteDialogAnzeigen, AddressOf Funktionen.WarteDialogAnzeigen
