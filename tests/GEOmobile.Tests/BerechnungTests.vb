@@ -46,7 +46,7 @@ Public Class BerechnungTests
     End Sub
 
     ' Entry of the calculation page chosen as a user does (double click); returns when its screen closed.
-    Private Shared Sub Menü(f As frmMain, index As Integer)
+    Friend Shared Sub Menü(f As frmMain, index As Integer)
         Dim m As ctrlMenü = Programmstart.Element(Of ctrlMenü)(f, "CtrlMenü1")
         Do Until Programmstart.Element(Of Control)(m, "cmdTitel").Text.Contains("Berechnung")
             m.Menü_wechseln(True)

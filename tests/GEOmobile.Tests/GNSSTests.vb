@@ -13,7 +13,6 @@ Public Class GNSSTests
     Private _socat As Process, _gerät As GnssReceiver.Receiver, _f As frmGPS_Messung
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _f IsNot Nothing Then _f.Close()
         If Globale_Objekte.GPS_Antenne IsNot Nothing AndAlso Globale_Objekte.GPS_Antenne.Antenne_verbunden Then Globale_Objekte.GPS_Antenne.Antenne_trennen(False)
         Globale_Objekte.GPS_Antenne = Nothing
         Globale_Objekte.myfrmGPSMessung = Nothing
@@ -33,8 +32,9 @@ Public Class GNSSTests
         Globale_Objekte.Parameter.Reset()
     End Sub
 
-    ''' <summary>A new project as frmMain opens one (Messaufbau), with the GPS module licensed.</summary>
+    ''' <summary>frmMain, and a new project as it opens one (Messaufbau), with the GPS module licensed.</summary>
     Private Shared Sub Projekt_öffnen(ParamArray punkte()() As Object)
+        Programmstart.frmMain_öffnen()
         Messaufbau.Projekt_öffnen(punkte)
         Globale_Objekte.Lizenz.Modul_GPS_Erfassung = Softlock.Lizenz.Modulstatus.Vollversion
         Globale_Objekte.Parameter.GPS_Messung_beenden = False
@@ -42,8 +42,8 @@ Public Class GNSSTests
 
     Private Shared _nr As Integer
     ''' <summary>The receiver on a socat pty pair, chosen in the settings as a user does; the GNSS
-    ''' screen opened and connected to it.</summary>
-    Private Sub GNSS_öffnen()
+    ''' screen opened from the calculation menu and connected to it, then the test's steps.</summary>
+    Private Sub GNSS_öffnen(schritte As Action)
         _nr += 1
         Dim a As String = Pty("gnss15_a" & _nr), b As String = Pty("gnss15_b" & _nr)
         _socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", a, b)) With {.UseShellExecute = False})
@@ -51,12 +51,12 @@ Public Class GNSSTests
         _gerät = GnssReceiver.Receiver.OnPty(b, New GnssReceiver.Dialect())
         If Globale_Objekte.myfrmParameter Is Nothing Then Globale_Objekte.myfrmParameter = New frmParameter(True)
         Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren("externe NMEA-Daten", a)
-        _f = New frmGPS_Messung
-        Globale_Objekte.myfrmGPSMessung = _f
-        _f.Show()
-        Warten(500)
-        Item_klicken(_f, "cmdGPS_Antenne_verbinden")
-        Warten(1500)
+        Über_Menü(3, Sub(f)
+                         _f = DirectCast(f, frmGPS_Messung)
+                         Item_klicken(_f, "cmdGPS_Antenne_verbinden")
+                         Warten(1500)
+                         schritte()
+                     End Sub)
     End Sub
 
     ''' <summary>Types the text into the item's editor and leaves it, as a user does (raises Changed).</summary>
@@ -97,6 +97,7 @@ Public Class GNSSTests
     ''' <summary>Measures a point of that number for about 2.5 s (a reference height if given).</summary>
     Private Sub Messen(pnr As String, Optional Sollhöhe As Double = 0)
         Feld(Of DetailView)(_f, "DetailView1").CurrentPageIndex = 1
+        Bedienbar(_f, "DetailView1", "cmdMessung_StartStop")
         Eingeben(_f, "txtPNR_N", pnr)
         Eingeben(_f, "txtSH", Sollhöhe)
         Drücken(_f, "cmdMessung_StartStop")
@@ -120,19 +121,20 @@ Public Class GNSSTests
     Public Sub GNSS_Referenzhöhe()
         Dialoge.Starten()
         Projekt_öffnen()
-        GNSS_öffnen()
-        Dim gesehen As String = Nothing
-        Dialoge.Antworten(New Action(Of Form)(Sub(d)
-                                                  gesehen = d.GetType.Name & ": " & Feld(Of Item)(d, "itmGemittelte_Höhendifferenz").Text
-                                                  Klicken(d, "cmdOK")
-                                              End Sub))
-        Messen("30", 590.3)
-        Hinzu()
-        Messen("31")
-        Hinzu()
-        Assert.Equal("frmGPS_Messung_Referenzhöhen: 2,000 m", gesehen)
-        Assert.Equal(590.3, Punkt("30").Höhen(0).ci, 3)
-        Assert.Equal(590.3, Punkt("31").Höhen(0).ci, 3)
+        GNSS_öffnen(Sub()
+            Dim gesehen As String = Nothing
+            Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                      gesehen = d.GetType.Name & ": " & Feld(Of Item)(d, "itmGemittelte_Höhendifferenz").Text
+                                                      Klicken(d, "cmdOK")
+                                                  End Sub))
+            Messen("30", 590.3)
+            Hinzu()
+            Messen("31")
+            Hinzu()
+            Assert.Equal("frmGPS_Messung_Referenzhöhen: 2,000 m", gesehen)
+            Assert.Equal(590.3, Punkt("30").Höhen(0).ci, 3)
+            Assert.Equal(590.3, Punkt("31").Höhen(0).ci, 3)
+        End Sub)
         Assert.Empty(Dialoge.Ausnahmen)
     End Sub
 
@@ -144,38 +146,39 @@ Public Class GNSSTests
     Public Sub GNSS_Bogenschnitt()
         Dialoge.Starten()
         Projekt_öffnen()
-        GNSS_öffnen()
-        Messen("30")
-        _gerät.Latitude = 48.1174
-        Warten(600)
-        ' The dialog is driven step by step from a timer while the screen waits for it.
-        Dim Winkel As New List(Of String), schritt As Integer, c As Control = Nothing
-        Dialoge.Antworten(New Action(Of Form)(Sub(d)
-                                                  Dialoge.Gesteuert.Add(d)
-                                                  c = d.Controls(0)
-                                              End Sub))
-        Dim uhr As New Timer With {.Interval = 500}
-        AddHandler uhr.Tick, Sub()
-                                 If c Is Nothing Then Return
-                                 schritt += 1
-                                 If schritt = 1 OrElse schritt = 7 Then Item_klicken(c, "cmdMessen_P2")
-                                 If schritt = 9 OrElse schritt = 10 Then
-                                     Tippen(c, "txtStreckeS1", If(schritt = 9, "4", "8"))
-                                     Tippen(c, "txtStreckeS2", If(schritt = 9, "5", "10"))
-                                     Winkel.Add(Feld(Of Item)(c, "itmSchnittwinkel").Text)
-                                 End If
-                                 If schritt = 11 Then Klicken(c, "cmdOK")
-                                 ' Not accepted (a message instead): cancelled, so the test fails rather than waits.
-                                 If schritt = 30 Then Dialoge.Ergebnis_setzen(c, DialogResult.Cancel)
-                             End Sub
-        uhr.Start()
-        Klicken(_f, "cmdBogenschnitt")
-        uhr.Dispose()
-        Hinzu()
-        Dim p As Lage = Punkt("30").Lagen(0)
-        Assert.Equal({"kein Schnitt möglich!", "84 Gon"}, Winkel)
-        Assert.Equal(32687306.407, p.Y, 0.003)
-        Assert.Equal(5332405.412, p.X, 0.003)
+        GNSS_öffnen(Sub()
+            Messen("30")
+            _gerät.Latitude = 48.1174
+            Warten(600)
+            ' The dialog is driven step by step from a timer while the screen waits for it.
+            Dim Winkel As New List(Of String), schritt As Integer, c As Control = Nothing
+            Dialoge.Antworten(New Action(Of Form)(Sub(d)
+                                                      Dialoge.Gesteuert.Add(d)
+                                                      c = d.Controls(0)
+                                                  End Sub))
+            Dim uhr As New Timer With {.Interval = 500}
+            AddHandler uhr.Tick, Sub()
+                                     If c Is Nothing Then Return
+                                     schritt += 1
+                                     If schritt = 1 OrElse schritt = 7 Then Item_klicken(c, "cmdMessen_P2")
+                                     If schritt = 9 OrElse schritt = 10 Then
+                                         Tippen(c, "txtStreckeS1", If(schritt = 9, "4", "8"))
+                                         Tippen(c, "txtStreckeS2", If(schritt = 9, "5", "10"))
+                                         Winkel.Add(Feld(Of Item)(c, "itmSchnittwinkel").Text)
+                                     End If
+                                     If schritt = 11 Then Klicken(c, "cmdOK")
+                                     ' Not accepted (a message instead): cancelled, so the test fails rather than waits.
+                                     If schritt = 30 Then Dialoge.Ergebnis_setzen(c, DialogResult.Cancel)
+                                 End Sub
+            uhr.Start()
+            Klicken(_f, "cmdBogenschnitt")
+            uhr.Dispose()
+            Hinzu()
+            Dim p As Lage = Punkt("30").Lagen(0)
+            Assert.Equal({"kein Schnitt möglich!", "84 Gon"}, Winkel)
+            Assert.Equal(32687306.407, p.Y, 0.003)
+            Assert.Equal(5332405.412, p.X, 0.003)
+        End Sub)
         Assert.Empty(Dialoge.Ausnahmen)
     End Sub
 
@@ -185,15 +188,16 @@ Public Class GNSSTests
     Public Sub GNSS_Absteckung()
         Dialoge.Starten()
         Projekt_öffnen({"40", 32687302.578, 5332397.245})
-        GNSS_öffnen()
-        Feld(Of DetailView)(_f, "DetailView1").CurrentPageIndex = 2
-        Eingeben(_f, "txtPNR_Absteckung", "99")
-        Dim fehlt As String = Feld(Of Item)(_f, "HeaderAbstPkt_Y").Label
-        Eingeben(_f, "txtPNR_Absteckung", "40")
-        Warten(1000)
-        Assert.Equal("nicht vorhanden!", fehlt)
-        Assert.Equal(3.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDQ").Text), 0.002)
-        Assert.Equal(4.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDL").Text), 0.002)
+        GNSS_öffnen(Sub()
+            Feld(Of DetailView)(_f, "DetailView1").CurrentPageIndex = 2
+            Eingeben(_f, "txtPNR_Absteckung", "99")
+            Dim fehlt As String = Feld(Of Item)(_f, "HeaderAbstPkt_Y").Label
+            Eingeben(_f, "txtPNR_Absteckung", "40")
+            Warten(1000)
+            Assert.Equal("nicht vorhanden!", fehlt)
+            Assert.Equal(3.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDQ").Text), 0.002)
+            Assert.Equal(4.0, CDbl(Feld(Of Item)(_f, "HeaderAbsteckungDL").Text), 0.002)
+        End Sub)
         Assert.Empty(Dialoge.Ausnahmen)
     End Sub
 
@@ -210,11 +214,12 @@ Public Class GNSSTests
         Globale_Objekte.Parameter.HST = "100"
         Dim ohne_Lizenz As Boolean = Geoid_Höhen_SQLite.Geoid_DB_öffnen(Nothing)
         Globale_Objekte.Lizenz.Modul_Geoid = Softlock.Lizenz.Modulstatus.Vollversion
-        GNSS_öffnen()
-        Messen("30")
-        Hinzu()
-        Assert.False(ohne_Lizenz)
-        Assert.Equal(545.211, Punkt("30").Höhen(0).ci, 3)
+        GNSS_öffnen(Sub()
+            Messen("30")
+            Hinzu()
+            Assert.False(ohne_Lizenz)
+            Assert.Equal(545.211, Punkt("30").Höhen(0).ci, 3)
+        End Sub)
         Assert.Empty(Dialoge.Ausnahmen)
     End Sub
 
@@ -231,14 +236,15 @@ Public Class GNSSTests
             Dim fehlt As Transformationssatz = Globale_Objekte.Transformationssatz_für_GPS
             Globale_Objekte.Parameter.GPS_Transformationssatz = "GNSS15"
             Funktionen.Transformationssatz_für_Projekt_initialisieren(Globale_Objekte.Parameter.GPS_Transformationssatz)
-            GNSS_öffnen()
-            Messen("30")
-            Hinzu()
-            Dim p As Punkt = Punkt("30")
-            Assert.Null(fehlt)
-            Assert.Equal(280.409, p.Lagen(0).Y, 0.003)
-            Assert.Equal(41.250, p.Lagen(0).X, 0.003)
-            Assert.Equal(592.8, p.Höhen(0).ci, 3)
+            GNSS_öffnen(Sub()
+                Messen("30")
+                Hinzu()
+                Dim p As Punkt = Punkt("30")
+                Assert.Null(fehlt)
+                Assert.Equal(280.409, p.Lagen(0).Y, 0.003)
+                Assert.Equal(41.250, p.Lagen(0).X, 0.003)
+                Assert.Equal(592.8, p.Höhen(0).ci, 3)
+            End Sub)
             Assert.Empty(Dialoge.Ausnahmen)
         Finally
             IO.File.Delete(IO.Path.Combine(Globale_Objekte.TransformationsSätzePfad, "GNSS15.trs"))

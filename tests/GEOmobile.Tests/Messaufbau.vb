@@ -1,6 +1,7 @@
 Imports System.Windows.Forms
 Imports GEO_mobile
 Imports Resco.Controls.DetailView
+Imports Xunit
 
 ''' <summary>Test-only steps the measuring tests (MessungTests, PolarTests, GNSSTests) share.</summary>
 Public Module Messaufbau
@@ -41,6 +42,45 @@ Public Module Messaufbau
         Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
         Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
         Globale_Objekte.Tachymetertreiber = Nothing
+    End Sub
+
+    ''' <summary>Opens the screen of the calculation page's entry as a user does (frmMain's menu,
+    ''' frmMain.4.vb), in the project Projekt_öffnen made after Programmstart.frmMain_öffnen, and runs the
+    ''' steps on it once it shows; then closes it and frmMain. What the steps throw is thrown here.</summary>
+    Public Sub Über_Menü(index As Integer, schritte As Action(Of Form))
+        Dim fehler As Exception = Nothing
+        ' the day's batch question already answered
+        Globale_Objekte.SQL_Datenbankzugriff.setParameter("Datum_Messstapelabfrage", Now.ToString("dd.MM.yyyy"))
+        Dialoge.Antworten(New Action(Of Form)(Sub(f)
+                                                  Dialoge.Gesteuert.Add(f)
+                                                  Dim uhr As New Timer With {.Interval = 100}
+                                                  AddHandler uhr.Tick, Sub()
+                                                                           uhr.Dispose()
+                                                                           Try
+                                                                               schritte(f)
+                                                                           Catch ex As Exception
+                                                                               fehler = ex
+                                                                           End Try
+                                                                           f.Close()
+                                                                       End Sub
+                                                  uhr.Start()
+                                              End Sub))
+        Try
+            BerechnungTests.Menü(Globale_Objekte.myfrmMain, index)
+        Finally
+            Programmstart.frmMain_schließen()
+        End Try
+        If fehler IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(fehler).Throw()
+    End Sub
+
+    ''' <summary>Fails unless each named control of the screen can be seen and tapped: shown, of a real
+    ''' size, on the screen and uppermost at its middle.</summary>
+    Public Sub Bedienbar(f As Form, ParamArray namen() As String)
+        For Each n As String In namen
+            Dim c As Control = Feld(Of Control)(f, n)
+            Dim mitte As New Drawing.Point(c.Left + c.Width \ 2, c.Top + c.Height \ 2)
+            Assert.True(c.Visible AndAlso c.Width >= 40 AndAlso c.Height >= 20 AndAlso Screen.PrimaryScreen.Bounds.Contains(c.RectangleToScreen(c.ClientRectangle)) AndAlso f.GetChildAtPoint(mitte, GetChildAtPointSkip.Invisible) Is c, n & ": " & c.Bounds.ToString)
+        Next
     End Sub
 
     ''' <summary>Pseudo-terminal for the program's side of the serial line (socat makes the pair).</summary>

@@ -46,8 +46,8 @@ Public Class PolarTests
         Warten(300)
     End Sub
 
-    ' Job 14. Station 1 (Y 1000, X 2000), orientation on 2 (due north): the stand-in reads Hz 50,
-    ' so the orientation is 350 gon. Eccentric point 11 at Hz 150 (bearing 100), S 50, V 100 with
+    ' Job 14, the screen opened from the calculation menu. Station 1 (Y 1000, X 2000), orientation
+    ' on 2 (due north): the stand-in reads Hz 50, so the orientation is 350 gon. Eccentric point 11 at Hz 150 (bearing 100), S 50, V 100 with
     ' 0.5 m along the line and 1 m to the right: Y 1000 + 50.5, X 2000 - 1.
     ' Axis 3 (1100, 1970) -> 4 (1100, 2070), target 2.00 right at 30.25 along; the stand-in puts
     ' the prism at Hz 150, S 101.9 = Y 1101.9, X 2000: along 30.000, right 1.900, so the prism
@@ -56,56 +56,92 @@ Public Class PolarTests
     Public Sub Achsabsteckung_und_Exzentrum()
         Dialoge.Starten()
         Try
+            Programmstart.frmMain_öffnen()
             Projekt_öffnen({"1", 1000, 2000}, {"2", 1000, 2100}, {"3", 1100, 1970}, {"4", 1100, 2070})
             Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
             Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("polar_achse")
             Using Gerät As New Tachymeter(Protokoll.GeoCOM) With {.Hz = 50, .V = 100, .Strecke = 100}
                 Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
-                Dim f As New frmPolarpunktberechnung
-                Globale_Objekte.myfrmPolarPunktBerechnung = f
-                f.Show()
-                Warten(300)
-                Eingeben(f, "txtPNR_1", "1")
-                Dim dv As DetailView = Feld(Of DetailView)(f, "DetailView1")
-                dv.CurrentPageIndex = 1
-                Warten(200)
-                Eingeben(f, "txtPNR_N", "2")
-                Eingeben(f, "cmbPunktcode", 2)
-                Messen(f)
-                Dialoge.Antworten(New Action(Of Form)(Sub(d) Klicken(d, "cmdOK")))
-                Klicken(f, "cmdHinzu")
-                Eingeben(f, "txtPNR_N", "11")
-                Eingeben(f, "cmbPunktcode", 0)
-                Gerät.Hz = 150 : Gerät.Strecke = 50
-                Messen(f)
-                Eingeben(f, "txtLEH", 0.5)
-                Eingeben(f, "txtSE", 1.0)
-                Klicken(f, "cmdHinzu")
-                Warten(300)
-                Dim p11 As Lage = Funktionen.Ermittle_Punkt_zu_PNR("11").Lagen(0)
-                dv.CurrentPageIndex = 3
-                Warten(200)
-                Eingeben(f, "txtSG_Punkt_A", "3")
-                Klicken(f, "cmdSG_OK")
-                Warten(400)
-                Dim Meldungen As New List(Of String)(Dialoge.Texte)
-                Eingeben(f, "txtSG_Punkt_E", "4")
-                Eingeben(f, "txtSG_Sollwert_Y", 2.0)
-                Eingeben(f, "txtSG_Sollwert_X", 30.25)
-                Klicken(f, "cmdSG_OK")
-                Eingeben(f, "txtPNR_N", "12")
-                Gerät.Strecke = 101.9
-                Messen(f)
-                Dim Anzeige = From n In {"Header_pnl_SG_X", "Header_pnl_SG_Y", "Header_pnl_SG_dX", "Header_pnl_SG_dY"} Select Feld(Of Item)(f, n).Text
-                Dim Werte As String() = Anzeige.ToArray
-                f.Close()
-                Assert.Equal(1050.5, p11.Y, 3)
-                Assert.Equal(1999.0, p11.X, 3)
-                Assert.StartsWith("Bitte legen Sie den Endpunkt der Referenzgeraden fest.", Meldungen.Last)
-                Assert.Equal({"30,000", "1,900", "0,250", "0,100"}, Werte)
+                Über_Menü(2, Sub(f)
+                                 Eingeben(f, "txtPNR_1", "1")
+                                 Dim dv As DetailView = Feld(Of DetailView)(f, "DetailView1")
+                                 dv.CurrentPageIndex = 1
+                                 Warten(200)
+                                 Bedienbar(f, "DetailView1", "cmdMessung_W", "cmdHinzu")
+                                 Eingeben(f, "txtPNR_N", "2")
+                                 Eingeben(f, "cmbPunktcode", 2)
+                                 Messen(f)
+                                 Dialoge.Antworten(New Action(Of Form)(Sub(d) Klicken(d, "cmdOK")))
+                                 Klicken(f, "cmdHinzu")
+                                 Eingeben(f, "txtPNR_N", "11")
+                                 Eingeben(f, "cmbPunktcode", 0)
+                                 Gerät.Hz = 150 : Gerät.Strecke = 50
+                                 Messen(f)
+                                 Eingeben(f, "txtLEH", 0.5)
+                                 Eingeben(f, "txtSE", 1.0)
+                                 Klicken(f, "cmdHinzu")
+                                 Warten(300)
+                                 Dim p11 As Lage = Funktionen.Ermittle_Punkt_zu_PNR("11").Lagen(0)
+                                 dv.CurrentPageIndex = 3
+                                 Warten(200)
+                                 Eingeben(f, "txtSG_Punkt_A", "3")
+                                 Klicken(f, "cmdSG_OK")
+                                 Warten(400)
+                                 Dim Meldungen As New List(Of String)(Dialoge.Texte)
+                                 Eingeben(f, "txtSG_Punkt_E", "4")
+                                 Eingeben(f, "txtSG_Sollwert_Y", 2.0)
+                                 Eingeben(f, "txtSG_Sollwert_X", 30.25)
+                                 Klicken(f, "cmdSG_OK")
+                                 Eingeben(f, "txtPNR_N", "12")
+                                 Gerät.Strecke = 101.9
+                                 Messen(f)
+                                 Dim Anzeige = From n In {"Header_pnl_SG_X", "Header_pnl_SG_Y", "Header_pnl_SG_dX", "Header_pnl_SG_dY"} Select Feld(Of Item)(f, n).Text
+                                 Assert.Equal(1050.5, p11.Y, 3)
+                                 Assert.Equal(1999.0, p11.X, 3)
+                                 Assert.StartsWith("Bitte legen Sie den Endpunkt der Referenzgeraden fest.", Meldungen.Last)
+                                 Assert.Equal({"30,000", "1,900", "0,250", "0,100"}, Anzeige.ToArray)
+                             End Sub)
                 Assert.Empty(Dialoge.Ausnahmen)
             End Using
         Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
+    ' Job 14 with a T/DI that reports its prompt as a status message (its driver's setting
+    ' "Statusmeldungen ausgeben"): W shows "Bitte ALL-Taste drücken" over the polar screen (005
+    ' EventStatusMeldung, joined as Main joins it); the stand-in's ALL key then sends the block.
+    <Fact>
+    Public Sub TDI_Statusmeldung_ALL_Taste()
+        Dialoge.Starten()
+        Dim Einstellung = Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Statusmeldungen_ausgeben
+        Try
+            Programmstart.frmMain_öffnen()
+            Projekt_öffnen({"1", 1000, 2000})
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TDI.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("tdi_status")
+            Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Einstellung) = "1"
+            Using Gerät As New Tachymeter(Protokoll.GSI) With {.Gsi16 = False, .Hz = 45.5, .V = 102.125, .Strecke = 12.345}
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Über_Menü(2, Sub(f)
+                                 Eingeben(f, "txtPNR_1", "1")
+                                 Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                                 Eingeben(f, "txtPNR_N", "5")
+                                 Drücken(f, "cmdMessung_W")
+                                 Dim Hinweis As ctrlHinweis_mit_Timeout = Nothing
+                                 Warten(3000, Function()
+                                                  Hinweis = Application.OpenForms.OfType(Of MideVo_Controls.NorbeTia_OverlayForm).SelectMany(Function(o) o.Controls.OfType(Of ctrlHinweis_mit_Timeout)).LastOrDefault
+                                                  Return Hinweis IsNot Nothing
+                                              End Function)
+                                 Assert.Equal("Bitte ALL-Taste drücken", If(Hinweis Is Nothing, Nothing, Hinweis.Hinweistext))
+                                 Gerät.Taste_drücken()
+                                 Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
+                                 Assert.Equal(12.345, CDbl(Feld(Of Item)(f, "txtS").Value), 3)
+                             End Sub)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Einstellung) = "0"
             Dialoge.Beenden()
         End Try
     End Sub
