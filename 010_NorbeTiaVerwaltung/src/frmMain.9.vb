@@ -420,8 +420,9 @@ Partial Public Class frmMain
                     Next
                     _xdoc = Nothing
             End Select
-            ' Refreshes the grid from _Symbolcodes, which the loops above filled.
-            BS_SY.ResetBindings(False)
+            ' Binds the grid anew to _Symbolcodes, which the loops above filled (resetting the
+            ' binding makes Mono's grid move its current cell from the new row and fail).
+            DataGridView_SY.DataSource = Nothing : DataGridView_SY.DataSource = BS_SY
             Dirty = True
         Catch ex As Exception
             Fehlermeldung(ex, "Fehler beim SY-Import (Datei: '" & Importdatei & "')!")
