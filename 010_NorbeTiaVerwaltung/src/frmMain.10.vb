@@ -309,9 +309,9 @@ Partial Public Class frmMain
         End Try
 
         Try
-            ' Errors while aborting the marquee thread are ignored so the form is always enabled
+            ' Errors while ending the marquee thread are ignored so the form is always enabled
             ' again.
-            th.Abort()
+            Show_Progress_Marquee_Beenden(th)
         Catch ex As Exception
         End Try
 
