@@ -40,8 +40,11 @@ Partial Public Class frmMain
             For i = 0 To aProcesses.Length - 1
                 ' Process names are compared lower-cased, without the extension. After a
                 ' successful kill, the one-second pause gives the process time to exit, and
-                ' Continue For skips the NorbeTia check for it.
-                If aProcesses(i).ProcessName.ToLower.Trim = "mymobiler" Then
+                ' Continue For skips the NorbeTia check for it. A process that ended after the
+                ' listing has no name to read any more (Mono reads it only now): it is neither.
+                Dim Prozessname As String = String.Empty
+                Try : Prozessname = aProcesses(i).ProcessName.ToLower.Trim : Catch ex As InvalidOperationException : End Try
+                If Prozessname = "mymobiler" Then
                     Try
                         aProcesses(i).Kill()
                         System.Threading.Thread.Sleep(1000)
@@ -53,7 +56,7 @@ Partial Public Class frmMain
                     End Try
                 End If
 
-                If aProcesses(i).ProcessName.ToLower.Trim = "geo mobile" Then
+                If Prozessname = "geo mobile" Then
                     GsMessageBox.Show("Bitte zunächst das laufende NorbeTia beenden.", Me.Programmname, MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
