@@ -9,8 +9,10 @@ Imports Xunit
 
 ''' <summary>
 ''' The jobs of frmMain on a stand-in device (a folder, see stubs/OpenNETCF.Desktop.Communication)
-''' holding one installation "\Program Files\GEO mobile" with its Parameter files. Message boxes
-''' answer with their default button; their texts are read back from GsMessageBox.Meldungen.
+''' holding one installation "\Program Files\GEO mobile" with its Parameter files. Each job is done
+''' as the user does it: its tab shown, its button clicked (a hidden or disabled button takes no
+''' click), a cell's value set. Message boxes answer with their default button; their texts are
+''' read back from GsMessageBox.Meldungen.
 ''' </summary>
 Public Class VerwaltungTests
     Implements IDisposable
@@ -19,6 +21,8 @@ Public Class VerwaltungTests
     Private ReadOnly _Ordner As String = Path.Combine(Path.GetTempPath(), "nt010_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly _Parameter As String = Path.Combine(_Ordner, "geraet", "Program Files", "GEO mobile", "Parameter")
     Private _Form As frmMain
+    ''' <summary>The answer waiting for the next file dialog; it ends with the test.</summary>
+    Private _Dialogantwort As Timer
     ''' <summary>The installation source and the version file beside the program, where the program looks for them.</summary>
     Private ReadOnly _Mobil As String = Path.Combine(Application.StartupPath, "mobil")
     Private ReadOnly _Version As String = Path.Combine(Application.StartupPath, "Ver_2.0")
@@ -35,13 +39,45 @@ Public Class VerwaltungTests
         Environment.SetEnvironmentVariable("RAPI_Geraeteordner", Path.Combine(_Ordner, "geraet"))
         GsMessageBox.Antworten = New Queue(Of DialogResult)
         GsMessageBox.Meldungen.Clear()
-        _Form = New frmMain
+        ' The main form as the application framework makes it (My.Forms.frmMain), shown; its device poll runs once.
+        Dim Formulare As Object = GetType(frmMain).Assembly.GetType("NorbeTia_Verwaltung.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        _Form = CType(Formulare.GetType.GetProperty("frmMain").GetValue(Formulare), frmMain)
+        Ctl(Of Timer)("Timer1").Interval = 50
         _Form.Show()
-        Aufruf("Timer1_Tick", Nothing, EventArgs.Empty)
+        Warte_auf(Function() Ctl(Of Label)("lbVerbindungsstatus").Text.StartsWith("Verbunden"))
         Ctl(Of Timer)("Timer1").Enabled = False
     End Sub
 
+    ''' <summary>Pumps the message loop until Bedingung holds (at most 10 s).</summary>
+    Private Sub Warte_auf(Bedingung As Func(Of Boolean))
+        Dim Ende As Date = Now.AddSeconds(10)
+        Do Until Bedingung() OrElse Now > Ende
+            Application.DoEvents() : Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>Shows the tab page Seite, with every tab page it lies on, as the user selects them.</summary>
+    Private Sub Reiter(Seite As String)
+        Dim Seiten As New Stack(Of TabPage)
+        Dim c As Control = Ctl(Of Control)(Seite)
+        Do Until c Is Nothing
+            If TypeOf c Is TabPage Then Seiten.Push(CType(c, TabPage))
+            c = c.Parent
+        Loop
+        For Each p As TabPage In Seiten
+            CType(p.Parent, TabControl).SelectedTab = p
+            Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>Clicks the button as the user does: only a visible, enabled button takes the click.</summary>
+    Private Sub Klick(Knopf As String)
+        Ctl(Of Button)(Knopf).PerformClick()
+        Application.DoEvents()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        _Dialogantwort?.Dispose()
         _Form.Dispose()
         ' Its fonts are finalized here, not at process exit: there libgdiplus freed one twice (abort in GdipDeleteFont) and the test host hung.
         GC.Collect() : GC.WaitForPendingFinalizers()
@@ -50,10 +86,6 @@ Public Class VerwaltungTests
         File.Delete(_Version)
         If Directory.Exists(_CF) Then Directory.Delete(_CF, True)
     End Sub
-
-    Private Function Aufruf(Name As String, ParamArray Args() As Object) As Object
-        Return GetType(frmMain).GetMethod(Name, Alle).Invoke(_Form, Args)
-    End Function
 
     Private Function Ctl(Of T)(Name As String) As T
         Dim p As PropertyInfo = GetType(frmMain).GetProperty(Name, Alle)
@@ -72,7 +104,9 @@ Public Class VerwaltungTests
 
     ''' <summary>Answers the next file dialog of the program with the given file, as a user would.</summary>
     Private Sub Dateidialog_antwortet(Datei As String)
+        _Dialogantwort?.Dispose()
         Dim t As New Timer With {.Interval = 200}
+        _Dialogantwort = t
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
                                    If f.GetType.Name = "DialogForm" Then
@@ -104,9 +138,11 @@ Public Class VerwaltungTests
 
     <Fact>
     Public Sub Job39_Tabellen_bearbeiten_und_auf_dem_Geraet_speichern()
+        Reiter("TabPage_SY_XML")
         Ctl(Of DataGridView)("DataGridView_SY").Rows(0).Cells("Bezeichner").Value = "Laubbaum"
+        Reiter("TabPage_Exzentren_XML")
         Ctl(Of DataGridView)("DataGridView_Exzentren").Rows(0).Cells("Wert").Value = "0.25"
-        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Klick("cmdOK")
         Assert.Contains("<Bezeichner>Laubbaum</Bezeichner>", File.ReadAllText(Path.Combine(_Parameter, "SY.xml")))
         Assert.Contains("<Wert>0.25</Wert>", File.ReadAllText(Path.Combine(_Parameter, "Exzentren.xml")))
         Assert.Contains("Erdradius = 6380", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
@@ -115,8 +151,7 @@ Public Class VerwaltungTests
     <Fact>
     Public Sub Job39_Exzentren_Wert_nimmt_keine_Buchstaben()
         Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_Exzentren")
-        Ctl(Of Janus.Windows.UI.Tab.UITab)("TabControl2").SelectedTab = Ctl(Of Janus.Windows.UI.Tab.UITabPage)("Tab_Einrichtung")
-        Ctl(Of Janus.Windows.UI.Tab.UITab)("TabControl1").SelectedTab = Ctl(Of Janus.Windows.UI.Tab.UITabPage)("TabPage_Exzentren_XML")
+        Reiter("TabPage_Exzentren_XML")
         Grid.CurrentCell = Grid.Rows(0).Cells(1)
         Grid.BeginEdit(True)
         Dim Taste = Function(c As Char)
@@ -129,65 +164,93 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
+    Public Sub Job39_Exzentren_ungueltigen_Wert_melden()
+        Reiter("TabPage_Exzentren_XML")
+        Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_Exzentren")
+        ' The grid raises DataError for an Art its list lacks (from a file of another version).
+        Dim Fehler As New DataGridViewDataErrorEventArgs(New ArgumentException("DataGridViewComboBoxCell value is not valid."), 0, 0, DataGridViewDataErrorContexts.Display)
+        GetType(DataGridView).GetMethod("OnDataError", Alle).Invoke(Grid, {False, Fehler})
+        Assert.StartsWith("Ungültiger Wert in Zeile 1, Spalte 'Art' der Exzentren!", LetzteMeldung())
+    End Sub
+
+    <Fact>
     Public Sub Job40_Symbolcodes_importieren_und_falsches_Format_melden()
-        Aufruf("Importiere_Datei_SY", Datei("codes.csv", "10;Laterne" & vbCrLf & "11;Hydrant" & vbCrLf))
-        Assert.Equal({"10", "11"}, Ctl(Of List(Of frmMain.Symbolcode))("_Symbolcodes").Select(Function(s) s.Wert).Where(Function(w) w <> "").ToArray())
-        Aufruf("Importiere_Datei_SY", Datei("codes.xml", "<StandardWerte><StandardWert Wert=""1"" /></StandardWerte>"))
+        Reiter("TabPage_SY_XML")
+        Dateidialog_antwortet(Datei("codes.csv", "4711;Laterne" & vbCrLf & "4712;Hydrant" & vbCrLf & "4713;Schieber" & vbCrLf))
+        Klick("cmdImport")
+        Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_SY")
+        Assert.Equal({"4711", "4712", "4713"}, Grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("Wert").Value)).ToArray())
+        Klick("cmdOK")
+        Assert.Contains("<Wert>4713</Wert>", File.ReadAllText(Path.Combine(_Parameter, "SY.xml")))
+        Assert.DoesNotContain(GsMessageBox.Meldungen, Function(m) m.StartsWith("Fehler"))
+        Dateidialog_antwortet(Datei("codes.xml", "<StandardWerte><StandardWert Wert=""1"" /></StandardWerte>"))
+        Klick("cmdImport")
         Assert.StartsWith("Fehler beim SY-Import", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job40_AUTOgraf_Einstellungen_importieren_und_Zahlfehler_melden()
-        Aufruf("Importiere_Datei_AUTOgraf", Datei("a.ini", "[Optionen]" & vbCrLf & "AnzahlLinienDef=1" & vbCrLf & "LIN1=100, zaun, 0" & vbCrLf & "Linienpunkt=5 1" & vbCrLf))
+        Reiter("TabPage_AUTOgraf")
+        Dateidialog_antwortet(Datei("a.ini", "[Optionen]" & vbCrLf & "AnzahlLinienDef=1" & vbCrLf & "LIN1=100, zaun, 0" & vbCrLf & "Linienpunkt=5 1" & vbCrLf))
+        Klick("cmdImport")
         Dim Zeile As DataGridViewRow = Ctl(Of DataGridView)("DataGridView_AUTOgraf").Rows(0)
         Assert.Equal({"100", "Zaun"}, {Zeile.Cells(0).Value, Zeile.Cells(1).Value})
         Assert.Equal(5D, Ctl(Of NumericUpDown)("txtSY81").Value)
-        Aufruf("Importiere_Datei_AUTOgraf", Datei("b.ini", "[Optionen]" & vbCrLf & "Bogenanfang=abc" & vbCrLf))
+        Dateidialog_antwortet(Datei("b.ini", "[Optionen]" & vbCrLf & "Bogenanfang=abc" & vbCrLf))
+        Klick("cmdImport")
         Assert.StartsWith("Fehler beim AUTOgraf-Import", LetzteMeldung())
     End Sub
 
     <Fact>
-    Public Sub Job41_Symbolcodes_exportieren_und_ungueltigen_Namen_melden()
+    Public Sub Job41_Symbolcodes_exportieren_und_unbeschreibbaren_Ordner_melden()
+        Reiter("TabPage_SY_XML")
         Dim Ziel As String = Path.Combine(_Ordner, "export.csv")
-        Aufruf("Exportiere_Datei", Ziel)
+        Dateidialog_antwortet(Ziel)
+        Klick("cmdExport")
         Assert.Equal("1;Baum", File.ReadAllText(Ziel, Text.Encoding.Default).Trim())
-        Aufruf("Exportiere_Datei", "x")
+        Dateidialog_antwortet("/proc/export.csv")
+        Klick("cmdExport")
         Assert.StartsWith("Fehler beim Export", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job42_Linienarten_importieren_und_falsches_Format_melden()
+        Reiter("TabPage_GEOINT_INI_Grafik")
         Dateidialog_antwortet(Datei("neu.G8L", "<Linienarten><Linienart Name=""Hecke"" NorbeTia=""true"" /></Linienarten>"))
-        Aufruf("cmdLinienarten_G8L_importieren_Click", Nothing, EventArgs.Empty)
+        Klick("cmdLinienarten_G8L_importieren")
         Assert.Equal({"", "Hecke"}, Ctl(Of DataGridViewComboBoxColumn)("cLinienart").Items.Cast(Of String).ToArray())
         Dateidialog_antwortet(Datei("alt.G8L", "<Symbole />"))
-        Aufruf("cmdLinienarten_G8L_importieren_Click", Nothing, EventArgs.Empty)
+        Klick("cmdLinienarten_G8L_importieren")
         Assert.StartsWith("Das Format der G8L", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job48_Einstellungen_als_ZIP_exportieren_und_importieren()
+        Reiter("Tab_Datenaustausch")
         Dim Zip As String = Path.Combine(_Ordner, "NorbeTia_Parameter.zip")
         Dateidialog_antwortet(Zip)
-        Aufruf("cmdDatenaustauschExport_Click", Nothing, EventArgs.Empty)
+        Klick("cmdDatenaustauschExport")
         Using z As ZipArchive = ZipFile.OpenRead(Zip)
             Assert.Contains("NorbeTia.tmp", z.Entries.Select(Function(e) e.FullName))
             Assert.Contains("geoint.ini", z.Entries.Select(Function(e) e.FullName))
         End Using
         File.Delete(Path.Combine(_Parameter, "SY.xml"))
+        ' After the export the program shows the settings page: the user returns to the exchange page.
+        Reiter("Tab_Datenaustausch")
         Dateidialog_antwortet(Zip)
-        Aufruf("cmdDatenaustauschImport_Click", Nothing, EventArgs.Empty)
+        Klick("cmdDatenaustauschImport")
         Assert.Contains("Baum", File.ReadAllText(Path.Combine(_Parameter, "SY.xml")))
     End Sub
 
     <Fact>
     Public Sub Job48_Import_lehnt_fremde_ZIP_ab()
+        Reiter("Tab_Datenaustausch")
         Dim Zip As String = Path.Combine(_Ordner, "fremd.zip")
         Using z As ZipArchive = ZipFile.Open(Zip, ZipArchiveMode.Create)
             z.CreateEntry("geoint.ini")
         End Using
         Dateidialog_antwortet(Zip)
-        Aufruf("cmdDatenaustauschImport_Click", Nothing, EventArgs.Empty)
+        Klick("cmdDatenaustauschImport")
         Assert.StartsWith("Bei der gewählten ZIP-Datei handelt es sich offenbar nicht", LetzteMeldung())
         Assert.Contains("Erdradius = 6380", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
     End Sub
@@ -195,36 +258,40 @@ Public Class VerwaltungTests
     <Fact>
     Public Sub Job34_ohne_Geraet_keine_Installation()
         Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
-        Aufruf("Timer1_Tick", Nothing, EventArgs.Empty)
+        Ctl(Of Timer)("Timer1").Enabled = True
+        Warte_auf(Function() Ctl(Of Label)("lbVerbindungsstatus").Text = "Kein Gerät verbunden")
         Assert.Equal("Kein Gerät verbunden", Ctl(Of Label)("lbVerbindungsstatus").Text)
         Assert.Equal(0, Ctl(Of ListView)("lvInstallationen").Items.Count)
     End Sub
 
     <Fact>
     Public Sub Job35_ohne_Installationsdateien_wird_nichts_installiert()
-        Aufruf("Update_bzw_Neuinstallation_durchführen", True)
+        Reiter("Tab_Installation")
+        Klick("cmdInstallieren")
         Assert.StartsWith("Die Installationsdateien für das mobile Gerät (Ordner 'mobil') wurden nicht gefunden!", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job43_Lizenzdatei_uebertragen_und_fehlende_Datei_melden()
+        Reiter("Tab_Lizenz")
         File.WriteAllText(Path.Combine(_Parameter, "..", "alt.gslic"), "")
         Ctl(Of TextBox)("txtLizenzdatei").Text = Datei("buero.gslic", "Lizenz=")
-        Aufruf("cmdLizenzAktualisieren_Click", Nothing, EventArgs.Empty)
+        Klick("cmdLizenzAktualisieren")
         Assert.Equal({"buero.gslic"}, Directory.GetFiles(Path.Combine(_Parameter, ".."), "*.gslic").Select(Function(f) Path.GetFileName(f)).ToArray())
         Ctl(Of TextBox)("txtLizenzdatei").Text = Path.Combine(_Ordner, "fehlt.gslic")
-        Aufruf("cmdLizenzAktualisieren_Click", Nothing, EventArgs.Empty)
+        Klick("cmdLizenzAktualisieren")
         Assert.StartsWith("Die Lizenzdatei wurde nicht gefunden!", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job45_Geoidtabelle_uebertragen_und_fehlende_Datei_melden()
+        Reiter("TabPage_GEOID")
         Ctl(Of TextBox)("txtGeoidundulationsdatei").Text = Datei("Geoid_NW.db", "x")
-        Aufruf("cmdGeoidtabelle_Übertragen_Click", Nothing, EventArgs.Empty)
+        Klick("cmdGeoidtabelle_Übertragen")
         Assert.True(File.Exists(Path.Combine(_Parameter, "Geoid_NW.db")))
         Assert.Contains("Geoid_NW", Ctl(Of DataGridViewComboBoxColumn)("HST_colUndulationstabelleCombo").Items.Cast(Of String))
         Ctl(Of TextBox)("txtGeoidundulationsdatei").Text = Path.Combine(_Ordner, "fehlt.db")
-        Aufruf("cmdGeoidtabelle_Übertragen_Click", Nothing, EventArgs.Empty)
+        Klick("cmdGeoidtabelle_Übertragen")
         Assert.StartsWith("Die Geoidundulationstabelle wurde nicht gefunden!", LetzteMeldung())
     End Sub
 
@@ -232,20 +299,22 @@ Public Class VerwaltungTests
     Public Sub Job47_Projekte_auf_dem_Geraet_sichern()
         Directory.CreateDirectory(Path.Combine(_Parameter, "..", "Daten"))
         File.WriteAllText(Path.Combine(_Parameter, "..", "Daten", "p1.db"), "x")
+        Reiter("TabPage_GEOINT_INI_allgemein")
         Ctl(Of CheckBox)("chkProjekteSichern").Checked = True
-        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Klick("cmdOK")
         Assert.True(File.Exists(Path.Combine(_Ordner, "geraet", "SD Card", "NorbeTia Sicherung", "p1.db")))
         Assert.Contains("Ein Projekt wurde erfolgreich gesichert.", GsMessageBox.Meldungen)
     End Sub
 
     <Fact>
     Public Sub Job44_Softlock_auf_dem_Geraet_erzeugen_und_fehlendes_Programm_melden()
-        Aufruf("cmdSoftlock_Click", Nothing, EventArgs.Empty)
+        Reiter("Tab_Lizenz")
+        Klick("cmdSoftlock")
         Assert.StartsWith("Die benötigte Datei 'Softlock.exe' wurde nicht", LetzteMeldung())
         File.WriteAllText(Path.Combine(_Parameter, "..", "softlock.exe"), "")
         File.WriteAllText(Path.Combine(_Parameter, "..", "softlock.exe.sh"), "echo 4711 > softlock_4711.gid")
         Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Directory.CreateDirectory(Path.Combine(_Ordner, "Desktop")).FullName)
-        Aufruf("cmdSoftlock_Click", Nothing, EventArgs.Empty)
+        Klick("cmdSoftlock")
         Assert.Equal("4711", File.ReadAllText(Path.Combine(_Ordner, "Desktop", "softlock_4711.gid")).Trim())
     End Sub
 
@@ -253,7 +322,8 @@ Public Class VerwaltungTests
     Public Sub Job46_Compact_Framework_auf_dem_Geraet_installieren()
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(_CF).FullName, "NETCFv35.wce.armv4.CAB"), "cab")
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
-        Aufruf("cmdCompactFrameworkInstallieren_Click", Nothing, EventArgs.Empty)
+        Reiter("Tab_Installation")
+        Klick("cmdCompactFrameworkInstallieren")
         Assert.Equal("cab", File.ReadAllText(Path.Combine(_Ordner, "geraet", "NETCFv35.wce.armv4.CAB")))
         Assert.Contains("\Windows\wceload.exe NETCFv35.wce.armv4.CAB", File.ReadAllText(Path.Combine(_Ordner, "geraet", "Windows", "prozesse.log")))
         Assert.StartsWith("Das .NET - Compact Framework 3.5 wird nun installiert.", LetzteMeldung())
@@ -261,16 +331,38 @@ Public Class VerwaltungTests
 
     <Fact>
     Public Sub Job46_Compact_Framework_ohne_Installationsdateien_melden()
-        Aufruf("cmdCompactFrameworkInstallieren_Click", Nothing, EventArgs.Empty)
+        Reiter("Tab_Installation")
+        Klick("cmdCompactFrameworkInstallieren")
         Assert.Contains("mit den benötigten Installationsdateien wurde nicht gefunden!", LetzteMeldung())
+    End Sub
+
+    <Fact>
+    Public Sub Job46_Heute_Bildschirm_installieren_und_fehlende_Setupdatei_melden()
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
+        Reiter("Tab_Installation")
+        Ctl(Of RadioButton)("rbWinMobile").Checked = True
+        Klick("cmdWindowsMobile_TodayScreen_Verknüpfung")
+        ' The message names the file the program looks for beside itself.
+        Dim Setupdatei As String = LetzteMeldung().Split("'"c)(1)
+        Assert.EndsWith("NorbeTia_TodayScreen.cab", Setupdatei)
+        File.WriteAllText(Setupdatei, "cab")
+        Try
+            Klick("cmdWindowsMobile_TodayScreen_Verknüpfung")
+        Finally
+            File.Delete(Setupdatei)
+        End Try
+        Assert.Equal("cab", File.ReadAllText(Path.Combine(_Ordner, "geraet", "NorbeTia_TodayScreen.cab")))
+        Assert.Contains("\Windows\wceload.exe NorbeTia_TodayScreen.cab", File.ReadAllText(Path.Combine(_Ordner, "geraet", "Windows", "prozesse.log")))
+        Assert.StartsWith("Die Windows Mobile Desktop-Verknüpfung wird nun installiert.", LetzteMeldung())
     End Sub
 
     <Fact>
     Public Sub Job35_Installation_im_Standardpfad_behaelt_vorhandene_Parameter()
         Installationsdateien_anlegen()
         Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows", "Desktop"))
+        Reiter("Tab_Installation")
         Ctl(Of Janus.Windows.EditControls.UICheckBox)("chkInstallStandardpfad").Checked = True
-        Aufruf("Update_bzw_Neuinstallation_durchführen", True)
+        Klick("cmdInstallieren")
         Assert.Equal("neu", File.ReadAllText(Path.Combine(_Parameter, "..", "GEO mobile.exe")))
         Assert.True(File.Exists(Path.Combine(_Parameter, "LST.xml")))
         Assert.Contains("Erdradius = 6380", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
@@ -279,19 +371,20 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job36_Update_ohne_Lizenzserver_laesst_die_Lizenz_auf_dem_Geraet()
+    Public Sub Job36_Update_ueber_den_Knopf_der_Installation()
         Installationsdateien_anlegen()
         File.WriteAllText(_Version, "")
         File.WriteAllText(Path.Combine(_Parameter, "..", "Ver_1.0"), "")
         Dim Lizenz As String = Datei("geraet/Program Files/GEO mobile/geoint.gslic", "Lizenz=" & vbCrLf & "Signatur=")
-        _Form.UpdateButton_Click(0)
+        ' Each row of the installation list draws its update button when the list is shown.
+        Reiter("Tab_Installation")
+        Dim Liste As ListView = Ctl(Of ListView)("lvInstallationen")
+        Warte_auf(Function() Liste.Controls.OfType(Of Button).Any())
+        Liste.Controls.OfType(Of Button).First().PerformClick()
         Assert.Equal("neu", File.ReadAllText(Path.Combine(_Parameter, "..", "GEO mobile.exe")))
         Assert.Equal({"Ver_2.0"}, Directory.GetFiles(Path.Combine(_Parameter, ".."), "Ver_*").Select(Function(f) Path.GetFileName(f)).ToArray())
         Assert.Equal("NorbeTia wurde erfolgreich auf Version 2.0 aktualisiert.", LetzteMeldung())
-        ' The refresh with an office name: the server (127.0.0.1:9) refuses, the update stays allowed.
-        Dim Args As Object() = {"\program files\geo mobile\", "Büro", False, True}
-        Aufruf("Aktualisiere_Lizenz_Onlineabfrage", Args)
-        Assert.True(CBool(Args(2)))
+        ' A licence the program cannot read names no office: it stays on the device as it was.
         Assert.Equal("Lizenz=" & vbCrLf & "Signatur=", File.ReadAllText(Lizenz))
     End Sub
 
@@ -299,34 +392,36 @@ Public Class VerwaltungTests
     Public Sub Job37_Einstellungen_vom_Geraet_laden_und_fehlendes_Geraet_melden()
         File.WriteAllText(Path.Combine(_Parameter, "geoint.ini"), "[GEOINT]" & vbCrLf & "Erdradius = 6390" & vbCrLf)
         File.WriteAllText(Path.Combine(_Parameter, "SY.xml"), File.ReadAllText(Path.Combine(_Parameter, "SY.xml")).Replace("Baum", "Eiche"))
-        Aufruf("cmdHoleDateien_Click", Nothing, EventArgs.Empty)
+        Reiter("TabPage_GEOINT_INI_allgemein")
+        Klick("cmdHoleDateien")
         Assert.Equal(6390D, Ctl(Of NumericUpDown)("txtErdradius").Value)
         Assert.Equal("Eiche", Ctl(Of DataGridView)("DataGridView_SY").Rows(0).Cells("Bezeichner").Value)
         ' Without a device nothing can be read: the program says so and shows the standard values.
         Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
-        Aufruf("cmdHoleDateien_Click", Nothing, EventArgs.Empty)
+        Klick("cmdHoleDateien")
         Assert.Contains(GsMessageBox.Meldungen, Function(m) m.StartsWith("In der gewählten NorbeTia-Installation wurden keine Einstellungsdateien gefunden."))
     End Sub
 
     <Fact>
     Public Sub Job38_Einstellungen_auf_dem_Geraet_speichern_und_fehlendes_Geraet_melden()
+        Reiter("TabPage_GEOINT_INI_allgemein")
         Ctl(Of NumericUpDown)("txtErdradius").Value = 6390
         File.Delete(Path.Combine(_Parameter, "Linienarten.G8L"))
-        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Klick("cmdOK")
         Assert.Contains("Erdradius = 6390", File.ReadAllText(Path.Combine(_Parameter, "geoint.ini")))
         Assert.Contains("Zaun", File.ReadAllText(Path.Combine(_Parameter, "Linienarten.G8L")))
         ' Without a device the copies do nothing (no connection kind): nothing is written, nothing reported.
         Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
-        Aufruf("cmdOK_Click", Nothing, EventArgs.Empty)
+        Klick("cmdOK")
         Assert.False(Directory.Exists(Path.Combine(_Ordner, "geraet")))
         Assert.Empty(GsMessageBox.Meldungen)
     End Sub
 
     <Fact>
     Public Sub Job49_fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
-        Aufruf("cmdUpdate_Download_Click", Nothing, EventArgs.Empty)
+        Klick("cmdUpdate_Download")
         Assert.StartsWith("Update kann nicht durchgeführt werden: 'NorbeTia Update.exe' nicht gefunden!", LetzteMeldung())
-        Aufruf("cmdGerätebildschirm_Click", Nothing, EventArgs.Empty)
+        Klick("cmdGerätebildschirm")
         Assert.Equal("Externes Programm 'MyMobiler' konnte nicht gefunden werden!", LetzteMeldung())
     End Sub
 
