@@ -167,7 +167,8 @@ Public Class VerwaltungTests
     Public Sub Job39_Exzentren_ungueltigen_Wert_melden()
         Reiter("TabPage_Exzentren_XML")
         Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_Exzentren")
-        ' The grid raises DataError for an Art its list lacks (from a file of another version).
+        ' Windows Forms' grid raises DataError when it shows an Art its list lacks (a file of another
+        ' version); Mono's grid raises it only from a failed commit, which these text columns never have.
         Dim Fehler As New DataGridViewDataErrorEventArgs(New ArgumentException("DataGridViewComboBoxCell value is not valid."), 0, 0, DataGridViewDataErrorContexts.Display)
         GetType(DataGridView).GetMethod("OnDataError", Alle).Invoke(Grid, {False, Fehler})
         Assert.StartsWith("Ungültiger Wert in Zeile 1, Spalte 'Art' der Exzentren!", LetzteMeldung())
