@@ -1,5 +1,5 @@
 // Stand-in for Resco.Controls.DetailView: a Windows Forms control that lays out its Items in rows
-// (label area + text area), splits them into pages at ItemPageBreak items (shown as tabs), paints them
+// (label area + text area), splits them into pages at ItemPageBreak items (shown as tabs; a hidden break hides its page), paints them
 // and edits the selected text, numeric or combo item in place; items raise Clicked/Changed/GotFocus/LostFocus.
 using System;
 using System.Collections;
@@ -536,7 +536,7 @@ namespace Resco.Controls.DetailView
         private int _contentHeight;
         private int _redrawSuspended;
         private readonly VScrollBar _vbar = new VScrollBar();
-        private bool _vbarShown;
+        private bool _vbarShown, _probing;
         internal readonly DVTextBox TextEditor = new DVTextBox();
         internal readonly DVComboBox ComboEditor = new DVComboBox();
         private Control _editor;
@@ -599,7 +599,7 @@ namespace Resco.Controls.DetailView
             get { return _currentPage; }
             set
             {
-                if (value < 0 || value >= Math.Max(1, _pages.Count) || value == _currentPage) return;
+                if (value < 0 || value >= Math.Max(1, _pages.Count) || value == _currentPage || _pages.Count > 0 && !_pages[value].PagingItem.Visible) return;
                 var e = new PageChangeEventArgs(_currentPage, value);
                 OnPageChanging(e);
                 if (e.Cancel) return;
@@ -772,7 +772,8 @@ namespace Resco.Controls.DetailView
         private readonly Dictionary<Item, Rectangle> _textBounds = new Dictionary<Item, Rectangle>();
         private readonly List<Rectangle> _tabs = new List<Rectangle>();
 
-        private int TabHeight { get { return _pages.Count > 1 && PagingStyle != RescoPageStyle.None ? Math.Max(16, PagerHeight) : 0; } }
+        /// <summary>A page whose break is hidden has no tab and cannot be shown.</summary>
+        private int TabHeight { get { return _pages.FindAll(p => p.PagingItem.Visible).Count > 1 && PagingStyle != RescoPageStyle.None ? Math.Max(16, PagerHeight) : 0; } }
 
         internal void PerformItemLayout()
         {
@@ -826,6 +827,13 @@ namespace Resco.Controls.DetailView
             int avail = ClientSize.Height - TabHeight;
             bool need = _contentHeight > avail && avail > 0 && ScrollbarWidth != 0;
             if (need != _vbarShown) { _vbarShown = need; _vbar.Visible = need; if (!need) _scroll = 0; PerformItemLayout(); return; }
+            if (need && _vbarShown && !_probing)
+            {
+                // the bar stays only while the content needs it at full width (beside the bar its rows may wrap)
+                _probing = true; _vbarShown = false; PerformItemLayout(); _probing = false;
+                if (!_vbarShown) { _vbar.Visible = false; _scroll = 0; PerformItemLayout(); }
+                return;
+            }
             if (need) { _vbar.Maximum = _contentHeight; _vbar.LargeChange = Math.Max(1, avail); _vbar.Value = Math.Min(_scroll, Math.Max(0, _contentHeight - avail)); _vbar.Top = TabHeight; }
             if (_editor != null && _selected != null)
             {
@@ -878,6 +886,7 @@ namespace Resco.Controls.DetailView
                 int tx = 0;
                 for (int p = 0; p < _pages.Count; p++)
                 {
+                    if (!_pages[p].PagingItem.Visible) { _tabs.Add(Rectangle.Empty); continue; }
                     string cap = _pages[p].Text ?? "";
                     int tw = Math.Max(24, TextRenderer.MeasureText(cap, Font).Width + 8);
                     var r = new Rectangle(tx, ty, tw, th);
