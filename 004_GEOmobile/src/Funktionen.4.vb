@@ -496,6 +496,7 @@ Partial Public NotInheritable Class Funktionen
                 ' Text of every scaled form are overwritten.
                 frm.WindowState = FormWindowState.Normal
                 frm.Size = New Size(Bildschirm_width(), Bildschirm_height())
+                frm.StartPosition = FormStartPosition.Manual : frm.Location = New Point(0, 0) ' at 0,0 as on the device (Mono places a form of WindowsDefaultLocation after its Load, 22 px further down and right for each window)
                 frm.Name = "NorbeTia"
                 frm.Text = "NorbeTia"
                 Controls_Design_anpassen(ctrl)
