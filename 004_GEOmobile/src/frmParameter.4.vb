@@ -404,17 +404,17 @@ Partial Public Class frmParameter
         LST_XML_einlesen.IsBackground = True
         LST_XML_einlesen.Start()
 
+        ' Both threads must have finished before Laden, the defaults and the LST check below run.
+        ' Projekt_LST_hinzu and Projekt_HST_hinzu read the lists those threads fill.
+        HST_XML_einlesen.Join()
+        LST_XML_einlesen.Join()
+
         Laden()
 
         ' With KeyPreview set, the form receives key events before the focused control.
         Me.KeyPreview = True
 
         Funktionen.Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
-
-        ' Both threads must have finished before the defaults and the LST check below run.
-        ' Projekt_LST_hinzu and Projekt_HST_hinzu read the lists those threads fill.
-        HST_XML_einlesen.Join()
-        LST_XML_einlesen.Join()
 
         ' Component defaults are written only the first time the project is opened.
         If Globale_Objekte.Parameter.Projekt_erstmalig_in_GEO_geöffnet Then
