@@ -70,7 +70,7 @@ Public Class BerechnungTests
     End Sub
 
     ' Drives a shown window: one step per timer tick, then closes it (a step that throws is recorded).
-    Private Shared Function Schritte(ParamArray s() As Action(Of Form)) As Action(Of Form)
+    Friend Shared Function Schritte(ParamArray s() As Action(Of Form)) As Action(Of Form)
         Return Sub(fenster)
                    Dim gezeigt As Boolean = False, i As Integer = -1, ticks As Integer = 0
                    Dialoge.Gesteuert.Add(fenster)
@@ -97,7 +97,7 @@ Public Class BerechnungTests
         Return Programmstart.Element(Of Item)(f, name)
     End Function
     ' Typed into the item's field (the view's editor); taken over when the field is left.
-    Private Shared Function Ein(name As String, text As String) As Action(Of Form)
+    Friend Shared Function Ein(name As String, text As String) As Action(Of Form)
         Return Sub(f)
                    Dim i As Item = It(f, name)
                    i.SetFocus()

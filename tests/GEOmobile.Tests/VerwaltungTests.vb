@@ -305,31 +305,58 @@ Public Class VerwaltungTests
         If punkte = 0 Then Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("In der Datei wurden keine von NorbeTia verwertbaren Daten gefunden!"))
     End Sub
 
-    ' 4: project settings (menu "Projekt- & Systemeinstellungen"): an interface the chosen instrument
-    ' does not support is refused; a changed point number step is stored in the PARAMETER table.
+    ' A tap on a button where the user sees it: the control under its centre takes the click (a list
+    ' lying over the button would take it instead).
+    Private Shared Function Tippen(name As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim knopf As Control = Programmstart.Element(Of Control)(f, name)
+                   Dim getroffen As Control = f.GetChildAtPoint(New Drawing.Point(knopf.Left + knopf.Width \ 2, knopf.Top + knopf.Height \ 2))
+                   Assert.Same(knopf, getroffen)
+                   GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(getroffen, {EventArgs.Empty})
+               End Sub
+    End Function
+
+    ' 4: project settings (menu "Projekt- & Systemeinstellungen"), driven step by step with OK and
+    ' Abbrechen tapped on the screen: Abbrechen leaves the values as they were; an interface the chosen
+    ' instrument does not support is refused; the point number step, the LST's mean easting and the
+    ' GNSS antenna's serial number are stored in the PARAMETER table.
     <Fact>
     Public Sub Einstellungen_speichern()
+        Dim vorher As String = Nothing, nach_Abbrechen As String = Nothing, im_Projekt As String = Nothing, alt As Integer
+        Dim Felder As Func(Of Form, String) = Function(p) Programmstart.Element(Of Resco.Controls.DetailView.Item)(p, "txtmittlRechtswert").Text & "|" & Programmstart.Element(Of Resco.Controls.DetailView.Item)(p, "txtGNSS_Seriennummer").Text
+        Dim Schnittstelle As Func(Of Form, Resco.Controls.DetailView.ItemComboBox) = Function(p) Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(p, "cmbTachymeterSchnittstelle")
         Dialoge.Starten()
         Try
             Projekt_anlegen("Par7")
             Dim f As frmMain = Projekt_öffnen("Par7")
-            Wieder_gezeigt(Globale_Objekte.myfrmParameter, Sub(p)
-                                                               Dim schnittstelle = Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(p, "cmbTachymeterSchnittstelle")
-                                                               Dim vorher As Integer = schnittstelle.SelectedIndex
-                                                               schnittstelle.SelectedIndex = Array.FindIndex(schnittstelle.Items, Function(i) i.ToString().Contains("USB"))
-                                                               Knopf(p, "cmdOK")
-                                                               schnittstelle.SelectedIndex = vorher
-                                                               Programmstart.Element(Of Resco.Controls.DetailView.ItemNumeric)(p, "txtPNInkrement").Value = 7
-                                                               Knopf(p, "cmdOK")
-                                                           End Sub)
+            ' the steps alone answer the settings, from the moment they show
+            Dialoge.Gesteuert.Add(Globale_Objekte.myfrmParameter)
+            Wieder_gezeigt(Globale_Objekte.myfrmParameter, BerechnungTests.Schritte(Sub(p) vorher = Felder(p), BerechnungTests.Ein("txtmittlRechtswert", "32"),
+                                                                                    BerechnungTests.Ein("txtGNSS_Seriennummer", "SN4711"), Tippen("cmdAbbrechen")))
+            Menü(f, 3)
+            im_Projekt = Globale_Objekte.Parameter.mittlerer_Rechtswert & "|" & Globale_Objekte.Parameter.GPS_Seriennummer_Antenne
+            Dialoge.Gesteuert.Add(Globale_Objekte.myfrmParameter)
+            Wieder_gezeigt(Globale_Objekte.myfrmParameter, BerechnungTests.Schritte(
+                           Sub(p)
+                               nach_Abbrechen = Felder(p)
+                               alt = Schnittstelle(p).SelectedIndex
+                               Schnittstelle(p).SelectedIndex = Array.FindIndex(Schnittstelle(p).Items, Function(i) i.ToString().Contains("USB"))
+                           End Sub, Tippen("cmdOK"), Sub(p) Schnittstelle(p).SelectedIndex = alt,
+                           BerechnungTests.Ein("txtPNInkrement", "7"), BerechnungTests.Ein("txtmittlRechtswert", "32"), BerechnungTests.Ein("txtGNSS_Seriennummer", "SN4711"), Tippen("cmdOK")))
             Menü(f, 3)
             Beenden(f)
         Finally
             Dialoge.Beenden()
             Programmstart.frmMain_schließen()
         End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal("0|", vorher)
+        Assert.Equal(vorher, nach_Abbrechen)
+        Assert.Equal("0|", im_Projekt)
         Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Die USB-Schnittstelle wird vom gewählten Tachymetertreiber nicht unterstützt."))
         Assert.Equal("7", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'pninkrement'"))
+        Assert.Equal("32", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'mittlrechtswert'"))
+        Assert.Equal("SN4711", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'gps_seriennummer_antenne'"))
     End Sub
 
     ' A control the program shows in its own overlay window (no modal form): acted on once it is there.
