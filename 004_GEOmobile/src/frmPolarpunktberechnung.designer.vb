@@ -604,7 +604,6 @@ Partial Class frmPolarpunktberechnung
             For Each Item As Resco.Controls.DetailView.Item In Ansicht.Items
                 Item.LabelFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Bold)
                 Item.TextFont = New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular)
-            If Item.GetType() Is GetType(Resco.Controls.DetailView.Item) Then Item.ItemBorder = Resco.Controls.DetailView.ItemBorder.None
                 If Item.GetType() Is GetType(Resco.Controls.DetailView.Item) Then Item.ItemBorder = Resco.Controls.DetailView.ItemBorder.None
                 If TypeOf Item Is ItemPicture_MideVo Then DirectCast(Item, ItemPicture_MideVo).Stretch_Image = False
             Next
