@@ -128,12 +128,10 @@ Public Class PolarTests
                                  Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
                                  Eingeben(f, "txtPNR_N", "5")
                                  Drücken(f, "cmdMessung_W")
-                                 Dim Hinweis As ctrlHinweis_mit_Timeout = Nothing
-                                 Warten(3000, Function()
-                                                  Hinweis = Application.OpenForms.OfType(Of MideVo_Controls.NorbeTia_OverlayForm).SelectMany(Function(o) o.Controls.OfType(Of ctrlHinweis_mit_Timeout)).LastOrDefault
-                                                  Return Hinweis IsNot Nothing
-                                              End Function)
-                                 Assert.Equal("Bitte ALL-Taste drücken", If(Hinweis Is Nothing, Nothing, Hinweis.Hinweistext))
+                                 ' A notice of an earlier test ("Messung erfolgt...") may still stand for up to 2 s
+                                 Dim Hinweise = Function() Application.OpenForms.OfType(Of MideVo_Controls.NorbeTia_OverlayForm).SelectMany(Function(o) o.Controls.OfType(Of ctrlHinweis_mit_Timeout)).Select(Function(h) h.Hinweistext).ToList()
+                                 Warten(3000, Function() Hinweise().Contains("Bitte ALL-Taste drücken"))
+                                 Assert.Contains("Bitte ALL-Taste drücken", Hinweise())
                                  Gerät.Taste_drücken()
                                  Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
                                  Assert.Equal(12.345, CDbl(Feld(Of Item)(f, "txtS").Value), 3)
