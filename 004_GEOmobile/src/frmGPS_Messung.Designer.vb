@@ -309,6 +309,8 @@ Partial Public Class frmGPS_Messung
         Me.HeaderGPS_Antenne_Status.Label = "Antenne:"
         Me.cmdGPS_Korrekturdaten_verbinden.Text = "Korrekturdaten verbinden"
         Me.HeaderGPS_Korrekturdaten_Status.Label = "Korrekturdaten:"
+        Me.HeaderVerbindung2.Style = Resco.Controls.DetailView.RescoItemStyle.Header
+        Me.HeaderGPS_Antenne_Status.LabelWidth = 100 : Me.HeaderGPS_Korrekturdaten_Status.LabelWidth = 100
         Me.cmbTransformationssatz.Label = "Transf.-Satz:"
         Me.cmdTransformationssatz_Info.Text = "Info"
         Me.cmdSeiteWechseln.Text = "Neupunkte"
