@@ -88,9 +88,11 @@ namespace Resco.Controls.DetailView
         public bool AutoHeight { get; set; }
         public bool LabelAutoHeight { get; set; }
 
+        // An item has its own default font (Tahoma 8 pt), not its view's: the program scales the view's Font and each item's fonts apart.
+        private static readonly Font DefaultItemFont = new Font("Tahoma", 8f, FontStyle.Regular);
         private Font _labelFont, _textFont;
-        public Font LabelFont { get { return _labelFont ?? (Parent != null ? Parent.Font : Control.DefaultFont); } set { _labelFont = value; Redraw(); } }
-        public Font TextFont { get { return _textFont ?? (Parent != null ? Parent.Font : Control.DefaultFont); } set { _textFont = value; Redraw(); } }
+        public Font LabelFont { get { return _labelFont ?? DefaultItemFont; } set { _labelFont = value; Redraw(); } }
+        public Font TextFont { get { return _textFont ?? DefaultItemFont; } set { _textFont = value; Redraw(); } }
         public Color LabelBackColor { get; set; } = Color.Transparent;
         public Color LabelForeColor { get; set; } = SystemColors.ControlText;
         public Color TextBackColor { get; set; } = Color.Transparent;
@@ -687,10 +689,16 @@ namespace Resco.Controls.DetailView
             if (!_textBounds.TryGetValue(_selected, out r)) return;
             _editor = ed;
             SyncEditor();
-            ed.Bounds = r;
+            PlaceEditor(ed, r);
             ed.Visible = true;
             ed.BringToFront();
             if (ContainsFocus) ed.Focus();
+        }
+        /// <summary>An editor of one line (its height set by its font) sits in the middle of the text area, over the item's text.</summary>
+        private static void PlaceEditor(Control ed, Rectangle r)
+        {
+            ed.Bounds = r;
+            if (ed.Height < r.Height) ed.Top = r.Y + (r.Height - ed.Height) / 2;
         }
         private void HideEditor()
         {
@@ -800,15 +808,18 @@ namespace Resco.Controls.DetailView
             foreach (var it in PageItems())
             {
                 if (!it.Visible) continue;
-                int h = it.Height > 0 ? it.Height : it.TextFont.Height + 4;
-                if (it.Style == RescoItemStyle.LabelTop && it.Label.Length > 0) h += it.LabelHeight > 0 ? it.LabelHeight : it.LabelFont.Height;
+                // an item of height 0 with a label and no text has no text row: its label is the item, across it
+                bool labelOnly = it.Height == 0 && it.Label.Length > 0 && it.Text.Length == 0;
+                int h = it.Height > 0 ? it.Height : labelOnly && it.LabelHeight > 0 ? it.LabelHeight
+                    : Math.Max(it.TextFont.Height, it.Label.Length > 0 && (labelOnly || it.Style != RescoItemStyle.LabelTop) ? it.LabelFont.Height : 0) + 4;
+                if (it.Style == RescoItemStyle.LabelTop && it.Label.Length > 0 && !labelOnly) h += it.LabelHeight > 0 ? it.LabelHeight : it.LabelFont.Height;
                 int w = it.ItemWidth > 0 ? it.ItemWidth : width - (it.NewLine ? 0 : x);
                 if (it.NewLine || x + w > width + 1) { y += rowH; x = 0; rowH = 0; if (it.ItemWidth <= 0) w = width; }
                 var r = new Rectangle(x, y, Math.Max(0, w), h);
                 _bounds[it] = r;
                 Rectangle lb, tb;
                 int lw = it.LabelWidth;
-                if (it.Style == RescoItemStyle.Header && it.Label.Length > 0 && it.Text.Length == 0) { lb = r; tb = Rectangle.Empty; }
+                if (labelOnly || it.Style == RescoItemStyle.Header && it.Label.Length > 0 && it.Text.Length == 0) { lb = r; tb = Rectangle.Empty; }
                 else if (it.Style == RescoItemStyle.Header && it.Label.Length == 0) { lb = Rectangle.Empty; tb = r; }
                 else if (it.Style == RescoItemStyle.LabelTop)
                 {
@@ -841,7 +852,7 @@ namespace Resco.Controls.DetailView
             if (_editor != null && _selected != null)
             {
                 Rectangle r;
-                if (_textBounds.TryGetValue(_selected, out r) && r.Bottom > ItemsTop && r.Top < ItemsBottom) _editor.Bounds = r; else HideEditor();
+                if (_textBounds.TryGetValue(_selected, out r) && r.Bottom > ItemsTop && r.Top < ItemsBottom) PlaceEditor(_editor, r); else HideEditor();
             }
             Invalidate();
         }

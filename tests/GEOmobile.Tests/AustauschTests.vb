@@ -148,6 +148,28 @@ Public Class AustauschTests
         Menü(f, If(export, 5, 4))
     End Sub
 
+    ' 5: the import screen as the menu opens it at this screen's scale: each choice is drawn no larger
+    ' than its caption (an item's text was scaled twice and covered the rows below).
+    <Fact>
+    Public Sub Import_Auswahl_in_Größe_der_Beschriftung()
+        Dim größen As New List(Of String)
+        Dialoge.Starten(Gezeigt(Sub(d)
+                                    For Each n In {"cmbDatenaustauschTyp", "cmbCOMParameter", "cmbMittelungsoption"}
+                                        Dim i = Programmstart.Element(Of Resco.Controls.DetailView.Item)(d, n)
+                                        If i.TextFont.Size > i.LabelFont.Size Then größen.Add(n & ": " & i.TextFont.Size & " > " & i.LabelFont.Size)
+                                    Next
+                                    d.Close()
+                                End Sub))
+        Try
+            Menü(Öffnen(), 4)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal(1, Dialoge.Fenster.Count)
+        Assert.Empty(größen)
+    End Sub
+
     ' 6: the project's points written to the remembered CSV (Trimble) or JXL file; with no file
     ' remembered the export asks for one.
     <Theory>
