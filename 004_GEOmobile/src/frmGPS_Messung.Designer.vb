@@ -368,6 +368,16 @@ Partial Public Class frmGPS_Messung
         Me.cmdAntennentest.Text = "Antennentest starten"
         Me.txtEpochen_Antennentest.Label = "Epochen:"
         Me.itmDurchläufe_Antennentest.Label = "Durchläufe:"
+        ' The heights show their places as the sibling calculation forms do, to the millimetre (ABM,
+        ' GST, DES, KST are codes, the epochs a count: they stay whole).
+        For Each Zahl As ItemNumeric_MideVo In New ItemNumeric_MideVo() {Me.txtAntennenhöhe, Me.txtSH, Me.txtAbsteckung_Antennenhöhe, Me.txtAbsteckung_RH, Me.txtAchsabsteckung_Antennenhöhe}
+            Zahl.DecimalPlaces = 3 : Zahl.DisplayFormat = "{0:0.###}"
+        Next
+        ' The correction status takes two lines (state or network, then signal); the stake-out point's Y and
+        ' X lie side by side (as the code sets X beside Y), its point count gets room for its text.
+        Me.HeaderGPS_Korrekturdaten_Status.Height = 32
+        Me.HeaderAbstPkt_Y.ItemWidth = 150 : Me.HeaderAbstPkt_X.NewLine = False
+        Me.HeaderAbsteckungPosition.LabelWidth = 120
         ' Each page of the view ends in a blank row as high as the button rows, so its last field scrolls clear of them.
         Me.Item8.Height = 64 : Me.Item50.Height = 64 : Me.Item19.Height = 64 : Me.Item40.Height = 64
         Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
@@ -543,7 +553,7 @@ Partial Public Class frmGPS_Messung
         Me.cmdAchse_Hinzu.Bounds = New System.Drawing.Rectangle(194, 188, 29, 29) : Me.cmdAchse_Hinzu.Text = "Hinzu"
         Me.cmdAchse_Löschen.Bounds = New System.Drawing.Rectangle(226, 188, 29, 29) : Me.cmdAchse_Löschen.Text = "Lösch."
         Me.cmdAchse_Maße.Bounds = New System.Drawing.Rectangle(258, 188, 29, 29) : Me.cmdAchse_Maße.Text = "Maße"
-        Me.Antenne_Batteriestatus.Bounds = New System.Drawing.Rectangle(2, 184, 100, 34)
+        Me.Antenne_Batteriestatus.Bounds = New System.Drawing.Rectangle(186, 184, 100, 34)
         Me.ListBox_Antennentest.Bounds = New System.Drawing.Rectangle(0, 82, 320, 136)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(320, 240)

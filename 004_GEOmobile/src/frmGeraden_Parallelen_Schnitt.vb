@@ -42,7 +42,7 @@ Partial Class frmGeraden_Parallelen_Schnitt
     Friend WithEvents ItemPlatzhalter_Lot As Resco.Controls.DetailView.Item
 
 #Region "Klassenvariablen"
-    Private _XY_Maximale_Anzahl_Zeichen As Integer
+    Private _XY_Maximale_Anzahl_Zeichen As Integer = 7
 
     ''' <summary>
     ''' One slot per point 1 to 4, indexes 0 to 3.

@@ -438,6 +438,23 @@ Partial Class frmPolarpunktberechnung
         Me.txtAbstand_P_HP1HP2.Label = "Abstand:"
         Me.Header_P_gerechnet2.Label = "P ber.:"
         Me.Header_P_Abstand2.Label = "Abstand:"
+        ' The number fields show their places as the sibling calculation forms do: lengths and heights
+        ' to the millimetre, angles in gon to four places (ABM, GST, DES, KST are codes and stay whole).
+        For Each Zahl As ItemNumeric_MideVo In New ItemNumeric_MideVo() {Me.txtInstrumentenhöhe, Me.txtStandpunkthöhe, Me.txtS, Me.txtReflektorhöhe, Me.txtLEH, Me.txtSE,
+                Me.txtLEH_Hochformat, Me.txtSE_Hochformat, Me.txtAbsteckung_RH, Me.txtAbsteckung_LEH, Me.txtAbsteckung_SE, Me.txtSG_Sollwert_Y, Me.txtSG_Sollwert_X,
+                Me.txtSG_Sollwert_Z, Me.txtAchsabsteckung_LEH, Me.txtAchsabsteckung_SE, Me.txtAbstand_P_HP1HP2}
+            Zahl.DecimalPlaces = 3 : Zahl.DisplayFormat = "{0:0.###}"
+        Next
+        Me.txtR.DecimalPlaces = 4 : Me.txtR.DisplayFormat = "{0:0.####}"
+        Me.txtZ.DecimalPlaces = 4 : Me.txtZ.DisplayFormat = "{0:0.####}"
+        ' Each point's Y and X side by side below its number (the code puts the stake-out point's X
+        ' beside its Y); the point count and the axis panel's title and axis points get room for their text.
+        For Each Y As Resco.Controls.DetailView.Item In New Resco.Controls.DetailView.Item() {Me.Header1Pkt_Y, Me.HeaderAbstPkt_Y, Me.HeaderAPkt_Y, Me.HeaderEPkt_Y}
+            Y.ItemWidth = 150
+        Next
+        Me.Header1Pkt_X.NewLine = False : Me.HeaderAbstPkt_X.NewLine = False : Me.HeaderAPkt_X.NewLine = False : Me.HeaderEPkt_X.NewLine = False
+        Me.HeaderAbsteckungPosition.LabelWidth = 120
+        Me.Header_pnl_SG.LabelWidth = 150 : Me.Header_pnl_SG_PNR.LabelWidth = 150
         ' Each page of the view ends in a blank row as high as the button rows, so its last field scrolls clear of them.
         Me.Item24.Height = 64 : Me.Item28.Height = 64 : Me.Item22.Height = 64 : Me.Item14.Height = 64
         Me.DetailView1.Items.Add(Me.ItemPageBreak1)

@@ -111,7 +111,7 @@ Partial Public Class frmPolarpunktberechnung
 
 #Region "Variablen_FP"
 
-    Private _XY_Maximale_Anzahl_Zeichen As Integer
+    Private _XY_Maximale_Anzahl_Zeichen As Integer = 7
     Private _SRZ_DummyWerte_Dateiname As String
     Private _SRZ_DummyWerte As List(Of Polarpunkt.clsMessdaten)
 

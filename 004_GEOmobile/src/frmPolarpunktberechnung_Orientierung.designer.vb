@@ -81,7 +81,7 @@ Partial Class frmPolarpunktberechnung_Orientierung
         Me.HeaderTitel.LabelAlignment = System.Windows.Forms.HorizontalAlignment.Left
         Me.HeaderTitel.LabelBackColor = System.Drawing.Color.FromArgb(CType(CType(234, Byte), Integer), CType(CType(186, Byte), Integer), CType(CType(139, Byte), Integer))
         Me.HeaderTitel.LabelFont = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Bold)
-        Me.HeaderTitel.LabelWidth = 125
+        Me.HeaderTitel.LabelWidth = 150
         Me.HeaderTitel.LineAlign = Resco.Controls.DetailView.VerticalAlignment.Top
         Me.HeaderTitel.Name = "HeaderTitel"
         Me.HeaderTitel.Text = "StandPkt 123"

@@ -807,7 +807,7 @@ namespace Resco.Controls.DetailView
                 var r = new Rectangle(x, y, Math.Max(0, w), h);
                 _bounds[it] = r;
                 Rectangle lb, tb;
-                int lw = it.LabelWidth;
+                int lw = it.LabelWidth < 0 ? LabelWidth : it.LabelWidth; // -1: the view's label width
                 if (it.Style == RescoItemStyle.Header && it.Label.Length > 0 && it.Text.Length == 0) { lb = r; tb = Rectangle.Empty; }
                 else if (it.Style == RescoItemStyle.Header && it.Label.Length == 0) { lb = Rectangle.Empty; tb = r; }
                 else if (it.Style == RescoItemStyle.LabelTop)

@@ -221,11 +221,12 @@ Public Class BerechnungTests
     Public Sub Geradenschnitt()
         Dim w As New Dictionary(Of String, String), par As New Dictionary(Of String, String)
         Rechnen("Ber17", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Ein("txtPNR_4", "4"), Fokus("cmdSeiteWechseln"),
-                                     Lesen(w, "lbSchnittwinkel"), Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "10"), Fokus("txtSY"), Knopf("cmdHinzu")))
+                                     Lesen(w, "lbSchnittwinkel"), Sub(f) w("Pkt 1") = It(f, "Header1Pkt_Y").Label & " " & It(f, "Header1Pkt_X").Label, Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "10"), Fokus("txtSY"), Knopf("cmdHinzu")))
         Assert.Equal("150,000 250,000", Gespeichert("10"))
         Rechnen("Ber17p", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Ein("txtPNR_3", "4"), Ein("txtPNR_4", "3"), Fokus("cmdSeiteWechseln"),
                                       Lesen(par, "lbSchnittgüte")))
         Assert.Equal("100,0000", w("lbSchnittwinkel"))
+        Assert.Equal("100,000 200,000", w("Pkt 1"))
         Assert.Equal("0,0000", par("lbSchnittgüte"))
     End Sub
 

@@ -128,10 +128,12 @@ Public Class GNSSTests
                                                       Klicken(d, "cmdOK")
                                                   End Sub))
             Messen("30", 590.3)
+            Dim Sollhöhe As String = Feld(Of Item)(_f, "txtSH").Text
             Hinzu()
             Messen("31")
             Hinzu()
             Assert.Equal("frmGPS_Messung_Referenzhöhen: 2,000 m", gesehen)
+            Assert.Equal("590,3", Sollhöhe)
             Assert.Equal(590.3, Punkt("30").Höhen(0).ci, 3)
             Assert.Equal(590.3, Punkt("31").Höhen(0).ci, 3)
         End Sub)

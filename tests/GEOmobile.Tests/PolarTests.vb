@@ -117,7 +117,7 @@ Public Class PolarTests
         Dim Einstellung = Global.NorbeTia.Tachymeter.Parameter.eSpezielle_Einstellung.Statusmeldungen_ausgeben
         Try
             Programmstart.frmMain_öffnen()
-            Projekt_öffnen({"1", 1000, 2000})
+            Projekt_öffnen({"1", 512.25, 734.5})
             Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TDI.Tachymetername
             Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("tdi_status")
             Global.NorbeTia.Tachymeter.Parameter.Spezielle_Einstellung(Einstellung) = "1"
@@ -135,6 +135,9 @@ Public Class PolarTests
                                  Gerät.Taste_drücken()
                                  Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
                                  Assert.Equal(12.345, CDbl(Feld(Of Item)(f, "txtS").Value), 3)
+                                 ' what the screen shows: the measured values with their places, the station's Y and X
+                                 Assert.Equal({"12,345", "45,5", "102,125"}, (From n In {"txtS", "txtR", "txtZ"} Select Feld(Of Item)(f, n).Text).ToArray)
+                                 Assert.Equal({"512,250", "734,500"}, (From n In {"Header1Pkt_Y", "Header1Pkt_X"} Select Feld(Of Item)(f, n).Label).ToArray)
                              End Sub)
                 Assert.Empty(Dialoge.Ausnahmen)
             End Using
