@@ -193,31 +193,29 @@ Partial Public NotInheritable Class Funktionen
         _Hinweis_mit_Timeout_abgebrochen = True
     End Sub
 
-    Private Shared WithEvents _Statusmeldung_Uhr As System.Windows.Forms.Timer
-    Private Shared _Statusmeldung_Hinweis As ctrlHinweis_mit_Timeout
+    Private Shared _Statuszeile As Label
 
     ''' <summary>
     ''' Status text of a device driver (005 EventStatusMeldung: "Prisma suchen...", "Bitte ALL-Taste
-    ''' drücken" …): shown as a notice that does not stop the driver, for 2 s or until the next one;
-    ''' an empty text closes it. Drivers report from their measuring thread, so it is shown on the
-    ''' windows' thread.
+    ''' drücken" …): a line along the top of the program's screen in front (the last one shown, not a
+    ''' dialog or overlay over it), which makes room for it, so the screen stays in sight and takes
+    ''' its taps; the text stands until the next one, and an empty text empties the line (the screen
+    ''' does not jump). Drivers report from their measuring thread, so it is shown on the windows'
+    ''' thread.
     ''' </summary>
     Public Shared Sub StatusMeldung(ByVal txt As String)
         If Application.OpenForms.Count > 0 AndAlso Application.OpenForms(0).InvokeRequired Then
             Application.OpenForms(0).BeginInvoke(New Action(Of String)(AddressOf StatusMeldung), txt)
         ElseIf txt = String.Empty Then
-            If _Hinweis_mit_Timeout Is _Statusmeldung_Hinweis Then Hinweis_mit_Timeout_schließen()
+            If _Statuszeile IsNot Nothing Then _Statuszeile.Text = txt
         Else
-            Hinweis_mit_Timeout_anzeigen(txt, 0, ctrlHinweis_mit_Timeout.Icon.Info, True, True)
-            _Statusmeldung_Hinweis = _Hinweis_mit_Timeout
-            If _Statusmeldung_Uhr Is Nothing Then _Statusmeldung_Uhr = New System.Windows.Forms.Timer With {.Interval = 2000}
-            _Statusmeldung_Uhr.Stop() : _Statusmeldung_Uhr.Start()
+            If _Statuszeile Is Nothing OrElse _Statuszeile.IsDisposed Then
+                _Statuszeile = New Label With {.Dock = DockStyle.Top, .Height = 18, .TextAlign = ContentAlignment.MiddleCenter, .Font = New Font("Tahoma", 9.0!, FontStyle.Bold), .BackColor = SystemColors.Info, .ForeColor = SystemColors.InfoText}
+                Skalieren(_Statuszeile)
+            End If
+            _Statuszeile.Text = txt
+            _Statuszeile.Parent = Application.OpenForms.OfType(Of MideVo_Controls.Form).LastOrDefault(Function(o) o.Visible)
         End If
-    End Sub
-
-    Private Shared Sub Statusmeldung_Uhr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Statusmeldung_Uhr.Tick
-        _Statusmeldung_Uhr.Stop()
-        If _Hinweis_mit_Timeout Is _Statusmeldung_Hinweis Then Hinweis_mit_Timeout_schließen()
     End Sub
 #End Region
 

@@ -40,6 +40,13 @@ Public Class PolarTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>A tap where the button lies on the screen: the X server gives it to the window on top there.</summary>
+    Private Shared Sub Tippen(f As Form, name As String)
+        Dim b As Control = Feld(Of Control)(f, name)
+        Dim p As Drawing.Point = b.PointToScreen(New Drawing.Point(b.Width \ 2, b.Height \ 2))
+        Process.Start(New ProcessStartInfo("xdotool", "mousemove " & p.X & " " & p.Y & " click 1") With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
     Private Shared Sub Messen(f As Object)
         Drücken(f, "cmdMessung_W")
         Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
@@ -79,7 +86,7 @@ Public Class PolarTests
                                  Messen(f)
                                  Eingeben(f, "txtLEH", 0.5)
                                  Eingeben(f, "txtSE", 1.0)
-                                 Klicken(f, "cmdHinzu")
+                                 Tippen(f, "cmdHinzu")
                                  Warten(300)
                                  Dim p11 As Lage = Funktionen.Ermittle_Punkt_zu_PNR("11").Lagen(0)
                                  dv.CurrentPageIndex = 3
@@ -109,8 +116,8 @@ Public Class PolarTests
     End Sub
 
     ' Job 14 with a T/DI that reports its prompt as a status message (its driver's setting
-    ' "Statusmeldungen ausgeben"): W shows "Bitte ALL-Taste drücken" over the polar screen (005
-    ' EventStatusMeldung, joined as Main joins it); the stand-in's ALL key then sends the block.
+    ' "Statusmeldungen ausgeben"): W shows "Bitte ALL-Taste drücken" in the polar screen's status line
+    ' (005 EventStatusMeldung, joined as Main joins it); the stand-in's ALL key then sends the block.
     <Fact>
     Public Sub TDI_Statusmeldung_ALL_Taste()
         Dialoge.Starten()
@@ -128,10 +135,11 @@ Public Class PolarTests
                                  Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
                                  Eingeben(f, "txtPNR_N", "5")
                                  Drücken(f, "cmdMessung_W")
-                                 ' A notice of an earlier test ("Messung erfolgt...") may still stand for up to 2 s
-                                 Dim Hinweise = Function() Application.OpenForms.OfType(Of MideVo_Controls.NorbeTia_OverlayForm).SelectMany(Function(o) o.Controls.OfType(Of ctrlHinweis_mit_Timeout)).Select(Function(h) h.Hinweistext).ToList()
-                                 Warten(3000, Function() Hinweise().Contains("Bitte ALL-Taste drücken"))
-                                 Assert.Contains("Bitte ALL-Taste drücken", Hinweise())
+                                 ' the instrument waits for its key: the status line on the polar screen still holds the prompt, whole
+                                 Warten(3000)
+                                 Dim Zeile As Label = f.Controls.OfType(Of Label).Single(Function(l) l.Text = "Bitte ALL-Taste drücken")
+                                 Assert.InRange(TextRenderer.MeasureText(Zeile.Text, Zeile.Font).Width, 1, Zeile.ClientSize.Width)
+                                 Assert.InRange(TextRenderer.MeasureText(Zeile.Text, Zeile.Font).Height, 1, Zeile.ClientSize.Height)
                                  Gerät.Taste_drücken()
                                  Warten(5000, Function() Not Feld(Of Boolean)(f, "Messung_läuft"))
                                  Assert.Equal(12.345, CDbl(Feld(Of Item)(f, "txtS").Value), 3)
