@@ -6,7 +6,9 @@ using ALRINOR.Zeno;
 using ALRINOR.Zeno.Forms;
 using ALRINOR.Zeno.GNSS;
 using ALRINOR.Zeno.GNSS.Realtime;
+using ALRINOR.Zeno.Devices;
 using ALRINOR.Zeno.Ports;
+using ALRINOR.Zeno.Wizards.Internet;
 using Xunit;
 
 namespace ALRINORZeno.Tests
@@ -127,11 +129,70 @@ namespace ALRINORZeno.Tests
             Assert.Equal("SBAS;", profilesListed);
         }
 
-        // Job: the wizards the settings dialog opens: a new SBAS profile made with the new-profile wizard (its
-        // button on the realtime tab) is kept beside the SBAS profile of the fresh settings folder.
-        [Fact]
-        public void NewProfileWizardAddsTheProfile()
+        private static T Field<T>(object page, string name)
         {
+            return (T)page.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page);
+        }
+
+        /// <summary>A tap on a picture button (its click path, as a tap raises it).</summary>
+        private static void Tap(Control button)
+        {
+            typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(button, new object[] { EventArgs.Empty });
+        }
+
+        /// <summary>Chooses the entry of that text, as the user picks it from the list.</summary>
+        private static void Choose(ListControl list, string text)
+        {
+            list.SelectedIndex = list is ComboBox ? ((ComboBox)list).FindStringExact(text) : ((ListBox)list).FindStringExact(text);
+            Assert.Equal(text, list.Text);
+        }
+
+        /// <summary>
+        /// With the profiles prepare() adds, opens the dialog of the survey product on its realtime tab, selects the
+        /// profile named select (if any) and taps the picture button named. The wizard it opens runs modally inside
+        /// the tap, and so does each window opened from there: a timer of its own hands the page of the topmost one to
+        /// step, which sets the page's values and gives the button to press, by its text or as the control to tap
+        /// (null: wait). The press is posted: Mono does not raise a timer again while its tick waits in a modal window.
+        /// Each page shown is checked for its layout. The dialog is left with OK, and saved() checks what the settings
+        /// folder holds then; returns the pages seen and the profiles the dialog listed.
+        /// </summary>
+        private static List<string> TapOnRealtimeTab(Action prepare, string select, string button, Func<object, object> step, List<string> listed, Action saved)
+        {
+            List<string> pages = new List<string>();
+            List<string> faults = new List<string>();
+            HashSet<Form> busy = new HashSet<Form>();
+            System.Diagnostics.Stopwatch sw = System.Diagnostics.Stopwatch.StartNew();
+            Timer timer = new Timer { Interval = 300 };
+            timer.Tick += delegate
+            {
+                Form top = null;
+                foreach (Form f in Application.OpenForms)
+                    if (f.Visible && !(f is GNSSSettingsDialog)) top = f;
+                if (top == null) return;
+                // A page that never lets go (a message box or a page left waiting) ends the test instead of hanging it.
+                if (sw.ElapsedMilliseconds > 60000) { top.Close(); return; }
+                if (busy.Contains(top)) return;
+                object page = top is WizardDialog ? ((WizardDialog)top).CurrentPage : top is EditPropertiesWizardDialog ? Field<object>(top, "m_page") : null;
+                if (page == null) return;
+                if (pages.Count == 0 || pages[pages.Count - 1] != page.GetType().Name)
+                {
+                    pages.Add(page.GetType().Name);
+                    LayoutFaults(top, faults);
+                }
+                object press;
+                try { press = step(page); }
+                catch (Exception ex) { faults.Add(page.GetType().Name + ": " + ex.Message); top.Close(); return; }
+                foreach (Control c in top.Controls)
+                    if (c is Button && c.Text.Equals(press)) press = c;
+                if (!(press is Control)) return;
+                busy.Add(top);
+                top.BeginInvoke((Action)delegate
+                {
+                    try { if (press is Button) ((Button)press).PerformClick(); else Tap((Control)press); }
+                    catch (Exception ex) { faults.Add(page.GetType().Name + ": " + ex.GetBaseException().Message); top.Close(); }
+                    busy.Remove(top);
+                });
+            };
             ProductType before = GNSSMeasurementEngine.ApplicationType;
             GNSSMeasurementEngine.ApplicationType = ProductType.Survey;
             try
@@ -139,46 +200,200 @@ namespace ALRINORZeno.Tests
                 using (EngineRig rig = new EngineRig())
                 {
                     rig.Start();
-                    bool wizardSeen = false;
-                    // The wizard runs modally inside the button's click handler: a timer of its own drives it.
-                    Timer wizardTimer = new Timer { Interval = 300 };
-                    wizardTimer.Tick += delegate
-                    {
-                        foreach (Form f in Application.OpenForms)
-                        {
-                            WizardDialog wizard = f as WizardDialog;
-                            if (wizard == null || !wizard.Visible) continue;
-                            wizardTimer.Stop();
-                            wizardSeen = true;
-                            object page = wizard.CurrentPage;
-                            ((TextBox)page.GetType().GetField("tbxName", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).Text = "Satellites";
-                            ((ComboBox)page.GetType().GetField("cmbSource", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(page)).SelectedIndex = 3;
-                            wizard.Next();
-                            return;
-                        }
-                    };
-                    bool seen = WithSettingsDialog(rig, f =>
+                    if (prepare != null) prepare();
+                    Assert.True(WithSettingsDialog(rig, f =>
                     {
                         ((TabControl)FindByName(f, "tbcSettings")).SelectedTab = (TabPage)FindByName(f, "tbpRealtime");
-                        wizardTimer.Start();
-                        // The picture button's click path, as a tap raises it.
-                        typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(FindByName(f, "tpxNewProfile"), new object[] { EventArgs.Empty });
+                        foreach (ListViewItem item in ((ListView)FindByName(f, "lsvProfiles")).Items) item.Selected = item.Text == select;
+                        timer.Start();
+                        Tap(FindByName(f, button));
+                        timer.Stop();
+                        foreach (ListViewItem item in ((ListView)FindByName(f, "lsvProfiles")).Items) listed.Add(item.Text);
                         ((Button)FindByName(f, "btnOk")).PerformClick();
-                    });
-                    wizardTimer.Dispose();
-
-                    Assert.True(seen && wizardSeen);
-                    RealtimeProfileManager profiles = GNSSMeasurementEngine.ProfileManager;
-                    Assert.Equal(2, profiles.Count);
-                    Assert.Equal("Satellites", profiles[0].Name);
-                    Assert.IsType<SBASDevice>(profiles[0].Device);
-                    Assert.True(EngineRig.WaitFor(() => System.IO.Directory.GetFiles(profiles.StoragePath, "*.xml").Length == 2, 3000));
+                    }));
+                    saved();
                 }
             }
             finally
             {
                 GNSSMeasurementEngine.ApplicationType = before;
+                timer.Dispose();
             }
+            Assert.Empty(faults);
+            return pages;
+        }
+
+        /// <summary>The profile of that name as the settings folder holds it.</summary>
+        private static IRealtimeProfile Saved(string name)
+        {
+            RealtimeProfileManager saved = new RealtimeProfileManager(GNSSMeasurementEngine.ProfileManager.StoragePath);
+            saved.LoadProfiles();
+            for (int i = 0; i < saved.Count; i++)
+                if (saved[i].Name == name) return saved[i];
+            return null;
+        }
+
+        // Job: the new-profile wizard (its button on the realtime tab) makes an internet profile: a phone on a
+        // cable, its link already up, a new NTRIP caster; the profile is listed and saved in the settings folder.
+        [Fact]
+        public void NewInternetProfileWizardSavesTheProfile()
+        {
+            List<string> listed = new List<string>();
+            List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
+            {
+                switch (page.GetType().Name)
+                {
+                    case "NewProfileWizardPage":
+                        Field<TextBox>(page, "tbxName").Text = "NTRIP";
+                        Choose(Field<ComboBox>(page, "cmbSource"), "Internet (NTRIP)");
+                        break;
+                    case "ConnectionTypeWizardPage":
+                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
+                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
+                        break;
+                    case "InternetConnectionTypeWizardPage":
+                        Field<ComboBox>(page, "cmbType").SelectedItem = InternetConnectionType.Active;
+                        break;
+                    case "InternetConnectionSettingsWizardPage":
+                        Field<CheckBox>(page, "chbUserId").Checked = false;
+                        break;
+                    case "RTKServerDetailsWizardPage":
+                        Field<TextBox>(page, "tbxName").Text = "Caster";
+                        Field<TextBox>(page, "tbxAddress").Text = "127.0.0.1";
+                        Field<TextBox>(page, "tbxMountpoint").Text = "ZENO";
+                        break;
+                    case "RTKDataFormatWizardPage":
+                        return "Finish";
+                }
+                return "Next >";
+            }, listed, () =>
+            {
+                IRealtimeProfile saved = Saved("NTRIP");
+                Assert.Equal(RealtimeProfileType.Internet, saved.Type);
+                Assert.Equal("ZENO", ((InternetConnection)saved.Device.SourceConnection).MountpointID);
+            });
+
+            Assert.Equal(new[] { "NewProfileWizardPage", "ConnectionTypeWizardPage", "MobileNetworkTypeWizardPage", "InternetConnectionTypeWizardPage",
+                "InternetConnectionSettingsWizardPage", "RTKServerDetailsWizardPage", "RTKDataFormatWizardPage" }, pages);
+            Assert.Equal(new[] { "NTRIP", "SBAS" }, listed);
+        }
+
+        // Job: the new-profile wizard makes a dial-up profile: a phone on a cable calls a base station, which is
+        // kept with the stations; the profile is listed and saved.
+        [Fact]
+        public void NewDialUpProfileWizardSavesTheProfileAndItsStation()
+        {
+            List<string> listed = new List<string>();
+            List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
+            {
+                switch (page.GetType().Name)
+                {
+                    case "NewProfileWizardPage":
+                        Field<TextBox>(page, "tbxName").Text = "Base";
+                        Choose(Field<ComboBox>(page, "cmbSource"), "Dial-up base station");
+                        break;
+                    case "ConnectionTypeWizardPage":
+                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
+                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
+                        break;
+                    case "DialUpStationDetailsWizardPage":
+                        Field<TextBox>(page, "tbxStationName").Text = "Reference";
+                        Field<TextBox>(page, "tbxNumber").Text = "0891234567";
+                        break;
+                    case "RTKDataFormatWizardPage":
+                        return "Finish";
+                }
+                return "Next >";
+            }, listed, () =>
+            {
+                IRealtimeProfile saved = Saved("Base");
+                Assert.Equal(RealtimeProfileType.Dialup, saved.Type);
+                Assert.Equal("0891234567", ((DialUpConnection)saved.Device.SourceConnection).ReferenceStation.PhoneNumber);
+                Assert.Equal("Reference", new DialUpStationManager(GNSSMeasurementEngine.SettingsPath)[0].Name);
+            });
+
+            Assert.Equal(new[] { "NewProfileWizardPage", "ConnectionTypeWizardPage", "DialUpStationDetailsWizardPage", "RTKDataFormatWizardPage" }, pages);
+            Assert.Equal(new[] { "Base", "SBAS" }, listed);
+        }
+
+        // Job: the new-profile wizard makes a radio profile: the radio on a cable (a pty here), its data format, and
+        // the connection status page, which opens the radio's line; the profile is listed and saved.
+        [Fact]
+        public void NewRadioProfileWizardConnectsTheRadioAndSavesTheProfile()
+        {
+            List<string> listed = new List<string>();
+            using (PtyPair radioLine = new PtyPair())
+            {
+                List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
+                {
+                    switch (page.GetType().Name)
+                    {
+                        case "NewProfileWizardPage":
+                            Field<TextBox>(page, "tbxName").Text = "UHF";
+                            Choose(Field<ComboBox>(page, "cmbSource"), Resource.Radio);
+                            break;
+                        case "RadioSelectionWizardPage":
+                            Choose(Field<ListBox>(page, "lbxRadioDevices"), Resource.Radio);
+                            break;
+                        case "ConnectionTypeWizardPage":
+                            Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
+                            Field<ComboBox>(page, "cmbPort").Text = radioLine.A;
+                            break;
+                        case "RadioConnectionStatusPage":
+                            return Field<Label>(page, "lblDeviceConnection").Text == Resource.StatusTextRadioConnected ? "Finish" : null;
+                    }
+                    return "Next >";
+                }, listed, () =>
+                {
+                    IRealtimeProfile saved = Saved("UHF");
+                    Assert.Equal(RealtimeProfileType.Radio, saved.Type);
+                    Assert.Equal(RadioDeviceType.Radio, ((RadioConnection)saved.Device.SourceConnection).DeviceType);
+                });
+
+                Assert.Equal(new[] { "NewProfileWizardPage", "RadioSelectionWizardPage", "ConnectionTypeWizardPage", "RTKDataFormatRadioWizardPage", "RadioConnectionStatusPage" }, pages);
+            }
+            Assert.Equal(new[] { "UHF", "SBAS" }, listed);
+        }
+
+        // Job: the properties button opens the RTK-server page of an existing internet profile; its mount-point
+        // button lists the mount points of the caster, and the one chosen is saved with the profile.
+        [Fact]
+        public void ProfilePropertiesTakeAMountPointFromTheCastersList()
+        {
+            NtripCaster.Caster caster = new NtripCaster.Caster("127.0.0.1", 0) { User = "zeno", Password = "secret" };
+            caster.MountPoints.AddRange(new[] { "ZENO", "NEAR" });
+            caster.Start();
+            string[] offered = null;
+            string address = null;
+            List<string> listed = new List<string>();
+            List<string> pages = TapOnRealtimeTab(() =>
+            {
+                IRealtimeProfile profile = GNSSMeasurementEngine.ProfileManager.CreateProfile();
+                profile.Name = "NTRIP";
+                InternetConnectionActive inet = new InternetConnectionActive { MountpointID = "ZENO" };
+                inet.Server = new RealtimeDataServer { Name = "Caster", Address = "127.0.0.1", PortNumber = caster.Port, UserID = "zeno", Password = "secret" };
+                profile.Device = new MobilePhone { SourceConnection = inet };
+                profile.Save();
+                GNSSMeasurementEngine.ProfileManager.InsertProfile(0, profile);
+            }, "NTRIP", "tpxProperties", page =>
+            {
+                if (page is SelectMountpointWizardPage)
+                {
+                    ListBox list = Field<ListBox>(page, "lbxMountpoints");
+                    offered = new string[list.Items.Count];
+                    list.Items.CopyTo(offered, 0);
+                    Choose(list, "NEAR");
+                    return "OK";
+                }
+                if (Field<TextBox>(page, "tbxMountpt").Text == "NEAR") return "OK";
+                address = Field<TextBox>(page, "tbxAddress").Text;
+                return Field<Control>(page, "tpxMountpt");
+            }, listed, () => Assert.Equal("NEAR", ((InternetConnection)Saved("NTRIP").Device.SourceConnection).MountpointID));
+            caster.Stop();
+
+            Assert.Equal(new[] { "RTKServerPropertiesWizardPage", "SelectMountpointWizardPage", "RTKServerPropertiesWizardPage" }, pages);
+            Assert.Equal("127.0.0.1", address);
+            Assert.Equal(new[] { "ZENO", "NEAR" }, offered);
         }
     }
 }

@@ -55,6 +55,9 @@ namespace ALRINOR.Zeno.Forms
         private void ShowPage()
         {
             m_pnlPageArea.Controls.Clear();
+            // The page's form gets its window here, on this thread, as Windows makes a parent's window before its
+            // child's (Mono does not): the radio status page Invokes on its form from a thread of its own.
+            IntPtr hwndForm = ((Control)CurrentPage).Handle;
             CurrentPage.Parent = m_pnlPageArea;
             CurrentPage.Activate();
             m_btnBack.Enabled = m_history.Count > 0 || m_nPage > 0;

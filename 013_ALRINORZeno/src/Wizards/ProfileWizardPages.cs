@@ -113,6 +113,9 @@ namespace ALRINOR.Zeno.Wizards.NewProfile
             get { return AppUtilities.GetDeviceConnectionTypeEnumValue((EnumListItem)cmbConnection.SelectedItem); }
         }
 
+        /// <summary>A page always follows; it is built only after Deactivate has stored the connection it reads.</summary>
+        public override bool HasWizard() { return true; }
+
         public override IWizard Wizard
         {
             get

@@ -469,6 +469,10 @@ namespace ALRINOR.Zeno.Connections.Forms
 					IRealtimeDevice remoteDevice = ((IRealtimeProfile)obj).Device;
 					m_mobilePhone = (MobilePhone)remoteDevice;
 					m_rtDeviceConnection= remoteDevice.DeviceConnection;
+					// The page shows and edits the server and mount point of the profile's internet connection.
+					InternetConnection internetConnection = (InternetConnection)m_mobilePhone.SourceConnection;
+					Server = internetConnection.Server;
+					MountpointID = internetConnection.MountpointID;
 				}
 			}
 		}

@@ -681,6 +681,10 @@ namespace ALRINOR.Zeno.Wizards.DialUp
                     //Get the device connection type
                     this.m_eDeviceConnType = this.m_rtDevice.DeviceConnection.Type;
 
+                    //Show the station of the profile being edited
+                    if (this.m_rtDevice.SourceConnection is DialUpConnection && ((DialUpConnection)this.m_rtDevice.SourceConnection).ReferenceStation != null)
+                        this.Station = ((DialUpConnection)this.m_rtDevice.SourceConnection).ReferenceStation;
+
                     //Modify the send user ID controls
                     this.ModifySendUserIDControls();
                     //Set the data rate

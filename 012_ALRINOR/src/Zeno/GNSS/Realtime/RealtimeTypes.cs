@@ -8,12 +8,13 @@ namespace ALRINOR.Zeno.GNSS.Realtime
     {
         Direct = 0,
         ComPort,
-        SerialPort,
         Bluetooth,
-        Cable,
         Internal,
-        InternalGSM,
-        External
+        External,
+        // One thing under the names its callers use: the serial cable, the internal modem.
+        SerialPort = ComPort,
+        Cable = ComPort,
+        InternalGSM = Internal
     }
 
     public enum RealtimeSourceConnectionType
@@ -22,9 +23,11 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         EXTERNAL,
         INTERNALGPS,
         DIALUP,
-        IP,
-        Internet,
-        Network
+        // The NTRIP caster over the internet; IP: the base station dialled up (the dial-up
+        // station page's "Internet/RTK").
+        Internet = INTERNET,
+        Network = INTERNET,
+        IP = DIALUP
     }
 
     public enum RTKDataFormat
@@ -45,19 +48,21 @@ namespace ALRINOR.Zeno.GNSS.Realtime
     {
         None = 0,
         UNKNOWN,
-        Internet,
-        Dialup,
-        Radio,
-        Code,
         SBAS,
         NETWORK,
         SINGLEBASE,
         DIALUP,
         NTRIP_CLIENT,
         SERIAL_PORT,
-        RadioProfile,
         BaseStart,
-        RoverStop
+        RoverStop,
+        // The names the dialog and the wizards use for what RealtimeProfile.Type returns
+        // (Code: the SBAS code corrections, which have no properties to edit).
+        Internet = NETWORK,
+        Dialup = DIALUP,
+        Radio = SINGLEBASE,
+        RadioProfile = SINGLEBASE,
+        Code = SBAS
     }
 
     public enum RealtimeDeviceType
@@ -73,14 +78,15 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         Radio = 0,
         RadioBeacon,
         RadioCGR,
-        PG,
-        GB,
-        CGR,
-        UhfPlus,
-        Beacon,
         Grx1200,
         Grx1200Pro,
-        Grx1200plusGNSS
+        Grx1200plusGNSS,
+        // The names the radio selection page (in the order of its list) and the radio properties page use.
+        PG = Radio,
+        GB = RadioBeacon,
+        CGR = RadioCGR,
+        UhfPlus = Radio,
+        Beacon = RadioBeacon
     }
 
     public enum RTKNetworkType
