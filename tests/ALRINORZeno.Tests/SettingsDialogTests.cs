@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Reflection;
+using System.Text;
 using System.Windows.Forms;
 using ALRINOR.Zeno;
 using ALRINOR.Zeno.Forms;
@@ -316,13 +318,21 @@ namespace ALRINORZeno.Tests
             Assert.Equal(new[] { "Base", "SBAS" }, listed);
         }
 
+        /// <summary>The radio status page has shown its position check, the last step of its connecting thread.</summary>
+        private static bool PageDone(object page)
+        {
+            return Field<PictureBox>(page, "pbxGnssPosition").Visible;
+        }
+
         // Job: the new-profile wizard makes a radio profile: the radio on a cable (a pty here), its data format, and
-        // the connection status page, which opens the radio's line; the profile is listed and saved.
+        // the connection status page, which opens the radio's line and reports the corrections the radio passes on;
+        // the profile is listed and saved.
         [Fact]
         public void NewRadioProfileWizardConnectsTheRadioAndSavesTheProfile()
         {
             List<string> listed = new List<string>();
             using (PtyPair radioLine = new PtyPair())
+            using (FileStream radio = new FileStream(radioLine.B, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1))
             {
                 List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
                 {
@@ -340,7 +350,9 @@ namespace ALRINORZeno.Tests
                             Field<ComboBox>(page, "cmbPort").Text = radioLine.A;
                             break;
                         case "RadioConnectionStatusPage":
-                            return Field<Label>(page, "lblDeviceConnection").Text == Resource.StatusTextRadioConnected ? "Finish" : null;
+                            if (Field<Label>(page, "lblDeviceConnection").Text != Resource.StatusTextRadioConnected) return null;
+                            radio.Write(new byte[] { 0xD3, 0x00, 0x13, 0x3E, 0xD0 }, 0, 5);
+                            return PageDone(page) && Field<Label>(page, "lblRtkCorrection").Text == Resource.StatusTextReceivingRTKCorrections ? "Finish" : null;
                     }
                     return "Next >";
                 }, listed, () =>
@@ -353,6 +365,71 @@ namespace ALRINORZeno.Tests
                 Assert.Equal(new[] { "NewProfileWizardPage", "RadioSelectionWizardPage", "ConnectionTypeWizardPage", "RTKDataFormatRadioWizardPage", "RadioConnectionStatusPage" }, pages);
             }
             Assert.Equal(new[] { "UHF", "SBAS" }, listed);
+        }
+
+        // Job: the new-profile wizard makes a profile of the CGR radio, which sits on the fixed port COM6: (here a pty
+        // linked under that name in the working folder, where Mono opens it; the test plays the radio): the channel
+        // typed on the channel page is set in the radio when the box is left, and the page shows the radio's
+        // frequency; the status page connects the radio on that channel, and the profile keeps it.
+        [Fact]
+        public void NewCGRRadioProfileWizardSetsTheChannelInTheRadio()
+        {
+            List<string> listed = new List<string>(), heard = new List<string>();
+            string frequency = null, com6 = Path.Combine(Environment.CurrentDirectory, "COM6:");
+            using (PtyPair radioLine = new PtyPair())
+            using (FileStream radio = new FileStream(radioLine.B, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1))
+            {
+                System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("ln", "-sfn " + radioLine.A + " " + com6) { UseShellExecute = false }).WaitForExit();
+                new System.Threading.Thread(() =>
+                {
+                    try
+                    {
+                        StreamReader reader = new StreamReader(radio, Encoding.ASCII);
+                        for (string line; (line = reader.ReadLine()) != null; )
+                        {
+                            lock (heard) heard.Add(line);
+                            byte[] answer = Encoding.ASCII.GetBytes(line.StartsWith("SL$F=") ? "OK\r\n" : line == "SL&FR?" ? "458.125MHz\r\n" : "ERROR\r\n");
+                            radio.Write(answer, 0, answer.Length);
+                        }
+                    }
+                    catch (Exception) { }
+                }) { IsBackground = true }.Start();
+                try
+                {
+                    List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
+                    {
+                        switch (page.GetType().Name)
+                        {
+                            case "NewProfileWizardPage":
+                                Field<TextBox>(page, "tbxName").Text = "CGR";
+                                Choose(Field<ComboBox>(page, "cmbSource"), Resource.Radio);
+                                break;
+                            case "RadioSelectionWizardPage":
+                                Choose(Field<ListBox>(page, "lbxRadioDevices"), Resource.RadioCGR);
+                                break;
+                            case "RadioChannelSelectionWizardPage":
+                                TextBox channel = Field<TextBox>(page, "tbxChannel");
+                                if (channel.Text == "7") { frequency = Field<TextBox>(page, "tbxFrequency").Text; break; }
+                                channel.Focus();
+                                channel.Text = "7";
+                                channel.FindForm().SelectNextControl(channel, true, true, true, true);
+                                return null;
+                            case "RadioConnectionStatusPage":
+                                return Field<Label>(page, "lblDeviceConnection").Text == Resource.StatusTextRadioConnected && PageDone(page) ? "Finish" : null;
+                        }
+                        return "Next >";
+                    }, listed, () => Assert.Equal(7, ((CGRRadio)Saved("CGR").Device).RadioChannel));
+
+                    Assert.Equal(new[] { "NewProfileWizardPage", "RadioSelectionWizardPage", "RadioChannelSelectionWizardPage", "RTKDataFormatRadioWizardPage", "RadioConnectionStatusPage" }, pages);
+                }
+                finally
+                {
+                    File.Delete(com6);
+                }
+            }
+            Assert.Equal("SL$F=7", heard[0]);
+            Assert.Equal("458,125 MHz", frequency);
+            Assert.Equal(new[] { "CGR", "SBAS" }, listed);
         }
 
         // Job: the properties button opens the RTK-server page of an existing internet profile; its mount-point

@@ -313,7 +313,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
     /// </summary>
     [Serializable]
     [XmlType(TypeName = "Radio", Namespace = "ALRINOR.Devices.GNSS.Realtime")]
-    class Radio : IRealtimeDevice
+    class Radio : IRealtimeDevice, IRadio
     {
         public delegate void OnConnectedToDeviceEventHandler(bool bSuccess);
 
@@ -325,6 +325,9 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         protected static readonly log4net.ILog log = log4net.LogManager.GetLogger("ALRINOR.Zeno.GNSS.Realtime.Radio");
 
         [XmlIgnore] [NonSerialized] protected SerialPort m_SerialPort;
+        [XmlIgnore] [NonSerialized] private Thread m_threadReceive;
+        [XmlElement(ElementName = "CanDelete")] private bool m_bCanDelete = true;
+        [XmlElement(ElementName = "IsReadOnly")] private bool m_bIsReadOnly;
         [XmlElement(ElementName = "DeviceConnection")] protected IRealtimeDeviceConnection m_rtDeviceConnection;
         [XmlElement(ElementName = "SourceConnection")] private IRealtimeSourceConnection m_SourceConnection = new RadioConnection();
 
@@ -333,6 +336,10 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         public virtual Guid ID { get { return new Guid("{0F3E2B6A-5C1D-4A8E-9B7F-2D6C4E8A1B35}"); } }
         public virtual int RadioChannel { get; set; }
         public virtual double Frequency { get { return double.NaN; } set { } }
+        public bool CanDelete { get { return m_bCanDelete; } set { m_bCanDelete = value; } }
+        public bool IsReadOnly { get { return m_bIsReadOnly; } set { m_bIsReadOnly = value; } }
+        /// <summary>A radio on a cable is there or not: there is nothing to scan for.</summary>
+        public void Scan() { }
 
         /// <summary>Opens the radio's serial line (a plain radio needs no further setting).</summary>
         public virtual void ConfigureDevice()
@@ -355,28 +362,42 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                 if (OnConnectedToDevice != null) OnConnectedToDevice(false);
                 throw;
             }
-            m_SerialPort.DataReceived -= SerialPort_DataReceived;
-            m_SerialPort.DataReceived += SerialPort_DataReceived;
+            // Read on a thread of its own, as Mono never raises SerialPort.DataReceived.
+            if (m_threadReceive == null || !m_threadReceive.IsAlive)
+            {
+                m_threadReceive = new Thread(ReceiveCorrections);
+                m_threadReceive.IsBackground = true;
+                m_threadReceive.Start(m_SerialPort);
+            }
             if (OnConnectedToDevice != null) OnConnectedToDevice(true);
         }
 
-        private void SerialPort_DataReceived(object sender, SerialDataReceivedEventArgs e)
+        private void ReceiveCorrections(object objPort)
         {
-            SerialPort sp = (SerialPort)sender;
-            int n = sp.BytesToRead;
-            if (n <= 0) return;
-            byte[] arr = new byte[n];
-            n = sp.Read(arr, 0, n);
-            if (OnCorrectionDataReceived != null) OnCorrectionDataReceived(arr, n);
+            SerialPort sp = (SerialPort)objPort;
+            try
+            {
+                while (sp.IsOpen)
+                {
+                    int n = sp.BytesToRead;
+                    if (n <= 0) { Thread.Sleep(20); continue; }
+                    byte[] arr = new byte[n];
+                    n = sp.Read(arr, 0, n);
+                    if (OnCorrectionDataReceived != null) OnCorrectionDataReceived(arr, n);
+                }
+            }
+            catch (Exception)
+            {
+            }
         }
 
         public void Disconnect()
         {
             if (m_SerialPort != null && m_SerialPort.IsOpen)
-            {
-                m_SerialPort.DataReceived -= SerialPort_DataReceived;
                 m_SerialPort.Close();
-            }
+            if (m_threadReceive != null && m_threadReceive != Thread.CurrentThread)
+                m_threadReceive.Join(2000);
+            m_threadReceive = null;
         }
     }
 
