@@ -73,7 +73,7 @@ Partial Class frmParameter
     ''' </summary>
     Private Sub InitializeComponent()
         Const Knopf As Integer = 130 ' width of the "als Standard" links left of OK and Abbrechen
-        Me.DetailView1 = New DetailView_MideVo With {.Name = "DetailView1", .Dock = System.Windows.Forms.DockStyle.Fill, .PagesNoPrefix = False, .UseGradient = True,
+        Me.DetailView1 = New DetailView_MideVo With {.Name = "DetailView1", .Dock = System.Windows.Forms.DockStyle.Fill, .PagesLocation = Resco.Controls.DetailView.RescoPagesLocation.Top, .PagesNoPrefix = False, .UseGradient = True,
             .GradientBackColor = New Resco.Controls.DetailView.GradientColor(System.Drawing.Color.WhiteSmoke, System.Drawing.Color.Silver, Resco.Controls.DetailView.FillDirection.ToLeft)}
 
         'Grundeinstellung

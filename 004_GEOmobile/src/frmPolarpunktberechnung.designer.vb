@@ -308,7 +308,7 @@ Partial Class frmPolarpunktberechnung
         ' buttons R, I, T take the places of the measuring buttons W, R, I, as Load expects), the
         ' line-capture buttons in a row above them; the two panels as the code sizes them.
         Me.DetailView1.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.DetailView1.Bounds = New System.Drawing.Rectangle(0, 0, 320, 240)
+        Me.DetailView1.Bounds = New System.Drawing.Rectangle(0, 0, 320, 240) : Me.DetailView1.PagesLocation = Resco.Controls.DetailView.RescoPagesLocation.Top ' the tabs on top, the buttons along the bottom
         Me.cmdLinksNeu.Bounds = New System.Drawing.Rectangle(2, 208, 29, 29) : Me.cmdLinksNeu.Text = "<"
         Me.cmdRechtsNeu.Bounds = New System.Drawing.Rectangle(34, 208, 29, 29) : Me.cmdRechtsNeu.Text = ">"
         Me.cmdLöschen.Bounds = New System.Drawing.Rectangle(66, 208, 29, 29) : Me.cmdLöschen.Text = "Lösch."
@@ -318,7 +318,7 @@ Partial Class frmPolarpunktberechnung
         Me.cmdMessung_I.Bounds = New System.Drawing.Rectangle(194, 208, 29, 29) : Me.cmdMessung_I.Text = "I"
         Me.cmdMessung_E.Bounds = New System.Drawing.Rectangle(226, 208, 29, 29) : Me.cmdMessung_E.Text = "E"
         Me.cmdMessung_GW.Bounds = New System.Drawing.Rectangle(226, 208, 29, 29) : Me.cmdMessung_GW.Text = "GW"
-        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(290, 208, 29, 29) : Me.cmdFoto.Text = "Foto"
+        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(274, 208, 29, 29) : Me.cmdFoto.Text = "Foto"
         Me.cmdAGLinienarten.Bounds = New System.Drawing.Rectangle(2, 176, 93, 29)
         Me.cmdAGLinienfunktion.Bounds = New System.Drawing.Rectangle(98, 176, 61, 29)
         Me.cmdAGBogenfunktion.Bounds = New System.Drawing.Rectangle(162, 176, 61, 29)

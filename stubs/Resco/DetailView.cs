@@ -70,7 +70,7 @@ namespace Resco.Controls.DetailView
         public virtual bool Enabled { get { return _enabled; } set { _enabled = value; Redraw(); } }
         public virtual bool Visible { get { return _visible; } set { if (_visible == value) return; _visible = value; Relayout(); } }
 
-        private int _height = 16, _labelWidth = 80, _labelHeight = 0, _itemWidth = 0;
+        private int _height = 16, _labelWidth = 80, _labelHeight = -1, _itemWidth = 0;   // LabelHeight -1: as high as the label font
         private bool _newLine = true;
         public int Height { get { return _height; } set { _height = value; Relayout(); } }
         public int LabelWidth { get { return _labelWidth; } set { _labelWidth = value; Relayout(); } }
@@ -548,7 +548,7 @@ namespace Resco.Controls.DetailView
             _items = new ItemCollection(this);
             SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.UserPaint | ControlStyles.ResizeRedraw | ControlStyles.Selectable, true);
             BackColor = SystemColors.Window;
-            _vbar.Visible = false; _vbar.Dock = DockStyle.Right;
+            _vbar.Visible = false;
             _vbar.Scroll += (s, e) => { _scroll = _vbar.Value; PerformItemLayout(); };
             Controls.Add(_vbar);
             Controls.Add(TextEditor);
@@ -586,7 +586,8 @@ namespace Resco.Controls.DetailView
         public int PagerHeight { get; set; } = 20;
         public bool PagesNoPrefix { get; set; } = true;
         public int LabelWidth { get; set; } = 80;
-        public RescoPagesLocation PagesLocation { get; set; } = RescoPagesLocation.Top;
+        /// <summary>The page tabs lie along the bottom unless set otherwise.</summary>
+        public RescoPagesLocation PagesLocation { get; set; } = RescoPagesLocation.Bottom;
         public bool UseClickVisualize { get; set; }
         public RescoBorderStyle BorderStyle { get; set; }
         public bool TouchScrolling { get; set; }
@@ -786,6 +787,9 @@ namespace Resco.Controls.DetailView
         private int ItemsTop { get { return PagesLocation == RescoPagesLocation.Bottom ? 0 : TabHeight; } }
         private int ItemsBottom { get { return ClientSize.Height - (PagesLocation == RescoPagesLocation.Bottom ? TabHeight : 0); } }
 
+        /// <summary>An item of height 0 with neither label nor text (a picture drawn where it says) takes no room.</summary>
+        private static bool Empty(Item it) { return it.Height == 0 && it.Label.Length == 0 && it.Text.Length == 0; }
+
         internal void PerformItemLayout()
         {
             // pages
@@ -803,27 +807,49 @@ namespace Resco.Controls.DetailView
 
             _bounds.Clear(); _labelBounds.Clear(); _textBounds.Clear();
             int top = ItemsTop;
+            if (ScrollbarWidth > 0) _vbar.Width = ScrollbarWidth;
             int width = ClientSize.Width - (_vbarShown ? _vbar.Width : 0);
-            int x = 0, y = top - _scroll, rowH = 0;
+            // rows: an item on a new line starts one, the others stay beside it (what passes the right edge is cut off);
+            // the items of no fixed width (ItemWidth 0) share what the row's fixed widths leave
+            var rows = new List<List<Item>>();
             foreach (var it in PageItems())
             {
                 if (!it.Visible) continue;
+                if (rows.Count == 0 || it.NewLine) rows.Add(new List<Item>());
+                rows[rows.Count - 1].Add(it);
+            }
+            var share = new Dictionary<Item, int>();
+            foreach (var row in rows)
+            {
+                var auto = row.FindAll(i => i.ItemWidth <= 0 && !Empty(i));
+                int rest = width;
+                foreach (var i in row) if (i.ItemWidth > 0) rest -= i.ItemWidth;
+                rest = Math.Max(0, rest);
+                for (int k = 0; k < auto.Count; k++) share[auto[k]] = k < auto.Count - 1 ? rest / auto.Count : rest - (auto.Count - 1) * (rest / auto.Count);
+            }
+            int x = 0, y = top - _scroll, rowH = 0;
+            foreach (var row in rows)
+            foreach (var it in row)
+            {
+                if (it == row[0]) { y += rowH; x = 0; rowH = 0; }
                 // an item of height 0 with a label and no text has no text row: its label is the item, across it
                 bool labelOnly = it.Height == 0 && it.Label.Length > 0 && it.Text.Length == 0;
+                // the label above the text: LabelTop, or the Label style given a LabelHeight (0: no label row, the text across the item)
+                bool labelTop = it.Style == RescoItemStyle.LabelTop || it.Style == RescoItemStyle.Label && it.LabelHeight >= 0;
+                int lh = it.Label.Length > 0 ? (it.LabelHeight >= 0 ? it.LabelHeight : it.LabelFont.Height) : 0;
                 int h = it.Height > 0 ? it.Height : labelOnly && it.LabelHeight > 0 ? it.LabelHeight
-                    : Math.Max(it.TextFont.Height, it.Label.Length > 0 && (labelOnly || it.Style != RescoItemStyle.LabelTop) ? it.LabelFont.Height : 0) + 4;
-                if (it.Style == RescoItemStyle.LabelTop && it.Label.Length > 0 && !labelOnly) h += it.LabelHeight > 0 ? it.LabelHeight : it.LabelFont.Height;
-                int w = it.ItemWidth > 0 ? it.ItemWidth : width - (it.NewLine ? 0 : x);
-                if (it.NewLine || x + w > width + 1) { y += rowH; x = 0; rowH = 0; if (it.ItemWidth <= 0) w = width; }
-                var r = new Rectangle(x, y, Math.Max(0, w), h);
+                    : Empty(it) ? 0
+                    : Math.Max(it.TextFont.Height, it.Label.Length > 0 && (labelOnly || !labelTop) ? it.LabelFont.Height : 0) + 4;
+                if (labelTop && !labelOnly) h += lh;
+                int w = it.ItemWidth > 0 ? it.ItemWidth : share.ContainsKey(it) ? share[it] : 0;
+                var r = new Rectangle(x, y, Math.Max(0, Math.Min(w, width - x)), h);
                 _bounds[it] = r;
                 Rectangle lb, tb;
                 int lw = it.LabelWidth < 0 ? LabelWidth : it.LabelWidth; // -1: the view's label width
                 if (labelOnly || it.Style == RescoItemStyle.Header && it.Label.Length > 0 && it.Text.Length == 0) { lb = r; tb = Rectangle.Empty; }
                 else if (it.Style == RescoItemStyle.Header && it.Label.Length == 0) { lb = Rectangle.Empty; tb = r; }
-                else if (it.Style == RescoItemStyle.LabelTop)
+                else if (labelTop)
                 {
-                    int lh = it.Label.Length > 0 ? (it.LabelHeight > 0 ? it.LabelHeight : it.LabelFont.Height) : 0;
                     lb = new Rectangle(r.X, r.Y, r.Width, lh); tb = new Rectangle(r.X, r.Y + lh, r.Width, r.Height - lh);
                 }
                 else if (it.Style == RescoItemStyle.LabelRightOfControl)
@@ -848,7 +874,7 @@ namespace Resco.Controls.DetailView
                 if (!_vbarShown) { _vbar.Visible = false; _scroll = 0; PerformItemLayout(); }
                 return;
             }
-            if (need) { _vbar.Maximum = _contentHeight; _vbar.LargeChange = Math.Max(1, avail); _vbar.Value = Math.Min(_scroll, Math.Max(0, _contentHeight - avail)); _vbar.Top = TabHeight; }
+            if (need) { _vbar.Maximum = _contentHeight; _vbar.LargeChange = Math.Max(1, avail); _vbar.Value = Math.Min(_scroll, Math.Max(0, _contentHeight - avail)); _vbar.Bounds = new Rectangle(ClientSize.Width - _vbar.Width, ItemsTop, _vbar.Width, avail); }
             if (_editor != null && _selected != null)
             {
                 Rectangle r;

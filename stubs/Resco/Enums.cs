@@ -24,7 +24,7 @@ namespace Resco.Controls.DetailView
     public enum RescoComboBoxStyle { DropDown, DropDownList, List, Popup, ReadOnly }
     public enum RescoItemStyle { LabelLeft, LabeledTextBox, SystemFont, OneLine, DefaultOneTouch, ActiveButton, AddRemove, Alone, Bevel, Button, Default, Edit, Gradient, Header, HeaderItem, Label, LabelRightOfControl, LabelTop, Line, Link, None, Normal, Numeric, NumericUpDown, Outlook, OutlookGroup, Paint, Raised, ReadOnly, Rule, Smart, Standard, TextBox, Toolbar }
     public enum RescoPageStyle { None, Bottom, Buttons, Label, Outlook, PageStyleYukon_Top_Left, PageTabs, PageerTabs, Pages, PressedGradientColor, TabLike, Tabs, TabsPager, Tabstrip, TextOnly, Top, TopArrows, TouchScreen }
-    public enum RescoPagesLocation { Bottom, Left, Top, TopLeft }
+    public enum RescoPagesLocation { Bottom, Top, Left, TopLeft }   // 1 is the top edge, as the program sets it
     [System.Flags] public enum RoundedCornerStyles { None = 0, TopLeft = 1, TopRight = 2, BottomLeft = 4, BottomRight = 8 }
     public enum VerticalAlignment { Center, Bottom, CenterMiddle, Centered, Middle, Near, Stretch, Stretched, Top }
 }

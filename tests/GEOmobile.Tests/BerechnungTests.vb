@@ -120,6 +120,13 @@ Public Class BerechnungTests
     Private Shared Function Taste(c As Char) As Action(Of Form)
         Return Sub(f) GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New KeyPressEventArgs(c)})
     End Function
+    ' The labels of two items that stand side by side in one row, each whole in its place ("" where not).
+    Private Shared Function Beieinander(links As Item, rechts As Item) As String
+        Dim l As Drawing.Rectangle = links.Parent.GetItemBounds(links), r As Drawing.Rectangle = rechts.Parent.GetItemBounds(rechts)
+        Dim ganz = Function(i As Item, b As Drawing.Rectangle) b.Width >= TextRenderer.MeasureText(i.Label, i.LabelFont).Width
+        If l.Top <> r.Top OrElse r.Left < l.Right OrElse Not ganz(links, l) OrElse Not ganz(rechts, r) Then Return ""
+        Return links.Label & " " & rechts.Label
+    End Function
     Private Shared Function Lesen(ziel As Dictionary(Of String, String), ParamArray namen() As String) As Action(Of Form)
         Return Sub(f)
                    For Each n In namen : ziel(n) = It(f, n).Text : Next
@@ -221,7 +228,7 @@ Public Class BerechnungTests
     Public Sub Geradenschnitt()
         Dim w As New Dictionary(Of String, String), par As New Dictionary(Of String, String)
         Rechnen("Ber17", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Ein("txtPNR_4", "4"), Fokus("cmdSeiteWechseln"),
-                                     Lesen(w, "lbSchnittwinkel"), Sub(f) w("Pkt 1") = It(f, "Header1Pkt_Y").Label & " " & It(f, "Header1Pkt_X").Label, Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "10"), Fokus("txtSY"), Knopf("cmdHinzu")))
+                                     Lesen(w, "lbSchnittwinkel"), Sub(f) w("Pkt 1") = Beieinander(It(f, "Header1Pkt_Y"), It(f, "Header1Pkt_X")), Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "10"), Fokus("txtSY"), Knopf("cmdHinzu")))
         Assert.Equal("150,000 250,000", Gespeichert("10"))
         Rechnen("Ber17p", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Ein("txtPNR_3", "4"), Ein("txtPNR_4", "3"), Fokus("cmdSeiteWechseln"),
                                       Lesen(par, "lbSchnittgüte")))
