@@ -86,11 +86,13 @@ namespace Resco.Controls.OutlookControls
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); Invalidate(); }
         protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); Invalidate(); }
 
-        private static RectangleF Place(Rectangle area, SizeF size, Alignment a)
+        /// <summary>Places image or text by its alignment, a margin (a quarter of the font's height) off the edges.</summary>
+        private RectangleF Place(Rectangle area, SizeF size, Alignment a)
         {
             string n = a.ToString();
-            float x = n.Contains("Left") || n == "Near" ? area.X + 2 : n.Contains("Right") || n == "Far" ? area.Right - size.Width - 2 : area.X + (area.Width - size.Width) / 2;
-            float y = n.StartsWith("Top") ? area.Y + 2 : n.StartsWith("Bottom") ? area.Bottom - size.Height - 2 : area.Y + (area.Height - size.Height) / 2;
+            int m = Math.Max(2, Font.Height / 4);
+            float x = n.Contains("Left") || n == "Near" ? area.X + m : n.Contains("Right") || n == "Far" ? area.Right - size.Width - m : area.X + (area.Width - size.Width) / 2;
+            float y = n.StartsWith("Top") ? area.Y + m : n.StartsWith("Bottom") ? area.Bottom - size.Height - m : area.Y + (area.Height - size.Height) / 2;
             return new RectangleF(x, y, size.Width, size.Height);
         }
 

@@ -40,11 +40,12 @@ namespace Resco.Controls.SmartGrid
     public class Column : Component
     {
         internal SmartGrid Grid;
-        private int _width = SmartGrid.DefaultColumnWidth;
+        private int _width = 50;
         public string Name { get; set; }
         public string HeaderText { get; set; } = "";
-        public int Width { get { return _width; } set { _width = value; if (Grid != null) Grid.Relayout(); } }
-        public int MinimumWidth { get; set; } = SmartGrid.DefaultColumnMinimumWidth;
+        /// <summary>Set to no less than MinimumWidth (a column is hidden by setting both to 0).</summary>
+        public int Width { get { return _width; } set { _width = Math.Max(value, MinimumWidth); if (Grid != null) Grid.Relayout(); } }
+        public int MinimumWidth { get; set; }
         public AutoSizeColumnMode AutoSizeColumnMode { get; set; }
         public string Style { get; set; }
         public string AlternatingStyle { get; set; }
@@ -208,8 +209,9 @@ namespace Resco.Controls.SmartGrid
         public Font HeaderFont { get; set; } = Control.DefaultFont;
         public Color HeaderBackColor { get; set; } = SystemColors.Control;
         public Color HeaderForeColor { get; set; } = SystemColors.ControlText;
-        public int RowHeight { get; set; } = DefaultRowHeight;
-        /// <summary>Row height, column width and minimum width that new grids and columns start with.</summary>
+        public int RowHeight { get; set; } = 16;
+        /// <summary>Defaults the program scales once for the whole process; a new grid or column starts at the
+        /// library's own (row 16, column 50, minimum 0), which the program's Skalieren then scales per grid.</summary>
         public static int DefaultRowHeight { get; set; } = 16;
         public static int DefaultColumnWidth { get; set; } = 50;
         public static int DefaultColumnMinimumWidth { get; set; }
