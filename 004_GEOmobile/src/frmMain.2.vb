@@ -320,6 +320,7 @@ Partial Public Class frmMain
     ''' The splash screen shows progress in steps from 5 to 90 while the dialogs are preloaded.
     ''' </summary>
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Skalieren(Me, 0, 0)
         Form_initialisiere_HardwareKeys_und_OnScreenTastatur(Me)
         _mySplash = New frmSplashscreen
         _mySplash.Show()

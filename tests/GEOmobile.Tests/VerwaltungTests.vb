@@ -374,17 +374,19 @@ Public Class VerwaltungTests
         uhr.Start()
     End Sub
 
-    ' 8: program info shows the program's version; its licence overview lists the modules of the
-    ' licence (here the one a passed check leaves, with no module licensed).
+    ' 8: program info shows the program's version, whole within its window (the overlay takes the main
+    ' window's size); its licence overview lists the modules of the licence (here the one a passed check
+    ' leaves, with no module licensed).
     <Fact>
     Public Sub Programminfo_und_Lizenzübersicht()
-        Dim version As String = Nothing, geoint As String = Nothing, gps As String = Nothing
+        Dim version As String = Nothing, geoint As String = Nothing, gps As String = Nothing, im_Fenster As Boolean
         Dialoge.Starten()
         Try
             Projekt_anlegen("Info8")
             Dim f As frmMain = Projekt_öffnen("Info8")
             Sobald(Of ctrlProgrammInfo)(Sub(info)
                                             version = Programmstart.Element(Of Resco.Controls.DetailView.Item)(info, "itmVersion").Text
+                                            im_Fenster = f.ClientRectangle.Contains(info.Bounds)
                                             Sobald(Of ctrlLizenzübersicht)(Sub(lz)
                                                                                geoint = Programmstart.Element(Of Resco.Controls.DetailView.Item)(lz, "ItemGEOINT").Text
                                                                                gps = Programmstart.Element(Of Resco.Controls.DetailView.Item)(lz, "ItemGPS_ERFASSUNG").Text
@@ -400,6 +402,7 @@ Public Class VerwaltungTests
             Programmstart.frmMain_schließen()
         End Try
         Assert.Equal("13.5.27.1", version)
+        Assert.True(im_Fenster)
         Assert.Equal("keine Lizenz", geoint)
         Assert.Equal("keine Lizenz", gps)
     End Sub
