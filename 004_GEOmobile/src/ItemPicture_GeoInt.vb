@@ -28,6 +28,7 @@ Public NotInheritable Class ItemPicture_MideVo
         End Get
         Set(ByVal Value As Bitmap)
             _Image = Value
+            If Value IsNot Nothing Then _Image_Rectangle = New Rectangle(0, 0, Value.Width, Value.Height)
             ' A new image gets its own color key at the next draw.
             _AutoTransparent_prüfen = True
         End Set

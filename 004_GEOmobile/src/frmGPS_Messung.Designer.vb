@@ -286,6 +286,9 @@ Partial Public Class frmGPS_Messung
         Me.cmbTopografieModus = New ItemCombobox_MideVo
         Me.itmAntennentyp = New Resco.Controls.DetailView.Item
         Me.cmdFoto = New MideVo_Controls.ImageButton_MideVo
+        ' The code draws the title-line status pictures (satellite count, antenna link, correction link) into lists of
+        ' 32x16 and 16x16, or 64x32 and 32x32 on a larger screen (frmGPS_Messung.18.vb).
+        Me.ImageList_Sat_S.ImageSize = New System.Drawing.Size(32, 16) : Me.ImageList_Sat_S64.ImageSize = New System.Drawing.Size(64, 32) : Me.ImageList_Verbindung32.ImageSize = New System.Drawing.Size(32, 32)
         ' The images of the lists are not in the sources: blank placeholders, as many as the code
         ' indexes (fix states, link states, arrows, stakeout modes, north arrow steps, 0 to 32 satellites).
         For Each Liste As KeyValuePair(Of System.Windows.Forms.ImageList, Integer) In New Dictionary(Of System.Windows.Forms.ImageList, Integer) From {
@@ -380,6 +383,19 @@ Partial Public Class frmGPS_Messung
         Me.HeaderAbsteckungPosition.LabelWidth = 120
         ' Each page of the view ends in a blank row as high as the button rows, so its last field scrolls clear of them.
         Me.Item8.Height = 64 : Me.Item50.Height = 64 : Me.Item19.Height = 64 : Me.Item40.Height = 64
+        ' Those pictures lie free in each page's first line, side by side as the portrait layout places them (.17.vb), here left in the label column.
+        For Each Seite As ItemPicture_MideVo() In New ItemPicture_MideVo()() {
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe_Verbindung, Me.ItemPic_Antennenstatus_Verbindung, Me.ItemPic_Datenstatus_Verbindung},
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe, Me.ItemPic_Antennenstatus, Me.ItemPic_Datenstatus},
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe_Absteckung, Me.ItemPic_Antennenstatus_Absteckung, Me.ItemPic_Datenstatus_Absteckung},
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe_Achsabsteckung, Me.ItemPic_Antennenstatus_Achsabsteckung, Me.ItemPic_Datenstatus_Achsabsteckung},
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe_SkyPlot, Me.ItemPic_Antennenstatus_SkyPlot, Me.ItemPic_Datenstatus_SkyPlot},
+                New ItemPicture_MideVo() {Me.ItemPic_Satelliten_Summe_Antennentest, Me.ItemPic_Antennenstatus_Antennentest, Me.ItemPic_Datenstatus_Antennentest}}
+            Seite(0).XY_Position_auf_Detailview = New System.Drawing.Rectangle(2, 0, 32, 16)
+            Seite(1).XY_Position_auf_Detailview = New System.Drawing.Rectangle(37, 0, 16, 16)
+            Seite(2).XY_Position_auf_Detailview = New System.Drawing.Rectangle(56, 0, 16, 16)
+            For Each Bild As ItemPicture_MideVo In Seite : Bild.freie_Positionierung = True : Bild.Height = 0 : Next
+        Next
         Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
         Me.DetailView1.Items.Add(Me.HeaderVerbindung)
         Me.DetailView1.Items.Add(Me.HeaderVerbindung2)
@@ -537,7 +553,7 @@ Partial Public Class frmGPS_Messung
         Me.lbTrenner2.Bounds = New System.Drawing.Rectangle(192, 188, 1, 29) : Me.lbTrenner2.BackColor = System.Drawing.Color.Black
         Me.cmdBogenschnitt.Bounds = New System.Drawing.Rectangle(194, 188, 29, 29) : Me.cmdBogenschnitt.Text = "Bogen"
         Me.cmdXYZ.Bounds = New System.Drawing.Rectangle(226, 188, 29, 29) : Me.cmdXYZ.Text = "XYZ"
-        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(290, 188, 29, 29) : Me.cmdFoto.Text = "Foto"
+        Me.cmdFoto.Bounds = New System.Drawing.Rectangle(277, 154, 29, 29) : Me.cmdFoto.Text = "Foto" ' above the row, beside the scroll bar
         Me.cmdAGLinienarten.Bounds = New System.Drawing.Rectangle(2, 156, 93, 29)
         Me.cmdAGLinienfunktion.Bounds = New System.Drawing.Rectangle(98, 156, 61, 29)
         Me.cmdAGBogenfunktion.Bounds = New System.Drawing.Rectangle(162, 156, 61, 29)
