@@ -319,7 +319,7 @@ Partial Class ctrlTachymeterSpezialmenü_SOKKIA_DX
         Me.Label1.Name = "Label1"
         Me.Label1.Size = New System.Drawing.Size(290, 18)
         Me.Label1.Text = "Tachymetermenü"
-        Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopRight
+        Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopCenter
         '
         'cmdSchließen
         '

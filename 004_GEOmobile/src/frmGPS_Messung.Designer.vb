@@ -396,7 +396,6 @@ Partial Public Class frmGPS_Messung
             Seite(2).XY_Position_auf_Detailview = New System.Drawing.Rectangle(56, 0, 16, 16)
             For Each Bild As ItemPicture_MideVo In Seite : Bild.freie_Positionierung = True : Bild.Height = 0 : Next
         Next
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
         Me.DetailView1.Items.Add(Me.HeaderVerbindung)
         Me.DetailView1.Items.Add(Me.HeaderVerbindung2)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_Verbindung)
@@ -416,7 +415,7 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.Item49)
         Me.DetailView1.Items.Add(Me.cmdSeiteWechseln)
         Me.DetailView1.Items.Add(Me.Item8)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo1)
         Me.DetailView1.Items.Add(Me.ItemPic_Fix)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe)
         Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus)
@@ -449,7 +448,7 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.itmAGLinienart)
         Me.DetailView1.Items.Add(Me.ItemAGLinienartUnten)
         Me.DetailView1.Items.Add(Me.Item50)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak2)
         Me.DetailView1.Items.Add(Me.cmdPNR_Absteckung)
         Me.DetailView1.Items.Add(Me.txtPNR_Absteckung)
         Me.DetailView1.Items.Add(Me.HeaderAbstPkt_Y)
@@ -482,7 +481,7 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.txtAbsteckung_SY)
         Me.DetailView1.Items.Add(Me.txtAbsteckung_Bemerkung)
         Me.DetailView1.Items.Add(Me.Item19)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_Achsabsteckung)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak4)
         Me.DetailView1.Items.Add(Me.cmbAchse)
         Me.DetailView1.Items.Add(Me.Item51)
         Me.DetailView1.Items.Add(Me.HeaderAchsabsteckungPosition)
@@ -520,13 +519,13 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.txtAchsabsteckung_Bemerkung)
         Me.DetailView1.Items.Add(Me.Item30)
         Me.DetailView1.Items.Add(Me.Item40)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo2)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_Achsabsteckung)
         Me.DetailView1.Items.Add(Me.HeaderSkyPlot)
         Me.DetailView1.Items.Add(Me.HeaderSkyPlot2)
         Me.DetailView1.Items.Add(Me.ItemPic_Satelliten_Summe_SkyPlot)
         Me.DetailView1.Items.Add(Me.ItemPic_Antennenstatus_SkyPlot)
         Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_SkyPlot)
-        Me.DetailView1.Items.Add(Me.ItemPageBreak_Antennentest)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_MideVo2)
         Me.DetailView1.Items.Add(Me.cmdAntennentest)
         Me.DetailView1.Items.Add(Me.txtEpochen_Antennentest)
         Me.DetailView1.Items.Add(Me.itmDurchläufe_Antennentest)
@@ -538,6 +537,7 @@ Partial Public Class frmGPS_Messung
         Me.DetailView1.Items.Add(Me.ItemPic_Datenstatus_Antennentest)
         Me.DetailView1.Items.Add(Me.ItemPic_Fix_Antennentest)
         Me.DetailView1.Items.Add(Me.Item53)
+        Me.DetailView1.Items.Add(Me.ItemPageBreak_Antennentest)
         ' Layout on the 320x240 landscape design that Skalieren scales to the screen: the detail view
         ' fills the form with its pages at the bottom (the sky plot ends above them), each page's
         ' buttons lie in a row above the pages (x 2 + 32 a place), the line-capture buttons above them.

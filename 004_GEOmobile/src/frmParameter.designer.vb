@@ -199,20 +199,20 @@ Partial Class frmParameter
         Me.cmdDisto_als_Standard = New ItemLink_MideVo With {.Name = "cmdDisto_als_Standard", .Text = "als Standard", .ButtonLike = True, .LabelWidth = 0, .ItemWidth = Knopf, .Height = 28}
 
         Me.DetailView1.Items.AddRange(New Resco.Controls.DetailView.Item() {
-            Me.ItemPageBreak1, Me.Item1, Me.cmbPNR_als_nächstes, Me.txtPNR_als_nächstes, Me.Item29, Me.txtPNInkrement, Me.Item2, Me.txtKMQ, Me.Item22, Me.cmbSpeichernVorwahl,
+            Me.Item1, Me.cmbPNR_als_nächstes, Me.txtPNR_als_nächstes, Me.Item29, Me.txtPNInkrement, Me.Item2, Me.txtKMQ, Me.Item22, Me.cmbSpeichernVorwahl,
             Me.Item32, Me.cmbBundesland, Me.Item30, Me.chkErsterStandpunktÖrtlich_Codierung_auswerten, Me.Item31, Me.Item27, Me.cmdGrund_als_Standard,
-            Me.ItemPageBreak_MideVo1, Me.Item28, Me.cmbGNSS_Antenne, Me.txtGNSS_Seriennummer, Me.cmbGNSS_Schnittstelle, Me.ItemGNSS_SchnittstelleTrenner, Me.cmdGNSS_Schnittstelle_Konfigurieren,
+            Me.ItemPageBreak1, Me.Item28, Me.cmbGNSS_Antenne, Me.txtGNSS_Seriennummer, Me.cmbGNSS_Schnittstelle, Me.ItemGNSS_SchnittstelleTrenner, Me.cmdGNSS_Schnittstelle_Konfigurieren,
             Me.ItemGNSS_Trenner_1, Me.cmbGNSS_Internetzugang, Me.ItemGNSS_Trenner_2, Me.ItemGNSS_Trenner_3, Me.cmdGNSS_INET_neu, Me.cmdGNSS_INET_bearbeiten, Me.cmdGNSS_INET_löschen,
             Me.ItemGNSS_Trenner_4, Me.cmbGNSS_RTK_Profil, Me.ItemGNSS_Trenner_5, Me.ItemGNSS_Trenner_6, Me.cmdGNSS_RTK_neu, Me.cmdGNSS_RTK_bearbeiten, Me.cmdGNSS_RTK_löschen,
             Me.ItemGNSS_Trenner_7, Me.Item24, Me.Item25, Me.cmdGNSS_Verbindung, Me.Item26, Me.cmdGNSS_Einstellungen, Me.ItemGNSS_Platzhalter, Me.Item20, Me.cmdGNSS_als_Standard,
-            Me.ItemPageBreak2, Me.Item9, Me.cmbTachymetertyp, Me.Item10, Me.cmbTachymeterSchnittstelle, Me.Item21, Me.ItemcmdBluetooth_Platzhalter, Me.cmdBluetooth,
+            Me.ItemPageBreak_MideVo1, Me.Item9, Me.cmbTachymetertyp, Me.Item10, Me.cmbTachymeterSchnittstelle, Me.Item21, Me.ItemcmdBluetooth_Platzhalter, Me.cmdBluetooth,
             Me.cmbFunkLinknummer, Me.cmbFunkKanal, Me.cmbFunkNetzwerkID, Me.Item18, Me.chkVerbindungHalten, Me.Item19, Me.Item14, Me.cmbLinExzArt, Me.Item15, Me.cmbSollwertabsteckung,
             Me.Item16, Me.Item23, Me.Item17, Me.cmdPolar_als_Standard,
-            Me.ItemPageBreak3, Me.Item11, Me.cmbLST, Me.Item12, Me.txtoptionale_LST, Me.cmdAuswahl, Me.Item3, Me.cmbVorschrift, Me.Item4, Me.cmbFehlergrenze, Me.Item5, Me.cmdmittlRechtswert,
+            Me.ItemPageBreak2, Me.Item11, Me.cmbLST, Me.Item12, Me.txtoptionale_LST, Me.cmdAuswahl, Me.Item3, Me.cmbVorschrift, Me.Item4, Me.cmbFehlergrenze, Me.Item5, Me.cmdmittlRechtswert,
             Me.txtmittlRechtswert, Me.Item6, Me.cmdmittlGelHöhe, Me.txtmittlGelHöhe, Me.ItemTrenner_Erdradius, Me.txtErdradius, Me.ItemTrenner_Faktor, Me.headerFakt, Me.Item7, Me.Item13,
             Me.cmdLSTalsStandard,
-            Me.ItemPageBreak4, Me.Item8, Me.cmbHST, Me.Item35, Me.itmHSTBeschreibung, Me.Item33, Me.cmbUndulationstabelle, Me.Item34, Me.cmdHSTalsStandard,
-            Me.ItemPageBreak_Disto, Me.Item36, Me.cmbDistotyp, Me.Item37, Me.cmdDisto_Bluetooth, Me.Item38, Me.cmdDisto_als_Standard})
+            Me.ItemPageBreak3, Me.Item8, Me.cmbHST, Me.Item35, Me.itmHSTBeschreibung, Me.Item33, Me.cmbUndulationstabelle, Me.Item34, Me.cmdHSTalsStandard,
+            Me.ItemPageBreak4, Me.Item36, Me.cmbDistotyp, Me.Item37, Me.cmdDisto_Bluetooth, Me.Item38, Me.cmdDisto_als_Standard, Me.ItemPageBreak_Disto})
         ' Each item a font of its own, as Skalieren scales an item's font once (one taken from the list, scaled with it, would grow twice)
         Dim Schrift As New System.Drawing.Font("Tahoma", 8.0!, System.Drawing.FontStyle.Regular)
         For Each Item As Resco.Controls.DetailView.Item In Me.DetailView1.Items : Item.LabelFont = Schrift : Item.TextFont = Schrift : Next

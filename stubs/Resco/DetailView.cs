@@ -1,5 +1,5 @@
 // Stand-in for Resco.Controls.DetailView: a Windows Forms control that lays out its Items in rows
-// (label area + text area), splits them into pages at ItemPageBreak items (shown as tabs; a hidden break hides its page), paints them
+// (label area + text area), splits them into pages at ItemPageBreak items (each ends its page and names its tab; a hidden break hides its page), paints them
 // and edits the selected text, numeric or combo item in place; items raise Clicked/Changed/GotFocus/LostFocus.
 using System;
 using System.Collections;
@@ -78,7 +78,7 @@ namespace Resco.Controls.DetailView
         public int ItemWidth { get { return _itemWidth; } set { _itemWidth = value; Relayout(); } }
         public bool NewLine { get { return _newLine; } set { _newLine = value; Relayout(); } }
         public VerticalAlignment LineAlign { get; set; }
-        public HorizontalAlignment LabelAlignment { get; set; }
+        public HorizontalAlignment LabelAlignment { get; set; } = HorizontalAlignment.Right; // the library's default: the designers set Left where they want it
         public HorizontalAlignment TextAlign { get; set; }
         public ItemBorder ItemBorder { get; set; }
         public RescoItemStyle Style { get; set; }
@@ -166,7 +166,7 @@ namespace Resco.Controls.DetailView
             if (labelBounds.Width <= 0 || labelBounds.Height <= 0 || Label.Length == 0 && LabelBackColor.A == 0) return;
             if (LabelBackColor.A != 0) using (var b = new SolidBrush(LabelBackColor)) gr.FillRectangle(b, labelBounds);
             using (var b = new SolidBrush(CurrentForeColor(LabelForeColor)))
-            using (var f = new StringFormat { Alignment = ToAlign(LabelAlignment), LineAlignment = LineAlignment, FormatFlags = StringFormatFlags.NoWrap, HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show })
+            using (var f = new StringFormat { Alignment = ToAlign(LabelAlignment), LineAlignment = LineAlignment, FormatFlags = StringFormatFlags.NoWrap, HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.None })
                 gr.DrawString(Label, LabelFont, b, labelBounds, f);
         }
 
@@ -177,8 +177,8 @@ namespace Resco.Controls.DetailView
             string t = DisplayText;
             if (!string.IsNullOrEmpty(t))
                 using (var b = new SolidBrush(CurrentForeColor(TextForeColor)))
-                using (var f = new StringFormat { Alignment = ToAlign(TextAlign), LineAlignment = LineAlignment, FormatFlags = StringFormatFlags.NoWrap, Trimming = StringTrimming.EllipsisCharacter })
-                    gr.DrawString(t, TextFont, b, textBounds, f);
+                using (var f = new StringFormat { Alignment = ToAlign(TextAlign), LineAlignment = LineAlignment, FormatFlags = textBounds.Height >= 2 * TextFont.Height ? 0 : StringFormatFlags.NoWrap, Trimming = StringTrimming.EllipsisCharacter })
+                    gr.DrawString(t, TextFont, b, textBounds, f); // a text area of two lines or more wraps its text
             if (ItemBorder != ItemBorder.None && ItemBorder != ItemBorder.Empty)
                 using (var p = new Pen(Enabled ? SystemColors.ControlDark : SystemColors.ControlLight))
                 {
@@ -198,7 +198,7 @@ namespace Resco.Controls.DetailView
         }
     }
 
-    /// <summary>Starts a new page; its Text (or Label) is the tab caption.</summary>
+    /// <summary>Ends a page; its Text (or Label), in its TextFont, is that page's tab caption.</summary>
     public class ItemPageBreak : Item
     {
         public ItemPageBreak() { ItemBorder = ItemBorder.None; }
@@ -479,7 +479,7 @@ namespace Resco.Controls.DetailView
         public bool EnableEnterKeyDropDown { get; set; } = true;
     }
 
-    /// <summary>A page of a DetailView: the items from one ItemPageBreak to the next.</summary>
+    /// <summary>A page of a DetailView: the items after the previous ItemPageBreak up to its own.</summary>
     public class Page
     {
         private readonly DetailView _view;
@@ -651,7 +651,15 @@ namespace Resco.Controls.DetailView
         public Rectangle GetItemBounds(Item item)
         {
             Rectangle r;
-            return _bounds.TryGetValue(item, out r) ? r : Rectangle.Empty;
+            if (_bounds.TryGetValue(item, out r) || _redrawSuspended > 0) return r;
+            // an item of another page: where that page shows it (that page laid out for the moment, then the current one again)
+            int i = _items.IndexOf(item), p = _pages.FindIndex(pg => i >= pg.FirstIndex && i < pg.FirstIndex + pg.Count);
+            if (p < 0 || p == _currentPage) return r;
+            int cur = _currentPage, scroll = _scroll; var sel = _selected;
+            _currentPage = p; _scroll = 0; _selected = null; PerformItemLayout();
+            _bounds.TryGetValue(item, out r);
+            _currentPage = cur; _scroll = scroll; _selected = sel; PerformItemLayout();
+            return r;
         }
 
         public ItemEventArgs GetItemAtPoint(Point p)
@@ -794,14 +802,10 @@ namespace Resco.Controls.DetailView
         {
             // pages
             _pages = new List<Page>();
-            int start = -1; ItemPageBreak brk = null;
+            int start = 0;
             for (int i = 0; i < _items.Count; i++)
-                if (_items[i].IsPageBreak)
-                {
-                    if (start >= 0 || i > 0) _pages.Add(new Page(this, brk ?? new ItemPageBreak(), Math.Max(0, start), i - Math.Max(0, start), _pages.Count));
-                    brk = (ItemPageBreak)_items[i]; start = i;
-                }
-            if (brk != null) _pages.Add(new Page(this, brk, start, _items.Count - start, _pages.Count));
+                if (_items[i].IsPageBreak) { _pages.Add(new Page(this, (ItemPageBreak)_items[i], start, i + 1 - start, _pages.Count)); start = i + 1; }
+            if (_pages.Count > 0 && start < _items.Count) _pages.Add(new Page(this, new ItemPageBreak(), start, _items.Count - start, _pages.Count));
             if (_currentPage >= _pages.Count) _currentPage = 0;
             if (_redrawSuspended > 0) return;
 
@@ -928,12 +932,13 @@ namespace Resco.Controls.DetailView
                 {
                     if (!_pages[p].PagingItem.Visible) { _tabs.Add(Rectangle.Empty); continue; }
                     string cap = _pages[p].Text ?? "";
-                    int tw = Math.Max(24, TextRenderer.MeasureText(cap, Font).Width + 8);
+                    Font tf = _pages[p].PagingItem.TextFont;
+                    int tw = Math.Max(24, TextRenderer.MeasureText(cap, tf).Width + 8);
                     var r = new Rectangle(tx, ty, tw, th);
                     _tabs.Add(r);
                     if (p == _currentPage) g.FillRectangle(SystemBrushes.Window, r);
                     g.DrawRectangle(SystemPens.ControlDark, r.X, r.Y, r.Width - 1, r.Height - 1);
-                    TextRenderer.DrawText(g, cap, Font, r, _pages[p].PagingItem.Enabled ? SystemColors.ControlText : DisabledForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                    TextRenderer.DrawText(g, cap, tf, r, _pages[p].PagingItem.Enabled ? SystemColors.ControlText : DisabledForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
                     tx += tw;
                 }
             }

@@ -72,6 +72,14 @@ namespace Resco.Controls.Keyboard
 
         private Layout Active { get { return _active < KeyboardLayouts.Count ? KeyboardLayouts[_active] : null; } }
 
+        /// <summary>The keyboard is as large as its active layout says (Width, Height), where the layout gives a size.</summary>
+        protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+        {
+            var l = Active;
+            if (l != null && l.Width > 0 && l.Height > 0) { width = l.Width; height = l.Height; }
+            base.SetBoundsCore(x, y, width, height, specified);
+        }
+
         /// <summary>Key bounds scaled from the layout size to the control size.</summary>
         private Rectangle Scaled(Layout l, Rectangle r)
         {

@@ -408,6 +408,10 @@ namespace Resco.Controls.SmartGrid
             var g = e.Graphics;
             g.Clear(BackColor);
             int hh = HeaderHeight;
+            // Fill columns give up what the columns take beyond the grid's width (down to their minimum)
+            int over = -DataWidth;
+            foreach (var c in _columns) if (c.Visible) over += c.Width;
+            foreach (var c in _columns) if (over > 0 && c.Visible && c.AutoSizeColumnMode == AutoSizeColumnMode.Fill && c.Width > c.MinimumWidth) { int d = Math.Min(over, c.Width - c.MinimumWidth); over -= d; c.Width -= d; }
             using (var gridPen = new Pen(GridLineColor))
             {
                 int x = -_xOffset;
@@ -423,7 +427,7 @@ namespace Resco.Controls.SmartGrid
                         DrawText(g, col.HeaderText, (st != null ? st.Font : null) ?? HeaderFont ?? Font, st != null && !st.ForeColor.IsEmpty ? st.ForeColor : HeaderForeColor, hr, st != null ? st.TextAlignment : Alignment.MiddleLeft);
                         g.DrawRectangle(SystemPens.ControlDark, hr.X, hr.Y, hr.Width - 1, hr.Height - 1);
                     }
-                    int y = hh;
+                    int y = hh, shown = 0;
                     for (int r = _firstRow; r < _rows.Count && y < DataHeight; r++)
                     {
                         int h = RowHeightOf(r);
@@ -444,10 +448,13 @@ namespace Resco.Controls.SmartGrid
                         {
                             if (cell.Image != null) g.DrawImage(cell.Image, cr.X + 1, cr.Y + Math.Max(0, (h - cell.Image.Height) / 2));
                             DrawText(g, cell.Text, (st != null ? st.Font : null) ?? Font, fore, cr, st != null ? st.TextAlignment : col.Alignment);
+                            if (!string.IsNullOrEmpty(cell.Text)) shown = Math.Max(shown, (int)Math.Ceiling(g.MeasureString(cell.Text, (st != null ? st.Font : null) ?? Font).Width) + 4);
                         }
                         if (GridLines && col.GridLine) g.DrawRectangle(gridPen, cr.X, cr.Y, cr.Width - 1, cr.Height - 1);
                         y += h;
                     }
+                    // a DisplayedCells column takes the width of the widest text it shows (no less than its minimum); painted again at once
+                    if (col.AutoSizeColumnMode == AutoSizeColumnMode.DisplayedCells && shown > 0 && col.Width != Math.Max(col.MinimumWidth, shown)) col.Width = shown;
                     x += col.Width;
                 }
             }
@@ -472,7 +479,7 @@ namespace Resco.Controls.SmartGrid
 
         private static void DrawText(Graphics g, string text, Font font, Color color, Rectangle r, Alignment a)
         {
-            if (string.IsNullOrEmpty(text)) return;
+            if (string.IsNullOrEmpty(text) || r.Width <= 4) return; // a column with no room inside its margins (a hidden one: width 0) shows no text
             string n = a.ToString();
             var f = new StringFormat { FormatFlags = StringFormatFlags.NoWrap, Trimming = StringTrimming.EllipsisCharacter };
             f.Alignment = n.EndsWith("Center") || n == "Center" ? StringAlignment.Center : n.EndsWith("Right") ? StringAlignment.Far : StringAlignment.Near;
