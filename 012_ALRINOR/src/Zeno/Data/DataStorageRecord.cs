@@ -109,20 +109,20 @@ namespace ALRINOR.Zeno.Data
             Read(byBuffer, 0, size);
 
             // An ASCIIEncoding field ends at one zero byte. Any other encoding needs two zero
-            // bytes in a row.
+            // bytes forming one whole character.
             int nTerminatorLen = (ec.GetType() == typeof(ASCIIEncoding)) ? 1 : 2;
             int nLen = 0;
             int nZeros = 0;
             // nLen stops just past the terminator, or at size if the field has no terminator.
             while (nLen < size && nZeros != nTerminatorLen)
             {
-                nZeros = (byBuffer[nLen] == 0) ? nZeros + 1 : 0;
+                nZeros = (byBuffer[nLen] == 0) ? ((nLen % nTerminatorLen == 0) ? 1 : nZeros + 1) : 0;
                 nLen++;
             }
 
             // Example: ASCII bytes "A\0" give nLen 2 and the string "A". A field that starts with
             // its terminator gives "".
-            val = (nLen > nTerminatorLen) ? ec.GetString(byBuffer, 0, nLen - 1) : "";
+            val = (nLen > nTerminatorLen) ? ec.GetString(byBuffer, 0, nLen - nTerminatorLen) : "";
         }
         protected void Read(byte[] byBuffer, int nOffset, int nCount)
         {
