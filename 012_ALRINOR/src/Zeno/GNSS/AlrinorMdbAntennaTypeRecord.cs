@@ -65,7 +65,7 @@ namespace ALRINOR.Zeno.GNSS
             // Fields go out in file order, not declaration order: content flag, names, type,
             // setup, creator, offsets. Load reads them back in the same order, so the two methods
             // must change together.
-            Write(this.byAntennaContentFlag);
+            Write((byte)(this.byAntennaContentFlag & ~0x02));
             // The name is written in a fixed slot of 31 characters as UTF-16, while the serial and
             // IGS name use 32-byte ASCII slots.
             Write(this.strAntennaName, ANTENNA_NAME_LENGTH, System.Text.Encoding.Unicode);
