@@ -75,11 +75,11 @@ namespace ALRINOR.Zeno.GNSS
             else if (unGPSweek < otherTime.unGPSweek)
             {
                 // When weeks differ, the result is computed as the rest of the earlier week plus
-                // the whole week gap plus the later milliseconds. Week 100 at 604,000,000 ms and
-                // week 101 at 1,000 ms give 800,000 + 604,800,000 + 1,000.
-                return (uint)(MSECS_PER_WEEK - ulGPSMilliSeconds + ((otherTime.unGPSweek - unGPSweek) * MSECS_PER_WEEK) + otherTime.ulGPSMilliSeconds);
+                // the whole weeks in between plus the later milliseconds. Week 100 at 604,000,000 ms and
+                // week 101 at 1,000 ms give 800,000 + 1,000.
+                return (uint)(MSECS_PER_WEEK - ulGPSMilliSeconds + ((otherTime.unGPSweek - unGPSweek - 1) * MSECS_PER_WEEK) + otherTime.ulGPSMilliSeconds);
             }
-            return (uint)(MSECS_PER_WEEK - otherTime.ulGPSMilliSeconds + ((unGPSweek - otherTime.unGPSweek) * MSECS_PER_WEEK) + ulGPSMilliSeconds);
+            return (uint)(MSECS_PER_WEEK - otherTime.ulGPSMilliSeconds + ((unGPSweek - otherTime.unGPSweek - 1) * MSECS_PER_WEEK) + ulGPSMilliSeconds);
         }
 
         public void ConvertTo(out DateTime dtDateTime)
@@ -279,11 +279,11 @@ namespace ALRINOR.Zeno.GNSS
 
                 nTickCount = WinNative.GetTickCount();
 
-                // If the tick counter has wrapped below the base, the elapsed time is taken
-                // through int.MaxValue.
+                // If the tick counter has wrapped below the base, the elapsed time is the
+                // wrapped difference of the two counts.
                 if (nTickCount < s_nBaseTicks)
                 {
-                    uiCurrentTime = (uint)(nTickCount + (int.MaxValue - s_nBaseTicks));
+                    uiCurrentTime = unchecked((uint)(nTickCount - s_nBaseTicks));
                 }
                 else
                 {
@@ -602,9 +602,9 @@ namespace ALRINOR.Zeno.GNSS
                     break;
                 }
 
-                // On a mismatch the match restarts at index 0 without checking whether this byte
-                // could begin the pattern.
-                nIndex = arrReadTo[nIndex] == (byte)nByte ? nIndex + 1 : 0;
+                // On a mismatch the match restarts at index 1 if this byte begins the pattern,
+                // and at index 0 otherwise.
+                nIndex = arrReadTo[nIndex] == (byte)nByte ? nIndex + 1 : (arrReadTo[0] == (byte)nByte ? 1 : 0);
             }
 
             return (nIndex == nLengthToSearch);
@@ -768,6 +768,7 @@ namespace ALRINOR.Zeno.GNSS
                 return;
             }
 
+            m_fs.Seek(0, SeekOrigin.End);
             Data.Save(m_fs);
         }
         #endregion
@@ -785,8 +786,8 @@ namespace ALRINOR.Zeno.GNSS
             try
             {
                 m_NextRecordToFind = Type;
-                // FindFirst always searches from the start of the file; after this, Store no
-                // longer appends unless the stream is moved back to the end.
+                // FindFirst always searches from the start of the file; Store still appends,
+                // as it moves the stream back to the end.
                 m_fs.Seek(0, System.IO.SeekOrigin.Begin);
                 bFound = FindRecord(Type, out DataRecord);
             }
