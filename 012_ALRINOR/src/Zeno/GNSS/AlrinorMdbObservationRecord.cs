@@ -117,11 +117,11 @@ namespace ALRINOR.Zeno.GNSS
             Write(ObsTime.unGPSweek);
             Write(ObsTime.ulGPSMilliSeconds);
             Write((byte)OBS_HEADER_LENGTH); //m Header length
-            // Channel length is the byte count of one tracked channel block. A set MMT flag takes
-            // precedence over the Doppler setting. 23 is 4 state + 1 PRN + 4 lock time + 1 C/N + 1
+            // Channel length is the byte count of one tracked channel block. A set MMT flag adds
+            // 10 bytes, and the Doppler setting applies either way. 23 is 4 state + 1 PRN + 4 lock time + 1 C/N + 1
             // RMS + 4 phase integer + 2 phase fraction + 2 cycles + 4 Doppler. Without Doppler the
             // 4 Doppler bytes are dropped, giving 19.
-            Write((byte)((unDataAvailFlag & OBS_MMT_VALUE ) == OBS_MMT_VALUE ? OBS_CHANNEL_LENGTH_WITH_MMT : (bDopplerOn ? OBS_CHANNEL_LENGTH : OBS_CHANNEL_LENGTH - 4))); // Channel length
+            Write((byte)((unDataAvailFlag & OBS_MMT_VALUE ) == OBS_MMT_VALUE ? (bDopplerOn ? OBS_CHANNEL_LENGTH_WITH_MMT : OBS_CHANNEL_LENGTH_WITH_MMT - 4) : (bDopplerOn ? OBS_CHANNEL_LENGTH : OBS_CHANNEL_LENGTH - 4))); // Channel length
             // A set OBS_STATIC bit writes 0. Any other value writes 1.
             Write((byte)(((unDataAvailFlag & OBS_STATIC) == OBS_STATIC) ? 0 : 1));//normal mode
             Write(FormatFlag);
@@ -135,7 +135,14 @@ namespace ALRINOR.Zeno.GNSS
                 // state.
                 if (arrObs[i].byPrnID != 0 && (!FrequencyManager.IsSBASSatellite(arrObs[i].byPrnID)))
                 {
-                    Write(arrObs[i].ulChannelState);
+                    UInt32 ulState = arrObs[i].ulChannelState;
+                    if ((ulState & OBS_TRACK) == OBS_TRACK &&
+                        Math.Abs(Math.Round(32 * (arrObs[i].dRange / FrequencyManager.GetWaveLength(arrObs[i]) - arrObs[i].dPhase))) > short.MaxValue)
+                    {
+                        log.Info("Cycles not properly adjusted.");
+                        ulState &= ~(UInt32)OBS_TRACK;
+                    }
+                    Write(ulState);
                     byte byPrnID = arrObs[i].byPrnID;
                     // GLONASS PRNs are shifted down by 37 before writing. This is byte arithmetic,
                     // so a PRN below 37 would wrap around.
@@ -145,7 +152,7 @@ namespace ALRINOR.Zeno.GNSS
 
                     // An untracked channel writes only channel state and PRN, with no measurement
                     // block.
-                    if ((arrObs[i].ulChannelState & OBS_TRACK) == OBS_TRACK)
+                    if ((ulState & OBS_TRACK) == OBS_TRACK)
                     {
                         double fWavelength = FrequencyManager.GetWaveLength(  arrObs[i]);
                         // This is the code-minus-phase difference in units of 1/32 cycle. For
@@ -154,8 +161,8 @@ namespace ALRINOR.Zeno.GNSS
                         double dCycles = 32* (arrObs[i].dRange/fWavelength- arrObs[i].dPhase);
                         dCycles = Math.Round(dCycles);
                         // The value is later cast to Int16, so anything beyond ±32767 would not
-                        // fit. Such a channel keeps its state and PRN but gets no measurement
-                        // block.
+                        // fit. Such a channel is written above as untracked, with its state and
+                        // PRN but no measurement block.
                         if (Math.Abs(dCycles) > double.Parse((short.MaxValue).ToString()))
                         {
                             log.Info("Cycles not properly adjusted.");
