@@ -34,7 +34,11 @@ namespace ALRINOR.Zeno.GNSS
 
 			if(m_DataLoggingSystem != null)
 			{
-				CloseStorage();
+				try
+				{
+					CloseStorage();
+				}
+				catch {}
 			}
 		}
 
@@ -219,7 +223,7 @@ namespace ALRINOR.Zeno.GNSS
 				{
 					byte[] arrBuf = null;
 					if(Msg is MemoryStream)
-						arrBuf = (Msg as MemoryStream).GetBuffer();
+						arrBuf = (Msg as MemoryStream).ToArray();
 					else
 					{
 						arrBuf = new byte[Msg.Length];
