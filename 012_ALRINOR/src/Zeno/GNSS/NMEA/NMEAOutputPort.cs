@@ -195,6 +195,11 @@ namespace ALRINOR.Zeno.GNSS.NMEA
                     if (OutputPort.IsOpen)
                     {
                         Close();
+                        if (!OutputPort.IsOpen && (m_threadSerialPort == null || !m_threadSerialPort.IsAlive))
+                        {
+                            m_spOutputPort.Dispose();
+                            m_spOutputPort = null;
+                        }
                         Open();
                     }
                 }
