@@ -85,7 +85,7 @@ namespace ALRINOR.Zeno.GNSS
             {
                 m_eDGPSSource = (Source)arrMsg[nIndex + 1];
                 fixed (byte* dstPtr = &arrMsg[nIndex + 2])
-                    m_ulBeaconFrequency = *(uint*)dstPtr;
+                    m_ulBeaconFrequency = ((uint)dstPtr[0] << 24) | ((uint)dstPtr[1] << 16) | ((uint)dstPtr[2] << 8) | dstPtr[3];
                 m_byBeaconBitrate = arrMsg[nIndex + 6];
             }
             catch (Exception e)
@@ -100,11 +100,11 @@ namespace ALRINOR.Zeno.GNSS
             //frequency
             fixed (uint* srcPtr = &m_ulBeaconFrequency)
             {
-                // The frequency is written in host memory order, the same order in which
+                // The frequency is written in big-endian order, the same order in which
                 // ReadMessageData reads it back.
                 for (int i = 0; i < 4; i++)
                 {
-                    arrMsg[nIndex + 2 + i] = ((byte*)srcPtr)[i];
+                    arrMsg[nIndex + 2 + i] = (byte)(*srcPtr >> (24 - 8 * i));
                 }
             }
             arrMsg[nIndex + 6] = m_byBeaconBitrate;
