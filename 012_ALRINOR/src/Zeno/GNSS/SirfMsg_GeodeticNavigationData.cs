@@ -208,8 +208,8 @@ namespace ALRINOR.Zeno.GNSS
                     fixed (byte* ptr = &s_arrBuffer[0]) m_dStdDevHeight = (*(UInt32*)ptr) / 100.0;
                 }
                 m_byNumSatellites = arrMsg[nIndex + 88];
-                // HDOP is taken from a single raw byte without any scaling.
-                m_dHDOP = arrMsg[nIndex + 89];
+                // HDOP is taken from a single raw byte transmitted as HDOP multiplied by five.
+                m_dHDOP = arrMsg[nIndex + 89] / 5.0;
 
                 // With fewer than 4 satellites, bit 1 of the validity flag is set and the low 3
                 // bits of the type flag are cleared. After this the validity check no longer
