@@ -270,6 +270,7 @@ namespace ALRINOR.Zeno.Ports
             m_SerialPort.WriteTimeout = 500;
             m_SerialPort.ReadTimeout = 500;
             m_SerialPort.NewLine = m_strNewLine;
+            m_SerialPort.Encoding = m_Encoding;
             m_SerialPort.Handshake = m_eHandshake;
             m_SerialPort.Open();
             m_evhDataReceived = new System.IO.Ports.SerialDataReceivedEventHandler(DataReceivedEventHandler);
