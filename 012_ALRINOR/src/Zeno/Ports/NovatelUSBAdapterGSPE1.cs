@@ -47,9 +47,9 @@ namespace ALRINOR.Zeno.Ports
 	    public void Open()
 	    {
 			WinNative.SECURITY_ATTRIBUTES securityAttributes = new WinNative.SECURITY_ATTRIBUTES();
-            // The handle is opened overlapped with read and write sharing, so other handles to the
+            // The handle is opened for synchronous I/O with read and write sharing, so other handles to the
             // same device can coexist with this one.
-            m_hUSBPort = WinNative.CreateFile(m_strPortName, GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero);
+            m_hUSBPort = WinNative.CreateFile(m_strPortName, GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, 0, IntPtr.Zero);
 
             // Any failure to open the device throws; a log file problem later on is only logged
             // and leaves the port open.
