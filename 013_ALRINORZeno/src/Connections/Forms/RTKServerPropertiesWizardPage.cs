@@ -500,9 +500,9 @@ namespace ALRINOR.Zeno.Connections.Forms
 					return false;
 				}
 				
-				// Uniqueness is checked only when an existing, non-empty name was changed. A
-				// server that started without a name skips this check.
-				if(string.IsNullOrEmpty(m_strNameBeforeEdit) == false && m_strNameBeforeEdit != m_rtDataServer.Name)
+				// Uniqueness is checked only when the name was changed, including a server that
+				// started without a name.
+				if(m_strNameBeforeEdit != m_rtDataServer.Name)
 				{
 					RealtimeDataServerManager rtDataServerManager = GNSSMeasurementEngine.RealtimeDataServerManager;
 					if(rtDataServerManager.IsServerNameUnique(m_rtDataServer.Name) == false)
