@@ -320,6 +320,7 @@ namespace ALRINOR.Zeno.Connections.Forms
                     if (editPropWizDlg.Run() == DialogResult.OK)
                     {
                         m_rtProfile.Device.DeviceConnection = comPortSettings;
+                        m_comPortConnection = comPortSettings;
                     }
                 }
                 else if (deviceConnection.Type == RealtimeDeviceConnectionType.Bluetooth)
@@ -626,11 +627,11 @@ namespace ALRINOR.Zeno.Connections.Forms
 
                     // The device is selected after the connection, because the device handler
                     // reads cmbConnection and may call SetDeviceConnection with it.
-                    cmbDevice.SelectedItem = AppUtilities.GetRadioDeviceTypeListItem(m_radioConnection.DeviceType);
-                    // The antenna name is read before the data format is selected, because the
-                    // format handler can change the antenna selection, and
+                    // The antenna name is read before the device and the data format are selected,
+                    // because their handlers can change the antenna selection, and
                     // cmbRefAntenna_SelectedIndexChanged then rewrites ReferenceAntennaName.
                     string strRefAntenna = m_radioConnection.RealtimeCorrectionSettings.ReferenceAntennaName;
+                    cmbDevice.SelectedItem = AppUtilities.GetRadioDeviceTypeListItem(m_radioConnection.DeviceType);
                     cmbRtkDataFormat.SelectedItem = AppUtilities.GetRTKDataFormatListItem(m_radioConnection.RealtimeCorrectionSettings.DataFormat);
                     // The antenna is selected last so that it overrides whatever selection the
                     // data format handler made.
