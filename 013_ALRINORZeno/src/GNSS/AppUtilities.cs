@@ -686,8 +686,8 @@ namespace ALRINOR.Zeno.GNSS
         private const string c_strNTsingleBase = "Single Base";
         private const string c_strNTfkp = "FKP";
         private const string c_strNTvrs = "VRS";
-        private const string c_strNTimax = "MAX";
-        private const string c_strNTmax = "i-MAX";
+        private const string c_strNTimax = "i-MAX";
+        private const string c_strNTmax = "MAX";
 
         public static RTKDataFormat BeaconDataFormat
         {
