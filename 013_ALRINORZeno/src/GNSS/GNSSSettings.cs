@@ -481,7 +481,8 @@ namespace ALRINOR.Zeno.GNSS
 							cp.Address = cps.BluetoothAddress;
 							vp = cp;
 						}
-						surveyDeviceDriver.Device.Port = vp;
+						if (surveyDeviceDriver.Device != null)
+							surveyDeviceDriver.Device.Port = vp;
 					}
 					else
 					{
