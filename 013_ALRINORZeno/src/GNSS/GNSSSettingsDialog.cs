@@ -1085,6 +1085,7 @@ namespace ALRINOR.Zeno.GNSS
                 try
                 {
                     bool bExists = false;
+                    string strOldName = null;
                     if (string.IsNullOrEmpty(strFile))
                         return;
                     IRealtimeProfile rtNewProfile = m_rtProfileManager.CreateProfile();
@@ -1118,6 +1119,7 @@ namespace ALRINOR.Zeno.GNSS
                                 if (rtProfile != null)
                                 {
                                     m_guidProfileIDToRemove = rtProfile.ID;
+                                    strOldName = rtProfile.Name;
                                     RemoveProfile();
                                 }
                             }
@@ -1152,7 +1154,7 @@ namespace ALRINOR.Zeno.GNSS
                             for (int nCount = 0; nCount < lsvProfiles.Items.Count; nCount++)
                             {
                                 ListViewItem lsvi = lsvProfiles.Items[nCount];
-                                if (lsvi.Text == rtNewProfile.Name)
+                                if (lsvi.Text == strOldName)
                                 {
                                     nIndex = nCount;
                                     break;
@@ -1853,6 +1855,10 @@ namespace ALRINOR.Zeno.GNSS
                             }
                         }
                     }
+                    if (!m_lstProfileActiveState.Contains(true) && m_rtProfileManager.CurrentProfile != null)
+                    {
+                        m_rtProfileManager.CurrentProfile = null;
+                    }
                 }
             }
             catch (Exception xcp)
@@ -2123,6 +2129,8 @@ namespace ALRINOR.Zeno.GNSS
             try
             {
                 bool bChecked = cbxGeoidFile.Checked;
+                if (!bChecked)
+                    m_strGeoidFile = null;
                 tbxGeoidFile.Enabled = bChecked;
                 tbxGeoidFile.Text = (bChecked) ? m_strGeoidFile : "";
                 tpxBrowseGeoidFile.Enabled = bChecked;
