@@ -408,7 +408,7 @@ namespace ALRINOR.Zeno.GNSS
         /// <param name="AddStyle"> Window style, which will be added</param>
         private void UpdateWindowStyle(IntPtr hwnd, int RemoveStyle, int AddStyle)
         {
-            int nStyle = NativeMethods.GetWindowLong(hwnd, NativeMethods.GWL_STYLE);
+            int nStyle = NativeMethods.GetWindowLong(hwnd, NativeMethods.GWL_EXSTYLE);
             nStyle &= ~RemoveStyle;     //Remove
             nStyle |= AddStyle; //Add
             NativeMethods.SetWindowLong(hwnd, NativeMethods.GWL_EXSTYLE, nStyle);
