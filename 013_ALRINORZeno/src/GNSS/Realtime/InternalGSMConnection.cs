@@ -352,10 +352,10 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                     }
                     strResponse += m_spIntGsmModem.ReadExisting();
                 }
-                // Reading stops at OK, ERROR, NO CARRIER, or any chunk that ends with CRLF, so a
-                // reply split across several lines may be cut short.
+                // Reading stops at OK, ERROR, a complete +CME ERROR line, or NO CARRIER, so a
+                // reply split across several lines is read in full.
                 while (strResponse.IndexOf("\r\nOK\r\n") < 0
-                    && !strResponse.EndsWith("\r\n")
+                    && !(strResponse.IndexOf("+CME ERROR") >= 0 && strResponse.EndsWith("\r\n"))
                     && !strResponse.EndsWith("\r\nERROR\r\n")
                     && strResponse.IndexOf("NO CARRIER") < 0);
 
