@@ -209,9 +209,9 @@ namespace ALRINOR.Zeno.GNSS.Realtime
           {
             IRealtimeProfile SelectProfile = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
 
-            // The modem stays on when the current profile also uses the internal modem and the
-            // GNSS device is connected, so switching profiles does not cut the link.
-            if (SelectProfile == null ||
+            // The modem stays on when the current profile is another profile that also uses the
+            // internal modem and the GNSS device is connected, so switching profiles does not cut the link.
+            if (SelectProfile == null || SelectProfile.ID == ID ||
                 !((SelectProfile.Device.DeviceConnection) is InternalGSMConnection) ||
                 !((ISurveyDevice)GNSSMeasurementEngine.Device).IsConnected())
               ((InternalGSMConnection)Device.DeviceConnection).SwitchOFFModem();
