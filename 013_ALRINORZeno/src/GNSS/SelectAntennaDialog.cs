@@ -506,7 +506,10 @@ namespace ALRINOR.Zeno.GNSS
         {
             // Tab index 0 is the Bluetooth tab, following the order the tabs are added in
             // InitializeComponent.
-            m_eConnType = (tbcAntennas.SelectedIndex == 0) ? AntennaManager.AntennaConnectionType.Bluetooth : AntennaManager.AntennaConnectionType.ComPort;
+            if (!m_bSearching)
+            {
+                m_eConnType = (tbcAntennas.SelectedIndex == 0) ? AntennaManager.AntennaConnectionType.Bluetooth : AntennaManager.AntennaConnectionType.ComPort;
+            }
             ToggleSearchStatus();
         }
 
