@@ -716,8 +716,8 @@ namespace ALRINOR.Zeno.Wizards.DialUp
                     DialUpStationManager stationMgr = GNSSMeasurementEngine.DialUpStationManager;
 
                     //Validate whether the station name is unique.
-                    if (!string.IsNullOrEmpty(this.m_strNameBeforeEdit) &&
-                        this.m_strNameBeforeEdit != this.m_dialUpStation.Name &&
+                    if ((string.IsNullOrEmpty(this.m_strNameBeforeEdit) ||
+                        this.m_strNameBeforeEdit != this.m_dialUpStation.Name) &&
                         !stationMgr.IsStationNameUnique(this.m_dialUpStation.Name))
                     {
                         MessageBox.Show(Resource.MsgStationExists, Resource.MsgCaptionInvalidEntry, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1);
@@ -759,6 +759,9 @@ namespace ALRINOR.Zeno.Wizards.DialUp
                         stationMgr.AddStation(this.m_dialUpStation);
                     //Save the station
                     stationMgr.Save();
+                    // The stored station now has this name, so a later Next (after Back) does not
+                    // take it for another station of the same name.
+                    this.m_strNameBeforeEdit = this.m_dialUpStation.Name;
 
                     //Set the access point in the source connection
                     if (this.m_rtDevice != null)
@@ -779,13 +782,14 @@ namespace ALRINOR.Zeno.Wizards.DialUp
 
                 return true;
             }
-            catch (Exception)
+            catch (Exception exception)
             {
+                AppUtilities.LogError(log, exception);
             }
 
-            // An exception during validation or saving is swallowed and the page still reports
-            // success, so navigation is never blocked by a failure here.
-            return true;
+            // An exception during validation or saving is logged and the page reports failure,
+            // so navigation does not continue with an unsaved station.
+            return false;
         }
 
         /// <summary>
