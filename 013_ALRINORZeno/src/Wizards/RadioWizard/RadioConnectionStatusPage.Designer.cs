@@ -150,6 +150,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
 
 
         private bool m_bProcessSuccess, m_bOverallSuccess;
+        private bool m_bConnectionSuccess = true, m_bPositionSuccess = true, m_bCorrectionSuccess = true, m_bDrawSuccess = true;
         private bool m_bDisconnectDevice;
         private ALRINOR.Zeno.GNSS.Realtime.Radio m_radio;
         private ALRINOR.Zeno.GNSS.Realtime.IRealtimeDevice m_rtDevice;
@@ -242,7 +243,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
                 System.Drawing.Bitmap imgSource;
 
                 // what image to use
-                imgSource = (this.m_bProcessSuccess) ? Resource.ProcessSuccess : Resource.ProcessFailed;
+                imgSource = (this.m_bDrawSuccess) ? Resource.ProcessSuccess : Resource.ProcessFailed;
 
                 // draw image to be displayed
                 graphics.DrawImage(imgSource, this.m_rectImgDestination, 0, 0, imgSource.Width,
@@ -262,6 +263,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
                 else
                     lblDeviceConnection.Text = Resource.StatusTextRadioConnected;
 
+                m_bConnectionSuccess = m_bProcessSuccess;
                 pbxDeviceConnection.Visible = true;
                 pbxDeviceConnection.Refresh();
 
@@ -292,6 +294,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
                 else
                     lblGnssPosition.Text = Resource.StatusTextPositionAcquired;
 
+                m_bPositionSuccess = m_bProcessSuccess;
                 pbxGnssPosition.Visible = true;
                 pbxGnssPosition.Refresh();
 
@@ -315,6 +318,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
                 else
                     lblRtkCorrection.Text =  Resource.StatusTextReceivingRTKCorrections;
 
+                m_bCorrectionSuccess = m_bProcessSuccess;
                 pbxRtkCorrection.Visible = true;
                 pbxRtkCorrection.Refresh();
 
@@ -432,7 +436,7 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
             { }
             finally
             {
-                if (this.OnProcessCompleted != null)
+                if (m_bReceivingCorrections && this.OnProcessCompleted != null)
                 {
                     this.OnProcessCompleted(this.m_bOverallSuccess);
                 }
@@ -482,16 +486,19 @@ namespace ALRINOR.Zeno.Wizards.RadioWizard
 
         private void pbxDeviceConnection_Paint(object sender, PaintEventArgs e)
         {
+            m_bDrawSuccess = m_bConnectionSuccess;
             DrawPictureBoxImage(e);
         }
 
         private void pbxGnssPosition_Paint(object sender, PaintEventArgs e)
         {
+            m_bDrawSuccess = m_bPositionSuccess;
             DrawPictureBoxImage(e);
         }
 
         private void pbxRtkCorrection_Paint(object sender, PaintEventArgs e)
         {
+            m_bDrawSuccess = m_bCorrectionSuccess;
             DrawPictureBoxImage(e);
         }
 
