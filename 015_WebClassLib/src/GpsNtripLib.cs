@@ -328,7 +328,7 @@ namespace WebClassLib
             try
             {
                 string path = System.IO.Path.GetDirectoryName(filename);
-                if (!Directory.Exists(path))
+                if (!string.IsNullOrEmpty(path) && !Directory.Exists(path))
                 {
                     Directory.CreateDirectory(path);
                 }
