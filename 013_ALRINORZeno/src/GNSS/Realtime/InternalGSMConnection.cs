@@ -98,7 +98,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                 try
                 {
                     WinNative.SECURITY_ATTRIBUTES securityAttributes = new WinNative.SECURITY_ATTRIBUTES();
-                    IntPtr hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero);
+                    IntPtr hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, 0, IntPtr.Zero);
                     if (hPort != new IntPtr(INVALID_HANDLE_VALUE))
                     {
                         char[] arrVersion = new char[64];
@@ -730,7 +730,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
             {
                 m_bIsModemInStableState = false;
                 WinNative.SECURITY_ATTRIBUTES securityAttributes = new WinNative.SECURITY_ATTRIBUTES();
-                hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero);
+                hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, 0, IntPtr.Zero);
                 int nIoControlCode = bOn ? IOCTL_PIO_GSM_MDM_ON_SEQUENCE : IOCTL_PIO_GSM_MDM_OFF_SEQUENCE;
                 if (hPort != new IntPtr(INVALID_HANDLE_VALUE))
                 {
