@@ -174,7 +174,7 @@ namespace ALRINORZeno.Tests
                 // A page that never lets go (a message box or a page left waiting) ends the test instead of hanging it.
                 if (sw.ElapsedMilliseconds > 60000) { top.Close(); return; }
                 if (busy.Contains(top)) return;
-                object page = top is WizardDialog ? ((WizardDialog)top).CurrentPage : top is EditPropertiesWizardDialog ? Field<object>(top, "m_page") : null;
+                object page = top is WizardDialog ? ((WizardDialog)top).CurrentPage : top is EditPropertiesWizardDialog ? Field<object>(top, "m_page") : top;
                 if (page == null) return;
                 if (pages.Count == 0 || pages[pages.Count - 1] != page.GetType().Name)
                 {
@@ -316,6 +316,84 @@ namespace ALRINORZeno.Tests
 
             Assert.Equal(new[] { "NewProfileWizardPage", "ConnectionTypeWizardPage", "DialUpStationDetailsWizardPage", "RTKDataFormatWizardPage" }, pages);
             Assert.Equal(new[] { "Base", "SBAS" }, listed);
+        }
+
+        // A new station under the name of a stored one is refused; once renamed it is kept, and going Back and
+        // Next again does not take it for a second station of its name.
+        [Fact]
+        public void NewDialUpStationNeedsANameOfItsOwn()
+        {
+            List<string> listed = new List<string>(), told = new List<string>();
+            int stationPages = 0, formatPages = 0;
+            List<string> pages = TapOnRealtimeTab(() =>
+            {
+                GNSSMeasurementEngine.DialUpStationManager.AddStation(new DialUpStation { Name = "Reference", PhoneNumber = "0891111111" });
+                GNSSMeasurementEngine.DialUpStationManager.Save();
+            }, null, "tpxNewProfile", page =>
+            {
+                switch (page.GetType().Name)
+                {
+                    case "NewProfileWizardPage":
+                        Field<TextBox>(page, "tbxName").Text = "Base";
+                        Choose(Field<ComboBox>(page, "cmbSource"), "Dial-up base station");
+                        break;
+                    case "ConnectionTypeWizardPage":
+                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
+                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
+                        break;
+                    case "DialUpStationDetailsWizardPage":
+                        Field<TextBox>(page, "tbxStationName").Text = ++stationPages == 1 ? "Reference" : "Reference 2";
+                        Field<TextBox>(page, "tbxNumber").Text = "0891234567";
+                        break;
+                    case "RTKDataFormatWizardPage":
+                        return ++formatPages == 1 ? "< Back" : "Finish";
+                    default:
+                        told.Add(((Form)page).Text);
+                        return "OK";
+                }
+                return "Next >";
+            }, listed, () =>
+            {
+                DialUpStationManager stations = new DialUpStationManager(GNSSMeasurementEngine.SettingsPath);
+                Assert.Equal(2, stations.Count);
+                Assert.Equal("Reference 2", stations[1].Name);
+                Assert.Equal("Reference 2", ((DialUpConnection)Saved("Base").Device.SourceConnection).ReferenceStation.Name);
+            });
+
+            Assert.Equal(new[] { "NewProfileWizardPage", "ConnectionTypeWizardPage", "DialUpStationDetailsWizardPage", "MessageBoxForm",
+                "DialUpStationDetailsWizardPage", "RTKDataFormatWizardPage", "DialUpStationDetailsWizardPage", "RTKDataFormatWizardPage" }, pages);
+            Assert.Equal(new[] { Resource.MsgCaptionInvalidEntry }, told);
+        }
+
+        // Cancel puts the profiles back as the dialog found them: with none active, a profile ticked meanwhile is
+        // no longer the current one.
+        [Fact]
+        public void CancelLeavesNoProfileCurrentWhenNoneWasActive()
+        {
+            IRealtimeProfile ticked = null;
+            ProductType before = GNSSMeasurementEngine.ApplicationType;
+            GNSSMeasurementEngine.ApplicationType = ProductType.Survey;
+            try
+            {
+                using (EngineRig rig = new EngineRig())
+                {
+                    rig.Start();
+                    Assert.Null(GNSSMeasurementEngine.ProfileManager.CurrentProfile);
+                    Assert.True(WithSettingsDialog(rig, f =>
+                    {
+                        ((TabControl)FindByName(f, "tbcSettings")).SelectedTab = (TabPage)FindByName(f, "tbpRealtime");
+                        ((ListView)FindByName(f, "lsvProfiles")).Items[0].Checked = true;
+                        ticked = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
+                        ((Button)FindByName(f, "btnCancel")).PerformClick();
+                    }));
+                    Assert.NotNull(ticked);
+                    Assert.Null(GNSSMeasurementEngine.ProfileManager.CurrentProfile);
+                }
+            }
+            finally
+            {
+                GNSSMeasurementEngine.ApplicationType = before;
+            }
         }
 
         /// <summary>The radio status page has shown its position check, the last step of its connecting thread.</summary>
