@@ -422,7 +422,7 @@ namespace ALRINOR.Zeno.GNSS
         /// </summary>
         private void OnMouseUp(object sender, MouseEventArgs e)
         {
-            #region AC 130292_2 - 9.11.2010
+            #region Not draggable when undocked or filling
 
             // When undocked or filling, the strip is not draggable, so the mouse handlers ignore
             // input.
@@ -500,7 +500,7 @@ namespace ALRINOR.Zeno.GNSS
         /// </summary>
         private void OnMouseDown(object sender, MouseEventArgs e)
         {
-            #region AC 130292_2 - 9.11.2010
+            #region Not draggable when undocked or filling
             if (DockingStyle == DockingStyle.None || DockingStyle == DockingStyle.Fill)
             {
                 return;
@@ -525,7 +525,7 @@ namespace ALRINOR.Zeno.GNSS
         /// </summary>
         private void OnMouseMove(object sender, MouseEventArgs e)
         {
-            #region AC 130292_2 - 9.11.2010
+            #region Not draggable when undocked or filling
             if (DockingStyle == DockingStyle.None || DockingStyle == DockingStyle.Fill)
             {
                 return;
