@@ -235,32 +235,32 @@ namespace ALRINOR.Zeno.GNSS
         {
             get
             {
-                byte btmp = 0;
+                byte byFormat = 0;
                 if ((unDataAvailFlag & OBS_RANGE_ONLY) != 0)
-                    btmp |= 4;
+                    byFormat |= 4;
                 // A masked value not matching any case leaves the coverage bits untouched.
                 switch( (unDataAvailFlag & OBS_COVERAGE_MASK) )
                 {
                     case OBS_SEL_COVERAGE:
                         // 231 clears bits 8 and 16, leaving no coverage bit set.
-                        btmp &= 231;
+                        byFormat &= 231;
                         break;
                     case OBS_MED_COVERAGE:
-                        btmp |= 8;
+                        byFormat |= 8;
                         break;
                     case OBS_MAX_COVERAGE:
-                        btmp |= 16;
+                        byFormat |= 16;
                         break;
                 }
 
                 if ((unDataAvailFlag & OBS_PREDICT_PHASE) != 0)
-                    btmp |= 64;
+                    byFormat |= 64;
                 if (bDopplerOn)
-                    btmp |= 32;
+                    byFormat |= OBS_DOPPLER_VALUE;
                 if ((unDataAvailFlag & OBS_MMT_VALUE) != 0)
-                    btmp |= (byte)128;
+                    byFormat |= OBS_MMT_VALUE;
 
-                return btmp;
+                return byFormat;
             }
         }
 
