@@ -111,17 +111,17 @@ namespace ALRINOR.Zeno.GNSS
         {
             double dNumGpsSeconds = ulGPSMilliSeconds / 1000.0;
             // 44244 is the MJD of the first day of GPS week 0, so week 1, 0 ms gives MJD 44251.
-            long lMjdDay = 44244 + (unGPSweek * 7) + (long)(dNumGpsSeconds / 86400);
+            long lMjdDay = 44244 + (unGPSweek * 7) + (long)(dNumGpsSeconds / SEC_PER_DAY);
 
             // Add 86400 seconds since IEEERemainder can return a negative value.
-            double dMjdTime = System.Math.IEEERemainder(dNumGpsSeconds, 86400);
+            double dMjdTime = System.Math.IEEERemainder(dNumGpsSeconds, SEC_PER_DAY);
             if (dMjdTime < 0)
             {
-                dMjdTime += 86400;
+                dMjdTime += SEC_PER_DAY;
             }
 
             // Convert from seconds to milliseconds keeping fractional seconds.
-            dMjdTime = (dMjdTime * 1000.0) ;
+            dMjdTime = (dMjdTime * MSEC_PER_SEC) ;
 
             // The result is whole MJD days plus the fraction of the day, e.g. 43,200,000 ms into
             // the day adds 0.5.
@@ -140,8 +140,8 @@ namespace ALRINOR.Zeno.GNSS
             // The Julian Date is MJD + 2400000.5; the calendar steps below then convert Julian day
             // number to year, month and day.
             double JD = dMjd + 2400000.5;
-            double fFracDay = (dMjd - Math.Floor(dMjd)) * (double)86400000;
-            double fSeconds = fFracDay / (double)1000;
+            double fFracDay = (dMjd - Math.Floor(dMjd)) * MSEC_PER_DAY;
+            double fSeconds = fFracDay / MSEC_PER_SEC;
 
             int iJD = (int)(JD + 0.5);
             int iC = iJD + 1537;
@@ -154,10 +154,10 @@ namespace ALRINOR.Zeno.GNSS
             int iMonth = iF - 1 - 12 * (int)(iF / 14.0);
             int iYear = iD - 4715 - (7 + iMonth) / 10;
 
-            int iHour = (int)(fSeconds / 3600.0);
-            fSeconds -= ((double)iHour * 3600.0);
-            int iMinute = (int)(fSeconds / 60.0);
-            fSeconds -= ((double)iMinute * 60.0);
+            int iHour = (int)(fSeconds / SEC_PER_HOUR);
+            fSeconds -= ((double)iHour * SEC_PER_HOUR);
+            int iMinute = (int)(fSeconds / SEC_PER_MIN);
+            fSeconds -= ((double)iMinute * SEC_PER_MIN);
 
             // Fractional seconds are truncated, so the DateTime loses any milliseconds.
             dtDateTime = new DateTime(iYear, iMonth, iDay, iHour, iMinute, (int)fSeconds);
@@ -168,15 +168,15 @@ namespace ALRINOR.Zeno.GNSS
             // Casting to long truncates toward zero, so this matches Floor only for non-negative
             // MJD values.
             long dnDay = (long)dMjd;
-            double dnFracDay = (dMjd - Math.Floor(dMjd)) * (double)86400000;
+            double dnFracDay = (dMjd - Math.Floor(dMjd)) * MSEC_PER_DAY;
 
             // Dates before MJD 44244 give a negative week count, which does not fit the UInt16
             // cast.
             unGPSweek = (UInt16)((dnDay - 44244) / 7);
             // The day within the week times MSEC_PER_DAY plus the milliseconds into the day gives
             // the time of week; MJD 44245.5 gives 86,400,000 + 43,200,000 = 129,600,000 ms.
-            double dTime = (((dnDay - 44244) % 7) * MSEC_PER_DAY + dnFracDay) / 1000.0;
-            ulGPSMilliSeconds = (UInt32)(dTime * 1000);
+            double dTime = (((dnDay - 44244) % 7) * MSEC_PER_DAY + dnFracDay) / MSEC_PER_SEC;
+            ulGPSMilliSeconds = (UInt32)(dTime * MSEC_PER_SEC);
         }
 
         static public void Convert(DateTime dtDateTime, out double dMjd)
@@ -377,8 +377,8 @@ namespace ALRINOR.Zeno.GNSS
         public override void Save(Stream stm)
         {
             base.Save(stm);
-            Write((UInt16)RefTime.unGPSweek);
-            Write((UInt32)RefTime.ulGPSMilliSeconds);
+            Write(RefTime.unGPSweek);
+            Write(RefTime.ulGPSMilliSeconds);
             // Anything other than a Valid source writes a single 0 flag byte and no ionosphere or
             // UTC data.
             if (eIonUtcSource != IonosphereSource.Valid)
@@ -398,17 +398,17 @@ namespace ALRINOR.Zeno.GNSS
                 Write((byte)byBeta3);
                 Write((byte)byBeta2);
                 Write((byte)byBeta1);
-                Write((byte)byA1_lsb0);
-                Write((byte)byA1_lsb1);
-                Write((byte)byA1_msb);
-                Write((byte)byA0_lsb1);
-                Write((byte)byA0_lsb2);
-                Write((byte)byA0_msb);
-                Write((byte)byWnt);
-                Write((byte)byTot);
-                Write((byte)byA0_lsb0);
-                Write((byte)byDn);
-                Write((byte)byWnlsf);
+                Write(byA1_lsb0);
+                Write(byA1_lsb1);
+                Write(byA1_msb);
+                Write(byA0_lsb1);
+                Write(byA0_lsb2);
+                Write(byA0_msb);
+                Write(byWnt);
+                Write(byTot);
+                Write(byA0_lsb0);
+                Write(byDn);
+                Write(byWnlsf);
                 Write((byte)byDeltaTls);
                 // Byte order here sets the record layout that readers of the file expect;
                 // reordering the writes changes the format.
@@ -478,8 +478,8 @@ namespace ALRINOR.Zeno.GNSS
                 // its own FinalizeRecord.
                 base.Save(stm);
                 Write(info.byContentFlag);
-				Write((UInt16)info.ObsTime.unGPSweek);
-				Write((UInt32)info.ObsTime.ulGPSMilliSeconds);
+				Write(info.ObsTime.unGPSweek);
+				Write(info.ObsTime.ulGPSMilliSeconds);
                 Write(info.bySlotNumber);
 
                 // Bit 0x01 of byContentFlag decides whether the orbital data follows; without it
@@ -493,14 +493,14 @@ namespace ALRINOR.Zeno.GNSS
                     Write(info.unNA);
                     Write(info.bySatType);
                     Write(info.unHealth);
-                    Write((double)info.dTLambdaN);
-                    Write((double)info.dLambdaN);
-                    Write((double)info.dDeltaI);
-                    Write((double)info.dEcc);
-                    Write((double)info.dArgPerigee);
-                    Write((double)info.dDeltaT);
-                    Write((double)info.dDeltaTD);
-                    Write((double)info.dTau);
+                    Write(info.dTLambdaN);
+                    Write(info.dLambdaN);
+                    Write(info.dDeltaI);
+                    Write(info.dEcc);
+                    Write(info.dArgPerigee);
+                    Write(info.dDeltaT);
+                    Write(info.dDeltaTD);
+                    Write(info.dTau);
                 }
 
                 FinalizeRecord();
