@@ -1249,7 +1249,7 @@ namespace ALRINOR.Zeno.GNSS
                         strFile += c_strExtXmlFile;
                     }
                     ListViewItem item = lsvProfiles.Items[indices[0]];
-                    IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[item.Index];
+                    IRealtimeProfile rtProfile = m_rtProfileManager[item.Index];
                     string strOldFile = rtProfile.FileName;
                     rtProfile.FileName = strFile;
                     // The file name is swapped only for this export. The profile then goes back to
@@ -1314,7 +1314,7 @@ namespace ALRINOR.Zeno.GNSS
                     return;
                 // Properties of a code profile cannot be edited
                 ListViewItem item = lsvProfiles.Items[lsvProfiles.SelectedIndices[0]];
-                IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[item.Index];
+                IRealtimeProfile rtProfile = m_rtProfileManager[item.Index];
                 // Code profiles cannot be edited. The method returns without a message.
                 if (rtProfile.Type == RealtimeProfileType.Code)
                 {
@@ -1879,7 +1879,7 @@ namespace ALRINOR.Zeno.GNSS
                 int nIndex = e.Index;
                 // The row index is used directly as the manager index. This depends on the list
                 // and the manager keeping the same order.
-                IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[nIndex];
+                IRealtimeProfile rtProfile = m_rtProfileManager[nIndex];
                 bool bChecked = (e.NewValue == CheckState.Checked) ? true : false;
                 ListViewItem item = lsvProfiles.Items[nIndex];
                 item.BackColor = (bChecked) ? Color.Gainsboro : Color.White;

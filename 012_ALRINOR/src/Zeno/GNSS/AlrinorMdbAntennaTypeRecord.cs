@@ -74,8 +74,8 @@ namespace ALRINOR.Zeno.GNSS
             Write(this.strIGSAntennaName, IGS_ANTENNA_NAME_LENGTH, System.Text.Encoding.ASCII);
             Write(this.bySetupID);
             Write(this.byCreator);
-            Write((float)this.fOffsetV);
-            Write((float)this.fOffsetHz);
+            Write(this.fOffsetV);
+            Write(this.fOffsetHz);
 
             FinalizeRecord();
         }

@@ -169,7 +169,7 @@ namespace ALRINOR.Zeno.GNSS
                         }
                         else
                         {
-                            Write((float)arrObs[i].fContLockTime); //Lock time
+                            Write(arrObs[i].fContLockTime); //Lock time
                             Write(arrObs[i].byCN0);// C/N
 
                             // Phase RMS goes in the high nibble and range RMS in the low nibble.
@@ -198,8 +198,8 @@ namespace ALRINOR.Zeno.GNSS
 
                             if ((unDataAvailFlag & OBS_MMT_VALUE) != 0)
                             {
-                                Write((byte)(arrObs[i].byMultipathStatus));
-                                Write((byte)(arrObs[i].byRms));
+                                Write(arrObs[i].byMultipathStatus);
+                                Write(arrObs[i].byRms);
                                 // The code correction is scaled to 1/32 units and the phase
                                 // correction to 1/32768 units, then rounded. For example, 0.5
                                 // becomes 16 and 16384 respectively. Both must fit Int16 after
@@ -294,7 +294,7 @@ namespace ALRINOR.Zeno.GNSS
         {
             base.Save(stm);
             Write((byte)0);
-            Write((float)fHeight);
+            Write(fHeight);
             // Vertical is encoded as 0 and anything else as 1.
             Write((byte)((bVertical) ? (byte)0 : (byte)1));
             FinalizeRecord();

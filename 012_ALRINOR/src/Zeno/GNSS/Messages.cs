@@ -125,7 +125,7 @@ namespace ALRINOR.Zeno.GNSS
             WriteMessageData(arrMsg, nSirfIdx);
 
             // The checksum covers the payload only.
-            short sChecksum = (short)ComputeChecksum(arrMsg, nSirfIdx, sLen);
+            short sChecksum = ComputeChecksum(arrMsg, nSirfIdx, sLen);
             nSirfIdx += sLen;
             unsafe
             {

@@ -85,7 +85,7 @@ namespace ALRINOR.Zeno.GNSS
             {
                 m_eDGPSMode = (Mode)arrMsg[nIndex + 1];
                 // The timeout is a single byte in seconds, so its range is 0 to 255.
-                m_byDGPSTimeOut = (byte)arrMsg[nIndex + 2];
+                m_byDGPSTimeOut = arrMsg[nIndex + 2];
             }
             catch (Exception e)
             {

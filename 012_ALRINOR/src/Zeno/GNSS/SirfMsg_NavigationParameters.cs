@@ -50,7 +50,7 @@ namespace ALRINOR.Zeno.GNSS
                 // everything else in it is ignored.
                 m_eDGPSSource = (SirfMsg_DGPSSource.Source)arrMsg[nIndex + 27];
                 m_eDGPSMode = (SirfMsg_DGPSControl.Mode)arrMsg[nIndex + 28];
-                m_byDGPSTimeOut = (byte)arrMsg[nIndex + 29];
+                m_byDGPSTimeOut = arrMsg[nIndex + 29];
             }
             catch (Exception e)
             {

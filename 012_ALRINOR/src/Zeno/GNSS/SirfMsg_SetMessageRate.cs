@@ -64,7 +64,7 @@ namespace ALRINOR.Zeno.GNSS
             arrMsg[nIndex] = ID;
             arrMsg[nIndex + 1] = (byte)m_eMsgMode;
             arrMsg[nIndex + 2] = (byte)m_eMsgType;
-            arrMsg[nIndex + 3] = (byte)m_byUpdateRate;
+            arrMsg[nIndex + 3] = m_byUpdateRate;
             // The last four bytes are always written as zero.
             arrMsg[nIndex + 4] = 0;
             arrMsg[nIndex + 5] = 0;
