@@ -117,8 +117,7 @@ namespace WebClassLib
         {
             // A null point requests "GET /", which asks for the source table. A null user leaves
             // the Basic authorization value empty.
-            string message = string.Format("GET /{0}  HTTP/1.1 \r\nUser-Agent: NTRIP GNSSInternetRadio/1.4.11\r\nAccept: */*\r\nAuthorization: Basic {1}\r\n\r\n", point, user);
-            return message;
+            return string.Format("GET /{0}  HTTP/1.1 \r\nUser-Agent: NTRIP GNSSInternetRadio/1.4.11\r\nAccept: */*\r\nAuthorization: Basic {1}\r\n\r\n", point, user);
         }
 
         private void tcpClient_ClientLost(TcpClient tcpClient, string info)
@@ -247,8 +246,7 @@ namespace WebClassLib
             string id = gpsNtripInfo.Username + ":" + gpsNtripInfo.Password;
             // The credentials go through the system ANSI code page before Base64, e.g. "a:b"
             // becomes "YTpi".
-            byte[] bocl = Encoding.Default.GetBytes(id);
-            id = Convert.ToBase64String(bocl);
+            id = Convert.ToBase64String(Encoding.Default.GetBytes(id));
             this.SendMsg(this.getMessge(point, id, null));
         }
 

@@ -721,8 +721,7 @@ namespace ALRINOR.Zeno.GNSS
                 Regex re = new Regex(strPattern);
                 // A null argument makes Match throw ArgumentNullException. The catch turns that
                 // into false.
-                Match match = re.Match(strIpAddress);
-                bResult = match.Success;
+                bResult = re.Match(strIpAddress).Success;
             }
             catch
             {

@@ -1292,8 +1292,7 @@ namespace ALRINOR.Zeno.GNSS
                     m_guidProfileIDToRemove = rtProfile.ID;
                     // The profile is removed on a worker thread. The row and its active-state
                     // entry are removed here first, so the two lists stay aligned with each other.
-                    Thread thRemoveProfile = new Thread(new ThreadStart(RemoveProfile));
-                    thRemoveProfile.Start();
+                    new Thread(new ThreadStart(RemoveProfile)).Start();
                 }
             }
             catch (Exception ex)
@@ -1514,8 +1513,7 @@ namespace ALRINOR.Zeno.GNSS
 
 
                 // Save abstract profiles.
-                Thread thSaveProfiles = new Thread(new ThreadStart(SaveProfiles));
-                thSaveProfiles.Start();
+                new Thread(new ThreadStart(SaveProfiles)).Start();
 
                 #region Quality gates
 

@@ -116,9 +116,7 @@ namespace ALRINOR.Zeno.GNSS
 		#region ICloneable Members
 		public object Clone()
 		{
-			GNSSPosition otherConcrete = new GNSSPosition(this);
-
-			return otherConcrete;
+			return new GNSSPosition(this);
 		}
 		#endregion
 

@@ -422,8 +422,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { m_ePosAccuracyType, dPosAccuracy });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { m_ePosAccuracyType, dPosAccuracy });
         }
       }
       catch { }
@@ -442,8 +441,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { m_ePosAccuracyType, Double.NaN });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { m_ePosAccuracyType, Double.NaN });
         }
       }
       catch { }
@@ -462,8 +460,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { PositionAccuracyControl.Type.CurrentPositionAccuracy, dPosAccuracy });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { PositionAccuracyControl.Type.CurrentPositionAccuracy, dPosAccuracy });
         }
       }
       catch { }
@@ -482,8 +479,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, dPosAccuracy });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, dPosAccuracy });
         }
       }
       catch { }
@@ -502,8 +498,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, m_DataLogger.EstimatedPositionAccuracy });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, m_DataLogger.EstimatedPositionAccuracy });
         }
       }
       catch { }
@@ -522,8 +517,7 @@ namespace ALRINOR.Zeno.GNSS.Controls
         }
         else
         {
-          PositionAccuracyControl.UpdatePositionAccuracyEventHandler evh = m_evhUpdatePositionAccuracy;
-          this.Invoke(evh, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, Double.NaN });
+          this.Invoke(m_evhUpdatePositionAccuracy, new Object[] { PositionAccuracyControl.Type.EstimatedPostProcessingAccuracy, Double.NaN });
         }
       }
       catch { }

@@ -231,8 +231,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                     log.Debug(string.Format("InternalGSMConnection: Trying to close port at {0}", DateTime.Now.ToString()));
                     // The port is closed on a separate thread, and this call waits only one second
                     // for it, so it does not block if the close stalls.
-                    Thread closeThread = new Thread(new ThreadStart(CloseSerialPort));
-                    closeThread.Start();
+                    new Thread(new ThreadStart(CloseSerialPort)).Start();
                     Thread.Sleep(1000);
                 }
             }

@@ -396,17 +396,16 @@ namespace ALRINOR.Zeno.GNSS.Realtime
     {
       // Switching on runs on a separate thread and is not awaited, so the caller returns before
       // the modem is on.
-      System.Threading.Thread Thread = new System.Threading.Thread(SwitchONDeviceConnection);
-      Thread.Start();
+      new System.Threading.Thread(SwitchONDeviceConnection).Start();
     }
 
     public void Deactivate()
     {
-      System.Threading.Thread Thread = new System.Threading.Thread(SwitchOFFDeviceConnection);
-      Thread.Start();
+      System.Threading.Thread thSwitchOff = new System.Threading.Thread(SwitchOFFDeviceConnection);
+      thSwitchOff.Start();
       // Waits up to 5 seconds for the switch-off; after that the caller continues while the thread
       // may still be running.
-      Thread.Join(5000);
+      thSwitchOff.Join(5000);
     }
 
     #endregion IRealtimeProfile Members

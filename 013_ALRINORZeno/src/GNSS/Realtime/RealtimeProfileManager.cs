@@ -115,8 +115,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         /// </summary>
         public void ScanProfiles()
         {
-            Thread thrd = new Thread(new ThreadStart(this.ScanForActiveProfiles));
-            thrd.Start();
+            new Thread(new ThreadStart(this.ScanForActiveProfiles)).Start();
         }
 
         public void LoadProfiles()

@@ -74,9 +74,7 @@ namespace ALRINOR.Zeno.Wizards.Bluetooth
 
                 if (m_bRadioProfile)
                 {
-                    IWizardPage[] arrPages = { new RTKDataFormatRadioWizardPage() };
-
-                    wizard = new Wizard(string.Empty, arrPages, m_arrObjects);
+                    wizard = new Wizard(string.Empty, new IWizardPage[] { new RTKDataFormatRadioWizardPage() }, m_arrObjects);
                 }
 
                 return wizard;

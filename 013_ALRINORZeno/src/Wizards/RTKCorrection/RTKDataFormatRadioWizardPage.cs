@@ -205,8 +205,7 @@ namespace ALRINOR.Zeno.Wizards.RTKCorrection
             get
             {
                 // Each read builds a new status page over the objects from SetObjects.
-                IWizardPage[] arrPages = new IWizardPage[] {new RadioConnectionStatusPage()};
-                return new Wizard("", arrPages, m_arrObjects);
+                return new Wizard("", new IWizardPage[] {new RadioConnectionStatusPage()}, m_arrObjects);
             }
         }
 
