@@ -36,7 +36,7 @@ namespace WebClassLib
 
         #region
 
-        string temp;
+        string received;
         private ITcpClient ItcpClient;
         #endregion
         #region
@@ -54,24 +54,24 @@ namespace WebClassLib
             this.gpsNtripInfo = new GpsNtripInfo();
         }
 
-        private MountPoint[] AnalyzeMountPoint(string temp)
+        private MountPoint[] AnalyzeMountPoint(string sourceTable)
         {
             List<MountPoint> pointList = new List<MountPoint>();
             try
             {
                 // Takes the text from the first "STR" up to "ENDSOURCETABLE", and field 1 of each
-                // ';'-separated line is the mount point name. A line with no ';' throws on ies[1].
+                // ';'-separated line is the mount point name. A line with no ';' throws on fields[1].
                 // The catch then ends the loop and keeps the points already added, so the empty
                 // piece after the final newline does no harm.
-                string temp1 = temp.Substring(temp.IndexOf("STR"), temp.IndexOf("ENDSOURCETABLE") - temp.IndexOf("STR"));
+                string table = sourceTable.Substring(sourceTable.IndexOf("STR"), sourceTable.IndexOf("ENDSOURCETABLE") - sourceTable.IndexOf("STR"));
                 char[] split = new char[] { '\n' };
-                foreach (var item in temp1.Split(split))
+                foreach (var item in table.Split(split))
                 {
                     split = new char[] { '\r', '\n' };
-                    string temp2 = item.Trim(split);
+                    string line = item.Trim(split);
                     split = new char[] { ';' };
-                    string[] ies = temp2.Split(split);
-                    MountPoint point = new MountPoint() { SourcePoint = ies[1] };
+                    string[] fields = line.Split(split);
+                    MountPoint point = new MountPoint() { SourcePoint = fields[1] };
                     pointList.Add(point);
                 }
             }
@@ -164,32 +164,32 @@ namespace WebClassLib
         {
             try
             {
-                // Chunks build up in temp until a marker appears. Only a full source table or an
+                // Chunks build up in received until a marker appears. Only a full source table or an
                 // "ICY 200 OK" clears it, so other data stays and is reported as RECEIVE on every
                 // chunk.
-                this.temp += msg;
+                this.received += msg;
                 // The source table is tested first and needs both markers, so a table split across
                 // chunks is parsed only once its end has arrived.
-                if (temp.Contains("SOURCETABLE 200 OK") && temp.Contains("ENDSOURCETABLE"))
+                if (received.Contains("SOURCETABLE 200 OK") && received.Contains("ENDSOURCETABLE"))
                 {
-                    this.gpsNtripInfo.MountPointArray = AnalyzeMountPoint(temp);
+                    this.gpsNtripInfo.MountPointArray = AnalyzeMountPoint(received);
                     // A caster answers a login to a mount point it does not serve with its source table.
                     string point = gpsNtripInfo.SelectedPoint;
                     bool unknown = !string.IsNullOrEmpty(point) && !Array.Exists(gpsNtripInfo.MountPointArray, p => p.SourcePoint == point);
                     this.OnGpsNtripStateChanged(unknown ? GPS_NTRIP_STATE.MOUNTPOINT_ERR : GPS_NTRIP_STATE.GETMOUNTPOINT_END);
-                    this.temp = "";
+                    this.received = "";
                 }
-                else if (temp.Contains("ICY 200 OK"))
+                else if (received.Contains("ICY 200 OK"))
                 {
                     this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.LOGIN);
-                    this.temp = "";
+                    this.received = "";
                 }
-                else if (temp.Contains("401 Unauthorized"))
+                else if (received.Contains("401 Unauthorized"))
                 {
                     this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.GpsNtripServerLoginError);
-                    this.temp = "";
+                    this.received = "";
                 }
-                else if (!string.IsNullOrEmpty(temp))
+                else if (!string.IsNullOrEmpty(received))
                 {
                     this.OnGpsNtripStateChanged(GPS_NTRIP_STATE.RECEIVE);
                 }
