@@ -258,12 +258,12 @@ namespace ALRINOR.Zeno.GNSS
                 m_elevationAngleCtrl.Visible = false;
 
                 // GNSS antenna list
-                ImageList imglArg = new ImageList();
-                imglArg.ImageSize = new Size(32, 32);
+                ImageList imglAntennas = new ImageList();
+                imglAntennas.ImageSize = new Size(32, 32);
                 
                 lsvGnssAntennas.Items.Clear();
-                lsvGnssAntennas.LargeImageList = imglArg;
-                lsvGnssAntennas.SmallImageList = imglArg;
+                lsvGnssAntennas.LargeImageList = imglAntennas;
+                lsvGnssAntennas.SmallImageList = imglAntennas;
 
                 IList<ISurveyDeviceDriver> drivers = GNSSMeasurementEngine.SurveyDeviceDriverFactory.GetDrivers(SurveyDeviceDriverType.Gnss);
                 for (int nIdx = 0, imgIdx = 0; nIdx < drivers.Count; nIdx++)
@@ -277,7 +277,7 @@ namespace ALRINOR.Zeno.GNSS
                             !((drivDevice.ID == AlrinorSurveyDeviceDriverIDs.GNSS.OtherAntenna) ||
                             (drivDevice.ID == AlrinorSurveyDeviceDriverIDs.GNSS.SirfStar)))
                         {
-                            imglArg.Images.Add(drivDevice.Image);
+                            imglAntennas.Images.Add(drivDevice.Image);
                             ListViewItem lvi = new ListViewItem(drivDevice.Name);
                             lvi.ImageIndex = imgIdx++;
                             lvi.Tag = drivDevice;
@@ -1151,12 +1151,12 @@ namespace ALRINOR.Zeno.GNSS
                         if (bExists)
                         {
                             int nIndex = -1;
-                            for (int nCount = 0; nCount < lsvProfiles.Items.Count; nCount++)
+                            for (int nItem = 0; nItem < lsvProfiles.Items.Count; nItem++)
                             {
-                                ListViewItem lsvi = lsvProfiles.Items[nCount];
+                                ListViewItem lsvi = lsvProfiles.Items[nItem];
                                 if (lsvi.Text == strOldName)
                                 {
-                                    nIndex = nCount;
+                                    nIndex = nItem;
                                     break;
                                 }
                             }

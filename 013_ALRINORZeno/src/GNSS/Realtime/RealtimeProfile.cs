@@ -207,12 +207,12 @@ namespace ALRINOR.Zeno.GNSS.Realtime
           
           if ((Device.DeviceConnection) is InternalGSMConnection)
           {
-            IRealtimeProfile SelectProfile = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
+            IRealtimeProfile rtCurrentProfile = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
 
             // The modem stays on when the current profile is another profile that also uses the
             // internal modem and the GNSS device is connected, so switching profiles does not cut the link.
-            if (SelectProfile == null || SelectProfile.ID == ID ||
-                !((SelectProfile.Device.DeviceConnection) is InternalGSMConnection) ||
+            if (rtCurrentProfile == null || rtCurrentProfile.ID == ID ||
+                !((rtCurrentProfile.Device.DeviceConnection) is InternalGSMConnection) ||
                 !((ISurveyDevice)GNSSMeasurementEngine.Device).IsConnected())
               ((InternalGSMConnection)Device.DeviceConnection).SwitchOFFModem();
           }

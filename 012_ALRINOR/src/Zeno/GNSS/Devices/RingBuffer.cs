@@ -150,30 +150,30 @@ namespace ALRINOR.Zeno.GNSS.Devices
             if (nCount > Count)
                 throw new ArgumentOutOfRangeException();
 
-            int nTmp = RingBuffer.SIZE - m_nReadIndex;
+            int nBytesToEnd = RingBuffer.SIZE - m_nReadIndex;
             // A strict less-than sends a read that ends exactly at the buffer end into the wrap
             // branch, which sets the read index to 0 instead of SIZE.
-            if (nCount < nTmp)
+            if (nCount < nBytesToEnd)
             {
                 strData = new string(m_Encoding.GetChars(m_arrBuffer, m_nReadIndex, nCount));
                 m_nReadIndex += nCount;
             }
             else
             {
-                int nTmp2 = nCount - nTmp;
+                int nBytesFromStart = nCount - nBytesToEnd;
                 // The two halves are decoded separately, which holds only for single-byte
                 // encodings such as ASCII.
                 if (m_Encoding == Encoding.ASCII)
                 {
-                    strData = new string(m_Encoding.GetChars(m_arrBuffer, m_nReadIndex, nTmp));
-                    strData += new string(m_Encoding.GetChars(m_arrBuffer, 0, nTmp2));
+                    strData = new string(m_Encoding.GetChars(m_arrBuffer, m_nReadIndex, nBytesToEnd));
+                    strData += new string(m_Encoding.GetChars(m_arrBuffer, 0, nBytesFromStart));
                 }
                 else
                 {
                     throw new Exception("Not implemented yet!");
                 }
 
-                m_nReadIndex = nTmp2;
+                m_nReadIndex = nBytesFromStart;
             }
         }
 
@@ -182,18 +182,18 @@ namespace ALRINOR.Zeno.GNSS.Devices
             if (nCount > Count)
                 throw new ArgumentOutOfRangeException();
 
-            int nTmp = RingBuffer.SIZE - m_nReadIndex;
-            if (nCount < nTmp)
+            int nBytesToEnd = RingBuffer.SIZE - m_nReadIndex;
+            if (nCount < nBytesToEnd)
             {
                 Array.Copy(m_arrBuffer, m_nReadIndex, arrBuffer, nIndex, nCount);
                 m_nReadIndex += nCount;
             }
             else
             {
-                int nTmp2 = nCount - nTmp;
-                Array.Copy(m_arrBuffer, m_nReadIndex, arrBuffer, nIndex, nTmp);
-                Array.Copy(m_arrBuffer, 0, arrBuffer, nIndex + nTmp, nTmp2);
-                m_nReadIndex = nTmp2;
+                int nBytesFromStart = nCount - nBytesToEnd;
+                Array.Copy(m_arrBuffer, m_nReadIndex, arrBuffer, nIndex, nBytesToEnd);
+                Array.Copy(m_arrBuffer, 0, arrBuffer, nIndex + nBytesToEnd, nBytesFromStart);
+                m_nReadIndex = nBytesFromStart;
             }
         }
 
