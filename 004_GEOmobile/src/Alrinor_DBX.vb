@@ -44,7 +44,7 @@ Partial Public NotInheritable Class Datenaustausch
         Public Shared Function Lese_ALRINOR_DBX(ByVal Dateiname As String, Optional ByRef ctrlProgress As ctrlBitteWarten = Nothing _
             , Optional ByVal von_PNR As String = "", Optional ByVal bis_PNR As String = "") As List(Of Datenaustausch.Import_Daten)
 
-            Dim munrec As New List(Of Datenaustausch.Import_Daten)
+            Dim Importdaten As New List(Of Datenaustausch.Import_Daten)
             ' Shared fields carry state from this read to Import_Punkte_über_Datei. That method
             ' reads this flag after saving, so it is reset on every read.
             _alphanumerische_Punktnummern_vorhanden = False
@@ -133,7 +133,7 @@ einen_Punkt_einlesen:
                     If Punkt.X = Double.MaxValue Then Punkt.X = 0
                     If Punkt.Y = Double.MaxValue Then Punkt.Y = 0
 
-                    munrec.Add(Punkt)
+                    Importdaten.Add(Punkt)
                     If ctrlProgress IsNot Nothing Then
                         AnzahlGePunkte += 1
                         If AnzahlGePunkte >= Punkteschritt Then
@@ -149,7 +149,7 @@ einen_Punkt_einlesen:
                     End If
                 End If
             Next
-            Return munrec
+            Return Importdaten
 
         End Function
 

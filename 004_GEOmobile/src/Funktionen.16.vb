@@ -24,7 +24,7 @@ Partial Public NotInheritable Class Funktionen
          ' Runs inside the message window's WndProc, so this pause also holds back the next
          ' message for 300 ms before any key is sent.
          System.Threading.Thread.Sleep(300)
-         Dim Ding As Boolean
+         Dim Enter_oder_F10 As Boolean
 
          ' Tastencodierung abhängig vom Gerät
          Select Case Platforminfo.Gerätetyp
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class Funktionen
                   Case 194 : SendKeys("{F8}")
                   Case 195 : SendKeys("{F4}")
                   Case 196 : SendKeys("{F9}")
-                  Case 197 : Ding = True
+                  Case 197 : Enter_oder_F10 = True
 
                   Case 293 : SendKeys("{F6}")
                   Case 294 : SendKeys("{F2}")
@@ -66,7 +66,7 @@ Partial Public NotInheritable Class Funktionen
                   Case 194 : Tastaturbelegung.Taste_F6 = System.Windows.Forms.Keys.F14 : SendKeys("{F14}")
                   Case 195 : SendKeys("{F8}")
                   Case 196 : SendKeys("{F9}")
-                  Case 197 : Ding = True
+                  Case 197 : Enter_oder_F10 = True
 
                   Case 293 : SendKeys("{F1}")
                   Case 294
@@ -144,7 +144,7 @@ Partial Public NotInheritable Class Funktionen
          End Select
 
          ' The same button confirms an open message box with Enter and otherwise sends F10.
-         If Ding Then
+         If Enter_oder_F10 Then
             If _Messagebox_wird_angezeigt Then
                SendKeys("{ENTER}")
             Else

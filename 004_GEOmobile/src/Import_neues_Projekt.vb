@@ -735,12 +735,12 @@ Abschluss:
         ' retried on each call.
         If _Lagestaten_aus_XML.Count = 0 Then
             Try
-                Dim FULIS As String = IO.Path.Combine(ParameterPfad, "LST.xml")
-                If IO.File.Exists(FULIS) Then
+                Dim LST_Dateipfad As String = IO.Path.Combine(ParameterPfad, "LST.xml")
+                If IO.File.Exists(LST_Dateipfad) Then
                     Dim XMLDoc As New System.Xml.XmlDocument
                     ' Without a resolver, no external DTDs or entities are fetched.
                     XMLDoc.XmlResolver = Nothing
-                    XMLDoc.Load(FULIS)
+                    XMLDoc.Load(LST_Dateipfad)
 
                     If XMLDoc.ChildNodes.Count > 0 Then
                         With XMLDoc

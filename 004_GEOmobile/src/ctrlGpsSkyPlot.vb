@@ -75,13 +75,13 @@ Public Class ctrlGpsSkyPlot
             ' Each redraw paints over the reused bitmap, so the gradient has to come first to wipe
             ' the previous frame.
             Resco.Drawing.GraphicsEx.DrawGradient(g, New Resco.Drawing.GradientColor(Color.WhiteSmoke, Color.Silver, Resco.Drawing.FillDirection.TopToBottom), New Drawing.Rectangle(0, 0, _imgSkyView.Width, _imgSkyView.Height))
-            Dim spcialDoorPanel As Boolean = False
+            Dim Hochformat As Boolean = False
             ' The portrait layout stacks the legend over the sky plot and leaves out the KQ/DOP
             ' box.
             If ist_Hochformat_Bildschirm() Then
-                spcialDoorPanel = True
+                Hochformat = True
             End If
-            If spcialDoorPanel = False Then
+            If Hochformat = False Then
                 ' Zeichne_Skyplot takes Integer, so these products are rounded. At scale 1 the
                 ' plot spans x 115 to 305 and y 3 to 193 inside the 320 x 200 control, to the
                 ' right of the 105-wide legend.

@@ -386,8 +386,8 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
     Private Function Lock_aufheben_Abfrage() As Boolean
         If _Lockstatus_ein = True Then
 
-            Dim buret As Microsoft.VisualBasic.MsgBoxResult = Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Prisma ist momentan eingeloggt!" & Environment.NewLine & Environment.NewLine & "Bindung aufheben?", MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
-            If buret <> Microsoft.VisualBasic.MsgBoxResult.Ok Then
+            Dim Antwort As Microsoft.VisualBasic.MsgBoxResult = Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Prisma ist momentan eingeloggt!" & Environment.NewLine & Environment.NewLine & "Bindung aufheben?", MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
+            If Antwort <> Microsoft.VisualBasic.MsgBoxResult.Ok Then
                 Return False
             Else
                 Lock_aufheben()

@@ -1172,20 +1172,20 @@ Public Class frmDatenaustausch
     Private Sub vorhandene_ImEx_Dateien_auflisten()
 
         ' Umrechnung des Datenaustauschverzeichnisses:
-        Dim foo() As String
+        Dim Dateien() As String
         Cursor_Waitcursor()
         Try
             ' An empty Tag stands for the default import or export folder. A missing or unreadable
             ' folder falls back to that default and clears the display, so the empty value is what
             ' gets saved on closing.
             If Not txtAustauschVerzeichnis.Tag Is Nothing AndAlso Not txtAustauschVerzeichnis.Tag = "" AndAlso System.IO.Directory.Exists(CStr(txtAustauschVerzeichnis.Tag)) Then
-                foo = System.IO.Directory.GetFiles(CStr(txtAustauschVerzeichnis.Tag))
+                Dateien = System.IO.Directory.GetFiles(CStr(txtAustauschVerzeichnis.Tag))
             Else
                 ' Verzeichnis nicht vorhanden > Standardverzeichnis lesen und in der Anzeige eintragen:
                 If _Exportmodus Then
-                    foo = System.IO.Directory.GetFiles(ExportPfad)
+                    Dateien = System.IO.Directory.GetFiles(ExportPfad)
                 Else
-                    foo = System.IO.Directory.GetFiles(ImportPfad)
+                    Dateien = System.IO.Directory.GetFiles(ImportPfad)
                 End If
                 txtAustauschVerzeichnis.Tag = ""
                 txtAustauschVerzeichnis.Text = ""
@@ -1195,38 +1195,38 @@ Public Class frmDatenaustausch
             txtAustauschVerzeichnis.Tag = ""
             txtAustauschVerzeichnis.Text = ""
             If _Exportmodus Then
-                foo = System.IO.Directory.GetFiles(ExportPfad)
+                Dateien = System.IO.Directory.GetFiles(ExportPfad)
             Else
-                foo = System.IO.Directory.GetFiles(ImportPfad)
+                Dateien = System.IO.Directory.GetFiles(ImportPfad)
             End If
         End Try
 
         ' Grid and path list are cleared and refilled together to keep their indices aligned.
         Me.GridDateien.Rows.Clear()
         Me._Import_Dateien.Clear()
-        If foo.Length > 0 Then
+        If Dateien.Length > 0 Then
             ' Die Dateien sortieren:
-            Array.Sort(foo)
-            For i As Integer = 0 To foo.Length - 1
+            Array.Sort(Dateien)
+            For i As Integer = 0 To Dateien.Length - 1
                 ' A file whose details cannot be read is logged and left out of both the grid and
                 ' _Import_Dateien, so the two stay aligned.
                 Try
 
-                    Dim foo_datei As New System.IO.FileInfo(foo(i))
+                    Dim Dateiinfo As New System.IO.FileInfo(Dateien(i))
 
                     Dim liste_datei As New List(Of String)
-                    liste_datei.Add(foo_datei.Name)
-                    liste_datei.Add(Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(foo_datei.Length))
-                    liste_datei.Add((foo_datei.LastWriteTime).ToString("dd.MM.yyyy"))
+                    liste_datei.Add(Dateiinfo.Name)
+                    liste_datei.Add(Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(Dateiinfo.Length))
+                    liste_datei.Add((Dateiinfo.LastWriteTime).ToString("dd.MM.yyyy"))
 
                     Dim row_datei As New Resco.Controls.SmartGrid.Row(liste_datei)
                     Me.GridDateien.Rows.Add(row_datei)
 
-                    Me._Import_Dateien.Add(foo(i))
+                    Me._Import_Dateien.Add(Dateien(i))
 
                 Catch ex As Exception
                     ' Fehlerbehandlung:
-                    Fehler_Log_Datei_schreiben(ex, "Datenaustausch: Fehler beim Auflisten der Datei '" & foo(i) & "'!", False)
+                    Fehler_Log_Datei_schreiben(ex, "Datenaustausch: Fehler beim Auflisten der Datei '" & Dateien(i) & "'!", False)
                 End Try
             Next
         End If
@@ -1366,7 +1366,7 @@ Public Class frmDatenaustausch
     End Sub
 
     Private Sub cmdAustauschVerzeichnis_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdAustauschVerzeichnis.Clicked
-        Dim foo As String
+        Dim gewähltes_Verzeichnis As String
         Dim initial_dir As String
         ' Starts in the saved folder if it still exists, otherwise in the default folder for the
         ' current mode.
@@ -1375,13 +1375,13 @@ Public Class frmDatenaustausch
             initial_dir = txtAustauschVerzeichnis.Tag
         End If
 
-        foo = FolderBrowseDialog(initial_dir)
+        gewähltes_Verzeichnis = FolderBrowseDialog(initial_dir)
 
         ' A cancelled dialog returns "", which keeps the previous folder and file list.
-        If Not foo = "" Then
+        If Not gewähltes_Verzeichnis = "" Then
             ' Anzeige setzen:
-            Me.txtAustauschVerzeichnis.Tag = foo
-            Me.txtAustauschVerzeichnis.Text = foo
+            Me.txtAustauschVerzeichnis.Tag = gewähltes_Verzeichnis
+            Me.txtAustauschVerzeichnis.Text = gewähltes_Verzeichnis
             Call vorhandene_ImEx_Dateien_auflisten()
         End If
 

@@ -339,16 +339,16 @@ Partial Public Class frmGPS_Messung
             ' Wenn in einem Eingabefeld der PNR der Buchstabe 'n' eingegeben wird, soll die Punktnummer automatisch vervollständigt werden
 
             If DetailView1.SelectedItem Is Me.txtPNR_N OrElse DetailView1.SelectedItem Is Me.txtPNR_Absteckung OrElse DetailView1.SelectedItem Is Me.txtSG_Punkt_A OrElse DetailView1.SelectedItem Is Me.txtSG_Punkt_E Then
-                Dim vervollstndigen As Boolean = True
+                Dim vervollständigen As Boolean = True
 
                 ' In line-capture mode (index 1), 'n' in the new point's PNR field is not
                 ' completed. It then passes on to the shared PNR key handling further down.
                 If DetailView1.SelectedItem Is Me.txtPNR_N AndAlso cmbTopografieModus.SelectedIndex = 1 Then
                     ' hier bekommt den 'n' zur Editierung einer vorangegangenen LinienErfassung verwendet
-                    vervollstndigen = False
+                    vervollständigen = False
                 End If
 
-                If vervollstndigen Then
+                If vervollständigen Then
                     e.Handled = True
 
                     PNR_Vervollständigen(False, True, True, False)

@@ -390,12 +390,12 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
         Aktualisiere_Detailview_Werte(True)
         ' The dialog works with 1-based positions and Position_aktuell is 0-based. For
         ' example, Position_aktuell = 0 is shown as 1, and a result of 3 selects index 2.
-        Dim blub As Integer = Messwerte_Punktnavigation_Dialog(Me.Position_aktuell + 1, Me._Neupunkte.Count, Me.Punkte_in_aktueller_Berechnung, True)
-        If blub <> Position_aktuell + 1 Then
+        Dim neue_Position As Integer = Messwerte_Punktnavigation_Dialog(Me.Position_aktuell + 1, Me._Neupunkte.Count, Me.Punkte_in_aktueller_Berechnung, True)
+        If neue_Position <> Position_aktuell + 1 Then
             ' The current point is stored in the list before switching, so its edits survive
             ' the move.
             Angezeigten_Neupunkt_in_Liste_aktualisieren(True, True)
-            Position_aktuell = blub - 1
+            Position_aktuell = neue_Position - 1
             Aktuellen_Neupunkt_anzeigen()
         End If
         cmdHinzu.Focus() : Application.DoEvents()
@@ -404,19 +404,19 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
     Private Function Punkte_in_aktueller_Berechnung() As List(Of ctrlPunktnavigation.PNR_Suche_Daten)
         Dim pnr_i_Punktcode As New List(Of ctrlPunktnavigation.PNR_Suche_Daten)
         For i As Integer = 0 To _Neupunkte.Count - 1
-            Dim zzz As New ctrlPunktnavigation.PNR_Suche_Daten
+            Dim Suchdaten As New ctrlPunktnavigation.PNR_Suche_Daten
             ' For the displayed point, the text box and combobox are read instead of the list,
             ' so the navigation list already shows unsaved edits.
-            zzz.PNR = If(Position_aktuell = i, txtPNR_N.Text, _Neupunkte(i).PNR)
+            Suchdaten.PNR = If(Position_aktuell = i, txtPNR_N.Text, _Neupunkte(i).PNR)
             ' Index is 1-based to match the navigation dialog.
-            zzz.Index = i + 1
+            Suchdaten.Index = i + 1
             Dim punktcode As Berechnungsschritt.mögliche_Punktcodes = If(Position_aktuell = i, Punktcode_in_Combobox, _Neupunkte(i).Punktcode)
             Select Case punktcode
-                Case Berechnungsschritt.mögliche_Punktcodes.Neubestimmung : zzz.Punktcode = "Neubestimmung"
-                Case Berechnungsschritt.mögliche_Punktcodes.Ignorieren : zzz.Punktcode = "Ignorieren"
-                Case Berechnungsschritt.mögliche_Punktcodes.Kontrollpunkt : zzz.Punktcode = "Kontrolle"
+                Case Berechnungsschritt.mögliche_Punktcodes.Neubestimmung : Suchdaten.Punktcode = "Neubestimmung"
+                Case Berechnungsschritt.mögliche_Punktcodes.Ignorieren : Suchdaten.Punktcode = "Ignorieren"
+                Case Berechnungsschritt.mögliche_Punktcodes.Kontrollpunkt : Suchdaten.Punktcode = "Kontrolle"
             End Select
-            pnr_i_Punktcode.Add(zzz)
+            pnr_i_Punktcode.Add(Suchdaten)
         Next
         Return pnr_i_Punktcode
     End Function

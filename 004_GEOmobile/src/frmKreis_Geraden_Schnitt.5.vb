@@ -385,11 +385,11 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
         If pNeuer_Neupunkt.Punktcode = Berechnungsschritt.mögliche_Punktcodes.Neubestimmung Then
             'beim Neubestimmung testen, ob eine Mittelung letztlich durchgeführt wurde
-            Dim Punkt_mittel_ge_als_Vorhnade_Mittelung_erkannt As Boolean = Funktionen.Mittelung_prüfen(pNeuer_Neupunkt.PNR, pNeuer_Neupunkt.Berechnungsschritt_ID, pNeuer_Neupunkt.Y, pNeuer_Neupunkt.X, pNeuer_Neupunkt.Z, If(_Bearbeiten_Modus OrElse wurde_geändert = False, False, True), False, False)
+            Dim als_Mittelung_erkannt As Boolean = Funktionen.Mittelung_prüfen(pNeuer_Neupunkt.PNR, pNeuer_Neupunkt.Berechnungsschritt_ID, pNeuer_Neupunkt.Y, pNeuer_Neupunkt.X, pNeuer_Neupunkt.Z, If(_Bearbeiten_Modus OrElse wurde_geändert = False, False, True), False, False)
 
             ' Differences are only reported when no averaging was detected and the point changed,
             ' or when the caller skips the full check.
-            If Not Punkt_mittel_ge_als_Vorhnade_Mittelung_erkannt AndAlso (wurde_geändert OrElse Not alle_Punkte_Prüfen) Then
+            If Not als_Mittelung_erkannt AndAlso (wurde_geändert OrElse Not alle_Punkte_Prüfen) Then
                 'Differenzen erst rechnen, wenn alle Punkte auch gesetzt sind
                 If pNeuer_Neupunkt.PNR <> "" AndAlso pNeuer_Neupunkt.PNR <> "0" AndAlso pNeuer_Neupunkt.Punktcode = Berechnungsschritt.mögliche_Punktcodes.Neubestimmung AndAlso _Bearbeiten_Modus = False AndAlso (pNeuer_Neupunkt.X <> 0 OrElse pNeuer_Neupunkt.Y <> 0 OrElse pNeuer_Neupunkt.Z <> 0) Then
                     Dim pPunkt As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(pNeuer_Neupunkt.PNR, -1)

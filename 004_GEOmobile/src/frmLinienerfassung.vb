@@ -701,9 +701,9 @@ Public Class frmLinienerfassung
                     End If
                     ' Changed and LostFocus are fired by hand so that txt_Changed writes the
                     ' completed number into the record.
-                    Dim exexe As New Resco.Controls.DetailView.ItemEventArgs
-                    aktEingabefeld.OnChanged(aktEingabefeld, exexe)
-                    aktEingabefeld.OnLostFocus(aktEingabefeld, exexe)
+                    Dim Ereignisargumente As New Resco.Controls.DetailView.ItemEventArgs
+                    aktEingabefeld.OnChanged(aktEingabefeld, Ereignisargumente)
+                    aktEingabefeld.OnLostFocus(aktEingabefeld, Ereignisargumente)
 
                     ' The cursor moves on only when a number was entered. Otherwise the same field
                     ' stays selected for a new entry.

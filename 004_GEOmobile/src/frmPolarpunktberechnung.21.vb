@@ -109,22 +109,22 @@ Partial Public Class frmPolarpunktberechnung
             Dim iPNR As String = txtPNR_Absteckung.Value
 
             Dim myId As Integer = -1
-            Dim myAbsteckunktkte_myPunkt As Punkt = Ermittle_Punkt_zu_PNR(iPNR, myId)
+            Dim Absteckpunkt_DB As Punkt = Ermittle_Punkt_zu_PNR(iPNR, myId)
             Dim Absteckungslage As Lage = Nothing : Dim Absteckungshöhe As Höhe = Nothing
-            If myAbsteckunktkte_myPunkt IsNot Nothing Then
+            If Absteckpunkt_DB IsNot Nothing Then
 
                 ' The text box Tag chooses between the _nur_ALT and _nur_aktuell coordinate
                 ' lookups.
                 If Not txtPNR_Absteckung.Tag Then
-                    Punkt_Standard_Lage_und_Höhe_ermitteln_nur_aktuell(myAbsteckunktkte_myPunkt, Absteckungslage, Absteckungshöhe, "", "", True, True, True)
+                    Punkt_Standard_Lage_und_Höhe_ermitteln_nur_aktuell(Absteckpunkt_DB, Absteckungslage, Absteckungshöhe, "", "", True, True, True)
                 Else
-                    Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(myAbsteckunktkte_myPunkt, Absteckungslage, Absteckungshöhe, "", "", True, True, True)
+                    Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(Absteckpunkt_DB, Absteckungslage, Absteckungshöhe, "", "", True, True, True)
                 End If
 
                 ' A point without a position leaves the target reset, and the display reports it
                 ' as missing.
                 If Absteckungslage IsNot Nothing Then
-                    _Absteckpunkt = myAbsteckunktkte_myPunkt : _Absteckpunkt_Lage = Absteckungslage : _Absteckpunkt_Höhe = Absteckungshöhe
+                    _Absteckpunkt = Absteckpunkt_DB : _Absteckpunkt_Lage = Absteckungslage : _Absteckpunkt_Höhe = Absteckungshöhe
                     Absteckwerte_rechnen()
                 End If
             End If

@@ -179,9 +179,9 @@ Partial Public Class frmPolarpunktberechnung
 
                         ' Changed and LostFocus are raised by hand, so the field's handlers run
                         ' with the completed value as if the user had left the field.
-                        Dim ehuhler As New ItemEventArgs
-                        fld.OnChanged(fld, ehuhler)
-                        fld.OnLostFocus(fld, ehuhler)  '24.7.18: Neu eingefügt, Super?????
+                        Dim Ereignisargumente As New ItemEventArgs
+                        fld.OnChanged(fld, Ereignisargumente)
+                        fld.OnLostFocus(fld, Ereignisargumente)  '24.7.18: Neu eingefügt, Super?????
 
                         If fld Is txtPNR_Absteckung Then
                             _PNR_wird_vervollständigt = False

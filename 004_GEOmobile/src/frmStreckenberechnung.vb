@@ -728,10 +728,10 @@ Public Class frmStreckenberechnung
         Dim Punktnummer_2 As String = Me.txtPNR_2.Value
         ' With a start point present, the pick starts at index 1 and the existing points are
         ' preselected, so the user continues with E.
-        Dim irgendwas As Integer = If(Punktnummer_1 Is Nothing OrElse Punktnummer_1 = "0" OrElse Punktnummer_1 = String.Empty, 0, 1)
-        Dim Wahl_ohne_Punkt1 As Boolean = If(irgendwas = 0, False, True)
-        myfrmPunktmatrix.ReInit(Punkte, 2, True, True, True, New String() {"A", "E"}, If(Wahl_ohne_Punkt1 = True, 1, 0), Berechnung.Typdefinitionen.Dateibeginn)
-        If Wahl_ohne_Punkt1 = True Then
+        Dim Startindex As Integer = If(Punktnummer_1 Is Nothing OrElse Punktnummer_1 = "0" OrElse Punktnummer_1 = String.Empty, 0, 1)
+        Dim Punkt1_vorhanden As Boolean = If(Startindex = 0, False, True)
+        myfrmPunktmatrix.ReInit(Punkte, 2, True, True, True, New String() {"A", "E"}, If(Punkt1_vorhanden = True, 1, 0), Berechnung.Typdefinitionen.Dateibeginn)
+        If Punkt1_vorhanden = True Then
             myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer_1)
             If Not Punktnummer_2 Is Nothing AndAlso Not Punktnummer_2 = "0" AndAlso Punktnummer_2 <> String.Empty Then
                 myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer_2)

@@ -369,7 +369,7 @@ Public Class GPS_Antennendummy
     Dim Ergebnisliste As New System.Collections.Generic.List(Of String)
     Dim Zeile As String
     Dim i, k, l As Integer
-    Dim Avanceiertes_Invaliditäts_Merkmal As Boolean
+    Dim Zeile_verwerfen As Boolean
     Dim GSTart As String
 
     Dim sw As New System.Diagnostics.Stopwatch : sw.Start()
@@ -406,12 +406,12 @@ Public Class GPS_Antennendummy
         If Ergebnisliste.Count > 0 Then
           For k = Ergebnisliste.Count - 1 To 0 Step -1
 
-            Avanceiertes_Invaliditäts_Merkmal = False
+            Zeile_verwerfen = False
             If Ergebnisliste(k).Length > 6 Then
               ' $PSIC8610,0,130210.90,                                                ' ---> Statusmeldung bei PC_Control Standardausgabe
               ' $PGSTAT,A33,,,,,,,,,,,,PC_CTRL,4.93,3b5ca1a4                          ' ---> Statusmeldung bei PC_Control verbose
               If Ergebnisliste(k).StartsWith("$PLEI") OrElse Ergebnisliste(k).StartsWith("$PSIC") Then
-                Avanceiertes_Invaliditäts_Merkmal = True
+                Zeile_verwerfen = True
               Else
                 ' Characters 1 to 5 are the source and type, e.g. "GPGGA". The Length > 6 check
                 ' above keeps this in range.
@@ -420,13 +420,13 @@ Public Class GPS_Antennendummy
 
                   Case "GLGGA", "GPGGQ", "GLGGQ"
 
-                    Avanceiertes_Invaliditäts_Merkmal = True
+                    Zeile_verwerfen = True
 
                   Case "GNGGA"
 
                     ' GNGGA is dropped once a GPGGA has been seen. The flag is a field and is
                     ' never reset, so it persists across calls and reconnects.
-                    Avanceiertes_Invaliditäts_Merkmal = GPGGA_vorhanden
+                    Zeile_verwerfen = GPGGA_vorhanden
 
                   Case "GPGGA"
 
@@ -436,7 +436,7 @@ Public Class GPS_Antennendummy
               End If
             End If
 
-            If Avanceiertes_Invaliditäts_Merkmal Then
+            If Zeile_verwerfen Then
               Ergebnisliste.RemoveAt(k)
             End If
           Next

@@ -149,18 +149,18 @@ Public Class GPS_South_S82_2013
         Log_Verbindung.Verbindung_Start()
         Cursor_Waitcursor()
 
-        Dim bolFehler As Boolean = False
+        Dim Verbunden As Boolean = False
 
         Select Case Verbindungsart
             Case mögliche_Verbindungsarten.serielle_Schnittstelle
                 ' 115200 baud, 8N1, no handshake. True here means the port opened; the branch
                 ' below logs success on True.
-                bolFehler = Serial.Öffnen(Me.COMPort, 115200, System.IO.Ports.Parity.None, 8, System.IO.Ports.StopBits.One, System.IO.Ports.Handshake.None, True)
+                Verbunden = Serial.Öffnen(Me.COMPort, 115200, System.IO.Ports.Parity.None, 8, System.IO.Ports.StopBits.One, System.IO.Ports.Handshake.None, True)
             Case mögliche_Verbindungsarten.Bluetooth
                 Dim strDefault_Com_Port As String = "default" 'gespeichert bei der letzten Verbindungsherstellung
-                bolFehler = Bluetooth_Verbindung_Öffnen(strDefault_Com_Port)
+                Verbunden = Bluetooth_Verbindung_Öffnen(strDefault_Com_Port)
         End Select
-        If bolFehler Then
+        If Verbunden Then
             Log_Verbindung.Log("Antennenverbindung OK", False)
         Else
             Log_Verbindung.Log("Antenne konnte nicht verbunden werden!", False)
@@ -170,7 +170,7 @@ Public Class GPS_South_S82_2013
         ' The 250 ms pause comes after opening and before any command. With
         ' nur_Geräteverbindung_initialisieren set, as in Mountpointliste_ermitteln, NTRIP is
         ' not set up.
-        If bolFehler Then
+        If Verbunden Then
             System.Threading.Thread.Sleep(250)
             If nur_Geräteverbindung_initialisieren = False Then
                 Me.VerbindungAufbauen(True, False)

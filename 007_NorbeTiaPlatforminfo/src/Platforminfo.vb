@@ -196,8 +196,8 @@ Public Class Platforminfo
             If Screen.PrimaryScreen.Bounds.Height > Screen.PrimaryScreen.Bounds.Width Then
                 _Gerätetyp = mögliche_Gerätetypen.Alrinor_CS_10
             Else
-                Dim abcd As String = RegRead_LocalMachine("Ident", "OrigName")
-                If abcd.Trim.ToLower.StartsWith("ts") Then
+                Dim Originalname As String = RegRead_LocalMachine("Ident", "OrigName")
+                If Originalname.Trim.ToLower.StartsWith("ts") Then
                     _Gerätetyp = mögliche_Gerätetypen.Alrinor_TS_15
                 Else
                     _Gerätetyp = mögliche_Gerätetypen.Alrinor_CS_15

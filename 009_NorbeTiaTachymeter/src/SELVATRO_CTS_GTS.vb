@@ -104,7 +104,7 @@ Public Class Selvatro_CTS_GTS
         Dim i As Integer
         Dim iCR As Integer
 
-        Dim bError As Boolean
+        Dim bErfolg As Boolean
         Dim strEmpfang As String = ""
 
         If Not SchnittstellenManager_Öffnen(True) Then Exit Sub
@@ -136,17 +136,17 @@ Public Class Selvatro_CTS_GTS
         'BCC-Prüfzeichen
         strAnfahr &= Format(Str(strBCC), "###")
         'CR -Abfrage
-        bError = SchnittstellenManager_sende_Daten("LS3044" + Trennzeichen, 5000)
+        bErfolg = SchnittstellenManager_sende_Daten("LS3044" + Trennzeichen, 5000)
         ' Each step runs only if the previous send or receive returned True. The first failure
         ' skips everything after it.
-        If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
         'Stecken IN
-        If bError Then bError = SchnittstellenManager_sende_Daten(strAnfahr & Trennzeichen, 5000)
-        If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+        If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten(strAnfahr & Trennzeichen, 5000)
+        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
         'Fernrohrlage einlesen
-        If bError Then bError = SchnittstellenManager_sende_Daten("Z41095" + Trennzeichen, 5000)
-        If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+        If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten("Z41095" + Trennzeichen, 5000)
+        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
     End Sub
 
@@ -155,7 +155,7 @@ Public Class Selvatro_CTS_GTS
         Dim strEmpfSave As String
         Dim sTrennzeichen As String
         Dim iCR As Integer
-        Dim bError As Boolean
+        Dim bErfolg As Boolean
 
         'Tachymeterwerte einlesen. Senden für Neumeß-EINSTAND. 
 
@@ -198,24 +198,24 @@ Public Class Selvatro_CTS_GTS
                 Case Parameter.Messmodus.aktueller_Modus
                     'Modus nach Eingabe auf dem Display abrufen.
                     'CR-Abfrage um zu sehen, ob Tachye noch spricht
-                    bError = SchnittstellenManager_sende_Daten("C067" & sTrennzeichen, 5000)
-                    If bError Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                    bErfolg = SchnittstellenManager_sende_Daten("C067" & sTrennzeichen, 5000)
+                    If bErfolg Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                     ' The GTS-3B sends an extra line here. It is read into strEmpfang and
                     ' dropped so that the next read gets the measurement record.
                     If Tachymeternummer = Parameter.eTachymeterNummern.Num_SELVATRO_GTS_3B Then
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
                     End If
 
                     'Messdaten abholen
-                    bError = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
+                    bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
                     ' Every fixed command carries its own three-digit XOR check value. The ACK
                     ' character Chr(6) alone XORs to 6, giving "006". "C067" works the same
                     ' way: "C" is 67. "Z34093" follows the same rule: 90 Xor 51 Xor 52 = 93.
-                    bError = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
+                    bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
 
                     If Tachymeternummer = Parameter.eTachymeterNummern.Num_SELVATRO_GTS_3B Then
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
                     End If
 
                     ' Outputs are zeroed first, so a record that starts with neither "?" nor
@@ -223,9 +223,9 @@ Public Class Selvatro_CTS_GTS
                     dStrecke = 0.0
                     dRichtung = 0.0
                     dZenit = 0.0
-                    ' bError holds only the result of the ACK send at this point, because each
+                    ' bErfolg holds only the result of the ACK send at this point, because each
                     ' earlier receive result was overwritten.
-                    If bError = True Then
+                    If bErfolg = True Then
 
                         ' A "?" record carries distance in characters 2-10 (divided by 1000),
                         ' zenith in 12-18 and direction in 20-26 (divided by 10000). For
@@ -250,9 +250,9 @@ Public Class Selvatro_CTS_GTS
 
 
                     'Infrarot-Standardmessung mit Winkel und Strecke
-                    bError = SchnittstellenManager_sende_Daten("Z34093" & sTrennzeichen, 5000)
+                    bErfolg = SchnittstellenManager_sende_Daten("Z34093" & sTrennzeichen, 5000)
                     TastInk(0.1)
-                    If bError Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                    If bErfolg Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                     'Backward to Modus?
                     Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -260,9 +260,9 @@ Public Class Selvatro_CTS_GTS
                 Case Parameter.Messmodus.IR_Fast_G
 
                     'Infrarot-Standardmessung mit Winkel und Strecke
-                    bError = SchnittstellenManager_sende_Daten("Z32091" & sTrennzeichen, 5000)
+                    bErfolg = SchnittstellenManager_sende_Daten("Z32091" & sTrennzeichen, 5000)
                     TastInk(0.1)
-                    If bError Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                    If bErfolg Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                     'Backward to Modus?
                     Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -270,9 +270,9 @@ Public Class Selvatro_CTS_GTS
                 Case Parameter.Messmodus.Winkel_W
 
                     'Winkelmessung ohne Zielung
-                    bError = SchnittstellenManager_sende_Daten("Z10091" & sTrennzeichen, 5000)
+                    bErfolg = SchnittstellenManager_sende_Daten("Z10091" & sTrennzeichen, 5000)
                     TastInk(0.1)
-                    If bError Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                    If bErfolg Then SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                     'Backward to Modus?
                     Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -339,15 +339,15 @@ Public Class SELVATRO_GPT9000
         'BCC-Prüfzeichen
         strAnfahr &= Right(Str(10000 + strBCC), 3)
 
-        Dim bError As Boolean = SchnittstellenManager_sende_Daten(strAnfahr & sTrennzeichen, 5000)
+        Dim bErfolg As Boolean = SchnittstellenManager_sende_Daten(strAnfahr & sTrennzeichen, 5000)
         ' The reply is read and not evaluated any further.
-        If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
     End Sub
 
     Public Overrides Function Messen(ByVal Messmodus As Parameter.Messmodus, ByRef dRichtung As Double, ByRef dStrecke As Double, ByRef dZenit As Double) As Boolean
 
-        Dim bError As Boolean = True
+        Dim bErfolg As Boolean = True
         Dim strEmpfang As String
         Dim strEmpfSave As String
         Dim iGelesen As Integer
@@ -369,17 +369,17 @@ Public Class SELVATRO_GPT9000
 
                     'Zwischentest ob eine Infrarot Standmessung vorher war
                     If iGelesen = 1 Then
-                        bError = SchnittstellenManager_sende_Daten("AIM069" & sTrennzeichen, 5000)
-                        If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_sende_Daten("AIM069" & sTrennzeichen, 5000)
+                        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
                     End If
 
                     'Abfrage der vorgegebenen Kette auf dem Bildschirm, kann sein dass Protokoll und Listenmodi nicht stimmen. siehe Bedienungsanleitung
                     '20.20.05.5
-                    If bError Then bError = SchnittstellenManager_sende_Daten("C067" & sTrennzeichen, 5000)
-                    If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                    If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten("C067" & sTrennzeichen, 5000)
+                    If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
-                    If bError Then bError = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
-                    If bError Then bError = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
+                    If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
+                    If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
 
                     dStrecke = 0.0
                     dRichtung = 0.0
@@ -399,16 +399,16 @@ Public Class SELVATRO_GPT9000
                         dZenit = Val(Mid$(strEmpfSave, 2, 7)) / 10000.0
                         Messstatus = 1
                     End If
-                    ' Returns True in every case that reaches here, regardless of bError. An
+                    ' Returns True in every case that reaches here, regardless of bErfolg. An
                     ' empty or unrecognised record leaves all three values at 0.
                     Return True
 
                 Case Parameter.Messmodus.IR_Standard_F
                     'Infrarot Standmessung mit Neigungsmessung
-                    bError = SchnittstellenManager_sende_Daten("Z34093" & sTrennzeichen, 5000)
-                    If bError Then
+                    bErfolg = SchnittstellenManager_sende_Daten("Z34093" & sTrennzeichen, 5000)
+                    If bErfolg Then
                         TastInk(0.1)
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                         'Zurückstellen in den ursprünglichen Modus
                         Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -423,10 +423,10 @@ Public Class SELVATRO_GPT9000
                 Case Parameter.Messmodus.IR_Fast_G 'Taste: Taste "GSI" und 1 drücken
                     'Winkel und Strecke messen aber weniger präzise
                     'Infrarot-Fastmessung mit Winkelnessung ala TR
-                    bError = SchnittstellenManager_sende_Daten("Z32091" & sTrennzeichen, 5000)
-                    If bError Then
+                    bErfolg = SchnittstellenManager_sende_Daten("Z32091" & sTrennzeichen, 5000)
+                    If bErfolg Then
                         TastInk(0.1)
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                         'Zurückstellen in den ursprünglichen Modus
                         Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -438,10 +438,10 @@ Public Class SELVATRO_GPT9000
 
                 Case Parameter.Messmodus.Winkel_W
                     'Winkelmessung ohne Zielung
-                    bError = SchnittstellenManager_sende_Daten("Z10091" & sTrennzeichen, 5000)
-                    If bError Then
+                    bErfolg = SchnittstellenManager_sende_Daten("Z10091" & sTrennzeichen, 5000)
+                    If bErfolg Then
                         TastInk(0.1)
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                         'Zurückstellen in den ursprünglichen Modus
                         Messmodus = Parameter.Messmodus.aktueller_Modus
@@ -453,10 +453,10 @@ Public Class SELVATRO_GPT9000
 
                 Case Parameter.Messmodus.IR_Standard_I
                     'Infrarot-Standardmessung mit Winkel und Strecke
-                    bError = SchnittstellenManager_sende_Daten("ZB0040" & sTrennzeichen, 5000)
-                    If bError Then
+                    bErfolg = SchnittstellenManager_sende_Daten("ZB0040" & sTrennzeichen, 5000)
+                    If bErfolg Then
                         TastInk(0.1)
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                         'Zurückstellen in den ursprünglichen Modus
                         Messmodus = Parameter.Messmodus.IR_Standard_F 'Aus wMode := 3 wird wMode := 1 eingestellt,
@@ -467,10 +467,10 @@ Public Class SELVATRO_GPT9000
 
                 Case Parameter.Messmodus.RL_Standard_R
                     'Infrarot-Standardmessung mit Winkel und Strecke Reflektorlos
-                    bError = SchnittstellenManager_sende_Daten("ZB1041" & sTrennzeichen, 5000)
-                    If bError Then
+                    bErfolg = SchnittstellenManager_sende_Daten("ZB1041" & sTrennzeichen, 5000)
+                    If bErfolg Then
                         TastInk(0.1)
-                        bError = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
 
                         'Zurückstellen in den ursprünglichen Modus
                         Messmodus = Parameter.Messmodus.IR_Standard_F 'Aus wMode := 7 wird wMode := 1 eingestellt

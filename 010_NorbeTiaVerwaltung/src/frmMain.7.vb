@@ -425,13 +425,13 @@ Partial Public Class frmMain
                         ' the field, so it is never overwritten while in use.
                         _Thread_Device_Datei_kopieren_Obj = o
 
-                        Dim thx1 As New Threading.Thread(AddressOf Thread_Device_Datei_kopieren)
-                        thx1.IsBackground = True
-                        thx1.Start()
+                        Dim Kopierthread As New Threading.Thread(AddressOf Thread_Device_Datei_kopieren)
+                        Kopierthread.IsBackground = True
+                        Kopierthread.Start()
 
                         ' Polling every 50 ms with DoEvents keeps the progress form responsive.
                         ' The wait has no time limit and ends only when the thread finishes.
-                        While thx1.IsAlive
+                        While Kopierthread.IsAlive
                             Thread.Sleep(50) : Application.DoEvents()
                         End While
 

@@ -19,8 +19,8 @@ Partial Public Class frmMain
         Try
             ' Matching is case-sensitive on the last four characters. A name shorter than four
             ' characters throws and is reported through Fehlermeldung.
-            Dim dei As String = Exportdatei.Substring(Exportdatei.Length - 4)
-            Select Case dei
+            Dim Dateiendung As String = Exportdatei.Substring(Exportdatei.Length - 4)
+            Select Case Dateiendung
                 Case ".txt", ".csv"
                     ' FileMode.Create overwrites an existing file.
                     Using Dateistream As New FileStream(Exportdatei, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
