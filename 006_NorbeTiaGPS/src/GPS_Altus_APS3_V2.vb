@@ -307,8 +307,7 @@ Public Class GPS_Altus_APS3_V2
                 serial.Open()
                 _Output = serial.IsOpen
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim bluetooth_port As String = "default"
-                _Output = Bluetooth_Verbindung_Öffnen(bluetooth_port)
+                _Output = Bluetooth_Verbindung_Öffnen("default")
         End Select
 
         If _Output Then

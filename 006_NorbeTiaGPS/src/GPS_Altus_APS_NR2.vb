@@ -200,8 +200,7 @@ Public Class GPS_Altus_APS_NR2
                 serial.Open()
                 Verbindungsaufbau_Erfolgreich = serial.IsOpen
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim btAdr As String = "default"
-                Verbindungsaufbau_Erfolgreich = Bluetooth_Verbindung_Öffnen(btAdr)
+                Verbindungsaufbau_Erfolgreich = Bluetooth_Verbindung_Öffnen("default")
         End Select
 
         If Verbindungsaufbau_Erfolgreich Then

@@ -117,8 +117,7 @@ Public Class GPS_Selvatro_GRIL
                 ' and no handshake.
                 Verbindungsstatus = Serial.Öffnen(COMPort, 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None, True)
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim Suffix As String = "default"
-                Verbindungsstatus = Bluetooth_Verbindung_Öffnen(Suffix)
+                Verbindungsstatus = Bluetooth_Verbindung_Öffnen("default")
             Case Else
                 'mache nix
         End Select

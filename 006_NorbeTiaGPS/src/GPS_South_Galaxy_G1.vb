@@ -193,8 +193,7 @@ Public Class GPS_South_Galaxy_G1
             Case mögliche_Verbindungsarten.serielle_Schnittstelle
                 Verbindung_erfolgreich = Serial.Öffnen(COMPort, 115200, Parity.None, 8, StopBits.One, Handshake.None, True)
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim Name As String = "default"
-                Verbindung_erfolgreich = Bluetooth_Verbindung_Öffnen(Name)
+                Verbindung_erfolgreich = Bluetooth_Verbindung_Öffnen("default")
         End Select
 
         If Verbindung_erfolgreich Then

@@ -198,8 +198,7 @@ Public Class GPS_South_Galaxy_G1_Plus
                 BOOL_antennenverbindung_funktioniert = Serial.Öffnen(COMPort, 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None, True)
 
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim Antennen_BT_Name As String = "default"
-                BOOL_antennenverbindung_funktioniert = Bluetooth_Verbindung_Öffnen(Antennen_BT_Name)
+                BOOL_antennenverbindung_funktioniert = Bluetooth_Verbindung_Öffnen("default")
 
         End Select
 

@@ -157,8 +157,7 @@ Public Class GPS_South_S82_2013
                 ' below logs success on True.
                 Verbunden = Serial.Öffnen(Me.COMPort, 115200, System.IO.Ports.Parity.None, 8, System.IO.Ports.StopBits.One, System.IO.Ports.Handshake.None, True)
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim strDefault_Com_Port As String = "default" 'gespeichert bei der letzten Verbindungsherstellung
-                Verbunden = Bluetooth_Verbindung_Öffnen(strDefault_Com_Port)
+                Verbunden = Bluetooth_Verbindung_Öffnen("default")
         End Select
         If Verbunden Then
             Log_Verbindung.Log("Antennenverbindung OK", False)

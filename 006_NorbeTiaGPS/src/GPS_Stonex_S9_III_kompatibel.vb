@@ -186,8 +186,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                 ' The serial link is fixed at 115200 baud, 8N1, without handshake.
                 Verbunden = Serial.Öffnen(COMPort, 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None, True)
             Case mögliche_Verbindungsarten.Bluetooth
-                Dim MAC As String = "default"
-                Verbunden = Bluetooth_Verbindung_Öffnen(MAC)
+                Verbunden = Bluetooth_Verbindung_Öffnen("default")
         End Select
 
         If Verbunden Then

@@ -134,9 +134,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
             Case mögliche_Verbindungsarten.Bluetooth
 
-                Dim BluetoothGeräteNameUndNr As String = "default"
-
-                ErfolgreicheVerbindung = Bluetooth_Verbindung_Öffnen(BluetoothGeräteNameUndNr)
+                ErfolgreicheVerbindung = Bluetooth_Verbindung_Öffnen("default")
 
         End Select
 
