@@ -426,12 +426,12 @@ Partial Public NotInheritable Class Funktionen
                 ' Unlike in Koordinaten_aus_Messdaten, antenna height, both height offsets and
                 ' letzte_Höhendifferenz are taken off here in one go. The database geoid
                 ' undulation is also subtracted below.
-                gps_Punktdaten.Z = CDbl(aktuellster_GGA_Extended.Daten_GGA.Höhe_über_bzw_unter_Meeresspiegel) + Korrektur - Antennenhöhe - Globale_Objekte.GPS_Antenne.Höhenoffset - Globale_Objekte.Parameter.GPS_Höhenoffset
+                gps_Punktdaten.Z = aktuellster_GGA_Extended.Daten_GGA.Höhe_über_bzw_unter_Meeresspiegel + Korrektur - Antennenhöhe - Globale_Objekte.GPS_Antenne.Höhenoffset - Globale_Objekte.Parameter.GPS_Höhenoffset
 
                 gps_Punktdaten.Z -= letzte_Höhendifferenz
 
                 If Globale_Objekte.GPS_Antenne.GGA_Geoidundulation_addieren Then
-                    gps_Punktdaten.Z += CDbl(aktuellster_GGA_Extended.Daten_GGA.Geoidundulation)
+                    gps_Punktdaten.Z += aktuellster_GGA_Extended.Daten_GGA.Geoidundulation
                 End If
 
                 Dim Geoidundulation As Double = Geoid_Höhen_SQLite.Geoid_Höhe(gps_Punktdaten.Y, gps_Punktdaten.X, False)

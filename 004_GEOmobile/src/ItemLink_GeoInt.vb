@@ -256,7 +256,7 @@ Public NotInheritable Class ItemLink_MideVo
                     If Me.Text.Length > 0 Then
                         If Not wideList Is Nothing Then
                             Dim und As Boolean = False
-                            Using undeBrush As New Font(Me.TextFont.Name, CSng(Me.TextFont.Size), CType(Me.TextFont.Style + FontStyle.Underline, FontStyle))
+                            Using undeBrush As New Font(Me.TextFont.Name, Me.TextFont.Size, CType(Me.TextFont.Style + FontStyle.Underline, FontStyle))
 
                                 Dim uoffs As Double = 0
                                 Dim ofii As Integer = 0
@@ -311,7 +311,7 @@ Public NotInheritable Class ItemLink_MideVo
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, CSng(Me.LabelFont.Size), CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
+                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             If backBrush.Color <> Color.Transparent Then
                                 gr.FillRectangle(backBrush, labelBounds)

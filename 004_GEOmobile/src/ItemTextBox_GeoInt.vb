@@ -130,7 +130,7 @@ Public NotInheritable Class ItemTextBox_MideVo
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, CSng(Me.LabelFont.Size), CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
+                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             ' The label background is only filled while item and parent are
                             ' enabled and the item is not read-only.

@@ -709,7 +709,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
                 Try
                     ' Uses the same formatting and fallback as the prism list, so the label
                     ' matches the selected entry.
-                    ItemPrismaADD.Text = "Additionskonstante: " & CStr(Convert.ToDouble(_Prismen(cmbPrisma.SelectedIndex).Bezeichnung.Replace(".", ",")).ToString("0.0000")) & "m"
+                    ItemPrismaADD.Text = "Additionskonstante: " & Convert.ToDouble(_Prismen(cmbPrisma.SelectedIndex).Bezeichnung.Replace(".", ",")).ToString("0.0000") & "m"
                 Catch ex As Exception
                     ItemPrismaADD.Text = "Additionskonstante: " & _Prismen(cmbPrisma.SelectedIndex).Bezeichnung & "m"
                 End Try

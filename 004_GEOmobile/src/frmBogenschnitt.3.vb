@@ -236,7 +236,7 @@ Partial Public Class frmBogenschnitt
         ' Anpassen des alten Wertes, der in den Berechnungsliten verwendet wird, muss hier die Liste repariert werden
         Aktualisiere_Detailview_Werte(True)
 
-        Dim Eingabe As String = CType(txtPNR_N.Text, String).Trim
+        Dim Eingabe As String = txtPNR_N.Text.Trim
 
         ' An empty or "0" new point number starts a search for points near the current point
         ' instead of completion.
@@ -460,25 +460,25 @@ Langtext_anpassen:
         ' Bei obligatorischen Feldern fortsetzen
 
         If DetailView1.SelectedItem Is txtPNR_1 OrElse _Zuletzt_Selektiertes_Control Is txtPNR_1 Then
-            If CType(txtPNR_1.Text, String).Trim = "0" Then
+            If txtPNR_1.Text.Trim = "0" Then
                 Exit Sub
-            ElseIf CType(txtPNR_1.Text, String).Trim = "" Then
+            ElseIf txtPNR_1.Text.Trim = "" Then
                 ' Nicht mehr weiter-verschieben, wenn eine Punktnummer fehlt
                 Exit Sub
             End If
         End If
         If DetailView1.SelectedItem Is txtPNR_2 Then
-            If CType(txtPNR_2.Text, String).Trim = "0" Then
+            If txtPNR_2.Text.Trim = "0" Then
                 Exit Sub
-            ElseIf CType(txtPNR_2.Text, String).Trim = "" Then
+            ElseIf txtPNR_2.Text.Trim = "" Then
                 ' Nicht mehr weiter-verschieben, wenn eine Punktnummer fehlt
                 Exit Sub
             End If
         End If
         If DetailView1.SelectedItem Is txtPNR_N Then
-            If CType(txtPNR_N.Text, String).Trim = "0" Then
+            If txtPNR_N.Text.Trim = "0" Then
                 Exit Sub
-            ElseIf CType(txtPNR_N.Text, String).Trim = "" Then
+            ElseIf txtPNR_N.Text.Trim = "" Then
                 ' Nicht mehr weiter-verschieben, wenn eine Punktnummer fehlt
                 Exit Sub
             End If
@@ -498,7 +498,7 @@ Langtext_anpassen:
         ' If the control left before the move was a PNR field without a value, the selection
         ' returns to it.
         If _Zuletzt_Selektiertes_Control Is txtPNR_1 Then
-            If CType(txtPNR_1.Text, String).Trim = "0" OrElse CType(txtPNR_1.Text, String).Trim = "" Then
+            If txtPNR_1.Text.Trim = "0" OrElse txtPNR_1.Text.Trim = "" Then
 
                 ' Zurück-gehen, weil ein Wert in der Punktnummer fehlt
                 DetailView1.SelectedItem = txtPNR_1
@@ -507,7 +507,7 @@ Langtext_anpassen:
             End If
         End If
         If _Zuletzt_Selektiertes_Control Is txtPNR_2 Then
-            If CType(txtPNR_2.Text, String).Trim = "0" OrElse CType(txtPNR_2.Text, String).Trim = "" Then
+            If txtPNR_2.Text.Trim = "0" OrElse txtPNR_2.Text.Trim = "" Then
 
                 ' Zurück-gehen, weil ein Wert in der Punktnummer fehlt
                 DetailView1.SelectedItem = txtPNR_2
@@ -516,7 +516,7 @@ Langtext_anpassen:
             End If
         End If
         If _Zuletzt_Selektiertes_Control Is txtPNR_N Then
-            If CType(txtPNR_N.Text, String).Trim = "0" OrElse CType(txtPNR_N.Text, String).Trim = "" Then
+            If txtPNR_N.Text.Trim = "0" OrElse txtPNR_N.Text.Trim = "" Then
 
                 ' Zurück-gehen, weil ein Wert in der Punktnummer fehlt
                 DetailView1.SelectedItem = txtPNR_N

@@ -348,7 +348,7 @@ Partial Public Class frmGPS_Messung
             If HeaderAbsteckungDelta Is HeaderAbsteckungDQ Then
                 If Not als_ungültig_anzeigen Then
                     If Wert <> Double.MinValue Then
-                        HeaderAbsteckungDQ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                        HeaderAbsteckungDQ.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                     Else
                         HeaderAbsteckungDQ.Text = ""
                         Wert = 0
@@ -370,7 +370,7 @@ Partial Public Class frmGPS_Messung
             ElseIf HeaderAbsteckungDelta Is HeaderAbsteckungDL Then
                 If Not als_ungültig_anzeigen Then
                     If Wert <> Double.MinValue Then
-                        HeaderAbsteckungDL.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                        HeaderAbsteckungDL.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                     Else
                         HeaderAbsteckungDL.Text = ""
                         Wert = 0
@@ -392,7 +392,7 @@ Partial Public Class frmGPS_Messung
 
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAbsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAbsteckungDZ.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                         Else
                             HeaderAbsteckungDZ.Text = ""
                             Wert = 0
@@ -414,7 +414,7 @@ Partial Public Class frmGPS_Messung
                     If Wert = 0 OrElse Wert = Double.MinValue Then
                         HeaderAbsteckungDZ.Text = ""
                     Else
-                        HeaderAbsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000"))
+                        HeaderAbsteckungDZ.Value = Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000")
                     End If
                     HeaderAbsteckungDZPic.Image = Nothing
                 End If
@@ -424,7 +424,7 @@ Partial Public Class frmGPS_Messung
                 If HeaderAbsteckungDelta Is HeaderAchsabsteckungDQ Then
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAchsabsteckungDQ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAchsabsteckungDQ.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                         Else
                             HeaderAchsabsteckungDQ.Text = ""
                             Wert = 0
@@ -446,7 +446,7 @@ Partial Public Class frmGPS_Messung
                 ElseIf HeaderAbsteckungDelta Is HeaderAchsabsteckungDL Then
                     If Not als_ungültig_anzeigen Then
                         If Wert <> Double.MinValue Then
-                            HeaderAchsabsteckungDL.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                            HeaderAchsabsteckungDL.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                         Else
                             HeaderAchsabsteckungDL.Text = ""
                             Wert = 0
@@ -468,7 +468,7 @@ Partial Public Class frmGPS_Messung
 
                         If Not als_ungültig_anzeigen Then
                             If Wert <> Double.MinValue Then
-                                HeaderAchsabsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000"))
+                                HeaderAchsabsteckungDZ.Value = Global.NorbeTia.Basis.Funktionen.fns(Math.Abs(Wert)).ToString("0.000")
                             Else
                                 HeaderAchsabsteckungDZ.Text = ""
                                 Wert = 0
@@ -489,7 +489,7 @@ Partial Public Class frmGPS_Messung
                         If Wert = 0 OrElse Wert = Double.MinValue Then
                             HeaderAchsabsteckungDZ.Text = ""
                         Else
-                            HeaderAchsabsteckungDZ.Value = CStr(Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000"))
+                            HeaderAchsabsteckungDZ.Value = Global.NorbeTia.Basis.Funktionen.fns(Wert).ToString("0.000")
                         End If
                         HeaderAchsabsteckungDZPic.Image = Nothing
                     End If

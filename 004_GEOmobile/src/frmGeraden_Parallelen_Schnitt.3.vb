@@ -300,7 +300,7 @@ lblWeiter:
                 e.Handled = True
                 ' A point type with a real number, any attribute field, or cmbOA sends Enter
                 ' straight to the add button. Both "0" and "" count as no number.
-                If (DetailView1.SelectedItem Is cmbNeupunktArt AndAlso CStr(txtPNR_N.Text) <> "0" AndAlso CStr(txtPNR_N.Text) <> "") _
+                If (DetailView1.SelectedItem Is cmbNeupunktArt AndAlso txtPNR_N.Text <> "0" AndAlso txtPNR_N.Text <> "") _
                 OrElse DetailView1.SelectedItem Is txtABM OrElse DetailView1.SelectedItem Is txtDES OrElse DetailView1.SelectedItem Is txtGST OrElse DetailView1.SelectedItem Is txtKST OrElse DetailView1.SelectedItem Is txtSY _
                 OrElse DetailView1.SelectedItem Is cmbOA Then
                     DetailView1.SelectedItem = Nothing

@@ -357,13 +357,13 @@ Partial Public Class frmMesswerte_Editieren
                             ' The intermediate display calculates with line and offset 0, only to
                             ' get the measured end distance and PEX.
                             Rechnen_Kleinpunktberechnung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Ausgabe_Strecke_seitlich, Ausgabe_Strecke_ab_Anfangshöhe, Ausgabe_Z, Anfangshöhe, 0, 0)
-                            Dim gerEM As String = CType(_KP_Berechnung.EndmaßGer.Strecke, Double).ToString("0.000")
-                            Dim Fehlerspanne As String = CType(Fehlergrenzen.ermittle_Fehlergrenze(_KP_Berechnung.StreckeGer.Strecke, Fehlergrenzen.mögliche_Formelkennungen.Streckenvergleich, Fehlergrenzen.mögliche_Fehlergrenzen.nicht_definiert), Double).ToString("0.###")
+                            Dim gerEM As String = _KP_Berechnung.EndmaßGer.Strecke.ToString("0.000")
+                            Dim Fehlerspanne As String = Fehlergrenzen.ermittle_Fehlergrenze(_KP_Berechnung.StreckeGer.Strecke, Fehlergrenzen.mögliche_Formelkennungen.Streckenvergleich, Fehlergrenzen.mögliche_Fehlergrenzen.nicht_definiert).ToString("0.###")
                             ' If PEX is 0 the difference would equal the measured end distance
                             ' itself, so 0 is shown instead. Example: 25.000 and 24.985 gives
                             ' 0.015.
                             Dim ISTEM As Double = _KP_Berechnung.EndmaßGer.Strecke - _KP_Berechnung.PEX : If ISTEM = _KP_Berechnung.EndmaßGer.Strecke Then ISTEM = 0
-                            Dim Differenz As String = CType(ISTEM, Double).ToString("0.000")
+                            Dim Differenz As String = ISTEM.ToString("0.000")
                             Dim E As String = "orthogonale Kleinpunktberechnung" & Environment.NewLine & AP(0).Punktnummer & " - " & AP(1).Punktnummer & Environment.NewLine & Environment.NewLine _
                                                               & "AMass: " & Ausgabe_Strecke_ab_Anfangshöhe.ToString("0.###") & " / seitl.: " & Ausgabe_Strecke_seitlich.ToString("0.###") & Environment.NewLine _
                                                               & "EMass: " & Anfangshöhe.ToString("0.###") & " / seitl.: " & Ausgabe_Z.ToString("0.###") & Environment.NewLine & Environment.NewLine _

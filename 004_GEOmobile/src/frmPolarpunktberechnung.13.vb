@@ -295,15 +295,15 @@ Partial Public Class frmPolarpunktberechnung
 
                                                             'Text für Differenzen-Dialog
 
-                                                            Dim diffX As Double = CDbl(Polar_neu.X_Koordinate)
+                                                            Dim diffX As Double = Polar_neu.X_Koordinate
                                                             ' A component without a stored value keeps the full
                                                             ' computed coordinate. A dialog is only shown when a
                                                             ' position exists, so points with only a stored
                                                             ' height never produce one.
                                                             If SDLDB IsNot Nothing Then diffX = diffX - SDLDB.X
-                                                            Dim diffY As Double = CDbl(Polar_neu.Y_Koordinate)
+                                                            Dim diffY As Double = Polar_neu.Y_Koordinate
                                                             If SDLDB IsNot Nothing Then diffY = diffY - SDLDB.Y
-                                                            Dim diffZ As Double = CDbl(Polar_neu.Z_Koordinate)
+                                                            Dim diffZ As Double = Polar_neu.Z_Koordinate
                                                             If SDhDB IsNot Nothing Then diffZ = diffZ - SDhDB.ci
 
                                                             If SDLDB IsNot Nothing Then

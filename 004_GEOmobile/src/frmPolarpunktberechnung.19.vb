@@ -266,11 +266,11 @@ Partial Public Class frmPolarpunktberechnung
         Else
             ' Only the topography flag is compared here. Other changed start values are not saved
             ' again by this path.
-            If CBool(_Berechnung_Ausgangswerte.hole_Wert_Boolean((Berechnungsschritt.mögliche_Eigenschaften.Topographie))) = CBool(cmbTopografieModus.SelectedIndex = 1) Then
+            If _Berechnung_Ausgangswerte.hole_Wert_Boolean((Berechnungsschritt.mögliche_Eigenschaften.Topographie)) = (cmbTopografieModus.SelectedIndex = 1) Then
                 'Nichts neu speichern und aktualisieren
             Else
                 'Topografie neu speichern;
-                _Berechnung_Ausgangswerte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Topographie, CBool(cmbTopografieModus.SelectedIndex = 1))
+                _Berechnung_Ausgangswerte.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Topographie, cmbTopografieModus.SelectedIndex = 1)
                 _Berechnung_Ausgangswerte.Speichern(Nothing)
             End If
         End If
@@ -310,7 +310,7 @@ Partial Public Class frmPolarpunktberechnung
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt, CType(myNP.Ziel_ALT_Koordinaten, String))
 
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Prismenkonstante, myNP.Messung_Prismenkonstante)
-        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Prismenbezeichnung, CType(myNP.Messung_Prismenname, String))
+        myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Prismenbezeichnung, myNP.Messung_Prismenname)
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PPM, myNP.Messung_PPM)
         ' Always stored as True for steps saved here.
         myBerechnungsschritt.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Prismenkonstante_PPM_angebracht, True)

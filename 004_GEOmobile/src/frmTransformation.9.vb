@@ -87,7 +87,7 @@ Partial Public Class frmTransformation
         ' An empty field becomes "0", and "0" means no point, so nothing is looked up or asked
         ' for.
         If txtPNR_alt.Text = "" Then
-            txtPNR_alt.Value = CStr("0")
+            txtPNR_alt.Value = "0"
         End If
         If txtPNR_alt.Text.Trim = "0" Then
             _txtPNR_alt_Prüfung_läuft = False
@@ -264,7 +264,7 @@ Partial Public Class frmTransformation
         BS.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.LST_Lagestatus_Ziel, Parameter.LST)
         ' The residual option is stored as its combobox index and restored the same way on reload.
         BS.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Restklaffen_verteilen, CStr(cmbRestklaffenVerteilen.SelectedIndex))
-        BS.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Maßstab, CStr(cmbMaßstab.Text))
+        BS.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Maßstab, cmbMaßstab.Text)
         BS.Speichern(Nothing)
         _Berechnung_Ausgangswerte = BS
 
@@ -397,7 +397,7 @@ Partial Public Class frmTransformation
                             Grid_Paßpunkte.EditingTextBox.Text = Liste_PNR_Ziel(Punkt_Index)
                             Grid_Paßpunkte.EditingTextBox.SelectionStart = Grid_Paßpunkte.EditingTextBox.TextLength
                             Grid_Paßpunkte_SelectionChanging(Grid_Paßpunkte, New System.EventArgs)
-                            Grid_Paßpunkte.Rows(Grid_Paßpunkte.ActiveRowIndex).StringData(3) = If(Liste_PNR_aktiv(Punkt_Index) = "0", CStr("False"), CStr("True"))
+                            Grid_Paßpunkte.Rows(Grid_Paßpunkte.ActiveRowIndex).StringData(3) = If(Liste_PNR_aktiv(Punkt_Index) = "0", "False", "True")
                         Next Punkt_Index
                     End If
                     Grid_Paßpunkte.ActivateCell(Grid_Paßpunkte.Rows.Count - 1, 1)

@@ -415,7 +415,7 @@ Public Class GPS_Antennendummy
               Else
                 ' Characters 1 to 5 are the source and type, e.g. "GPGGA". The Length > 6 check
                 ' above keeps this in range.
-                GSTart = CType(Ergebnisliste(k).Substring(1, 5), String)
+                GSTart = Ergebnisliste(k).Substring(1, 5)
                 Select Case GSTart
 
                   Case "GLGGA", "GPGGQ", "GLGGQ"

@@ -952,7 +952,7 @@ Public MustInherit Class Tachymeter_Basis
 
                 'wenn die Schnittstelle bereits geöffnet war, aber der Treiber schon geschlossen ist
                 'alles zurücksetzen in diesem Fall!
-                If Schnittstelle_wurde_geöffnet AndAlso CType(Trimble_TPSDK, Tachymeter_Trimble_TPSDK).Verbindungsstatus() <> Trimble.Ssi.Connection.ConnectionState.Open Then
+                If Schnittstelle_wurde_geöffnet AndAlso Trimble_TPSDK.Verbindungsstatus() <> Trimble.Ssi.Connection.ConnectionState.Open Then
                     Trimble_TPSDK.TachymeterVerbindung_schließen()
                     Schnittstelle_wurde_geöffnet = False
                 End If
@@ -1074,7 +1074,7 @@ Public MustInherit Class Tachymeter_Basis
                 If Not Trimble_TPSDK Is Nothing Then
                     ' The wrapper is discarded after closing, so the next open builds a new one
                     ' and initializes the driver again.
-                    CType(Trimble_TPSDK, Tachymeter_Trimble_TPSDK).TachymeterVerbindung_schließen()
+                    Trimble_TPSDK.TachymeterVerbindung_schließen()
                     Trimble_TPSDK = Nothing
                 End If
             End If

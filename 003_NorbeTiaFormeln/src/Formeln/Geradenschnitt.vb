@@ -354,7 +354,7 @@ Public NotInheritable Class Geradenschnitt
       Strecke = New Ortho(RW_GES, True)
 
       If Not parallel Then
-         If CBool(Not (Pres.StreckeOert = 0)) Then
+         If Not (Pres.StreckeOert = 0) Then
             If (Strecke.X < 0) Or (Strecke.X > Pres.StreckeOert) Then Status = StatusCodes.SchnittpunktAußerhalb
          End If
       End If

@@ -127,7 +127,7 @@ Public NotInheritable Class Kleinpunktberechnung
       End If
 
       ' A zero measured length falls back to the computed one, which makes qMFaktor 1.
-      If CBool(StreckeGem.Strecke = 0) Then StreckeGem = StreckeGer
+      If StreckeGem.Strecke = 0 Then StreckeGem = StreckeGer
 
       ' Vergleichs Strecke
       qMFaktor = StreckeGem.Strecke / StreckeGer.Strecke
@@ -232,7 +232,7 @@ Public NotInheritable Class Kleinpunktberechnung
          Grad = New Ortho()
       End If
 
-      If CBool(StreckeGem.Strecke = 0) Then StreckeGem = StreckeGer
+      If StreckeGem.Strecke = 0 Then StreckeGem = StreckeGer
 
       ' Vergleichs Strecke
       qMFaktor = StreckeGem.Strecke / StreckeGer.Strecke
