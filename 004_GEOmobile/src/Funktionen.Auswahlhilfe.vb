@@ -40,9 +40,7 @@ Public Class Funktionen_Auswahlhilfe
 
                 ' A missing file yields Nothing, but it is still added so the later indexes stay
                 ' aligned. Ermittle_XML_Objekte turns Nothing into an empty list.
-                Dim xmltemp As XmlDocument = Lade_XML_aus_Verzeichnis(XML_Namen_Punktobjekte(i))
-
-                Globale_Objekte.Auswahlhilfe.XML_Liste.Add(xmltemp)
+                Globale_Objekte.Auswahlhilfe.XML_Liste.Add(Lade_XML_aus_Verzeichnis(XML_Namen_Punktobjekte(i)))
             Next
 
             Dim Anzahl As Integer = OpenNETCF.Enum2.GetValues(GetType(Funktionen_Auswahlhilfe.Typ)).Length

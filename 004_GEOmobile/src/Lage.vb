@@ -180,8 +180,7 @@ Public NotInheritable Class Lagestatus
                     ' Uses MGH regardless of KooStreckenMGH.
                     Dum3 = MGH / 1000
                     QStr = Dum_M0 * (1 - (Dum3 / Erdradius) + (Dum1 ^ 2 / (2 * CDbl(Erdradius) ^ 2)))
-                    Dim Dum_Qflaeche As Double = (Dum_M0 ^ 2) * (1 - (Dum3 / (Erdradius)) + (Dum1 ^ 2 / (2 * CDbl(Erdradius) ^ 2))) ^ 2
-                    Qflaeche = Dum_Qflaeche
+                    Qflaeche = (Dum_M0 ^ 2) * (1 - (Dum3 / (Erdradius)) + (Dum1 ^ 2 / (2 * CDbl(Erdradius) ^ 2))) ^ 2
                 End If
             End If
             ' lokal always ends with both factors at 1, overriding everything above.

@@ -864,8 +864,7 @@ Public Class ctrlGPS_Bogenschnitt
                 Call Me.GPS_Status_anzeigen()
             Else
                 If Not GPS_Antenne Is Nothing Then
-                    Dim _GPS_Daten_Neu As List(Of String) = GPS_Antenne.Hole_NMEA_Daten()
-                    Daten_auswerten(_GPS_Daten_Neu)
+                    Daten_auswerten(GPS_Antenne.Hole_NMEA_Daten())
                 End If
                 Call Me.GPS_Status_anzeigen()
             End If

@@ -192,8 +192,7 @@ Public Class ctrlMenü
                 For I1 As Integer = 0 To _Hauptmenüpunkte(_Hauptmenüpunkt_Index).Untermenüpunkte.Count - 1
                     ReDim abstract_Zeile(0)
                     abstract_Zeile(0) = _Hauptmenüpunkte(_Hauptmenüpunkt_Index).Untermenüpunkte(I1).Bezeichnung
-                    Dim x As Resco.Controls.AdvancedList.Row = New Row(0, 1, abstract_Zeile)
-                    AdvancedList1.DataRows.Add(x)
+                    AdvancedList1.DataRows.Add(New Row(0, 1, abstract_Zeile))
                 Next
             End If
 

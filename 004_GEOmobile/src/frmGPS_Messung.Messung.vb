@@ -116,8 +116,7 @@ Partial Public Class frmGPS_Messung
             'Daten von der Antenne holen
             If Globale_Objekte.GPS_Antenne Is Nothing = False Then
                 ' Daten_auswerten empties this list after processing.
-                Dim daten As List(Of String) = Globale_Objekte.GPS_Antenne.Hole_NMEA_Daten
-                Me.Daten_auswerten(daten)
+                Me.Daten_auswerten(Globale_Objekte.GPS_Antenne.Hole_NMEA_Daten)
             End If
 
             Me.GPS_Status_anzeigen()

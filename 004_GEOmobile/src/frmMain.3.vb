@@ -51,8 +51,7 @@ Partial Public Class frmMain
         ' The working copy sits next to the project file, e.g. "\SD\Bau12.db" gives
         ' "\SD\Bau12_tmp.db". A name without any dot makes Substring throw, which lands in the
         ' Catch below.
-        Dim tmpDateiname As String = _Dateiname.Substring(0, _Dateiname.LastIndexOf(".")) & "_tmp.db"
-        Globale_Objekte.TempDateiname = tmpDateiname
+        Globale_Objekte.TempDateiname = _Dateiname.Substring(0, _Dateiname.LastIndexOf(".")) & "_tmp.db"
         If File.Exists(_Dateiname) Then
           'alle Sicherheitsabfragen wurden bestanden, also jetzt erst Temporärdatei anlegen
           'falls das Speicherkartenpasswort falsch eingegeben wurde, so führt das zu einer Exception und die Löschroutine "Catch" wird ausgeführt

@@ -440,9 +440,7 @@ Partial Public Class frmMain
                         ' "...\Baustelle.db" becomes "...\Baustelle_tmp.db". The last dot is
                         ' always the one before "db", because the path was just built with ".db"
                         ' appended.
-                        Dim Temp_tmp_Pfad As String = neuer_Name.Substring(0, neuer_Name.LastIndexOf(".")) & "_tmp.db"
-
-                        TempDateiname = Temp_tmp_Pfad
+                        TempDateiname = neuer_Name.Substring(0, neuer_Name.LastIndexOf(".")) & "_tmp.db"
 
                         If IO.File.Exists(neuer_Name) Then
                             RemoveWriteProtection(neuer_Name)

@@ -168,8 +168,7 @@ Partial Public Class frmPolarpunktberechnung
             Achsabsteckung_Achsen_auflisten(cmbAchse, _Achsabsteckung_Achsen)
             Berechne_Achsabsteckung_Reiter()
         End If
-        Dim tmpsender As Object = sender
-        _Zuletzt_Selektiertes_Control = tmpsender
+        _Zuletzt_Selektiertes_Control = sender
     End Sub
 
 

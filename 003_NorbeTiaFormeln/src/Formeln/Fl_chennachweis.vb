@@ -394,8 +394,7 @@ Namespace Formeln
 						Exit Sub
 					End If
 
-					Dim nb1 As Integer = i
-					Bogenanteil = FlbRad(SchwerP, Fläche, FlbRadius, nb1, nb, YMinus, YPlus)
+					Bogenanteil = FlbRad(SchwerP, Fläche, FlbRadius, i, nb, YMinus, YPlus)
 					AnteilRad += Bogenanteil
 				Else
 					Dim XAkt As Double
