@@ -1783,15 +1783,15 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         Richtungswinkel(Entfernung, Winkel, Y2, X2, Y1, X1, False, 1.0)
         ' Converts radians to gon (200 gon = π) and adds a quarter turn, giving the direction in
         ' which the rectangle width is laid off.
-        Winkel = Winkel * (200 / Math.PI) + 100
+        Winkel = Winkel * Global.NorbeTia.Basis.Konstanten.rho + 100
         Winkel *= -1
 
         ' The rectangle width is converted from coordinate units to pixels, e.g. 3 / 0.5 = 6 px,
         ' and rounded to a whole pixel.
         Dim Breite_Pixel As Integer = CInt(Breite / _Maßstab_je_Pixel)
 
-        Dim Y As Double = Math.Sin((Winkel - 100) / (200 / Math.PI)) * Breite_Pixel
-        Dim X As Double = Math.Cos((Winkel - 100) / (200 / Math.PI)) * Breite_Pixel
+        Dim Y As Double = Math.Sin((Winkel - 100) / Global.NorbeTia.Basis.Konstanten.rho) * Breite_Pixel
+        Dim X As Double = Math.Cos((Winkel - 100) / Global.NorbeTia.Basis.Konstanten.rho) * Breite_Pixel
 
         Dim _X2 As Double = X2 - Y
         Dim _Y2 As Double = Y2 - X
@@ -1988,7 +1988,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                             dgroesse = dgroesse / (_Maßstab_je_Pixel * Skalierungsfaktor_Y)
 
                             Using neueSchriftart As Font = CreateRotatedFont("Arial", CInt(dgroesse), winkel, True)
-                                Dim s As Double = winkel / (200 / Math.PI)
+                                Dim s As Double = winkel / Global.NorbeTia.Basis.Konstanten.rho
                                 ' The text origin is moved back along the text direction by one
                                 ' font size.
                                 Dim y_f As Double = Math.Sin(s) * -neueSchriftart.Size

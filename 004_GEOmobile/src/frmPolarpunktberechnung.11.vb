@@ -272,7 +272,7 @@ Partial Public Class frmPolarpunktberechnung
         ' 63.66197723675813 is 200/pi, rho in gon. Example: s = 50 m and a direction difference of
         ' 0.0100 gon give E = 50 * 0.01 / 63.662 = 0.0079 m. E is positive when the new direction
         ' is larger than the one in txtR.
-        Dim E As Double = Entfernung * Winkel_E / 63.66197723675813
+        Dim E As Double = Entfernung * Winkel_E / Global.NorbeTia.Basis.Konstanten.rho
 
         'Winkel "übertragen"
         txtR.Value = _Messung_Richtung

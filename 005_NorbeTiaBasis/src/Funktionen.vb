@@ -214,7 +214,7 @@ Public Class Funktionen
 
         ' A full circle is 400 gon here, so one radian is 400 / (2π) ≈ 63.662. Example: 100 gon
         ' gives π/2 ≈ 1.5708.
-        Return Gradmaß / ((400 / (2 * Math.PI)))
+        Return Gradmaß / Konstanten.rho
 
     End Function
 
@@ -224,7 +224,7 @@ Public Class Funktionen
     Public Shared Function Bogenmaß_zu_Gradmaß(ByVal Bogenmaß As Double) As Double
 
         ' This is the inverse of the conversion above: π radians give 200.
-        Return Bogenmaß * ((400 / (2 * Math.PI)))
+        Return Bogenmaß * Konstanten.rho
 
     End Function
 
@@ -1005,7 +1005,7 @@ Public Class Funktionen
                     dZenit = Math.Abs(dZenit) + Math.PI
                 End If
             Else
-                If iIndex = 2 Then dZenit = Math.PI * 2 - dZenit
+                If iIndex = 2 Then dZenit = Konstanten.PI_mal_2 - dZenit
             End If
 
             ' The direction turns by atan(e / h0h). For example, e = 1 at h0h = 10 adds 0.0997 rad
@@ -1017,8 +1017,8 @@ Public Class Funktionen
             dStrecke = Math.Abs(dStrecke / Math.Sin(dZenit))
             ' If the direction was within 0 to 2π before, adding or removing one full turn brings
             ' it back into that range.
-            If dRichtung < 0 OrElse dRichtung > Math.PI * 2 Then
-                dRichtung = dRichtung - (Math.PI * 2 * Math.Sign(dRichtung))
+            If dRichtung < 0 OrElse dRichtung > Konstanten.PI_mal_2 Then
+                dRichtung = dRichtung - (Konstanten.PI_mal_2 * Math.Sign(dRichtung))
             End If
 
         End If
