@@ -108,10 +108,10 @@ Partial Public NotInheritable Class Funktionen
       If Anfrage_Schritt1 IsNot Nothing Then
         ' A version mismatch only warns, and the request is still answered. The message names the
         ' side with the lower version as the one to update.
-        If Anfrage_Schritt1.Schnittstellen_Version <> 1 Then
+        If Anfrage_Schritt1.Schnittstellen_Version <> Geo8_Export_Schnittstellenversion Then
           'Schnittstellenversionen stimmen nicht überein!
           Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Die Schnittstellenversionen stimmen nicht überein!" & Environment.NewLine & Environment.NewLine & _
-                                                         "Bitte " & If(Anfrage_Schritt1.Schnittstellen_Version > 1, "NorbeTia", "GEO8") & " updaten, um eine fehlerfreie und vollständige Übertragung zu gewährleisten.", _
+                                                         "Bitte " & If(Anfrage_Schritt1.Schnittstellen_Version > Geo8_Export_Schnittstellenversion, "NorbeTia", "GEO8") & " updaten, um eine fehlerfreie und vollständige Übertragung zu gewährleisten.", _
                                                          MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class Funktionen
     For fioi As Integer = 0 To fioliste.Count - 1
       ' The open project was already added from the live connection with id 0, and listing its
       ' file again would duplicate it. Files ending in _tmp.db are never offered.
-      If Not fioliste(fioi).Name.EndsWith("_tmp.db") AndAlso Not fioliste(fioi).Name = Globale_Objekte.Projektname & ".db" Then
+      If Not fioliste(fioi).Name.EndsWith(Globale_Objekte.TempDateiendung) AndAlso Not fioliste(fioi).Name = Globale_Objekte.Projektname & ".db" Then
         Dim fileDate As Date = fioliste(fioi).LastWriteTime.ToString("dd.MM.yyyy")
         If DateDiff(DateInterval.Day, heute.AddDays(-1 * seit_n_Tagen), fileDate) >= 0 Then
           ' Cuts the 3-character ".db" extension, so "Bau12.db" becomes the project name "Bau12".

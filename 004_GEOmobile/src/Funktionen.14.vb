@@ -508,10 +508,10 @@ Partial Public NotInheritable Class Funktionen
         If Fehler_aufgetreten Then
             Try
                 If Not Projektname.EndsWith(".db") Then Projektname &= ".db"
-                If Not Projektname.EndsWith("_tmp.db") Then
+                If Not Projektname.EndsWith(Globale_Objekte.TempDateiendung) Then
                     ' Example: "Baustelle" is saved as "Baustelle.db" and then "Baustelle_tmp.db"
                     ' is removed from the backup folder.
-                    Dim DBAbmeldeName As String = System.IO.Path.GetFileNameWithoutExtension(Projektname) & "_tmp.db"
+                    Dim DBAbmeldeName As String = System.IO.Path.GetFileNameWithoutExtension(Projektname) & Globale_Objekte.TempDateiendung
                     Dim AbmeldeDBPfad As String = System.IO.Path.Combine(BACKUP_Verzeichnis_NorbeTia(), DBAbmeldeName)
                     If System.IO.File.Exists(AbmeldeDBPfad) Then
                         System.IO.File.Delete(AbmeldeDBPfad)
@@ -535,7 +535,7 @@ Partial Public NotInheritable Class Funktionen
         Dim SichePfad_gesamt As String = BACKUP_Verzeichnis_NorbeTia()
         Dim SichePfad_Papierkorb As String = BACKUP_Verzeichnis_Papierkorb()
         Dim SicherPfadDB_Projekt As String = System.IO.Path.Combine(SichePfad_gesamt, Projektname & ".db")
-        Dim SicherPfadDB_Projekt_Tmp As String = System.IO.Path.Combine(SichePfad_gesamt, Projektname & "_tmp.db")
+        Dim SicherPfadDB_Projekt_Tmp As String = System.IO.Path.Combine(SichePfad_gesamt, Projektname & Globale_Objekte.TempDateiendung)
 
         ' Both backups are deleted before the project is copied to the trash folder, so if that
         ' copy fails the backups are already gone.

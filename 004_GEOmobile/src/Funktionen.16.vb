@@ -189,7 +189,7 @@ Partial Public NotInheritable Class Funktionen
       ''' Defaults are interface version 1 and one day.
       ''' </summary>
       Public Sub New()
-         Me.Schnittstellen_Version = 1
+         Me.Schnittstellen_Version = Geo8_Export_Schnittstellenversion
          Me.Anzahl_Tage = 1  'DEFAULTS
       End Sub
 

@@ -55,7 +55,7 @@ Public NotInheritable Class Import_neues_Projekt
 
         ' Projektname must contain a dot, or Substring fails. For example, "X\Feld.db" gives
         ' "X\Feld_tmp.db".
-        temp_Datenbank = Projektname.Substring(0, Projektname.LastIndexOf(".")) & "_tmp.db"
+        temp_Datenbank = Projektname.Substring(0, Projektname.LastIndexOf(".")) & Globale_Objekte.TempDateiendung
         If IO.File.Exists(temp_Datenbank) Then
             Messagebox_mit_Standardbuttons_anzeigen("Entweder ist das Projekt gerade geöffnet oder es liegt noch eine Sicherungsdatei vor." & System.Environment.NewLine & System.Environment.NewLine &
                                                     "Die Neuanlage wird sicherheitshalber abgebrochen." & System.Environment.NewLine & System.Environment.NewLine &

@@ -253,7 +253,7 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 					' The name is upper-cased, "_TMP.DB" is removed and any remaining
 					' extension is stripped, so a working copy and its project write to the
 					' same log file.
-					_Logdateiname = Path.Combine(Logpfad, Path.GetFileNameWithoutExtension(Path.GetFileName(_SQL.SQL_Dateiname).ToUpper.Replace("_tmp.db".ToUpper, String.Empty)) & ".dblog")
+					_Logdateiname = Path.Combine(Logpfad, Path.GetFileNameWithoutExtension(Path.GetFileName(_SQL.SQL_Dateiname).ToUpper.Replace(Globale_Objekte.TempDateiendung.ToUpper, String.Empty)) & ".dblog")
 					_Log_letzter_Datenbankdateiname = _SQL.SQL_Dateiname
 					LogFileStream_Schließen()
 					CommandText.Insert(0, "### Datenbank geöffnet")

@@ -508,7 +508,7 @@ Partial Public Class frmGPS_Messung
         If Not _Speicher_aufräumen.IsRunning Then _Speicher_aufräumen.Start()
         ' Cleanup runs at most once per 60000 ms (60 s). The stopwatch is reset before the cleanup
         ' starts the next interval.
-        If _Speicher_aufräumen.ElapsedMilliseconds >= 60000 Then
+        If _Speicher_aufräumen.ElapsedMilliseconds >= _Speicher_aufräumen_Intervall Then
             _Speicher_aufräumen.Reset()
             Global.NorbeTia.GPS.Funktionen.Hole_letzte_GPS_Daten_aus_Cache(_GPS_Daten, 3, True)
             GC_Release(50, 50)

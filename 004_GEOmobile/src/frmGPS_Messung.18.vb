@@ -217,7 +217,7 @@ End Sub
             ' The measurement is started here only for presses under 750 ms. A longer hold starts
             ' nothing and is left to the Rechtsklick event, which opens the GNSS settings. A
             ' running measurement is stopped above no matter how long the press was.
-            If _cmdMessung_StartStop_KlickDauer.ElapsedMilliseconds < 750 Then
+            If _cmdMessung_StartStop_KlickDauer.ElapsedMilliseconds < MideVo_Controls.ImageButton_MideVo.Rechtsklick_Klickdauer Then
                 'Rechtsclick abfangen:
                 If sender Is cmdMessung_StartStop Then
                     cmdMessung_StartStop_Click(cmdMessung_StartStop, New EventArgs)

@@ -51,7 +51,7 @@ Partial Public Class frmMain
         ' The working copy sits next to the project file, e.g. "\SD\Bau12.db" gives
         ' "\SD\Bau12_tmp.db". A name without any dot makes Substring throw, which lands in the
         ' Catch below.
-        Globale_Objekte.TempDateiname = _Dateiname.Substring(0, _Dateiname.LastIndexOf(".")) & "_tmp.db"
+        Globale_Objekte.TempDateiname = _Dateiname.Substring(0, _Dateiname.LastIndexOf(".")) & Globale_Objekte.TempDateiendung
         If File.Exists(_Dateiname) Then
           'alle Sicherheitsabfragen wurden bestanden, also jetzt erst Temporärdatei anlegen
           'falls das Speicherkartenpasswort falsch eingegeben wurde, so führt das zu einer Exception und die Löschroutine "Catch" wird ausgeführt
@@ -112,7 +112,7 @@ Partial Public Class frmMain
         ' From here on TempDateiname holds only the file name, e.g. "Bau12_tmp.db".
         Globale_Objekte.TempDateiname = DateiInfoTempDatei.Name
         ' Strips the 7-character "_tmp.db" suffix added above, e.g. "Bau12_tmp.db" gives "Bau12".
-        Globale_Objekte.Projektname = DateiInfoTempDatei.Name.Substring(0, DateiInfoTempDatei.Name.Length - "_tmp.db".Length)
+        Globale_Objekte.Projektname = DateiInfoTempDatei.Name.Substring(0, DateiInfoTempDatei.Name.Length - Globale_Objekte.TempDateiendung.Length)
 
         Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
         Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)

@@ -147,7 +147,7 @@ Partial Public Class frmMain
                     ' Cuts the 7-character "_tmp.db" suffix to get the project name, e.g.
                     ' "A1_tmp.db" gives "A1". The name always ends in "_tmp.db" here because
                     ' Prüfen_ob_Arbeitsdatei_vorhanden returns only such files.
-                    Dim Dateiname_zu_Arbeitsdatei As String = Arbeitsdatei_nur_name.Name.Substring(0, Arbeitsdatei_nur_name.Name.Length - "_tmp.db".Length)
+                    Dim Dateiname_zu_Arbeitsdatei As String = Arbeitsdatei_nur_name.Name.Substring(0, Arbeitsdatei_nur_name.Name.Length - Globale_Objekte.TempDateiendung.Length)
                     For i = 0 To cmbAuftragsnr_Dateiname.Items.Count - 1
                         ' Compared after trimming, with case taken into account.
                         If cmbAuftragsnr_Dateiname.Items.Item(i).ToString.Trim = Dateiname_zu_Arbeitsdatei.Trim Then
@@ -192,7 +192,7 @@ Partial Public Class frmMain
         ' Rückgabe des Pfades und Dateinamens zu dieser Datei (nur wenn vorhanden, ansonsten leerer String)
 
         For i As Integer = 0 To _Vorhandene_Dateien.Length - 1
-            If _Vorhandene_Dateien(i).Name.Trim.ToLower.EndsWith("_tmp.db") Then
+            If _Vorhandene_Dateien(i).Name.Trim.ToLower.EndsWith(Globale_Objekte.TempDateiendung) Then
                 Return _Vorhandene_Dateien(i).FullName
             End If
         Next i
@@ -313,7 +313,7 @@ Partial Public Class frmMain
             ' Runs only under the debugger. A leftover "X_tmp.db" is renamed to "X.db" only when
             ' "X.db" does not exist.
             For i = 0 To _Vorhandene_Dateien.Length - 1
-                Dateiname_temporär = _Vorhandene_Dateien(i).FullName().Replace("_tmp.db", ".db")
+                Dateiname_temporär = _Vorhandene_Dateien(i).FullName().Replace(Globale_Objekte.TempDateiendung, ".db")
                 If Not System.IO.File.Exists(Dateiname_temporär) Then
                     System.IO.File.Move(_Vorhandene_Dateien(i).FullName, Dateiname_temporär)
                 End If
@@ -347,7 +347,7 @@ Partial Public Class frmMain
 
             For i = 0 To _Vorhandene_Dateien.Length - 1
                 With _Vorhandene_Dateien(i)
-                    If Not .Name.Trim.ToLower.EndsWith("_tmp.db") Then
+                    If Not .Name.Trim.ToLower.EndsWith(Globale_Objekte.TempDateiendung) Then
                         ' Drops the extension, e.g. "A1.db" becomes "A1".
                         Auftragsnr_erw = .Name.Substring(0, .Name.Length - .Extension.Length)
                         cmbAuftragsnr_Dateiname.Items.Add(Auftragsnr_erw)
@@ -467,7 +467,7 @@ Partial Public Class frmMain
 
             ' Checks both with and without ".db" because grid and combo names carry no extension,
             ' e.g. "A1_tmp" is tested as "a1_tmp.db".
-            If Dateiname.Trim.ToLower().EndsWith("_tmp.db") OrElse (Dateiname.Trim.ToLower() & ".db").EndsWith("_tmp.db") Then
+            If Dateiname.Trim.ToLower().EndsWith(Globale_Objekte.TempDateiendung) OrElse (Dateiname.Trim.ToLower() & ".db").EndsWith(Globale_Objekte.TempDateiendung) Then
                 Messagebox_mit_Standardbuttons_anzeigen("Der gewählte Dateiname ist für NorbeTia reserviert." & _
                                               Environment.NewLine & _
                                               "Bitte geben Sie einen anderen Dateinamen für das Projekt an.", _
@@ -504,7 +504,7 @@ Partial Public Class frmMain
                     If _Vorhandene_Dateien(i).Name.Trim.ToLower = Dateiname.Trim.ToLower Then
                         ' Derives the working-copy path from the project file, e.g. "...\A1.db"
                         ' gives "...\A1_tmp.db".
-                        Dateiname_temporär = _Vorhandene_Dateien(i).FullName.Substring(0, _Vorhandene_Dateien(i).FullName.LastIndexOf(".")) & "_tmp.db"
+                        Dateiname_temporär = _Vorhandene_Dateien(i).FullName.Substring(0, _Vorhandene_Dateien(i).FullName.LastIndexOf(".")) & Globale_Objekte.TempDateiendung
                         If System.IO.File.Exists(Dateiname_temporär) Then
                             Result = Messagebox_mit_Standardbuttons_anzeigen("Es wurde eine Arbeitsdatei des Projektes gefunden:" & Environment.NewLine & _
                                                    "Möchten Sie diese wiederherstellen? (im Normalfall empfohlen)", _
@@ -532,7 +532,7 @@ Partial Public Class frmMain
                                 ' Projektname is switched for a moment so the log entry goes to
                                 ' the log of the discarded working copy's project. It is restored
                                 ' right after.
-                                Projektname = System.IO.Path.GetFileName(Dateiname_temporär).Replace("_tmp.db", String.Empty)
+                                Projektname = System.IO.Path.GetFileName(Dateiname_temporär).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
                                 Projektname = tmpString
                                 System.IO.File.Delete(Dateiname_temporär)
@@ -567,7 +567,7 @@ Partial Public Class frmMain
                         ' erneutes Einbeziehen ihrer Daten verhindert, indem sie berücksichtigt aber gelöscht wird! 
                         ' hier wird kontrolliert ob der Benutzer wirklich die Originaldatei und somit alle nachfolgenden Daten
                         ' überspielen möchte:
-                        Dim Projektname As String = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace("_tmp.db", String.Empty).ToLower.Trim
+                        Dim Projektname As String = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace(Globale_Objekte.TempDateiendung, String.Empty).ToLower.Trim
                         Dim Projektname_Überspielen As String = Dateiname.Replace(".db", String.Empty).ToLower.Trim
                         If Projektname <> Projektname_Überspielen Then
                             ' A result of 1 means the second option, "Abbrechen", was chosen. That
@@ -812,7 +812,7 @@ Partial Public Class frmMain
             ' copy and shows the forced dialog again.
             If Result = Microsoft.VisualBasic.MsgBoxResult.Yes Then
                 tmpString = Projektname ' Logdatei sichern
-                Projektname = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace("_tmp.db", String.Empty)
+                Projektname = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
                 Projektname = tmpString
 

@@ -440,7 +440,7 @@ Partial Public Class frmMain
                         ' "...\Baustelle.db" becomes "...\Baustelle_tmp.db". The last dot is
                         ' always the one before "db", because the path was just built with ".db"
                         ' appended.
-                        TempDateiname = neuer_Name.Substring(0, neuer_Name.LastIndexOf(".")) & "_tmp.db"
+                        TempDateiname = neuer_Name.Substring(0, neuer_Name.LastIndexOf(".")) & Globale_Objekte.TempDateiendung
 
                         If IO.File.Exists(neuer_Name) Then
                             RemoveWriteProtection(neuer_Name)
@@ -457,7 +457,7 @@ Partial Public Class frmMain
                         ' "Baustelle_tmp.db" (16 characters) minus 7 gives "Baustelle". It relies
                         ' on TempDateiname having been reduced to the bare file name on the line
                         ' above.
-                        Projektname = Neue_Datei_Temp.Name.Substring(0, Neue_Datei_Temp.Name.Length - "_tmp.db".Length)
+                        Projektname = Neue_Datei_Temp.Name.Substring(0, Neue_Datei_Temp.Name.Length - Globale_Objekte.TempDateiendung.Length)
 
                         Aktualisiere_Projektinfo()
                     Else

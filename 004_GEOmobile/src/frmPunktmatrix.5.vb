@@ -349,7 +349,7 @@ Partial Public Class frmPunktmatrix
     Private Sub cmdLinie_PLUS_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdLinie_PLUS.MouseUp
         s_Linie_PLUS_MouseDown.Stop()
         ' Only a press shorter than 750 ms toggles the mode; longer presses change nothing here.
-        If s_Linie_PLUS_MouseDown.ElapsedMilliseconds < 750 Then
+        If s_Linie_PLUS_MouseDown.ElapsedMilliseconds < MideVo_Controls.ImageButton_MideVo.Rechtsklick_Klickdauer Then
             cmdLinie_PLUS_Checked(cmdLinie_PLUS.Checked)
         End If
     End Sub
@@ -387,7 +387,7 @@ Partial Public Class frmPunktmatrix
 
     Private Sub cmdLinie_MINUS_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdLinie_MINUS.MouseUp
         s_Linie_MINUS_MouseDown.Stop()
-        If s_Linie_MINUS_MouseDown.ElapsedMilliseconds < 750 Then
+        If s_Linie_MINUS_MouseDown.ElapsedMilliseconds < MideVo_Controls.ImageButton_MideVo.Rechtsklick_Klickdauer Then
             cmdLinie_MINUS_Checked(cmdLinie_MINUS.Checked)
         End If
     End Sub
@@ -419,7 +419,7 @@ Partial Public Class frmPunktmatrix
 
     Private Sub cmdPositionAktuell_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdPositionAktuell.MouseUp
         s_PositionAktuell_MouseDown.Stop()
-        If s_PositionAktuell_MouseDown.ElapsedMilliseconds < 750 Then
+        If s_PositionAktuell_MouseDown.ElapsedMilliseconds < MideVo_Controls.ImageButton_MideVo.Rechtsklick_Klickdauer Then
             ' A short press only shows or hides the current position; following it is chosen
             ' through the right click.
             picGrafik.CtrlPunktmatrix1.aktuelle_Position_anzeigen() = cmdPositionAktuell.Checked
