@@ -90,12 +90,12 @@ Partial Class frmGeraden_Parallelen_Schnitt
     Private _Auswahlhilfe_angezeigt As Boolean
     Private _Auswahlhilfe_Item As Object
 
-    'Bugfix: #5172 Beim Eingabe der Raute, Schnittgüte und Schnittwinkel springt die Ansicht nicht auf die Eingabefelder, was 
+    'Beim Eingabe der Raute, Schnittgüte und Schnittwinkel springt die Ansicht nicht auf die Eingabefelder, was 
     'ein bedienen der Software extrem behindert. Lösung: Anzeige der Eingabehilfe auch beim Lostfocus Ereignis der PNR des 
     'ersten und 3. Punktes.
     Private _txtPNR_LostFocus_läuft As Boolean
 
-    Private _Neupunkt_Anzeige_wird_aufgebaut As Boolean ' TFS#4137
+    Private _Neupunkt_Anzeige_wird_aufgebaut As Boolean
 
     ''' <summary>
     ''' This flag starts as False and keeps its value until it is assigned, so it stays set if a

@@ -403,7 +403,6 @@ Partial Public Class frmMesswerte_Editieren
                         Dim Einzelpunkt_oder_Punktgruppe As Integer = CInt(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Einzelpunkt_oder_Punktgruppe))
                         kein_Altpunkt_Flag = alle_Schritte(Schritt_Index).hole_Wert_Boolean(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt)
 
-                        'KORREKTUR DER #4494: 
                         'Helmerttransformation wird nun zumindest mit allen gültigen Passpunkte berechnet.
                         'Sollten jedoch manuelle Passpunkte fehlen / nicht vorhanden sein, so wird die Berechnung nicht durchgeführt!!!
 

@@ -122,14 +122,12 @@ Partial Public Class frmPunktbearbeitung
         ' The point matrix form is disposed both before and after the dialog, so no copy of it
         ' survives a filter change.
         Form_Dispose_x86(myfrmPunktmatrix)
-        '23.09.2019, 33.33.1
         If myfrmFilter Is Nothing Then myfrmFilter = New frmFilter
 
         ' Filter mode only changes when the dialog returns OK. It is on only when a last filter
         ' exists and is not empty; a missing or empty filter turns it off. Cancel leaves it as it
         ' was.
         If myfrmFilter.ShowDialog = DialogResult.OK Then
-            '24.09.2019, 33.33.2
             If Not Letzter_Ausgeführter_Filter Is Nothing Then
                 If Letzter_Ausgeführter_Filter.istFilterLeer Then
                     If Filter_Modus Then Filter_Modus = False

@@ -416,7 +416,7 @@ Partial Public Class frmTransformation
 
         ' A point with X, Y and Z all zero is not stored. This check runs after the attributes are
         ' filled, so Nothing is returned regardless of them.
-        If NP(PNR).X = 0 AndAlso NP(PNR).Y = 0 AndAlso NP(PNR).Z = 0 Then Return Nothing ' #35225
+        If NP(PNR).X = 0 AndAlso NP(PNR).Y = 0 AndAlso NP(PNR).Z = 0 Then Return Nothing
 
         Dim Lage As Lage
 

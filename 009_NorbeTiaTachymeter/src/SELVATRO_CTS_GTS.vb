@@ -325,7 +325,7 @@ Public Class SELVATRO_GPT9000
 
         ' A zenith below 50 or above 150 is sent as 100 instead.
         If dZenit < 50 OrElse dZenit > 150 Then
-            dZenit = 100 'Quickfix for #3862: Topkon: Nach Punkt anfahren wird ein im Tachymeter angezeigter Zähler gleich 0. 
+            dZenit = 100 'Topkon: Nach Punkt anfahren wird ein im Tachymeter angezeigter Zähler gleich 0. 
         End If
 
         ' Angles are scaled by 10000 and padded to seven digits through 1E8. For example,
