@@ -137,7 +137,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job39_Tabellen_bearbeiten_und_auf_dem_Geraet_speichern()
+    Public Sub Tabellen_bearbeiten_und_auf_dem_Geraet_speichern()
         Reiter("TabPage_SY_XML")
         Ctl(Of DataGridView)("DataGridView_SY").Rows(0).Cells("Bezeichner").Value = "Laubbaum"
         Reiter("TabPage_Exzentren_XML")
@@ -149,7 +149,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job39_Exzentren_Wert_nimmt_keine_Buchstaben()
+    Public Sub Exzentren_Wert_nimmt_keine_Buchstaben()
         Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_Exzentren")
         Reiter("TabPage_Exzentren_XML")
         Grid.CurrentCell = Grid.Rows(0).Cells(1)
@@ -164,7 +164,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job39_Exzentren_ungueltigen_Wert_melden()
+    Public Sub Exzentren_ungueltigen_Wert_melden()
         Reiter("TabPage_Exzentren_XML")
         Dim Grid As DataGridView = Ctl(Of DataGridView)("DataGridView_Exzentren")
         ' Windows Forms' grid raises DataError when it shows an Art its list lacks (a file of another
@@ -175,7 +175,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job40_Symbolcodes_importieren_und_falsches_Format_melden()
+    Public Sub Symbolcodes_importieren_und_falsches_Format_melden()
         Reiter("TabPage_SY_XML")
         Dateidialog_antwortet(Datei("codes.csv", "4711;Laterne" & vbCrLf & "4712;Hydrant" & vbCrLf & "4713;Schieber" & vbCrLf))
         Klick("cmdImport")
@@ -190,7 +190,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job40_AUTOgraf_Einstellungen_importieren_und_Zahlfehler_melden()
+    Public Sub AUTOgraf_Einstellungen_importieren_und_Zahlfehler_melden()
         Reiter("TabPage_AUTOgraf")
         Dateidialog_antwortet(Datei("a.ini", "[Optionen]" & vbCrLf & "AnzahlLinienDef=1" & vbCrLf & "LIN1=100, zaun, 0" & vbCrLf & "Linienpunkt=5 1" & vbCrLf))
         Klick("cmdImport")
@@ -203,7 +203,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job41_Symbolcodes_exportieren_und_unbeschreibbaren_Ordner_melden()
+    Public Sub Symbolcodes_exportieren_und_unbeschreibbaren_Ordner_melden()
         Reiter("TabPage_SY_XML")
         Dim Ziel As String = Path.Combine(_Ordner, "export.csv")
         Dateidialog_antwortet(Ziel)
@@ -215,7 +215,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job42_Linienarten_importieren_und_falsches_Format_melden()
+    Public Sub Linienarten_importieren_und_falsches_Format_melden()
         Reiter("TabPage_GEOINT_INI_Grafik")
         Dateidialog_antwortet(Datei("neu.G8L", "<Linienarten><Linienart Name=""Hecke"" NorbeTia=""true"" /></Linienarten>"))
         Klick("cmdLinienarten_G8L_importieren")
@@ -226,7 +226,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job48_Einstellungen_als_ZIP_exportieren_und_importieren()
+    Public Sub Einstellungen_als_ZIP_exportieren_und_importieren()
         Reiter("Tab_Datenaustausch")
         Dim Zip As String = Path.Combine(_Ordner, "NorbeTia_Parameter.zip")
         Dateidialog_antwortet(Zip)
@@ -244,7 +244,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job48_Import_lehnt_fremde_ZIP_ab()
+    Public Sub Import_lehnt_fremde_ZIP_ab()
         Reiter("Tab_Datenaustausch")
         Dim Zip As String = Path.Combine(_Ordner, "fremd.zip")
         Using z As ZipArchive = ZipFile.Open(Zip, ZipArchiveMode.Create)
@@ -257,7 +257,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job34_ohne_Geraet_keine_Installation()
+    Public Sub ohne_Geraet_keine_Installation()
         Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
         Ctl(Of Timer)("Timer1").Enabled = True
         Warte_auf(Function() Ctl(Of Label)("lbVerbindungsstatus").Text = "Kein Gerät verbunden")
@@ -266,7 +266,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job35_ohne_Installationsdateien_wird_nichts_installiert()
+    Public Sub ohne_Installationsdateien_wird_nichts_installiert()
         Reiter("Tab_Installation")
         Klick("cmdInstallieren")
         Assert.StartsWith("Die Installationsdateien für das mobile Gerät (Ordner 'mobil') wurden nicht gefunden!", LetzteMeldung())
@@ -285,7 +285,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job45_Geoidtabelle_uebertragen_und_fehlende_Datei_melden()
+    Public Sub Geoidtabelle_uebertragen_und_fehlende_Datei_melden()
         Reiter("TabPage_GEOID")
         Ctl(Of TextBox)("txtGeoidundulationsdatei").Text = Datei("Geoid_NW.db", "x")
         Klick("cmdGeoidtabelle_Übertragen")
@@ -297,7 +297,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job47_Projekte_auf_dem_Geraet_sichern()
+    Public Sub Projekte_auf_dem_Geraet_sichern()
         Directory.CreateDirectory(Path.Combine(_Parameter, "..", "Daten"))
         File.WriteAllText(Path.Combine(_Parameter, "..", "Daten", "p1.db"), "x")
         Reiter("TabPage_GEOINT_INI_allgemein")
@@ -320,7 +320,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job46_Compact_Framework_auf_dem_Geraet_installieren()
+    Public Sub Compact_Framework_auf_dem_Geraet_installieren()
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(_CF).FullName, "NETCFv35.wce.armv4.CAB"), "cab")
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
         Reiter("Tab_Installation")
@@ -331,14 +331,14 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job46_Compact_Framework_ohne_Installationsdateien_melden()
+    Public Sub Compact_Framework_ohne_Installationsdateien_melden()
         Reiter("Tab_Installation")
         Klick("cmdCompactFrameworkInstallieren")
         Assert.Contains("mit den benötigten Installationsdateien wurde nicht gefunden!", LetzteMeldung())
     End Sub
 
     <Fact>
-    Public Sub Job46_Heute_Bildschirm_installieren_und_fehlende_Setupdatei_melden()
+    Public Sub Heute_Bildschirm_installieren_und_fehlende_Setupdatei_melden()
         File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
         Reiter("Tab_Installation")
         Ctl(Of RadioButton)("rbWinMobile").Checked = True
@@ -358,7 +358,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job35_Installation_im_Standardpfad_behaelt_vorhandene_Parameter()
+    Public Sub Installation_im_Standardpfad_behaelt_vorhandene_Parameter()
         Installationsdateien_anlegen()
         Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows", "Desktop"))
         Reiter("Tab_Installation")
@@ -372,7 +372,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job36_Update_ueber_den_Knopf_der_Installation()
+    Public Sub Update_ueber_den_Knopf_der_Installation()
         Installationsdateien_anlegen()
         File.WriteAllText(_Version, "")
         File.WriteAllText(Path.Combine(_Parameter, "..", "Ver_1.0"), "")
@@ -390,7 +390,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job37_Einstellungen_vom_Geraet_laden_und_fehlendes_Geraet_melden()
+    Public Sub Einstellungen_vom_Geraet_laden_und_fehlendes_Geraet_melden()
         File.WriteAllText(Path.Combine(_Parameter, "geoint.ini"), "[GEOINT]" & vbCrLf & "Erdradius = 6390" & vbCrLf)
         File.WriteAllText(Path.Combine(_Parameter, "SY.xml"), File.ReadAllText(Path.Combine(_Parameter, "SY.xml")).Replace("Baum", "Eiche"))
         Reiter("TabPage_GEOINT_INI_allgemein")
@@ -404,7 +404,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job38_Einstellungen_auf_dem_Geraet_speichern_und_fehlendes_Geraet_melden()
+    Public Sub Einstellungen_auf_dem_Geraet_speichern_und_fehlendes_Geraet_melden()
         Reiter("TabPage_GEOINT_INI_allgemein")
         Ctl(Of NumericUpDown)("txtErdradius").Value = 6390
         File.Delete(Path.Combine(_Parameter, "Linienarten.G8L"))
@@ -419,7 +419,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job49_fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
+    Public Sub fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
         Klick("cmdUpdate_Download")
         Assert.StartsWith("Update kann nicht durchgeführt werden: 'NorbeTia Update.exe' nicht gefunden!", LetzteMeldung())
         Klick("cmdGerätebildschirm")
