@@ -51,7 +51,7 @@ Public Class CS20DistoTests
         Xdotool("key --delay 300 F7 F7")
     End Sub
 
-    ' Jobs 32 and 33: the stand-in laser's 7.8912 m plus the back offset 0.21 m with 3 places is typed
+    ' The stand-in laser's 7.8912 m plus the back offset 0.21 m with 3 places is typed
     ' as "8,101" into the focused field of another program; F8's settings (front, 2 places) are used by
     ' the next measurement ("7,89"); a laser error (255) types nothing and is logged.
     <Fact>

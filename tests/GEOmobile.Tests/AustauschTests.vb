@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports System.Xml.Linq
 Imports Xunit
 
-' Data exchange (jobs 5-7): the automatic GEO8 request/response files and frmDatenaustausch as the
+' Data exchange: the automatic GEO8 request/response files and frmDatenaustausch as the
 ' menu of the administration page opens it, behind the licence check as Programmstart opens frmMain.
 Public Class AustauschTests
 

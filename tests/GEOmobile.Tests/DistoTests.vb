@@ -3,7 +3,7 @@ Imports GEO_mobile
 Imports Resco.Controls.DetailView
 Imports Xunit
 
-''' <summary>Job 75: the Disto in the project settings (frmParameter.6.vb, frmParameter.10.vb).</summary>
+''' <summary>The Disto in the project settings (frmParameter.6.vb, frmParameter.10.vb).</summary>
 Public Class DistoTests
 
     ' The settings offer only "kein Disto" (the factory's only driver, Bluetooth LE, is not listed),

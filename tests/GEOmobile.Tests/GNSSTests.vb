@@ -3,7 +3,7 @@ Imports GEO_mobile
 Imports Resco.Controls.DetailView
 Imports Xunit
 
-''' <summary>Job 15 in frmGPS_Messung against the stand-in receiver ("externe NMEA-Daten" on a serial
+''' <summary>In frmGPS_Messung against the stand-in receiver ("externe NMEA-Daten" on a serial
 ''' line): reference heights, arc intersection, stake-out, geoid table, transformation sets. The
 ''' stand-in sends 48.1173 N, 11.5166667 E: by hand (GRS80, UTM 32) Y 32687299.578, X 5332401.245;
 ''' GGA height + undulation 545.4 + 46.9 = 592.3 m.</summary>

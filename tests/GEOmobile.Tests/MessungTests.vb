@@ -4,7 +4,7 @@ Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
 Imports Xunit
 
-''' <summary>Jobs 14, 25, 26, 75 (and 15): measuring screens against the stand-in devices.</summary>
+''' <summary>Measuring screens against the stand-in devices.</summary>
 Public Class MessungTests
     Implements IDisposable
 
@@ -105,7 +105,7 @@ Public Class MessungTests
             Dialoge.Beenden()
         End Try
     End Sub
-    ' Job 75: the Disto type of the project settings is connected as the calculation menu does it
+    ' The Disto type of the project settings is connected as the calculation menu does it
     ' (Disto_initialisieren). "kein Disto" leaves no driver; the Bluetooth LE driver opens no link
     ' (its InitialisiereVerbindung returns False), so the driver is dropped again.
     <Fact>
@@ -124,7 +124,7 @@ Public Class MessungTests
         objekt.GetType.GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objekt, args)
     End Sub
 
-    ' Job 26: in topography mode the polar screen's line dialog (frmLinienerfassung) takes a line
+    ' In topography mode the polar screen's line dialog (frmLinienerfassung) takes a line
     ' type from Linienarten.G8L; the ticked line goes to the point being measured and the line
     ' types to the project.
     <Fact>
@@ -161,7 +161,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' Job 25: the instrument menu of the TPS 1200 (not telemetry-capable, so its special menu
+    ' The instrument menu of the TPS 1200 (not telemetry-capable, so its special menu
     ' ctrlTachymeterSpezialmenü_ALRINOR_TPS_1200), opened from the polar screen as a long press
     ' does: the laser pointer command reaches the stand-in (GeoCOM EDM_Laserpointer 1004 with
     ' 1 = on), and "Schließen" ends the menu.
@@ -194,7 +194,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' Error path of job 14: the instrument set in the settings does not answer (nothing on its
+    ' Error path: the instrument set in the settings does not answer (nothing on its
     ' serial line): the driver reports that the line cannot be opened and no values are taken.
     <Fact>
     Public Sub Polarpunkt_ohne_Instrument()
@@ -223,7 +223,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' Manual entry (job 14, ctrlSRZ): with no instrument set ("manuelle Eingabe") the measuring
+    ' Manual entry (ctrlSRZ): with no instrument set ("manuelle Eingabe") the measuring
     ' button asks for distance, direction and zenith angle; the typed values become the point's
     ' measurement.
     <Fact>
@@ -268,7 +268,7 @@ Public Class MessungTests
         Return socat
     End Function
 
-    ' Job 15: the receiver chosen in the settings (plain NMEA on a serial port) is connected in
+    ' The receiver chosen in the settings (plain NMEA on a serial port) is connected in
     ' frmGPS_Messung; the screen shows the stand-in's accuracy (position sigmas 0.012 and 0.016 m:
     ' sqrt(0.012² + 0.016²) = 0.020 m) and PDOP 1.6 (the DOP the project checks). Measuring a point needs the GNSS module of
     ' the licence, which no licence here has: the screen refuses RTK corrections (caster stand-in)
@@ -388,7 +388,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' RTK (job 15): a South Galaxy G1 chosen in the settings on a serial line, with the RTK and
+    ' RTK: a South Galaxy G1 chosen in the settings on a serial line, with the RTK and
     ' internet profiles pointing at the caster stand-in: connecting the receiver in the GNSS
     ' screen makes the receiver's modem log in to the caster, and the caster's RTCM frames reach it.
     <Fact>
@@ -436,7 +436,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' Point shift (job 15): old point 30 lies 0.100 m east of where the stand-in puts it; measured
+    ' Point shift: old point 30 lies 0.100 m east of where the stand-in puts it; measured
     ' again by GNSS under the same number, the screen shows the differences, and the point shift
     ' dialog (point ticked) gives a shift of 0.100 m.
     <Fact>

@@ -4,7 +4,7 @@ Imports NorbeTia.StandIn
 Imports Resco.Controls.DetailView
 Imports Xunit
 
-''' <summary>Jobs 14 (axis stake-out, eccentric points) and 25 (telemetry menu) against the stand-in total station.</summary>
+''' <summary>Axis stake-out, eccentric points and the telemetry menu against the stand-in total station.</summary>
 Public Class PolarTests
     Implements IDisposable
 
@@ -53,7 +53,7 @@ Public Class PolarTests
         Warten(300)
     End Sub
 
-    ' Job 14, the screen opened from the calculation menu. Station 1 (Y 1000, X 2000), orientation
+    ' The screen opened from the calculation menu. Station 1 (Y 1000, X 2000), orientation
     ' on 2 (due north): the stand-in reads Hz 50, so the orientation is 350 gon. Eccentric point 11 at Hz 150 (bearing 100), S 50, V 100 with
     ' 0.5 m along the line and 1 m to the right: Y 1000 + 50.5, X 2000 - 1.
     ' Axis 3 (1100, 1970) -> 4 (1100, 2070), target 2.00 right at 30.25 along; the stand-in puts
@@ -115,7 +115,7 @@ Public Class PolarTests
         End Try
     End Sub
 
-    ' Job 14 with a T/DI that reports its prompt as a status message (its driver's setting
+    ' With a T/DI that reports its prompt as a status message (its driver's setting
     ' "Statusmeldungen ausgeben"): W shows "Bitte ALL-Taste drücken" in the polar screen's status line
     ' (005 EventStatusMeldung, joined as Main joins it); the stand-in's ALL key then sends the block.
     <Fact>
@@ -177,7 +177,7 @@ Public Class PolarTests
         Return Menü
     End Function
 
-    ' Job 25: an Alrinor with telemetry (TPS/TS+ext. Funk) set in the settings; F6 shows its
+    ' An Alrinor with telemetry (TPS/TS+ext. Funk) set in the settings; F6 shows its
     ' telemetry menu, whose lock button locks on the prism: GeoCOM AUT_LockIn (9013) reaches the
     ' stand-in and the menu shows the lock.
     <Fact>
@@ -207,7 +207,7 @@ Public Class PolarTests
         End Try
     End Sub
 
-    ' Job 25, lock: the lock button searches the prism and, as it forces automatic log-in for the
+    ' Lock: the lock button searches the prism and, as it forces automatic log-in for the
     ' search, logs in: the stand-in gets *SJ3 with log-in 0, then with log-in 1 (it answers ACK,
     ' then OK 300 ms later, as an instrument does once it has found the prism).
     <Fact>
@@ -238,7 +238,7 @@ Public Class PolarTests
         End Try
     End Sub
 
-    ' Error path of job 25: the Sokkia set in the settings is not on its line. The menu still
+    ' Error path: the Sokkia set in the settings is not on its line. The menu still
     ' opens; its lock button (prism search) reports the failed search with the driver's code -1
     ' (line not open) and the lock stays off.
     <Fact>
@@ -267,7 +267,7 @@ Public Class PolarTests
         End Try
     End Sub
 
-    ' Error path of job 25: the Alrinor stops answering while its menu is open (the stand-in goes
+    ' Error path: the Alrinor stops answering while its menu is open (the stand-in goes
     ' off the line); the lock reports the failed log-in with the driver's code and stays off.
     <Fact>
     Public Sub Telemetriemenü_Instrument_antwortet_nicht_mehr()

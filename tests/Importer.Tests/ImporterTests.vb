@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' Job 31: the importer program, started with a GEO8 file, makes <DatenPfad>\<name>.db.
+' The importer program, started with a GEO8 file, makes <DatenPfad>\<name>.db.
 Public Class ImporterTests
 
     Private Shared ReadOnly Programmordner As String = Path.GetDirectoryName(GetType(ImporterTests).Assembly.Location)

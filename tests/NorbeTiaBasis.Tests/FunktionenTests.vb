@@ -19,7 +19,7 @@ Public Class FunktionenTests
         _Logeinträge.Add(InfoText)
     End Sub
 
-    ' Job 59: the dialog is raised as an event; the program's answer comes back to the caller.
+    ' The dialog is raised as an event; the program's answer comes back to the caller.
     <Fact>
     Public Sub Messagebox_liefert_die_Antwort_des_Programms()
         AddHandler Funktionen.EventMessagebox, AddressOf Messagebox_beantworten
@@ -31,7 +31,7 @@ Public Class FunktionenTests
         End Try
     End Sub
 
-    ' Job 60: log lines are appended to the file; a failed deserialisation goes to the error log.
+    ' Log lines are appended to the file; a failed deserialisation goes to the error log.
     <Fact>
     Public Sub Logdatei_und_Fehlerlog()
         Dim datei As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".log")
@@ -63,7 +63,7 @@ End Class
 
 Public Class VermessungsmathematikTests
 
-    ' Job 61: rounding keeps the decimal value (2.675 -> 2.68), half to even; away from zero on request.
+    ' Rounding keeps the decimal value (2.675 -> 2.68), half to even; away from zero on request.
     <Fact>
     Public Sub Runden()
         Assert.Equal(2.68, Funktionen.Runden(2.675, 2))
@@ -99,7 +99,7 @@ End Class
 
 Public Class HilfsfunktionenTests
 
-    ' Job 62: hex strings, lists, compression, CRC and file names.
+    ' Hex strings, lists, compression, CRC and file names.
     <Fact>
     Public Sub Hexstring_in_Bytes()
         Assert.Equal(New Byte() {26, 43}, Funktionen.ConvertHexStringToByteArray("0x1A 0x2B"))

@@ -15,7 +15,7 @@ Public Class FormelnTests
         Return New Ortho(y, x, 0)
     End Function
 
-    ' Job 50: the diagonals of the square (0,0)-(10,10) meet at (5,5); parallel lines do not meet.
+    ' The diagonals of the square (0,0)-(10,10) meet at (5,5); parallel lines do not meet.
     <Fact>
     Public Sub Schnitt_zweier_Geraden()
         Dim g As New Geradenschnitt With {.PA1 = P(0, 0), .PE1 = P(10, 10), .PA2 = P(0, 10), .PE2 = P(10, 0)}
@@ -30,7 +30,7 @@ Public Class FormelnTests
         Assert.Equal(Geradenschnitt.InitCodes.KeinSchnittmöglich, parallel.InitStatus)
     End Sub
 
-    ' Job 51: circles of radius 5 about (0,0) and (0,8) meet at X 4, Y ±3; radii 3 and 3 do not reach.
+    ' Circles of radius 5 about (0,0) and (0,8) meet at X 4, Y ±3; radii 3 and 3 do not reach.
     <Fact>
     Public Sub Bogenschnitt_zweier_Kreise()
         Dim b As New KreisBogenschnitt With {.MP1 = P(0, 0), .MP2 = P(0, 8), .R1 = 5, .R2 = 5, .WO = WinkelOptionen.Rechts}
@@ -45,7 +45,7 @@ Public Class FormelnTests
         Assert.Equal(KreisBogenschnitt.InitCodes.KeinSchnittMöglich, keiner.Status)
     End Sub
 
-    ' Job 52: the X axis cuts the circle of radius 5 about the origin at X -5 (nearer PA) and X 5.
+    ' The X axis cuts the circle of radius 5 about the origin at X -5 (nearer PA) and X 5.
     <Fact>
     Public Sub Kreis_Geradenschnitt()
         Dim k As New KreisGeradenschnitt With {.PA = P(0, -10), .PE = P(0, 10), .PM = P(0, 0), .Radius = 5}
@@ -61,7 +61,7 @@ Public Class FormelnTests
         Assert.Equal(KreisGeradenschnitt.StatusCodes.RadiusKleinerNull, k.Status)
     End Sub
 
-    ' Job 53: (-5,0), (0,5), (5,0) lie on the circle of radius 5 about the origin; points on a line give none.
+    ' (-5,0), (0,5), (5,0) lie on the circle of radius 5 about the origin; points on a line give none.
     <Fact>
     Public Sub Kreis_aus_3_Punkten()
         Dim k As New KreisAus3Punkten With {.P1 = P(-5, 0), .P2 = P(0, 5), .P3 = P(5, 0)}
@@ -76,7 +76,7 @@ Public Class FormelnTests
         Assert.Equal(KreisAus3Punkten.StatusCodes.PunkteAufEinerGeraden, gerade.Status)
     End Sub
 
-    ' Job 54: an arc of radius 2 fitted into the right angle between the axes touches them at 2 from the corner.
+    ' An arc of radius 2 fitted into the right angle between the axes touches them at 2 from the corner.
     <Fact>
     Public Sub Bogen_zwischen_zwei_Tangenten()
         Dim t As New TangentenSchnitt With {.PA1 = P(0, 10), .PE1 = P(0, 0), .PA2 = P(0, 0), .PE2 = P(10, 0), .Radius = 2}
@@ -88,7 +88,7 @@ Public Class FormelnTests
         Assert.Equal(2.0, Math.Abs(t.BM.X), 6)
     End Sub
 
-    ' Job 55: on the line (0,0)-(0,100) measured as 100 m, station 30 / offset 2 is (Y 2, X 30);
+    ' On the line (0,0)-(0,100) measured as 100 m, station 30 / offset 2 is (Y 2, X 30);
     ' staking that point out gives the same measures back. A line measured 10 % long is scaled.
     <Fact>
     Public Sub Kleinpunkte_und_Absteckung()
@@ -108,7 +108,7 @@ Public Class FormelnTests
         Assert.Equal(50.0, lang.m_Werte.X, 6)
     End Sub
 
-    ' Job 56: two intermediate points on the quarter arc from (0,5) to (5,0) about the origin,
+    ' Two intermediate points on the quarter arc from (0,5) to (5,0) about the origin,
     ' at 30 and 60 degrees, each step 5·π/6 long; a centre that does not fit the ends is refused.
     <Fact>
     Public Sub Bogenzwischenpunkte()
@@ -125,7 +125,7 @@ Public Class FormelnTests
         Assert.Equal(ZwischenPunktberechnung.StatusCodes.RadiusTolleranzÜberschritten, schief.Status)
     End Sub
 
-    ' Job 57: Gauss-Krüger, mean easting 450 km, earth radius 6381 km, mean height 300 m:
+    ' Gauss-Krüger, mean easting 450 km, earth radius 6381 km, mean height 300 m:
     ' 1 + (50²/(2·6.381²) − 300/6.381)/10⁶ = 0.99998369; a local system keeps 1.
     <Fact>
     Public Sub Maßstabsfaktoren()
@@ -145,7 +145,7 @@ Public Class FormelnTests
         End Try
     End Sub
 
-    ' Job 58: a 10 m square, corners clockwise, has 100 m².
+    ' A 10 m square, corners clockwise, has 100 m².
     <Fact>
     Public Sub Fläche_eines_Quadrats()
         Dim f As New Flächenberechnung(4)

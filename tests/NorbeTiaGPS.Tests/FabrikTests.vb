@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class FabrikTests
 
-    ' Job 67: each listed antenna type gives its driver class, "keine" gives none.
+    ' Each listed antenna type gives its driver class, "keine" gives none.
     <Fact>
     Public Sub Antennentyp_zu_Treiber()
         Dim erwartet As New Dictionary(Of String, Type) From {

@@ -5,7 +5,7 @@ Imports Xunit
 <Collection("Antenne")>
 Public Class NmeaFamilieTests
 
-    ' Job 67, plain NMEA over a serial line: the external tool delivers the stand-in's position.
+    ' Plain NMEA over a serial line: the external tool delivers the stand-in's position.
     <Fact>
     Public Sub Externes_Tool_seriell()
         Using pty As New PtyPaar()

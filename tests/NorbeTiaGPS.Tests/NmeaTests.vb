@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class NmeaTests
 
-    ' Job 70: GGA gives position, heights and the reference station of the corrections.
+    ' GGA gives position, heights and the reference station of the corrections.
     <Fact>
     Public Sub GGA_Position_und_Basisstation()
         Dim d As New GPS_Datensatz("$GPGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*6D")

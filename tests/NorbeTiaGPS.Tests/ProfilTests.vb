@@ -5,7 +5,7 @@ Imports Xunit
 <Collection("Profile")>
 Public Class ProfilTests
 
-    ' Job 69: RTK profiles are written to RTK.ini and read back in order; a second save keeps a .bak.
+    ' RTK profiles are written to RTK.ini and read back in order; a second save keeps a .bak.
     <Fact>
     Public Sub RTK_Profile_speichern_und_laden()
         Dim a As New RTK_Profil With {.Profilname = "SAPOS", .Benutzername = "nutzer", .Kennwort = "geheim",

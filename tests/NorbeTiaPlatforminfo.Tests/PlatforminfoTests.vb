@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class PlatforminfoTests
 
-    ' Job 63: on a machine without the Windows CE system call, the failure is caught and
+    ' On a machine without the Windows CE system call, the failure is caught and
     ' the device is reported as unknown with empty platform strings.
     <Fact>
     Public Sub Unbekanntes_Gerät_ohne_coredll()

@@ -14,7 +14,7 @@ Public Class BluetoothTests
         Environment.SetEnvironmentVariable("INTHEHAND_BLUETOOTH_DEVICES", "000A3A58F310|" & CType(_listener.LocalEndpoint, IPEndPoint).Port & "|TS16 LR")
     End Sub
 
-    ' Job 66 (Bluetooth): open by address, send, receive, close.
+    ' Bluetooth: open by address, send, receive, close.
     <Fact>
     Public Sub Öffnen_Senden_Empfangen_Schließen()
         Dim peer As New Gegenstelle("OK" & vbCr)

@@ -4,7 +4,7 @@ Imports Xunit
 
 Public Class FunkTests
 
-    ' Job 66 (radio CS10/CS15): the driver stand-in switches the radio on, the data runs over
+    ' Radio CS10/CS15: the driver stand-in switches the radio on, the data runs over
     ' the serial line (socat pty pair in place of COM2).
     <Fact>
     Public Sub Öffnen_Senden_Empfangen_Schließen()

@@ -4,7 +4,7 @@ Imports Xunit
 
 Public Class SeriellTests
 
-    ' Job 66 (serial): open, send, receive and close over a socat pty pair.
+    ' Serial: open, send, receive and close over a socat pty pair.
     <Fact>
     Public Sub Öffnen_Senden_Empfangen_Schließen()
         Using pty As New PtyPaar()

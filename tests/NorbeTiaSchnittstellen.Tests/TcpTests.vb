@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class TcpTests
 
-    ' Job 66 (TCP/IP): open, send, receive and close against a peer on 127.0.0.1.
+    ' TCP/IP: open, send, receive and close against a peer on 127.0.0.1.
     <Fact>
     Public Sub Öffnen_Senden_Empfangen_Schließen()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)

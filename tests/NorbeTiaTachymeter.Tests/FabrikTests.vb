@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class FabrikTests
 
-    ' Job 71: the settings screen lists getTachymetername of every type; the factory makes the
+    ' The settings screen lists getTachymetername of every type; the factory makes the
     ' driver of that type from the name.
     <Fact>
     Public Sub Jeder_gelistete_Name_gibt_seinen_Treiber()
