@@ -1,3 +1,0 @@
-Partial Public Class frmTransformation
-    Inherits MideVo_Controls.Form
-End Class
