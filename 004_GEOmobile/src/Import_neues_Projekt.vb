@@ -55,7 +55,7 @@ Public NotInheritable Class Import_neues_Projekt
 
         ' Projektname must contain a dot, or Substring fails. For example, "X\Feld.db" gives
         ' "X\Feld_tmp.db".
-        temp_Datenbank = Projektname.Substring(0, Projektname.LastIndexOf(".")) & "_tmp.db"
+        temp_Datenbank = Projektname.Substring(0, Projektname.LastIndexOf(".")) & Globale_Objekte.TempDateiendung
         If IO.File.Exists(temp_Datenbank) Then
             Messagebox_mit_Standardbuttons_anzeigen("Entweder ist das Projekt gerade geöffnet oder es liegt noch eine Sicherungsdatei vor." & System.Environment.NewLine & System.Environment.NewLine &
                                                     "Die Neuanlage wird sicherheitshalber abgebrochen." & System.Environment.NewLine & System.Environment.NewLine &
@@ -735,12 +735,12 @@ Abschluss:
         ' retried on each call.
         If _Lagestaten_aus_XML.Count = 0 Then
             Try
-                Dim FULIS As String = IO.Path.Combine(ParameterPfad, "LST.xml")
-                If IO.File.Exists(FULIS) Then
+                Dim LST_Dateipfad As String = IO.Path.Combine(ParameterPfad, "LST.xml")
+                If IO.File.Exists(LST_Dateipfad) Then
                     Dim XMLDoc As New System.Xml.XmlDocument
                     ' Without a resolver, no external DTDs or entities are fetched.
                     XMLDoc.XmlResolver = Nothing
-                    XMLDoc.Load(FULIS)
+                    XMLDoc.Load(LST_Dateipfad)
 
                     If XMLDoc.ChildNodes.Count > 0 Then
                         With XMLDoc

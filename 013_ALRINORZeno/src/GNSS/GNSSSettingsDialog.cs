@@ -258,12 +258,12 @@ namespace ALRINOR.Zeno.GNSS
                 m_elevationAngleCtrl.Visible = false;
 
                 // GNSS antenna list
-                ImageList imglArg = new ImageList();
-                imglArg.ImageSize = new Size(32, 32);
+                ImageList imglAntennas = new ImageList();
+                imglAntennas.ImageSize = new Size(32, 32);
                 
                 lsvGnssAntennas.Items.Clear();
-                lsvGnssAntennas.LargeImageList = imglArg;
-                lsvGnssAntennas.SmallImageList = imglArg;
+                lsvGnssAntennas.LargeImageList = imglAntennas;
+                lsvGnssAntennas.SmallImageList = imglAntennas;
 
                 IList<ISurveyDeviceDriver> drivers = GNSSMeasurementEngine.SurveyDeviceDriverFactory.GetDrivers(SurveyDeviceDriverType.Gnss);
                 for (int nIdx = 0, imgIdx = 0; nIdx < drivers.Count; nIdx++)
@@ -277,7 +277,7 @@ namespace ALRINOR.Zeno.GNSS
                             !((drivDevice.ID == AlrinorSurveyDeviceDriverIDs.GNSS.OtherAntenna) ||
                             (drivDevice.ID == AlrinorSurveyDeviceDriverIDs.GNSS.SirfStar)))
                         {
-                            imglArg.Images.Add(drivDevice.Image);
+                            imglAntennas.Images.Add(drivDevice.Image);
                             ListViewItem lvi = new ListViewItem(drivDevice.Name);
                             lvi.ImageIndex = imgIdx++;
                             lvi.Tag = drivDevice;
@@ -1085,6 +1085,7 @@ namespace ALRINOR.Zeno.GNSS
                 try
                 {
                     bool bExists = false;
+                    string strOldName = null;
                     if (string.IsNullOrEmpty(strFile))
                         return;
                     IRealtimeProfile rtNewProfile = m_rtProfileManager.CreateProfile();
@@ -1118,6 +1119,7 @@ namespace ALRINOR.Zeno.GNSS
                                 if (rtProfile != null)
                                 {
                                     m_guidProfileIDToRemove = rtProfile.ID;
+                                    strOldName = rtProfile.Name;
                                     RemoveProfile();
                                 }
                             }
@@ -1149,12 +1151,12 @@ namespace ALRINOR.Zeno.GNSS
                         if (bExists)
                         {
                             int nIndex = -1;
-                            for (int nCount = 0; nCount < lsvProfiles.Items.Count; nCount++)
+                            for (int nItem = 0; nItem < lsvProfiles.Items.Count; nItem++)
                             {
-                                ListViewItem lsvi = lsvProfiles.Items[nCount];
-                                if (lsvi.Text == rtNewProfile.Name)
+                                ListViewItem lsvi = lsvProfiles.Items[nItem];
+                                if (lsvi.Text == strOldName)
                                 {
-                                    nIndex = nCount;
+                                    nIndex = nItem;
                                     break;
                                 }
                             }
@@ -1247,7 +1249,7 @@ namespace ALRINOR.Zeno.GNSS
                         strFile += c_strExtXmlFile;
                     }
                     ListViewItem item = lsvProfiles.Items[indices[0]];
-                    IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[item.Index];
+                    IRealtimeProfile rtProfile = m_rtProfileManager[item.Index];
                     string strOldFile = rtProfile.FileName;
                     rtProfile.FileName = strFile;
                     // The file name is swapped only for this export. The profile then goes back to
@@ -1290,8 +1292,7 @@ namespace ALRINOR.Zeno.GNSS
                     m_guidProfileIDToRemove = rtProfile.ID;
                     // The profile is removed on a worker thread. The row and its active-state
                     // entry are removed here first, so the two lists stay aligned with each other.
-                    Thread thRemoveProfile = new Thread(new ThreadStart(RemoveProfile));
-                    thRemoveProfile.Start();
+                    new Thread(new ThreadStart(RemoveProfile)).Start();
                 }
             }
             catch (Exception ex)
@@ -1312,7 +1313,7 @@ namespace ALRINOR.Zeno.GNSS
                     return;
                 // Properties of a code profile cannot be edited
                 ListViewItem item = lsvProfiles.Items[lsvProfiles.SelectedIndices[0]];
-                IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[item.Index];
+                IRealtimeProfile rtProfile = m_rtProfileManager[item.Index];
                 // Code profiles cannot be edited. The method returns without a message.
                 if (rtProfile.Type == RealtimeProfileType.Code)
                 {
@@ -1512,8 +1513,7 @@ namespace ALRINOR.Zeno.GNSS
 
 
                 // Save abstract profiles.
-                Thread thSaveProfiles = new Thread(new ThreadStart(SaveProfiles));
-                thSaveProfiles.Start();
+                new Thread(new ThreadStart(SaveProfiles)).Start();
 
                 #region Quality gates
 
@@ -1853,6 +1853,10 @@ namespace ALRINOR.Zeno.GNSS
                             }
                         }
                     }
+                    if (!m_lstProfileActiveState.Contains(true) && m_rtProfileManager.CurrentProfile != null)
+                    {
+                        m_rtProfileManager.CurrentProfile = null;
+                    }
                 }
             }
             catch (Exception xcp)
@@ -1873,7 +1877,7 @@ namespace ALRINOR.Zeno.GNSS
                 int nIndex = e.Index;
                 // The row index is used directly as the manager index. This depends on the list
                 // and the manager keeping the same order.
-                IRealtimeProfile rtProfile = (IRealtimeProfile)m_rtProfileManager[nIndex];
+                IRealtimeProfile rtProfile = m_rtProfileManager[nIndex];
                 bool bChecked = (e.NewValue == CheckState.Checked) ? true : false;
                 ListViewItem item = lsvProfiles.Items[nIndex];
                 item.BackColor = (bChecked) ? Color.Gainsboro : Color.White;
@@ -2123,6 +2127,8 @@ namespace ALRINOR.Zeno.GNSS
             try
             {
                 bool bChecked = cbxGeoidFile.Checked;
+                if (!bChecked)
+                    m_strGeoidFile = null;
                 tbxGeoidFile.Enabled = bChecked;
                 tbxGeoidFile.Text = (bChecked) ? m_strGeoidFile : "";
                 tpxBrowseGeoidFile.Enabled = bChecked;

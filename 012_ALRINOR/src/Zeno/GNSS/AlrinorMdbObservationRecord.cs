@@ -117,11 +117,11 @@ namespace ALRINOR.Zeno.GNSS
             Write(ObsTime.unGPSweek);
             Write(ObsTime.ulGPSMilliSeconds);
             Write((byte)OBS_HEADER_LENGTH); //m Header length
-            // Channel length is the byte count of one tracked channel block. A set MMT flag takes
-            // precedence over the Doppler setting. 23 is 4 state + 1 PRN + 4 lock time + 1 C/N + 1
+            // Channel length is the byte count of one tracked channel block. A set MMT flag adds
+            // 10 bytes, and the Doppler setting applies either way. 23 is 4 state + 1 PRN + 4 lock time + 1 C/N + 1
             // RMS + 4 phase integer + 2 phase fraction + 2 cycles + 4 Doppler. Without Doppler the
             // 4 Doppler bytes are dropped, giving 19.
-            Write((byte)((unDataAvailFlag & OBS_MMT_VALUE ) == OBS_MMT_VALUE ? OBS_CHANNEL_LENGTH_WITH_MMT : (bDopplerOn ? OBS_CHANNEL_LENGTH : OBS_CHANNEL_LENGTH - 4))); // Channel length
+            Write((byte)((unDataAvailFlag & OBS_MMT_VALUE ) == OBS_MMT_VALUE ? (bDopplerOn ? OBS_CHANNEL_LENGTH_WITH_MMT : OBS_CHANNEL_LENGTH_WITH_MMT - 4) : (bDopplerOn ? OBS_CHANNEL_LENGTH : OBS_CHANNEL_LENGTH - 4))); // Channel length
             // A set OBS_STATIC bit writes 0. Any other value writes 1.
             Write((byte)(((unDataAvailFlag & OBS_STATIC) == OBS_STATIC) ? 0 : 1));//normal mode
             Write(FormatFlag);
@@ -135,7 +135,14 @@ namespace ALRINOR.Zeno.GNSS
                 // state.
                 if (arrObs[i].byPrnID != 0 && (!FrequencyManager.IsSBASSatellite(arrObs[i].byPrnID)))
                 {
-                    Write(arrObs[i].ulChannelState);
+                    UInt32 ulState = arrObs[i].ulChannelState;
+                    if ((ulState & OBS_TRACK) == OBS_TRACK &&
+                        Math.Abs(Math.Round(32 * (arrObs[i].dRange / FrequencyManager.GetWaveLength(arrObs[i]) - arrObs[i].dPhase))) > short.MaxValue)
+                    {
+                        log.Info("Cycles not properly adjusted.");
+                        ulState &= ~(UInt32)OBS_TRACK;
+                    }
+                    Write(ulState);
                     byte byPrnID = arrObs[i].byPrnID;
                     // GLONASS PRNs are shifted down by 37 before writing. This is byte arithmetic,
                     // so a PRN below 37 would wrap around.
@@ -145,7 +152,7 @@ namespace ALRINOR.Zeno.GNSS
 
                     // An untracked channel writes only channel state and PRN, with no measurement
                     // block.
-                    if ((arrObs[i].ulChannelState & OBS_TRACK) == OBS_TRACK)
+                    if ((ulState & OBS_TRACK) == OBS_TRACK)
                     {
                         double fWavelength = FrequencyManager.GetWaveLength(  arrObs[i]);
                         // This is the code-minus-phase difference in units of 1/32 cycle. For
@@ -154,15 +161,15 @@ namespace ALRINOR.Zeno.GNSS
                         double dCycles = 32* (arrObs[i].dRange/fWavelength- arrObs[i].dPhase);
                         dCycles = Math.Round(dCycles);
                         // The value is later cast to Int16, so anything beyond ±32767 would not
-                        // fit. Such a channel keeps its state and PRN but gets no measurement
-                        // block.
+                        // fit. Such a channel is written above as untracked, with its state and
+                        // PRN but no measurement block.
                         if (Math.Abs(dCycles) > double.Parse((short.MaxValue).ToString()))
                         {
                             log.Info("Cycles not properly adjusted.");
                         }
                         else
                         {
-                            Write((float)arrObs[i].fContLockTime); //Lock time
+                            Write(arrObs[i].fContLockTime); //Lock time
                             Write(arrObs[i].byCN0);// C/N
 
                             // Phase RMS goes in the high nibble and range RMS in the low nibble.
@@ -191,8 +198,8 @@ namespace ALRINOR.Zeno.GNSS
 
                             if ((unDataAvailFlag & OBS_MMT_VALUE) != 0)
                             {
-                                Write((byte)(arrObs[i].byMultipathStatus));
-                                Write((byte)(arrObs[i].byRms));
+                                Write(arrObs[i].byMultipathStatus);
+                                Write(arrObs[i].byRms);
                                 // The code correction is scaled to 1/32 units and the phase
                                 // correction to 1/32768 units, then rounded. For example, 0.5
                                 // becomes 16 and 16384 respectively. Both must fit Int16 after
@@ -228,32 +235,32 @@ namespace ALRINOR.Zeno.GNSS
         {
             get
             {
-                byte btmp = 0;
+                byte byFormat = 0;
                 if ((unDataAvailFlag & OBS_RANGE_ONLY) != 0)
-                    btmp |= 4;
+                    byFormat |= 4;
                 // A masked value not matching any case leaves the coverage bits untouched.
                 switch( (unDataAvailFlag & OBS_COVERAGE_MASK) )
                 {
                     case OBS_SEL_COVERAGE:
                         // 231 clears bits 8 and 16, leaving no coverage bit set.
-                        btmp &= 231;
+                        byFormat &= 231;
                         break;
                     case OBS_MED_COVERAGE:
-                        btmp |= 8;
+                        byFormat |= 8;
                         break;
                     case OBS_MAX_COVERAGE:
-                        btmp |= 16;
+                        byFormat |= 16;
                         break;
                 }
 
                 if ((unDataAvailFlag & OBS_PREDICT_PHASE) != 0)
-                    btmp |= 64;
+                    byFormat |= 64;
                 if (bDopplerOn)
-                    btmp |= 32;
+                    byFormat |= OBS_DOPPLER_VALUE;
                 if ((unDataAvailFlag & OBS_MMT_VALUE) != 0)
-                    btmp |= (byte)128;
+                    byFormat |= OBS_MMT_VALUE;
 
-                return btmp;
+                return byFormat;
             }
         }
 
@@ -287,7 +294,7 @@ namespace ALRINOR.Zeno.GNSS
         {
             base.Save(stm);
             Write((byte)0);
-            Write((float)fHeight);
+            Write(fHeight);
             // Vertical is encoded as 0 and anything else as 1.
             Write((byte)((bVertical) ? (byte)0 : (byte)1));
             FinalizeRecord();
@@ -325,51 +332,51 @@ namespace ALRINOR.Zeno.GNSS
             Write(time.unGPSweek);
             Write(time.ulGPSMilliSeconds);
 
-            Write((byte)1);
-            Write((byte)2);
-            Write((byte)21);
-            Write((byte)101);
-            Write((byte)17);
-            Write((byte)102);
-            Write((byte)17);
-            Write((byte)104);
-            Write((byte)33);
-            Write((byte)108);
-            Write((byte)33);
-            Write((byte)109);
-            Write((byte)17);
-            Write((byte)110);
-            Write((byte)17);
-            Write((byte)112);
-            Write((byte)17);
-            Write((byte)113);
-            Write((byte)33);
-            Write((byte)115);
-            Write((byte)17);
-            Write((byte)120);
-            Write((byte)33);
-            Write((byte)121);
-            Write((byte)17);
-            Write((byte)122);
-            Write((byte)17);
-            Write((byte)124);
-            Write((byte)17);
-            Write((byte)123);
-            Write((byte)17);
-            Write((byte)127);
-            Write((byte)17);
-            Write((byte)128);
-            Write((byte)17);
-            Write((byte)130);
-            Write((byte)17);
-            Write((byte)131);
-            Write((byte)17);
-            Write((byte)140);
-            Write((byte)16);
-            Write((byte)141);
-            Write((byte)16);
-            Write((byte)142);
-            Write((byte)16);
+            Write(MdbDataStorage.MDB_MAIN_VERSION);
+            Write(MdbDataStorage.MDB_SUB_VERSION);
+            Write(MdbDataStorage.NUMBER_OF_RECORD_TYPES);
+            Write((byte)MdbRecordType.Header);
+            Write(MdbDataStorage.HEADER_REC_VERSION);
+            Write((byte)MdbRecordType.Job);
+            Write(MdbDataStorage.JOB_REC_VERSION);
+            Write((byte)MdbRecordType.System);
+            Write(MdbDataStorage.SYSTEM_REC_VERSION);
+            Write((byte)MdbRecordType.AntennaType);
+            Write(MdbDataStorage.ANTENNA_TYPE_REC_VERSION);
+            Write((byte)MdbRecordType.MovingAntennaHeight);
+            Write(MdbDataStorage.MOVING_ANTENNA_HEIGHT_REC_VERSION);
+            Write((byte)MdbRecordType.DateTimePos);
+            Write(MdbDataStorage.DATE_TIME_POS_REC_VERSION);
+            Write((byte)MdbRecordType.Initialization);
+            Write(MdbDataStorage.INITIALIZATION_REC_VERSION);
+            Write((byte)MdbRecordType.Point);
+            Write(MdbDataStorage.POINT_REC_VERSION);
+            Write((byte)MdbRecordType.GPSEphemeris);
+            Write(MdbDataStorage.GPS_EPHEMERIS_REC_VERSION);
+            Write((byte)MdbRecordType.Observation);
+            Write(MdbDataStorage.OBSERVATION_REC_VERSION);
+            Write((byte)MdbRecordType.GPSAlmanac);
+            Write(MdbDataStorage.GPS_ALMANAC_REC_VERSION);
+            Write((byte)MdbRecordType.IonosphereUTC);
+            Write(MdbDataStorage.IONOSPHERE_UTC_REC_VERSION);
+            Write((byte)MdbRecordType.Page25_4);
+            Write(MdbDataStorage.PAGE25_4_REC_VERSION);
+            Write((byte)MdbRecordType.Page25_5);
+            Write(MdbDataStorage.PAGE25_5_REC_VERSION);
+            Write((byte)MdbRecordType.CanceledPoint);
+            Write(MdbDataStorage.CANCELED_POINT_REC_VERSION);
+            Write((byte)MdbRecordType.ObsLogRate);
+            Write(MdbDataStorage.OBS_LOG_RATE_REC_VERSION);
+            Write((byte)MdbRecordType.Survey);
+            Write(MdbDataStorage.SURVEY_REC_VERSION);
+            Write((byte)MdbRecordType.Interval);
+            Write(MdbDataStorage.INTERVAL_REC_VERSION);
+            Write((byte)MdbRecordType.GlonassAlmanac);
+            Write(MdbDataStorage.GLONASS_ALMANAC_REC_VERSION);
+            Write((byte)MdbRecordType.GlonassEphemeris);
+            Write(MdbDataStorage.GLONASS_EPHEMERIS_REC_VERSION);
+            Write((byte)MdbRecordType.GlonassClockInfo);
+            Write(MdbDataStorage.GLONASS_CLOCK_INFO_REC_VERSION);
 
             // The previous file name occupies a field of 64 bytes in ASCII.
             Write(m_strPreviousFile, MDB_NAME_OF_PREV_FILE_LENGTH, Encoding.ASCII); // Name of previous file.

@@ -98,7 +98,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                 try
                 {
                     WinNative.SECURITY_ATTRIBUTES securityAttributes = new WinNative.SECURITY_ATTRIBUTES();
-                    IntPtr hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero);
+                    IntPtr hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, 0, IntPtr.Zero);
                     if (hPort != new IntPtr(INVALID_HANDLE_VALUE))
                     {
                         char[] arrVersion = new char[64];
@@ -231,8 +231,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                     log.Debug(string.Format("InternalGSMConnection: Trying to close port at {0}", DateTime.Now.ToString()));
                     // The port is closed on a separate thread, and this call waits only one second
                     // for it, so it does not block if the close stalls.
-                    Thread closeThread = new Thread(new ThreadStart(CloseSerialPort));
-                    closeThread.Start();
+                    new Thread(new ThreadStart(CloseSerialPort)).Start();
                     Thread.Sleep(1000);
                 }
             }
@@ -352,10 +351,10 @@ namespace ALRINOR.Zeno.GNSS.Realtime
                     }
                     strResponse += m_spIntGsmModem.ReadExisting();
                 }
-                // Reading stops at OK, ERROR, NO CARRIER, or any chunk that ends with CRLF, so a
-                // reply split across several lines may be cut short.
+                // Reading stops at OK, ERROR, a complete +CME ERROR line, or NO CARRIER, so a
+                // reply split across several lines is read in full.
                 while (strResponse.IndexOf("\r\nOK\r\n") < 0
-                    && !strResponse.EndsWith("\r\n")
+                    && !(strResponse.IndexOf("+CME ERROR") >= 0 && strResponse.EndsWith("\r\n"))
                     && !strResponse.EndsWith("\r\nERROR\r\n")
                     && strResponse.IndexOf("NO CARRIER") < 0);
 
@@ -730,7 +729,7 @@ namespace ALRINOR.Zeno.GNSS.Realtime
             {
                 m_bIsModemInStableState = false;
                 WinNative.SECURITY_ATTRIBUTES securityAttributes = new WinNative.SECURITY_ATTRIBUTES();
-                hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero);
+                hPort = (IntPtr)WinNative.CreateFile("PIO1:", GENERIC_READ | GENERIC_WRITE, FILE_SHARE_READ | FILE_SHARE_WRITE, ref securityAttributes, OPEN_EXISTING, 0, IntPtr.Zero);
                 int nIoControlCode = bOn ? IOCTL_PIO_GSM_MDM_ON_SEQUENCE : IOCTL_PIO_GSM_MDM_OFF_SEQUENCE;
                 if (hPort != new IntPtr(INVALID_HANDLE_VALUE))
                 {

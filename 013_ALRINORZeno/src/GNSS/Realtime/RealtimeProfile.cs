@@ -207,12 +207,12 @@ namespace ALRINOR.Zeno.GNSS.Realtime
           
           if ((Device.DeviceConnection) is InternalGSMConnection)
           {
-            IRealtimeProfile SelectProfile = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
+            IRealtimeProfile rtCurrentProfile = GNSSMeasurementEngine.ProfileManager.CurrentProfile;
 
-            // The modem stays on when the current profile also uses the internal modem and the
-            // GNSS device is connected, so switching profiles does not cut the link.
-            if (SelectProfile == null ||
-                !((SelectProfile.Device.DeviceConnection) is InternalGSMConnection) ||
+            // The modem stays on when the current profile is another profile that also uses the
+            // internal modem and the GNSS device is connected, so switching profiles does not cut the link.
+            if (rtCurrentProfile == null || rtCurrentProfile.ID == ID ||
+                !((rtCurrentProfile.Device.DeviceConnection) is InternalGSMConnection) ||
                 !((ISurveyDevice)GNSSMeasurementEngine.Device).IsConnected())
               ((InternalGSMConnection)Device.DeviceConnection).SwitchOFFModem();
           }
@@ -396,17 +396,16 @@ namespace ALRINOR.Zeno.GNSS.Realtime
     {
       // Switching on runs on a separate thread and is not awaited, so the caller returns before
       // the modem is on.
-      System.Threading.Thread Thread = new System.Threading.Thread(SwitchONDeviceConnection);
-      Thread.Start();
+      new System.Threading.Thread(SwitchONDeviceConnection).Start();
     }
 
     public void Deactivate()
     {
-      System.Threading.Thread Thread = new System.Threading.Thread(SwitchOFFDeviceConnection);
-      Thread.Start();
+      System.Threading.Thread thSwitchOff = new System.Threading.Thread(SwitchOFFDeviceConnection);
+      thSwitchOff.Start();
       // Waits up to 5 seconds for the switch-off; after that the caller continues while the thread
       // may still be running.
-      Thread.Join(5000);
+      thSwitchOff.Join(5000);
     }
 
     #endregion IRealtimeProfile Members
