@@ -235,6 +235,21 @@ namespace ALRINORZeno.Tests
             return null;
         }
 
+        /// <summary>The wizard's first two pages for a profile of that name and source, its device on a cable at COM3; false on any other page.</summary>
+        private static bool NewProfileOnCable(object page, string name, string source)
+        {
+            if (page.GetType().Name == "NewProfileWizardPage")
+            {
+                Field<TextBox>(page, "tbxName").Text = name;
+                Choose(Field<ComboBox>(page, "cmbSource"), source);
+                return true;
+            }
+            if (page.GetType().Name != "ConnectionTypeWizardPage") return false;
+            Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
+            Field<ComboBox>(page, "cmbPort").Text = "COM3";
+            return true;
+        }
+
         // Job: the new-profile wizard (its button on the realtime tab) makes an internet profile: a phone on a
         // cable, its link already up, a new NTRIP caster; the profile is listed and saved in the settings folder.
         [Fact]
@@ -243,16 +258,9 @@ namespace ALRINORZeno.Tests
             List<string> listed = new List<string>();
             List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
             {
+                if (NewProfileOnCable(page, "NTRIP", "Internet (NTRIP)")) return "Next >";
                 switch (page.GetType().Name)
                 {
-                    case "NewProfileWizardPage":
-                        Field<TextBox>(page, "tbxName").Text = "NTRIP";
-                        Choose(Field<ComboBox>(page, "cmbSource"), "Internet (NTRIP)");
-                        break;
-                    case "ConnectionTypeWizardPage":
-                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
-                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
-                        break;
                     case "InternetConnectionTypeWizardPage":
                         Field<ComboBox>(page, "cmbType").SelectedItem = InternetConnectionType.Active;
                         break;
@@ -288,16 +296,9 @@ namespace ALRINORZeno.Tests
             List<string> listed = new List<string>();
             List<string> pages = TapOnRealtimeTab(null, null, "tpxNewProfile", page =>
             {
+                if (NewProfileOnCable(page, "Base", "Dial-up base station")) return "Next >";
                 switch (page.GetType().Name)
                 {
-                    case "NewProfileWizardPage":
-                        Field<TextBox>(page, "tbxName").Text = "Base";
-                        Choose(Field<ComboBox>(page, "cmbSource"), "Dial-up base station");
-                        break;
-                    case "ConnectionTypeWizardPage":
-                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
-                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
-                        break;
                     case "DialUpStationDetailsWizardPage":
                         Field<TextBox>(page, "tbxStationName").Text = "Reference";
                         Field<TextBox>(page, "tbxNumber").Text = "0891234567";
@@ -331,16 +332,9 @@ namespace ALRINORZeno.Tests
                 GNSSMeasurementEngine.DialUpStationManager.Save();
             }, null, "tpxNewProfile", page =>
             {
+                if (NewProfileOnCable(page, "Base", "Dial-up base station")) return "Next >";
                 switch (page.GetType().Name)
                 {
-                    case "NewProfileWizardPage":
-                        Field<TextBox>(page, "tbxName").Text = "Base";
-                        Choose(Field<ComboBox>(page, "cmbSource"), "Dial-up base station");
-                        break;
-                    case "ConnectionTypeWizardPage":
-                        Choose(Field<ComboBox>(page, "cmbConnection"), Resource.Cable);
-                        Field<ComboBox>(page, "cmbPort").Text = "COM3";
-                        break;
                     case "DialUpStationDetailsWizardPage":
                         Field<TextBox>(page, "tbxStationName").Text = ++stationPages == 1 ? "Reference" : "Reference 2";
                         Field<TextBox>(page, "tbxNumber").Text = "0891234567";

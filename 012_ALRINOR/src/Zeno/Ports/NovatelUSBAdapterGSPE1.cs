@@ -211,7 +211,6 @@ namespace ALRINOR.Zeno.Ports
         private const int FILE_ANY_ACCESS = 0;
         private const int FILE_SHARE_READ = 0x00000001;
         private const int FILE_SHARE_WRITE = 0x00000002;
-        private const int FILE_FLAG_OVERLAPPED = 0x40000000;
         private const int GENERIC_READ = unchecked((int)0x80000000);
         private const int GENERIC_WRITE = unchecked((int)0x40000000);
         private const int METHOD_BUFFERED = 0;

@@ -23,7 +23,6 @@ namespace ALRINOR.Zeno.GNSS.Realtime
         private const int INVALID_HANDLE_VALUE = -1;
         private const int GENERIC_WRITE = 0x40000000;
         private const int IOCTL_PIO_GSM_GET_VERSION = 17;
-        private const int FILE_FLAG_OVERLAPPED = 0x40000000;
         private const int IOCTL_PIO_GSM_MDM_ON_SEQUENCE = 10;
         private const int IOCTL_PIO_GSM_MDM_OFF_SEQUENCE = 11;
         /// <summary>
