@@ -30,6 +30,7 @@ Public Class frmMain
     Private _DistoThreadException As Exception = Nothing
     Private _DistoThreadSlopeDistance As Double = 0.0
     Private _DistoThreadInclination As Double = 0.0
+    Private _DistoLaeuft As Boolean = False
 
 
     Public Shared Sub Main()
@@ -132,6 +133,10 @@ Public Class frmMain
 
     Private Sub Disto()
 
+        ' Ignores a hotkey press that arrives while a measurement is still running.
+        If Me._DistoLaeuft Then Exit Sub
+        Me._DistoLaeuft = True
+
         Try
             If _Laser = True Then
 
@@ -230,6 +235,7 @@ Ende_Disto_Sub:
         ' Runs after both paths, even after a logged exception, so each hotkey press alternates
         ' between switching the laser on and measuring.
         Me._Laser = Not _Laser
+        Me._DistoLaeuft = False
 
     End Sub
 
