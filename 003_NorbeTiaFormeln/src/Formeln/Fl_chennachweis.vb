@@ -154,7 +154,7 @@ Namespace Formeln
 					Exit Sub
 			End Select
 			If Typ = Typen.Bogenlänge Then
-				m_Ridelta = Math.Abs(Bogenlänge) / m_Radius
+				m_Ridelta = Math.Abs(Bogenlänge) * Rechenparameter.QStr / m_Radius
 				' CInt rounds instead of truncating, so the check at 148 may drop one point.
 				Zwischenpunktanzahl = CInt(Bogenwinkel / m_Ridelta)
 			Else
@@ -240,15 +240,25 @@ Namespace Formeln
 				' A radius above 0 and below 0.02 marks an arc whose radius is taken from this
 				' corner and the next two. The result is written to both arc corners.
 				If Eckpunkte(I).Radius > 0 And Eckpunkte(I).Radius < 0.02 Then
+					Dim n1 As Integer = I + 1
+					Dim n2 As Integer = I + 2
+					If n2 > AnzZ Then
+						' Past the end the ring continues with its first corners; a last entry that
+						' repeats corner 0 is skipped.
+						n1 = 0 : n2 = 1
+						If Eckpunkte(AnzZ).Punkt.Y <> Eckpunkte(0).Punkt.Y OrElse Eckpunkte(AnzZ).Punkt.X <> Eckpunkte(0).Punkt.X Then
+							n1 = I + 1 : n2 = 0
+						End If
+					End If
 					P1.Y = Eckpunkte(I).Punkt.Y
 					P1.X = Eckpunkte(I).Punkt.X
-					P2.Y = Eckpunkte(I + 1).Punkt.Y
-					P2.X = Eckpunkte(I + 1).Punkt.X
-					P3.Y = Eckpunkte(I + 2).Punkt.Y
-					P3.X = Eckpunkte(I + 2).Punkt.X
+					P2.Y = Eckpunkte(n1).Punkt.Y
+					P2.X = Eckpunkte(n1).Punkt.X
+					P3.Y = Eckpunkte(n2).Punkt.Y
+					P3.X = Eckpunkte(n2).Punkt.X
 					Dim s_GSB_FlbRadius As Double = RadiusAus3Punkten(P1, P2, P3)
 					Eckpunkte(I).Radius = s_GSB_FlbRadius
-					Eckpunkte(I + 1).Radius = s_GSB_FlbRadius
+					Eckpunkte(n1).Radius = s_GSB_FlbRadius
 				End If
 			Next
 		End Sub
@@ -326,11 +336,13 @@ Namespace Formeln
 				End If
 			Next
 
-			' When the last corner starts an arc, the first corner is appended so the arc has an
-			' end point.
+			' When the last corner starts an arc, a copy of the first corner without radius is
+			' appended so the arc has an end point.
 			If liste_eckpunkte.Count >= 3 Then
 				If liste_eckpunkte(liste_eckpunkte.Count - 1).Radius <> 0 Then
-					liste_eckpunkte.Add(liste_eckpunkte(0))
+					Dim schlusspunkt As New EckpunktFLFormeln
+					schlusspunkt.Punkt = liste_eckpunkte(0).Punkt
+					liste_eckpunkte.Add(schlusspunkt)
 				End If
 			End If
 			' Corners without a point are dropped here and Eckpunkte is replaced. With fewer than
