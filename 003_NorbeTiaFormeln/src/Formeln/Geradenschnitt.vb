@@ -167,6 +167,8 @@ Public NotInheritable Class Geradenschnitt
 
       'Schnittpunktberechnung
       'Verschiebung bei NichtLoten
+      ParallelFall1 = False
+      ParallelFall2 = False
       GerSNeuParallel(PA_1, a1, Not PP1 Is Nothing, 1)
       GerSNeuParallel(PA_2, a2, Not PP2 Is Nothing, 2)
 
