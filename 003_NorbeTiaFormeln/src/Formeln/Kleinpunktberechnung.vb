@@ -295,9 +295,9 @@ Public NotInheritable Class Kleinpunktberechnung
       ' Abstecken
       m_Werte.Y = PA.Y + (oNeu * PPos.X) + (aNeu * PPos.Y)
       m_Werte.X = PA.X + (aNeu * PPos.X) - (oNeu * PPos.Y)
-      ' The height is interpolated over station X − PAX along StreckeGer.Strecke, which Init may
+      ' The height is interpolated over station X − PAX along StreckeGem.Strecke, which Init may
       ' already have reduced to its along-line part.
-      If Höhen Then m_Werte.Z = Geradenschnitt.InterpolHoehe(PA.Z, PE.Z, StreckeGer.Strecke, X - PAX)
+      If Höhen Then m_Werte.Z = Geradenschnitt.InterpolHoehe(PA.Z, PE.Z, StreckeGem.Strecke, X - PAX)
    End Sub
 
 
