@@ -66,6 +66,7 @@ Public NotInheritable Class KreisAus3Punkten
          Exit Sub
       Else
          Status = StatusCodes.Normal
+         If PM Is Nothing Then PM = New Ortho()
       End If
 
       Dim dis As Double
@@ -78,7 +79,7 @@ Public NotInheritable Class KreisAus3Punkten
       If (M.YAB < 0) Then Bogenrichtung = DrehwinkelEnum.rechts Else Bogenrichtung = DrehwinkelEnum.links
       ' The radius is measured to P2 only.
       Radius = PM.Delta(P2).StreckeOert
-      MittelpunktsWinkel = 4 * Math.Atan(Math.Abs(M.YAB) / DSehne.StreckeOert)
+      MittelpunktsWinkel = 4 * Math.Atan(2 * Math.Abs(M.YAB) / DSehne.StreckeOert)
    End Sub
 #End Region
 
