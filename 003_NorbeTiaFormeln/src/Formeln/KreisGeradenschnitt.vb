@@ -103,7 +103,7 @@ Public NotInheritable Class KreisGeradenschnitt
 			Dim TestPunkt As Ortho = PA.Delta(PE)
 			If TestPunkt.X = 0 Then TestPunkt.X = 0.0000000001
 			dtanAlpha = TestPunkt.Y / TestPunkt.X
-			dtanAlpha = 1000000
+			dtanAlpha = Math.Sign(PE.Y - PA.Y) * 1000000
 			dAlpha = 0
 		Else
 			dY = PE.Y - PA.Y
