@@ -65,7 +65,7 @@ Partial Public NotInheritable Class Datenaustausch
             ' Each point reserves two progress steps. The read advances at most one per accepted
             ' point. Rejected points give back both steps below. The control is then passed on to
             ' Punkte_und_Linien_speichern.
-            If ctrlProgress IsNot Nothing Then ctrlProgress.ProgressBar1.Maximum = (AlrinorPunkte.Count - 1) * 2
+            If ctrlProgress IsNot Nothing Then ctrlProgress.ProgressBar1.Maximum = Math.Max(0, (AlrinorPunkte.Count - 1) * 2)
             ' VB's / yields a Double that is rounded on assignment. For example, 25 points give
             ' 2.5, which becomes 2 (banker's rounding). Fewer than 5 points give 0, so every
             ' accepted point reports a step.
@@ -145,7 +145,7 @@ einen_Punkt_einlesen:
                     If ctrlProgress IsNot Nothing Then
                         ' Shrinking the maximum keeps the bar's total in line with the points
                         ' actually kept.
-                        ctrlProgress.ProgressBar1.Maximum -= 2
+                        ctrlProgress.ProgressBar1.Maximum = Math.Max(0, ctrlProgress.ProgressBar1.Maximum - 2)
                     End If
                 End If
             Next
