@@ -487,7 +487,12 @@ Public NotInheritable Class Berechnungsschritt
           ' The point is turned into a comma before CDbl, which parses with the current culture.
           ' For example, "12.5" becomes "12,5", which reads as 12.5 where the comma is the decimal
           ' separator.
-          Return CDbl(Wert.Replace("."c, ","c))
+          Try
+            Return CDbl(Wert.Replace("."c, ","c))
+          Catch ex As InvalidCastException
+            'Wert ist nicht numerisch
+            Return 0
+          End Try
         Else
           'Wert ist nicht numerisch
           Return 0
