@@ -86,20 +86,22 @@ Partial Public NotInheritable Class Datenaustausch
                     If doppelte_Punkte_Indizes.Count > 0 Then
                         'Mittelung anbieten:
                         If Überschreibmodus = Überschreibmodus_Typ.fragen Then
-                            Dim doppelte_Punkte_PNR As New List(Of String)
+                            Dim doppelte_Punkte_PNR As New List(Of Integer)
                             For Each i As Integer In doppelte_Punkte_Indizes
-                                ' Each PNR is collected once, so a run of three equal records
-                                ' opens only one dialog.
-                                If Not doppelte_Punkte_PNR.Contains(importierte_Daten(i).PNR) Then doppelte_Punkte_PNR.Add(importierte_Daten(i).PNR)
+                                ' The first index of each run is collected once, so a run of
+                                ' three equal records opens only one dialog.
+                                If Not doppelte_Punkte_Indizes.Contains(i - 1) Then doppelte_Punkte_PNR.Add(i)
                             Next
-                            For Each pnr As String In doppelte_Punkte_PNR
+                            For Each idx As Integer In doppelte_Punkte_PNR
+                                Dim pnr As String = importierte_Daten(idx).PNR
+                                Dim dup_LST As String = importierte_Daten(idx).LST
+                                Dim dup_HST As String = importierte_Daten(idx).HST
                                 Dim mittelungILage As New List(Of Lage)
                                 Dim mittelungsHöhe As New List(Of Höhe)
                                 For i As Integer = 0 To importierte_Daten.Count - 1
-                                    ' Every record with this PNR goes into the dialog, regardless
-                                    ' of LST and HST, even though duplicates were detected on PNR,
-                                    ' LST and HST together.
-                                    If importierte_Daten(i).PNR = pnr Then
+                                    ' Every record with this PNR, LST and HST goes into the
+                                    ' dialog, matching how duplicates were detected.
+                                    If importierte_Daten(i).PNR = pnr AndAlso importierte_Daten(i).LST = dup_LST AndAlso importierte_Daten(i).HST = dup_HST Then
                                         Dim ILage As New Lage
                                         Dim HHöhe As New Höhe
                                         ILage.Y = importierte_Daten(i).Y
@@ -119,10 +121,9 @@ Partial Public NotInheritable Class Datenaustausch
                                         For i As Integer = 0 To importierte_Daten.Count - 1
                                             ' The averaged values go only to the record that is
                                             ' not in doppelte_Punkte_Indizes, because all others
-                                            ' are removed right after. Grouping here is by PNR
-                                            ' alone, so records with the same PNR but a different
-                                            ' LST or HST also receive the average.
-                                            If importierte_Daten(i).PNR = pnr AndAlso Not doppelte_Punkte_Indizes.Contains(i) Then
+                                            ' are removed right after. Grouping here is by PNR,
+                                            ' LST and HST, as in the duplicate detection.
+                                            If importierte_Daten(i).PNR = pnr AndAlso importierte_Daten(i).LST = dup_LST AndAlso importierte_Daten(i).HST = dup_HST AndAlso Not doppelte_Punkte_Indizes.Contains(i) Then
                                                 importierte_Daten(i).Y = myfrmMittelung.Mittel_Y
                                                 importierte_Daten(i).X = myfrmMittelung.Mittel_X
                                                 importierte_Daten(i).Z = myfrmMittelung.Mittel_Z
@@ -136,7 +137,7 @@ Partial Public NotInheritable Class Datenaustausch
                                         ' cancel the import, whatever the dialog holds as the mean
                                         ' is still applied.
                                         For i As Integer = 0 To importierte_Daten.Count - 1
-                                            If importierte_Daten(i).PNR = pnr AndAlso Not doppelte_Punkte_Indizes.Contains(i) Then
+                                            If importierte_Daten(i).PNR = pnr AndAlso importierte_Daten(i).LST = dup_LST AndAlso importierte_Daten(i).HST = dup_HST AndAlso Not doppelte_Punkte_Indizes.Contains(i) Then
                                                 importierte_Daten(i).Y = myfrmMittelung.Mittel_Y
                                                 importierte_Daten(i).X = myfrmMittelung.Mittel_X
                                                 importierte_Daten(i).Z = myfrmMittelung.Mittel_Z
@@ -334,12 +335,15 @@ Partial Public NotInheritable Class Datenaustausch
                             Else
                                 Dim result As MsgBoxResult
                                 result = Messagebox_mit_Standardbuttons_anzeigen("Import abbrechen?", MessageBoxButtons.YesNo, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
-                                ' Exit For here only ends the point loop. Lines, labels, areas and
-                                ' parameters are still processed and committed afterwards. The
-                                ' earlier cancel in the duplicate check returns False before any
-                                ' transaction starts, so nothing is written there. This point is
-                                ' not counted in Anzahl_aktualisierte_Punkte.
-                                If result = MsgBoxResult.Yes Then Exit For
+                                ' A cancel here commits the points written so far and returns
+                                ' False, so lines, labels, areas and parameters are not processed.
+                                ' The earlier cancel in the duplicate check returns False before
+                                ' any transaction starts, so nothing is written there. This point
+                                ' is not counted in Anzahl_aktualisierte_Punkte.
+                                If result = MsgBoxResult.Yes Then
+                                    Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+                                    Return False
+                                End If
                                 idComp.X = myfrmMittelung.Mittel_X
                                 idComp.Y = myfrmMittelung.Mittel_Y
                                 idComp.Z = myfrmMittelung.Mittel_Z
@@ -382,10 +386,9 @@ Partial Public NotInheritable Class Datenaustausch
                         alte_DB_Lage.ALKIS_Description = idComp.DES
                         alte_DB_Lage.ALKIS_Genauigkeitsstufe = idComp.GST
                         alte_DB_Lage.ALKIS_Koordinatenstatus = idComp.KST
-                        ' The raw LST from the file is tested here. A record that got the standard
-                        ' LST only through the blank-default above is not checked, even if the
-                        ' standard LST ends in 89.
-                        If idComp.LST.EndsWith("89") Then alte_DB_Lage.Y = Import_Y_Koordinate_bei_LST_489_prüfen(alte_DB_Lage.Y)
+                        ' The LST after the blank-default above is tested here, so a record that
+                        ' got the standard LST is checked too if the standard LST ends in 89.
+                        If LST_zum_Eintragen.EndsWith("89") Then alte_DB_Lage.Y = Import_Y_Koordinate_bei_LST_489_prüfen(alte_DB_Lage.Y)
                     End If
 
                     'Höhe:
@@ -744,7 +747,7 @@ Partial Public NotInheritable Class Datenaustausch
                     Next
 
                     If Not LST_schon_vorhanden Then
-                        LST_zum_Projekt_hinzu(LST_aus_Importdatei, True, 0, 0)
+                        LST_zum_Projekt_hinzu(LST_aus_Importdatei, True, mrw_param, mhw_param)
                         ' Both values are reset whenever a new LST is added.
                         mrw_param = 0
                         mhw_param = 0
