@@ -261,7 +261,7 @@ Partial Public NotInheritable Class Datenaustausch
                                     End Try
 
                                     Beschriftung.Beschriftung.Winkel = CDbl(Werte(4).Replace(".", ","))
-                                    Beschriftung.Beschriftung.Art = Werte(5)
+                                    If Werte.Length >= 6 Then Beschriftung.Beschriftung.Art = Werte(5)
                                     ' Target coordinates for the label are optional fields 6 and
                                     ' 7.
                                     If Werte.Length >= 7 Then
@@ -508,9 +508,9 @@ Partial Public NotInheritable Class Datenaustausch
                                                 Dim ImportDaten_neuerSatz As New Import_Daten
                                                 'mehrfach benötigte Eigenschaften in neuen Import_Daten - Satz übertragen
                                                 ImportDaten_neuerSatz.ABM = Punktdaten.ABM
-                                                ImportDaten_neuerSatz.DES = Punktdaten.DES
-                                                ImportDaten_neuerSatz.GST = Punktdaten.GST
-                                                ImportDaten_neuerSatz.KST = Punktdaten.KST
+                                                ImportDaten_neuerSatz.DES = Lagen(i).ALKIS_Description
+                                                ImportDaten_neuerSatz.GST = Lagen(i).ALKIS_Genauigkeitsstufe
+                                                ImportDaten_neuerSatz.KST = Lagen(i).ALKIS_Koordinatenstatus
                                                 ImportDaten_neuerSatz.OA = Punktdaten.OA
                                                 ImportDaten_neuerSatz.PNR = Punktdaten.PNR
                                                 ImportDaten_neuerSatz.SY = Punktdaten.SY
