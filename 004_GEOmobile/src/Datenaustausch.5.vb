@@ -177,6 +177,7 @@ Partial Public NotInheritable Class Datenaustausch
                 Return Datenaustausch.Punkte_und_Linien_speichern(alle_Datensätze, ctrlProgress, False)
 
             Catch ex As Exception
+                Globale_Objekte.Schnittstelle_Seriell.Schließen()
                 Funktionen.Fehlerdialog(ex, "Datenaustausch (GEO8 seriell IM)" & Environment.NewLine & Environment.NewLine & _
                                         "Bitte stellen Sie sicher, dass in GEO8 das MIDEVO 4 - Ausgabeformat eingestellt ist!")
                 Return False
