@@ -221,7 +221,8 @@ Partial Public NotInheritable Class Datenaustausch
                         ' Only the first decimal digit goes into column 65, truncated rather than
                         ' rounded, so 1234.57 writes "5". LTrim drops the sign blank that Str puts
                         ' before positive numbers.
-                        Mid(Datensatzzeile, 65, 1) = LTrim(Str(Int((Globale_Objekte.Punkte(i).Punktnummer - Int(Globale_Objekte.Punkte(i).Punktnummer)) * 10)))
+                        Mid(Datensatzzeile, 65, 1) = LTrim(Str(Int((CDec(Globale_Objekte.Punkte(i).Punktnummer) - Int(CDec(Globale_Objekte.Punkte(i).Punktnummer))) * 10)))
+                        PNR = CStr(Int(CDec(Globale_Objekte.Punkte(i).Punktnummer))).PadLeft(14, " ")
                     End If
 
                     ' The number is padded to 14 characters and split into five leading and nine
