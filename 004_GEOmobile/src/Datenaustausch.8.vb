@@ -96,6 +96,7 @@ Partial Public NotInheritable Class Datenaustausch
                 If Undulation_anbringen Then
                     ' The flag becomes the result of opening the geoid database. Geoid heights are
                     ' added and the database closed only when that call returned True.
+                    Undulation_anbringen = False
                     Undulation_anbringen = Geoid_Höhen_SQLite.Geoid_DB_öffnen(Nothing)
                 End If
                 For i As Integer = 0 To Globale_Objekte.Punkte.Count - 1
@@ -109,9 +110,9 @@ Partial Public NotInheritable Class Datenaustausch
                     Dim Höhe As Höhe = Nothing
 
                     Dim pnr_lag_innerhalb_von_bis_PNR As Boolean = True
-                    ' The defaults are "", not Nothing, so the range check runs unless a caller
-                    ' passes Nothing explicitly.
-                    If von_PNR IsNot Nothing OrElse bis_PNR IsNot Nothing Then
+                    ' The range check runs only when a bound is given. Nothing and "" both
+                    ' mean no bound.
+                    If Not String.IsNullOrEmpty(von_PNR) OrElse Not String.IsNullOrEmpty(bis_PNR) Then
                         ' Every point number must convert to a decimal. A failure here ends the
                         ' whole export through the outer Catch.
                         Dim punkt_PNR_dec As Decimal = Convert.ToDecimal(Globale_Objekte.Punkte(i).Punktnummer.Replace(".", ","))
@@ -132,7 +133,7 @@ Partial Public NotInheritable Class Datenaustausch
                         If Höhe IsNot Nothing Then
                             h = Höhe.ci
                             ' falls bei der Punkttabelle eine Undulation angegeben ist, muss diese vor dem Export angebracht werden
-                            If Undulation_anbringen Then
+                            If Undulation_anbringen AndAlso Lage IsNot Nothing Then
                                 h += Geoid_Höhen_SQLite.Geoid_Höhe(Y, X, False)
                             End If
                         End If
@@ -161,6 +162,7 @@ Partial Public NotInheritable Class Datenaustausch
                 Next
                 If Undulation_anbringen Then
                     Geoid_Höhen_SQLite.Geoid_DB_schließen()
+                    Undulation_anbringen = False
                 End If
 
                 ' die Y-Koordinate kann maximal 6 Stellen vor der Komma haben. Falls es welche mehr sind, müssen die Stellen abgeschnitten werden
@@ -189,26 +191,26 @@ Partial Public NotInheritable Class Datenaustausch
                                 ' For example, 412345,6 rounds to 412346, giving 6.
                                 Dim anzahl_vor_Komma As Integer = Runden(Punktliste(i).ETRSKoordinate.Y, 0).ToString.Length()
                                 If anzahl_vor_Komma >= Anzahl AndAlso anzahl_vor_Komma < import_Y_Vorkommastellen Then
-                                    ' The comma form is assigned back to the numeric Y through
-                                    ' late-bound conversion under Option Strict Off. It only
-                                    ' parses as intended where the comma is the decimal separator.
-                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString.Replace(".", ",")
+                                    ' The invariant form is parsed back to the numeric Y with the
+                                    ' same culture, so it does not depend on the device's
+                                    ' decimal separator.
+                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                     ' Leading digits are borrowed from the value returned through
                                     ' y_nach_Komma to make up the file's count. For example, an
                                     ' export Y of 412345,678 (6 digits) against a file with 8
                                     ' digits gets its first 2 characters prepended.
                                     Y_String = y_nach_Komma.ToString.Substring(0, (import_Y_Vorkommastellen - anzahl_vor_Komma)) & Y_String
-                                    Punktliste(i).ETRSKoordinate.Y = Y_String
+                                    Punktliste(i).ETRSKoordinate.Y = Double.Parse(Y_String, System.Globalization.CultureInfo.InvariantCulture)
                                 End If
                             Next
                         ElseIf Anzahl_Y_Vorkommastellen > import_Y_Vorkommastellen Then
                             For i As Integer = 0 To Punktliste.Count - 1
                                 Dim anzahl_vor_Komma As Integer = Runden(Punktliste(i).ETRSKoordinate.Y, 0).ToString.Length
                                 If anzahl_vor_Komma >= Anzahl AndAlso anzahl_vor_Komma > import_Y_Vorkommastellen Then
-                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString.Replace(".", ",")
+                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                     ' damit die Vorkommastellen entfernt werden
                                     Y_String = Y_String.Substring(anzahl_vor_Komma - import_Y_Vorkommastellen)
-                                    Punktliste(i).ETRSKoordinate.Y = Y_String
+                                    Punktliste(i).ETRSKoordinate.Y = Double.Parse(Y_String, System.Globalization.CultureInfo.InvariantCulture)
                                 End If
                             Next
                         End If
@@ -218,16 +220,17 @@ Partial Public NotInheritable Class Datenaustausch
                             For i As Integer = 0 To Punktliste.Count - 1
                                 Dim anzahl_vor_Komma As Integer = Runden(Punktliste(i).ETRSKoordinate.Y, 0).ToString.Length
                                 If anzahl_vor_Komma > Anzahl Then
-                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString.Replace(".", ",")
+                                    Dim Y_String As String = Punktliste(i).ETRSKoordinate.Y.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                     ' damit die Vorkommastellen entfernt werden
                                     Y_String = Y_String.Substring(anzahl_vor_Komma - Anzahl)
-                                    Punktliste(i).ETRSKoordinate.Y = Y_String
+                                    Punktliste(i).ETRSKoordinate.Y = Double.Parse(Y_String, System.Globalization.CultureInfo.InvariantCulture)
                                 End If
                             Next
                         End If
                     End If
                 Catch ex As Exception
                     Fehlerdialog(ex, "Fehler beim Anpassen der Y-Koordinatenlänge (PELVOMEX: " & Anzahl_Y_Vorkommastellen & " / DBX: " & import_Y_Vorkommastellen & ")!")
+                    Return False
                 End Try
 
                 If ctrlProgress IsNot Nothing Then
@@ -266,17 +269,22 @@ Partial Public NotInheritable Class Datenaustausch
 
                     If Not DBX.SchreibeGeoIntPunkte(Dateiname, Punktliste) Then
                         Messagebox_mit_Standardbuttons_anzeigen("Fehler beim Schreiben der Punkte in die DBX - Datei!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+                        Return False
                     End If
                 Else
                     Messagebox_mit_Standardbuttons_anzeigen("Keine Punkte für den Export vorhanden!" & _
                         System.Environment.NewLine & System.Environment.NewLine & _
                         "Bitte prüfen Sie ggf. den eingestellten Punktnummernbereich.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+                    Return False
                 End If
 
-                ' True is returned even when writing fails or no points matched. False is returned
-                ' only on an exception.
+                ' True is returned only when the points were written. Write failures, an empty
+                ' selection and exceptions return False.
                 b = True
             Catch ex As Exception
+                If Undulation_anbringen Then
+                    Geoid_Höhen_SQLite.Geoid_DB_schließen()
+                End If
                 Fehlerdialog(ex, "Datenaustausch (ALRINOR DBX EX)")
                 b = False
             End Try
