@@ -355,6 +355,7 @@ Partial Public NotInheritable Class Funktionen
                             ' CDate throws on a NULL or unconvertible maximum. The set just added
                             ' is then dropped again instead of being listed without a date.
                             tmp_ProjektMessstapel.RemoveAt(tmp_ProjektMessstapel.Count - 1)
+                            Continue While
                           End Try
                         End Using
 
