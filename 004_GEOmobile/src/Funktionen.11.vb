@@ -129,7 +129,6 @@ Partial Public NotInheritable Class Funktionen
                             ' the range.
                             GST_je_Farbe.AddRange(Nummernliste_anhand_Bereich(GST1, GST2, False, _mögliche_GSTs, True))
                         Else
-                            GST = GST.Replace("-", "")
                             GST_je_Farbe.Add(Wert)
                         End If
                     Next
@@ -217,7 +216,6 @@ Partial Public NotInheritable Class Funktionen
 
 
                         Else
-                            DES = DES.Replace("-", "")
                             DES_je_Farbe.Add(Wert)
                         End If
                     Next
@@ -329,10 +327,10 @@ Partial Public NotInheritable Class Funktionen
                 If Linienart.Contains(".") Then
                     'Ebene angegeben (Ebene.Linienart)
                     Dim Part() As String = Linienart.Split(CChar("."))
-                    If Part.Length = 2 AndAlso Part(0).Trim <> String.Empty Then
+                    If i = -1 AndAlso Part.Length = 2 AndAlso Part(0).Trim <> String.Empty Then
                         'Nachsehen, ob die ANGEGEBENE Ebene korrekt ist (kann der Anwender ja auch verschrieben haben)
                         For z As Integer = 0 To _Linienarten_G8L_ToLower.Count - 1
-                            If _Linienarten_G8L_ToLower(z).Ebene.Trim.ToLower = Part(0) Then
+                            If _Linienarten_G8L_ToLower(z).Ebene.Trim.ToLower = Part(0) AndAlso _Linienarten_G8L_ToLower(z).Name = Part(1) Then
                                 i = z
                                 Exit For
                             End If
