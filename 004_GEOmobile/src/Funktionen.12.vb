@@ -250,7 +250,7 @@ Partial Public NotInheritable Class Funktionen
             Ausgang = 0
 
             ' Numeric mode turns an empty prefill into 0 so Init always gets a number.
-            If Vorbelegung Is Nothing OrElse Vorbelegung = "" Then
+            If Vorbelegung Is Nothing OrElse (TypeOf Vorbelegung Is String AndAlso CStr(Vorbelegung) = "") Then
                 Vorbelegung = 0
             End If
 
@@ -682,16 +682,18 @@ Fläche_neu_beginnen:
         'Veränderungen wurden vorgenommen, deswegen Eintrag neu laden
         If Veränderungen Then
 
-            ' The selection is restored by index, not by text, so an insert or removal before it
-            ' moves the selection to a different code.
+            ' The selection is restored by text, so an insert or removal before it keeps the
+            ' same code selected.
             Dim Index As Integer = cmb.SelectedIndex
+            Dim Auswahl As String = Nothing
+            If Index >= 0 AndAlso Index < cmb.StringData.Length Then Auswahl = cmb.StringData(Index)
 
             cmb.Clear()
             For n As Integer = 0 To Punktcodes.Count - 1
                 cmb.Add(Punktcodes(n))
             Next
 
-            cmb.SelectedIndex = Index
+            cmb.SelectedIndex = If(Auswahl IsNot Nothing, Punktcodes.IndexOf(Auswahl), Index)
         End If
 
     End Sub
@@ -773,10 +775,10 @@ Fläche_neu_beginnen:
                 Dim Strecke_ALT As Double = Math.Sqrt((Diff_Y_ALT * Diff_Y_ALT) + (Diff_X_ALT * Diff_X_ALT)) / Rechenparameter.QStr
 
                 Nachricht &= "Altpunkt:" & Environment.NewLine & _
-                            "ΔY: " & fns(Diff_Y_ALT).ToString("0.000") & Environment.NewLine & _
-                            "ΔX: " & fns(Diff_X_ALT).ToString("0.000") & Environment.NewLine & _
-                            "ΔZ: " & fns(Diff_Z_ALT).ToString("0.000") & Environment.NewLine & _
-                            " S: " & fns(Strecke_ALT).ToString("0.000") & Environment.NewLine & _
+                            If(Lage_Alt IsNot Nothing, "ΔY: " & fns(Diff_Y_ALT).ToString("0.000") & Environment.NewLine & _
+                            "ΔX: " & fns(Diff_X_ALT).ToString("0.000") & Environment.NewLine, "") & _
+                            If(Hoehe_Alt IsNot Nothing, "ΔZ: " & fns(Diff_Z_ALT).ToString("0.000") & Environment.NewLine, "") & _
+                            If(Lage_Alt IsNot Nothing, " S: " & fns(Strecke_ALT).ToString("0.000") & Environment.NewLine, "") & _
                             Environment.NewLine
             End If
 
@@ -805,10 +807,10 @@ Fläche_neu_beginnen:
                 Dim Strecke_NEU As Double = Math.Sqrt((Diff_Y_NEU * Diff_Y_NEU) + (Diff_X_NEU * Diff_X_NEU)) / Rechenparameter.QStr
 
                 Nachricht &= "Neupunkt:" & Environment.NewLine & _
-                            "ΔY: " & fns(Diff_Y_NEU).ToString("0.000") & Environment.NewLine & _
-                            "ΔX: " & fns(Diff_X_NEU).ToString("0.000") & Environment.NewLine & _
-                            "ΔZ: " & fns(Diff_Z_NEU).ToString("0.000") & Environment.NewLine & _
-                            " S: " & fns(Strecke_NEU).ToString("0.000")
+                            If(Lage_NEU IsNot Nothing, "ΔY: " & fns(Diff_Y_NEU).ToString("0.000") & Environment.NewLine & _
+                            "ΔX: " & fns(Diff_X_NEU).ToString("0.000") & Environment.NewLine, "") & _
+                            If(Hoehe_NEU IsNot Nothing, "ΔZ: " & fns(Diff_Z_NEU).ToString("0.000") & Environment.NewLine, "") & _
+                            If(Lage_NEU IsNot Nothing, " S: " & fns(Strecke_NEU).ToString("0.000"), "")
             End If
 
             If Bearbeiten_Automatik_mit_Info = False Then
