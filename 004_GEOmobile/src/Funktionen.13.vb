@@ -508,12 +508,14 @@ Partial Public NotInheritable Class Funktionen
 
     Public Shared Sub Bemerkung_AUTOGRAF_Vorlage_prüfen_und_ggf_ausführen(ByRef Bemerkung As String, ByRef SY As String)
         If Not Bemerkung_ist_AUTOGRAF_Vorlage(Bemerkung) Then Exit Sub
-        If Bemerkung.Contains("NL") Then
+        Dim B As String = Bemerkung.ToUpper
+        If B.Contains("NL") Then
             ' nur den Linienartencode vor dem "=" aus der Bemerkung verwenden
-            If Bemerkung.Contains("=") Then
-                ' The substring starts at index 1 to drop the leading "[". For example,
+            If B.Contains("=") Then
+                ' Brackets are removed before the code is taken. For example,
                 ' "[NL12=abc]" becomes "NL12".
-                Bemerkung = Bemerkung.Substring(1, Bemerkung.IndexOf("=") - 1).Trim
+                Dim Code As String = Bemerkung.Replace("[", "").Replace("]", "")
+                Bemerkung = Code.Substring(0, Code.IndexOf("=")).Trim
             Else
                 Bemerkung = Bemerkung.Replace("[", "").Replace("]", "").Trim
             End If
@@ -522,21 +524,21 @@ Partial Public NotInheritable Class Funktionen
             SY = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.AUTOGRAF_SY_81)
             Exit Sub
         End If
-        If Bemerkung.Contains("EP") Then
+        If B.Contains("EP") Then
             ' Bemerkung  auf nur "EP" setzen
             Bemerkung = "EP"
             Exit Sub
         End If
-        If Bemerkung.Contains("ANP") OrElse Bemerkung.Contains("ABP") Then
+        If B.Contains("ANP") OrElse B.Contains("ABP") Then
             ' Punktauswahl zum Auswählen des Punktes anzeigen.
             Dim Vorwahl As String
             ' "ANP" is checked first, so a remark containing both codes is treated as ANP.
-            If Bemerkung.Contains("ANP") Then
+            If B.Contains("ANP") Then
                 Vorwahl = "ANP"
             Else
                 Vorwahl = "ABP"
             End If
-            Dim PNR_Vorwahl As String = Bemerkung.Replace(Vorwahl, String.Empty).Trim
+            Dim PNR_Vorwahl As String = B.Replace(Vorwahl, String.Empty).Trim
             ' The text after the code preselects a point only if it is numeric and an existing
             ' point number. For example, "ANP 105" preselects point 105.
             If Not IsNumeric(PNR_Vorwahl) OrElse Ermittle_Punkt_zu_PNR(PNR_Vorwahl, -1) Is Nothing Then
