@@ -427,7 +427,9 @@ Partial Public NotInheritable Class Funktionen
         Try
             If Not _myWarten Is Nothing Then
                 If _myWarten.InvokeRequired Then
-                    _myWarten.Invoke(New Warten_AbgebrochenPrüfen_Invoker(AddressOf WarteDialogAbgebrochenPrüfen), abgebrochen)
+                    Dim Argumente As Object() = {abgebrochen}
+                    _myWarten.Invoke(New Warten_AbgebrochenPrüfen_Invoker(AddressOf WarteDialogAbgebrochenPrüfen), Argumente)
+                    abgebrochen = CBool(Argumente(0))
                 Else
                     abgebrochen = _myWarten.ist_abgebrochen
                 End If
