@@ -92,6 +92,7 @@ Partial Public NotInheritable Class Funktionen
                                     Länge_einzeln = GPS_Funktionen.Länge_ToDouble(Messdaten(n).Daten_GGA.Länge)
                                     If Länge_einzeln = 0 Then Continue For
                                 Catch ex As Exception
+                                    Continue For
                                 End Try
 
                                 ' In this mode each epoch is converted to plane coordinates and
@@ -142,6 +143,7 @@ Partial Public NotInheritable Class Funktionen
                         ' adds no Korrektur and does no per-epoch plane conversion.
                         If Not Globale_Objekte.GPS_Antenne Is Nothing AndAlso Globale_Objekte.GPS_Antenne.Unterstützt_StatischenModus Then
                             n_gesamt = 0
+                            Auswertung_in_Gauss_Krüger = False
                             Breiten_gesamt = 0
                             Längen_gesamt = 0
                             Höhen_gesamt = 0
@@ -160,7 +162,7 @@ Partial Public NotInheritable Class Funktionen
                                             X_Aktuell = GPS_Funktionen.Länge_ToDouble(Messdaten(n).Daten_GGA.Länge)
                                             If X_Aktuell = 0 Then Continue For
                                         Catch ex As Exception
-
+                                            Continue For
                                         End Try
                                         Breiten_gesamt += Y_Aktuell
                                         Längen_gesamt += X_Aktuell
@@ -335,7 +337,7 @@ Partial Public NotInheritable Class Funktionen
                                                         Basis_Funktionen.eLogdatei_Datumsausgabe.Standard)
                         Next
                         Basis_Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "", Basis_Funktionen.eLogdatei_Datumsausgabe.Standard)
-                        If Not Globale_Objekte.GPS_Antenne Is Nothing AndAlso Globale_Objekte.GPS_Antenne.Unterstützt_StatischenModus Then
+                        If Not Globale_Objekte.GPS_Antenne Is Nothing AndAlso Globale_Objekte.GPS_Antenne.Unterstützt_StatischenModus AndAlso Breiten_Liste_Ebene.Count > 0 Then
                             Basis_Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Y (StaticMode): " & Basis_Funktionen.FNS(Breiten_Liste_Ebene.Item(Breiten_Liste_Ebene.Count - 1)), Basis_Funktionen.eLogdatei_Datumsausgabe.Standard)
                             Basis_Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "X (StaticMode): " & Basis_Funktionen.FNS(Längen_Liste_Ebene.Item(Längen_Liste_Ebene.Count - 1)), Basis_Funktionen.eLogdatei_Datumsausgabe.Standard)
                             Basis_Funktionen.Logdatei_Ausgabe(GPS_Koordinaten_Log_Dateiname, "Z (StaticMode): " & Basis_Funktionen.FNS(Z_Liste.Item(Z_Liste.Count - 1)), Basis_Funktionen.eLogdatei_Datumsausgabe.Standard)
