@@ -132,7 +132,7 @@ Partial Public NotInheritable Class Funktionen
                 Dim zaw As Double = (datum - 1 + (LT + MIN / 60.0# + SEC / 3600.0# - 12) / 24) / 365
                 ' The series yields the declination in radians, and dividing by Grad_to_BM turns
                 ' it into degrees.
-                dec = (0.006918 - 0.399912 * Cos(2 * Math.PI * zaw) + 0.070257 * Sin(2 * Math.PI * zaw) - 0.006758 * Cos(2 * Math.PI * zaw)) / Grad_to_BM
+                dec = (0.006918 - 0.399912 * Cos(2 * Math.PI * zaw) + 0.070257 * Sin(2 * Math.PI * zaw) - 0.006758 * Cos(4 * Math.PI * zaw)) / Grad_to_BM
                 ' This is the equation of time in minutes.
                 xsi = 229.18 * (0.000075 + 0.001868 * Cos(2 * Math.PI * zaw) - 0.032077 * Sin(2 * Math.PI * zaw) - 0.014615 * Cos(4 * Math.PI * zaw) - 0.040849 * Sin(4 * Math.PI * zaw))
                 ' The hour angle in degrees is 0 at solar noon. Minutes of the day plus the
@@ -320,16 +320,21 @@ Partial Public NotInheritable Class Funktionen
                 ' When no point qualifies, all outputs stay 0.
                 If Einzelergebnisse.Count > 0 Then
                     'Mittelwert bilden:
+                    Dim Vollkreis As Double = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(2.0# * Math.PI)
+                    Dim Summe_Sin As Double = 0.0#
+                    Dim Summe_Cos As Double = 0.0#
                     For Each Ergebnis_Einzel As Punktverschub_Einzelergebnis In Einzelergebnisse
                         dX += Ergebnis_Einzel.dX
                         dY += Ergebnis_Einzel.dY
                         Strecke += Ergebnis_Einzel.Strecke
-                        Richtung += Ergebnis_Einzel.Richtung
+                        Summe_Sin += Math.Sin(Ergebnis_Einzel.Richtung / Vollkreis * 2.0# * Math.PI)
+                        Summe_Cos += Math.Cos(Ergebnis_Einzel.Richtung / Vollkreis * 2.0# * Math.PI)
                     Next
                     dX /= Einzelergebnisse.Count
                     dY /= Einzelergebnisse.Count
                     Strecke /= Einzelergebnisse.Count
-                    Richtung /= Einzelergebnisse.Count
+                    Richtung = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Math.Atan2(Summe_Sin, Summe_Cos))
+                    If Richtung < 0.0# Then Richtung += Vollkreis
                 End If
             Catch ex As Exception
                 Funktionen.Fehler_Log_Datei_schreiben(ex, "Fehler bei der Berechnung des Punktverschubs!", False)
@@ -371,7 +376,9 @@ Partial Public NotInheritable Class Funktionen
                 ' The dialog must be created and shown on the UI thread, so calls from other
                 ' threads are marshalled through the main form.
                 If myfrmMain.InvokeRequired Then
-                    myfrmMain.Invoke(New Bluetooth_Geräte_Auswahldialog_Invoker(AddressOf Bluetooth_Geräte_Auswahldialog_GPS), dlgResult)
+                    Dim Argumente As Object() = New Object() {dlgResult}
+                    myfrmMain.Invoke(New Bluetooth_Geräte_Auswahldialog_Invoker(AddressOf Bluetooth_Geräte_Auswahldialog_GPS), Argumente)
+                    dlgResult = DirectCast(Argumente(0), DialogResult)
                 Else
                     ' The form is created once and reused on later calls.
                     If myfrmParameter_Bluetooth Is Nothing Then myfrmParameter_Bluetooth = New frmParameter_Bluetooth
