@@ -478,7 +478,7 @@ Partial Public NotInheritable Class Funktionen
         skalierte_ImageList.ImageSize = New Size(CInt(myImageList.ImageSize.Width * Faktor_X), CInt(myImageList.ImageSize.Height * Faktor_Y))
 
         For i As Integer = 0 To myImageList.Images.Count - 1
-            skalierte_ImageList.Images.Add(Skaliere_Image(myImageList.Images(i)))
+            skalierte_ImageList.Images.Add(Skaliere_Image(myImageList.Images(i), Faktor_X, Faktor_Y))
         Next
 
         Return skalierte_ImageList
