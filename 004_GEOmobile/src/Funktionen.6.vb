@@ -187,7 +187,7 @@ Partial Public NotInheritable Class Funktionen
             End If
 
             'Ansonsten Auswahlhilfe aufrufen
-            Dim Breite As Integer = UserControls_Update_Intervall_ms
+            Dim Breite As Integer = 20
             If Anzahl_bearbeitbar = 0 Then
                 'Es wurde kein Punkt in näherer Umgebung gefunden.
                 Dim msgtext As String = "Keine Punkte im Radius von " & Suchradius.ToString("0.00") & "m gefunden!" & Environment.NewLine & Environment.NewLine & "Sollen stattdessen die nächsten Punkte aufgelistet werden?"
