@@ -23,6 +23,7 @@ Partial Public NotInheritable Class Funktionen
         ' that call this method again. The flag is cleared only at the very end, so every exit
         ' path must reset it.
         _TelemetrieTachymeter_Menü_läuft = True
+        Try
 
         Cursor_Waitcursor()
         Application.DoEvents()
@@ -334,7 +335,10 @@ Partial Public NotInheritable Class Funktionen
         Cursor_Default()
         Application.DoEvents()
 
-        _TelemetrieTachymeter_Menü_läuft = False
+        Finally
+            _TelemetrieTachymeter_Menü_läuft = False
+            If _TelemetrieTachymeter_Menü_OverlayForm IsNot Nothing Then _TelemetrieTachymeter_Menü_OverlayForm.Dispose()
+        End Try
     End Sub
 
 
