@@ -314,7 +314,7 @@ Public Class frmGPS_Messung_Referenzhöhen
             cmdOK_Neuauswertung.Size = New Size(110, 29)
             cmdOK_Neuauswertung.Location = New System.Drawing.Point(5, 288)
 
-            cmdAbbrechen_Neuauswertung.Size = New Size(230, 29)
+            cmdAbbrechen_Neuauswertung.Size = New Size(110, 29)
             cmdAbbrechen_Neuauswertung.Location = New System.Drawing.Point(125, 288)
 
             advancedList1.Width = 240
