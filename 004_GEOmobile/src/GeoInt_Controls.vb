@@ -266,7 +266,7 @@ Public NotInheritable Class MideVo_Controls
                 Exit Sub
             End If
 
-            Using g As Graphics = e.Graphics
+            Dim g As Graphics = e.Graphics
                 Graphics_HighQuality_Einstellungen_setzen(g, False)
 
                 g.Clear(_BackColor)
@@ -275,7 +275,7 @@ Public NotInheritable Class MideVo_Controls
                     Using b As New SolidBrush(Color.Black)
 
                         'Berechnung der Rechtecksgröße
-                        Dim r As Rectangle = e.ClipRectangle
+                        Dim r As Rectangle = Me.ClientRectangle
                         'Beschriftung
                         Dim Beschriftung1 As String = "L"
                         Dim Beschriftung2 As String = "R"
@@ -431,7 +431,6 @@ Public NotInheritable Class MideVo_Controls
                         End Using
                     End Using
                 End Using
-            End Using
         End Sub
     End Class
 
