@@ -453,6 +453,9 @@ Public NotInheritable Class Globale_Objekte
             _Tachymeterschnittstelle_CACHE = Nothing
             _TachymeterTCP_IP_CACHE = Nothing
             _Tachymetertyp_CACHE = Nothing
+            _Distotyp_CACHE = Nothing
+            _TachymeterUSB_CACHE = Nothing
+            _TachymeterALRINOR_LongRange_Bluetooth_CACHE = Nothing
             _Vorwahl_BerechnungSpeichern_CACHE = Nothing
             _Vorwahl_Auswertung_Codierung_erster_Standpunkt_örtlich_CACHE = Nothing
             _Vorwahl_Auswertung_MittelungPunktcodes_CACHE = Nothing
@@ -780,7 +783,7 @@ Public NotInheritable Class Globale_Objekte
                 Return _TachymeterUSB_CACHE
             End Get
             Set(value As String)
-                If _TachymeterUSB_CACHE <> value Then
+                If TachymeterUSB <> value Then
                     SQL_Datenbankzugriff.setParameter("TachymeterUSB", value)
                     _TachymeterUSB_CACHE = value
                 End If
@@ -1279,7 +1282,7 @@ Public NotInheritable Class Globale_Objekte
                 Return _GPS_Transformationssatz
             End Get
             Set(value As String)
-                If _GPS_Transformationssatz <> value Then
+                If GPS_Transformationssatz <> value Then
                     SQL_Datenbankzugriff.setParameter("GPS_Transformationssatz", value)
                     _GPS_Transformationssatz = value
                 End If
@@ -1386,7 +1389,7 @@ Public NotInheritable Class Globale_Objekte
                 Return _Bundesland_CACHE
             End Get
             Set(value As String)
-                If _Bundesland_CACHE <> value Then
+                If Bundesland <> value Then
                     SQL_Datenbankzugriff.setParameter("Bundesland", value)
                     _Bundesland_CACHE = value
                 End If
