@@ -118,7 +118,7 @@ Public NotInheritable Class ItemCombobox_MideVo
                                             gr.FillRectangle(labelShortcutBackgroundBrush, CInt(CSng((labelBounds.X + dZeichenpos) - 1)), labelBounds.Y, CInt(lbl_B_b + 1), If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight))
                                         End If
                                         'Bloss Zeichendruck
-                                        If Not (labelShortcutForegroundBrush.Color = Color.Transparent) Then
+                                        If Not (If(select_label_font, labelShortcutForegroundBrush, labelForegroundBrush).Color = Color.Transparent) Then
                                             If select_label_font Then
                                                 'Label-Font mit Underline
                                                 gr.DrawString(Me.Label(i), sonderfont, If(select_label_font, labelShortcutForegroundBrush, labelForegroundBrush), CSng(labelBounds.X + dZeichenpos), CSng(labelBounds.Y))
