@@ -167,7 +167,7 @@ Public NotInheritable Class ItemTextBox_MideVo
                                             gr.FillRectangle(bkBrush, CSng(labelBounds.X + offs - 1), CSng(labelBounds.Y), CSng(wue + 1), CSng(If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight)))
                                         End If
 
-                                        If sforeBrush.Color <> Color.Transparent Then
+                                        If Not und OrElse sforeBrush.Color <> Color.Transparent Then
                                             If und Then
                                                 gr.DrawString(Me.Label.Chars(i), undeBrush, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             Else
