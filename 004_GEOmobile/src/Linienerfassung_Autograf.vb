@@ -245,6 +245,7 @@ Public NotInheritable Class Auswertung
                                                 End If
                                             End With
                                         Next p
+                                        ReDim Preserve tmpArray(punktanzahl - 1)
                                         Parallelmass = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, i)
                                         LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Spline, _
                                                                                                              .Linienart, .BerechnungID, Parallelmass, i, _
@@ -327,7 +328,11 @@ Public NotInheritable Class Auswertung
                                             If t < Linienerfassungen.Count - 2 _
                                             AndAlso Linienerfassungen(t).SY = Optionen.SY_83_Bogenende _
                                             AndAlso Linienerfassungen(t + 1).SY = Optionen.SY_81_Linienpunkt _
-                                            AndAlso Linienerfassungen(t + 2).SY = Optionen.SY_83_Bogenende Then
+                                            AndAlso Not Linienerfassungen(t + 1).NeueLinie _
+                                            AndAlso Linienerfassungen(t + 1).BerechnungID = .BerechnungID _
+                                            AndAlso Linienerfassungen(t + 2).SY = Optionen.SY_83_Bogenende _
+                                            AndAlso Not Linienerfassungen(t + 2).NeueLinie _
+                                            AndAlso Linienerfassungen(t + 2).BerechnungID = .BerechnungID Then
 
                                                 'die ersten 2 Datensätze als verarbeitet markieren
                                                 For ii As Integer = t To t + 1
