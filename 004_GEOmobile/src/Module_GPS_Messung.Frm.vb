@@ -390,7 +390,7 @@ Partial Public Class frmGPS_Messung
                 If Anzahl < 0 Then
                     ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(0)
                 Else
-                    ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(ImageList_Sat_S.Images.Count - 1)
+                    ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(ImageList_Sat_S64.Images.Count - 1)
                 End If
             End If
         End If
