@@ -101,7 +101,7 @@ Public NotInheritable Class Auswertung
         Loop While Schleife_Neu
 
         ' Must run after the removal and before the main loop. It reads the first three
-        ' coordinates of every arc, and Index in the loop refers to positions in the list after
+        ' coordinates of every arc that has three, and Index in the loop refers to positions in the list after
         ' all removals.
         Linienerfassung_Parallelen_prüfe_Bogenradien(Linienobjekte)
 
@@ -176,17 +176,17 @@ Public NotInheritable Class Auswertung
                         Dim ParallelPunkt As New Formeln.Ortho
                         ' Chain start: offset across the first segment at point 0, with point 1
                         ' giving the direction.
-                        If _intKoordinate = 0 AndAlso PNR_Koordinaten_des_vorgehenden_Linienzugelementes.Count <= 0 Then
+                        If _intKoordinate = 0 AndAlso PNR_Koordinaten_des_vorgehenden_Linienzugelementes.Count <= 0 AndAlso Aktuelles_LinienObjekt.Objekttyp <> eObjektTyp.Bogen Then
                             'erster Punkt - erster Teilabschnitt
                             Linienerfassung_Parallelen_rechtwinklig_rechnen(PNR_Koordinaten_dieses_Linienzugelementes(0), PNR_Koordinaten_dieses_Linienzugelementes(1), _
                                                                             PNR_Koordinaten_dieses_Linienzugelementes(0).Parallelmaß, 0.0, ParallelPunkt.Y, ParallelPunkt.X)
-                        ElseIf _intKoordinate = PNR_Koordinaten_dieses_Linienzugelementes.Count - 1 AndAlso PNR_Koordinaten_des_nächsten_Linienzugelementes.Count <= 0 Then
+                        ElseIf _intKoordinate = PNR_Koordinaten_dieses_Linienzugelementes.Count - 1 AndAlso PNR_Koordinaten_des_nächsten_Linienzugelementes.Count <= 0 AndAlso Aktuelles_LinienObjekt.Objekttyp <> eObjektTyp.Bogen Then
                             'letzter Punkt - letzter Teilabschnitt
                             Linienerfassung_Parallelen_rechtwinklig_rechnen(PNR_Koordinaten_dieses_Linienzugelementes(_intKoordinate), PNR_Koordinaten_dieses_Linienzugelementes(_intKoordinate - 1), _
                                                                             PNR_Koordinaten_dieses_Linienzugelementes(_intKoordinate).Parallelmaß * -1.0, 0.0, ParallelPunkt.Y, ParallelPunkt.X)
                         Else
                             Dim istBehandelt As Boolean = False
-                            If PNR_Koordinaten_des_vorgehenden_Linienzugelementes.Count > 0 OrElse PNR_Koordinaten_des_nächsten_Linienzugelementes.Count > 0 Then
+                            If PNR_Koordinaten_des_vorgehenden_Linienzugelementes.Count > 0 OrElse PNR_Koordinaten_des_nächsten_Linienzugelementes.Count > 0 OrElse Aktuelles_LinienObjekt.Objekttyp = eObjektTyp.Bogen Then
 
                                 'Punkt befindet sich in einem Bogen ('ist Bestandteil eines Bogens')
                                 If Aktuelles_LinienObjekt.Objekttyp = eObjektTyp.Bogen Then
@@ -203,7 +203,7 @@ Public NotInheritable Class Auswertung
                                         '1. Punkt
 
                                         'Wurde die voreilende Paralleler zu einem Linienobjekt gerechnet
-                                        If Not (_vorgehendes_LinienObjekt Is Nothing) AndAlso _vorgehendes_LinienObjekt.Objekttyp = eObjektTyp.Linie Then
+                                        If Not (_vorgehendes_LinienObjekt Is Nothing) AndAlso _vorgehendes_LinienObjekt.Objekttyp = eObjektTyp.Linie AndAlso _vorgehendes_LinienObjekt.Parallelpunkte.Count >= 2 Then
                                             Dim _GradenKreisschnitt As New Formeln.Formeln.KreisGeradenschnitt
                                             _GradenKreisschnitt.PA = _vorgehendes_LinienObjekt.Parallelpunkte(0)
                                             _GradenKreisschnitt.PE = _vorgehendes_LinienObjekt.Parallelpunkte(1)
@@ -453,14 +453,14 @@ Public NotInheritable Class Auswertung
 
     ''' <summary>
     ''' Removes arcs whose radius is smaller than their offset, for example radius 1.5 with offset
-    ''' 2. Because the signed value is compared, only positive offsets can trigger this. Runs
-    ''' backwards so RemoveAt does not shift entries still to visit. Each arc needs three
-    ''' coordinates here.
+    ''' 2. The offset is compared on the side it shrinks the arc (sign turned for a right-hand arc). Runs
+    ''' backwards so RemoveAt does not shift entries still to visit. Arcs with fewer than three
+    ''' coordinates are skipped here.
     ''' </summary>
     Private Shared Sub Linienerfassung_Parallelen_prüfe_Bogenradien(ByRef Linienobjekte As List(Of LinienObjekt))
         'Überprüfen, ob die Parallelmaße kleiner als die Radien sind
         For intI As Integer = Linienobjekte.Count - 1 To 0 Step -1
-            If Linienobjekte(intI).Objekttyp = eObjektTyp.Bogen AndAlso Linienobjekte(intI).Parallelmaß <> 0 Then
+            If Linienobjekte(intI).Objekttyp = eObjektTyp.Bogen AndAlso Linienobjekte(intI).Parallelmaß <> 0 AndAlso Linienobjekte(intI).PNRKoordinaten.Count >= 3 Then
                 Dim _PNRO1 As Formeln.Ortho = Linienobjekte(intI).PNRKoordinaten(0)
                 Dim _PNRO2 As Formeln.Ortho = Linienobjekte(intI).PNRKoordinaten(1)
                 Dim _PNRO3 As Formeln.Ortho = Linienobjekte(intI).PNRKoordinaten(2)
@@ -469,7 +469,7 @@ Public NotInheritable Class Auswertung
                 _Kreis3Punkte.P2 = _PNRO2
                 _Kreis3Punkte.P3 = _PNRO3
                 _Kreis3Punkte.Rechnen()
-                If _Kreis3Punkte.Radius < Linienobjekte(intI).Parallelmaß Then Linienobjekte.RemoveAt(intI)
+                If _Kreis3Punkte.Radius < If(_Kreis3Punkte.Bogenrichtung = Formeln.Formeln.KreisAus3Punkten.DrehwinkelEnum.Rechts, Linienobjekte(intI).Parallelmaß * -1.0, Linienobjekte(intI).Parallelmaß) Then Linienobjekte.RemoveAt(intI)
             End If
         Next
     End Sub
