@@ -173,15 +173,15 @@ Public NotInheritable Class Punkt
                        Optional ByVal IDs_aktualisieren As Boolean = True) As Boolean
         Dim im_Aufruf_Transaction_begonnen As Boolean = False
         If SQL_Datenbankzugriff Is Nothing Then SQL_Datenbankzugriff = Globale_Objekte.SQL_Datenbankzugriff
+        ' Only a point that already had an ID can have stored positions and heights to delete
+        ' before reinserting.
+        Dim PunktID_vor_Speichern As Integer = ID
         Try
             If Not SQL_Datenbankzugriff.Transaction_Aktiv Then
                 im_Aufruf_Transaction_begonnen = True
                 SQL_Datenbankzugriff.Transaction_Begin()
             End If
 
-            ' Only a point that already had an ID can have stored positions and heights to delete
-            ' before reinserting.
-            Dim PunktID_vor_Speichern As Integer = ID
             ' An ID of 0 or below counts as failure and rolls back.
             ID = SQL_Datenbankzugriff.setPunkt(Me)
             If ID > 0 Then
@@ -239,6 +239,7 @@ Public NotInheritable Class Punkt
                 End If
             Else
                 Messagebox_mit_Standardbuttons_anzeigen("Punkt konnte nicht gespeichert werden!" & Environment.NewLine & "ID <= 0")
+                ID = PunktID_vor_Speichern
                 If im_Aufruf_Transaction_begonnen Then
                     SQL_Datenbankzugriff.Transaction_Rollback()
                 End If
@@ -249,6 +250,7 @@ Public NotInheritable Class Punkt
             Messagebox_mit_Standardbuttons_anzeigen("Punkt konnte nicht gespeichert werden!" & Environment.NewLine & "Fehler: " & ex.Message)
             If im_Aufruf_Transaction_begonnen Then
                 SQL_Datenbankzugriff.Transaction_Rollback()
+                ID = PunktID_vor_Speichern
             End If
             Return False
         End Try
