@@ -421,10 +421,10 @@ Public NotInheritable Class SQL_Datenbank
                             Exit Sub
                         End If
                     End If
-                    ' Reads from the global access object even when another one was passed in.
+                    ' Reads from the access object used for this database.
                     ' Like the check above, it leaves the connection open and skips the
                     ' update.
-                    If Not String.IsNullOrEmpty(Globale_Objekte.SQL_Datenbankzugriff.getParameter("NorbeTia2", "")) Then
+                    If Not String.IsNullOrEmpty(SQL_DB_Zugriff_lokal.getParameter("NorbeTia2", "")) Then
                         'Vorsicht, die Datenbank wird gerade mit NorbeTia2 bearbeitet!
                         Exit Sub
                     End If
