@@ -218,8 +218,8 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 
 	Public Sub LogFileStream_Schließen()
 		Try
-			' Nur, wenn protokolliert werden soll ...
-			If INI_Wert_lesen(INIWert.SQL_Log) <> "1" Then Exit Sub
+			' Nur, wenn protokolliert werden soll oder noch eine Logdatei offen ist ...
+			If INI_Wert_lesen(INIWert.SQL_Log) <> "1" AndAlso _LogFileStream Is Nothing AndAlso _LogStreamWriter Is Nothing Then Exit Sub
 
 			If _LogStreamWriter IsNot Nothing Then
 				_LogStreamWriter.Close()
@@ -450,7 +450,14 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 					' With a debugger attached, the failing row is skipped and reading goes
 					' on. Otherwise the exception propagates, and getPunkte shows the error
 					' dialog and returns an empty list.
-					If Debugger.IsAttached Then Debugger.Break() Else Throw
+					If Debugger.IsAttached Then
+						Debugger.Break()
+					Else
+						Ordinal_ID = -1
+						Ordinal_Lage_ID = -1
+						Ordinal_Höhe_ID = -1
+						Throw
+					End If
 				End Try
 			Loop While sqldatareader.Read
 		End If
@@ -490,11 +497,11 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 			If Filter.PNR_von <> "" Then
 				Dim PNR As String = Filter.PNR_von.Trim.Replace("'", "''")
 				If Filter.genaue_Entsprechung Then
-					Filterbedingung_hinzu(SQLSTring, "PNR = '" & PNR & "' OR PNR LIKE '" & PNR & ".%'")
+					Filterbedingung_hinzu(SQLSTring, "(PNR = '" & PNR & "' OR PNR LIKE '" & PNR & ".%')")
 				Else
 					' "Versteckte" LIKE-Operatoren entfernen 
 					PNR = PNR.Replace("%", "")
-					Filterbedingung_hinzu(SQLSTring, "PNR LIKE('%" & PNR & "') OR PNR LIKE('%" & PNR & ".%')")
+					Filterbedingung_hinzu(SQLSTring, "(PNR LIKE('%" & PNR & "') OR PNR LIKE('%" & PNR & ".%'))")
 				End If
 			End If
 		Else
@@ -1394,16 +1401,16 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 					F.Art = GetString(sqldatareader, Ordinal_Flächen_Art)
 					Dim YX As String = GetString(sqldatareader, Ordinal_Flächen_YX)
 					' YX alternates Y and X. "1,5|-|3|-|2|-|4,25" gives Y = [1.5, 2] and X =
-					' [3, 4.25] when CDbl reads the comma as the decimal separator. An odd
+					' [3, 4.25], the comma being read as the decimal separator. An odd
 					' count leaves a last Y without an X. An empty YX splits into one empty
-					' entry, which CDbl rejects, so an area without corners is not returned.
+					' entry, which the parse rejects, so an area without corners is not returned.
 					Dim Yx_Liste() As String = Split(YX, "|-|")
 					Dim YKoordinate_kommt As Boolean = True
 					For i As Integer = 0 To (Yx_Liste.Length - 1)
 						If YKoordinate_kommt Then
-							F.Y.Add(CDbl(Yx_Liste(i)))
+							F.Y.Add(Double.Parse(Yx_Liste(i).Replace(",", "."), Globalization.CultureInfo.InvariantCulture))
 						Else
-							F.X.Add(CDbl(Yx_Liste(i)))
+							F.X.Add(Double.Parse(Yx_Liste(i).Replace(",", "."), Globalization.CultureInfo.InvariantCulture))
 						End If
 						YKoordinate_kommt = Not YKoordinate_kommt
 					Next
@@ -2332,6 +2339,7 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 		Dim Transaction_selber_begonnen As Boolean = Transaction_Aktiv = False
 
 		If Transaction_selber_begonnen Then Transaction_Begin()
+		Try
 		Using cmd As New SQLiteCommand(_SQL.SQL_Connection)
 			' The axes of this Meßstapelindex are replaced, not merged. Passing Nothing for
 			' Achsen leaves the index without axes.
@@ -2359,6 +2367,10 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 		End If
 		BACKUP_Projekt_sichern("", False, _SQL)
 		If Transaction_selber_begonnen Then Transaction_Commit()
+		Catch
+			If Transaction_selber_begonnen Then Transaction_Rollback()
+			Throw
+		End Try
 	End Sub
 #End Region
 
