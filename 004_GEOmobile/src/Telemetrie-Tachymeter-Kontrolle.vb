@@ -463,7 +463,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
 					If _Temperaturabfrage.Trim <> String.Empty AndAlso IsNumeric(_Temperaturabfrage) = True Then
 						' A point typed as the decimal separator is stored as a comma. Empty or
 						' non-numeric input leaves the field and the registry unchanged, and any
-						' exception is dropped.
+						' exception is shown.
 						txtTemperatur.Value = _Temperaturabfrage.Replace(".", ",")
 						Funktionen.RegWrite_MIDEVO("PPM", "Temperatur", txtTemperatur.Text)
 						' The correction is always sent with both current values, so changing one
@@ -472,6 +472,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
 						PPM_aktualisieren(False)
 					End If
 				Catch ex As Exception
+					Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Fehler (Temperatur): " & ex.Message, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
 				End Try
 				ctrlLibelle_mit_Werten.Aktiv = True
 			End If
