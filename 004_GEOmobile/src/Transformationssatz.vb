@@ -135,7 +135,7 @@ Public NotInheritable Class Transformationssatz
             INI_Info.Set("Erstellungsdatum", Now.ToString("dd.MM.yyyy HH:mm:ss"))
             INI_Info.Set("Erstellungsprojekt", Projektname)
             ' Laden reads exactly this many entries, so it must match Paßpunkte.Count.
-            INI_Info.Set("Anz_PP", CStr(Anzahl_Paßpunkte))
+            INI_Info.Set("Anz_PP", CStr(Paßpunkte.Count))
             INI_Info.Set("Verdrehung", CStr(Verdrehung))
             INI_Info.Set("Maßstab", CStr(Maßstab))
 
