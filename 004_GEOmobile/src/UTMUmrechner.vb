@@ -254,10 +254,6 @@ Public NotInheritable Class UTMUmrechner
       y -= 10000000.0
     End If
 
-    If y < 5000000.0 Then
-      y += 5000000.0
-    End If
-
     y /= UTMScaleFactor
 
     Dim cm As Double = UTMCentralMeridian(zone)
