@@ -28,8 +28,8 @@ Public Class ctrlAchsabsteckung_Maße
 
     'Initialisiere Control
     Skalieren(Me, 0, 0)
-    ' The format may use a comma; the field holds a point, which TextBox_getDouble turns back into
-    ' a comma before CDbl.
+    ' The format may use a comma; the field holds a point, which TextBox_getDouble reads with the
+    ' invariant culture.
     Me.txtAnlegemaß.Text = ctrlAchsabsteckung_Maße.TextBox_Formatierung(Anlegemaß).Replace(",", ".")
     Me.txtEndmaß.Text = ctrlAchsabsteckung_Maße.TextBox_Formatierung(Endmaß).Replace(",", ".")
 
@@ -154,7 +154,7 @@ Public Class ctrlAchsabsteckung_Maße
       'Eingabe auslesen
       If txtbox.Text.Trim <> String.Empty AndAlso _
          txtbox.Text.Trim <> "." AndAlso _
-         txtbox.Text.Trim <> "-" Then d = CDbl(txtbox.Text.Replace(".", ","))
+         txtbox.Text.Trim <> "-" Then d = Double.Parse(txtbox.Text, System.Globalization.CultureInfo.InvariantCulture)
     Catch ex As Exception
       d = 0
     End Try
