@@ -41,6 +41,7 @@ Public Class ctrlAuswahlhilfe
     Private _ParentForm As Windows.Forms.Form = Nothing
     Private _InfoText As String = Nothing
     Private _zuständigeStelle As Integer
+    Private _Vorwahl As String = ""
 
     Private _SmartGrid_Checkboxes As Boolean = False
     ''' <summary>
@@ -64,14 +65,14 @@ Public Class ctrlAuswahlhilfe
 
         ' The control ends 15 px narrower and 66 px taller than its designed 245 x 88. The grid
         ' gets all the extra height: 70 + 66 = 136.
-        Me.Width = 230
-        Me.Height = Me.Height + 66
         Label1.Width = 230
         cmdOK.Left = cmdOK.Left - 15
         cmdAbbrechen.Left = cmdAbbrechen.Left - 15
         chkSY_Kataster.Left = chkSY_Kataster.Left - 15
         chkSY_Topografie.Left = chkSY_Topografie.Left - 15
         SmartGrid1.Width = SmartGrid1.Width - 15
+        Me.Width = 230
+        Me.Height = Me.Height + 66
 
         SmartGrid1.Height = SmartGrid1.Height + 66
         ' Scaling runs last, so the adjusted sizes are scaled together.
@@ -90,6 +91,7 @@ Public Class ctrlAuswahlhilfe
         ' control give the location (5, 83).
         Me.Location = New System.Drawing.Point((ParentForm.Width / 2 - Me.Width / 2), (ParentForm.Height / 2 - Me.Height / 2))
         Label1.Text = InfoText
+        cmdOK.Visible = True
 
         ' A click right after reopening must not pair with the last click of the previous showing,
         ' so the row memory and the timer are cleared here.
@@ -128,11 +130,13 @@ Public Class ctrlAuswahlhilfe
                     Zuständige_Stelle = RegRead_MIDEVO("Auswahlhilfe", "SY_ZuständigeStelle", "1")
                 End If
 
+                _Vorwahl = Vorwahl
                 If Zuständige_Stelle = 2 Then
                     chkSY_Topografie.Checked = True
                 Else
                     chkSY_Kataster.Checked = True
                 End If
+                _Vorwahl = ""
                 ' Setting a button raises its CheckStateChanged handler, which calls Init again
                 ' with Stelle 1 or 2 and fills the grid. Leaving here stops this outer call from
                 ' filling it a second time.
@@ -140,6 +144,10 @@ Public Class ctrlAuswahlhilfe
             Else
                 ' The registry remembers the Stelle, so the next first showing starts on the same
                 ' button.
+                If Zuständige_Stelle = -1 Then
+                    Zuständige_Stelle = If(chkSY_Topografie.Checked, 2, 1)
+                    _zuständigeStelle = Zuständige_Stelle
+                End If
                 RegWrite_MIDEVO("Auswahlhilfe", "SY_ZuständigeStelle", Zuständige_Stelle)
             End If
         Else
@@ -255,7 +263,7 @@ Public Class ctrlAuswahlhilfe
         ' other, so exactly one stays pressed.
         If chkSY_Kataster.Checked = True Then
             chkSY_Topografie.Checked = False
-            Init(Typ.Symbolcode, Nothing, _ParentForm, "1", , _InfoText)
+            Init(Typ.Symbolcode, Nothing, _ParentForm, "1", _Vorwahl, _InfoText)
         Else
             If chkSY_Topografie.Checked = False Then chkSY_Topografie.Checked = True
         End If
@@ -265,7 +273,7 @@ Public Class ctrlAuswahlhilfe
     Private Sub chkSY_Topografie_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkSY_Topografie.CheckStateChanged
         If chkSY_Topografie.Checked = True Then
             chkSY_Kataster.Checked = False
-            Init(Typ.Symbolcode, Nothing, _ParentForm, "2", , _InfoText)
+            Init(Typ.Symbolcode, Nothing, _ParentForm, "2", _Vorwahl, _InfoText)
         Else
             If chkSY_Kataster.Checked = False Then chkSY_Kataster.Checked = True
         End If
@@ -710,7 +718,7 @@ Public Class ctrlAuswahlhilfe
     Private Sub Spaltenbreiten_anpassen()
         ' With a single text column, it takes the control width less 20. For example, a width of
         ' 230 gives 210 before scaling.
-        SmartGrid1.Columns(1).Width = (Me.Width - 20) * Skalierungsfaktor_X
+        SmartGrid1.Columns(1).Width = Me.Width - 20 * Skalierungsfaktor_X
         SmartGrid1.Columns(2).MinimumWidth = 0
         SmartGrid1.Columns(2).Width = 0
         SmartGrid1.Columns(3).MinimumWidth = 0
