@@ -156,17 +156,21 @@ Public Class ctrlBitteWarten
 
             Do While _Aktualisieren_aktiv
                 Thread.Sleep(200)
-                If ist_Abbruch_möglich Then
-                    Cursor_Default()
-                End If
-                Me.Refresh()
-                Me.Invalidate()
-                Me.Update()
-                Application.DoEvents()
+                Me.Invoke(New EventHandler(AddressOf Aktualisieren_UI))
             Loop
 
         Catch ex As Exception
         End Try
+    End Sub
+
+    Private Sub Aktualisieren_UI(ByVal sender As Object, ByVal e As EventArgs)
+        If ist_Abbruch_möglich Then
+            Cursor_Default()
+        End If
+        Me.Refresh()
+        Me.Invalidate()
+        Me.Update()
+        Application.DoEvents()
     End Sub
 
     Public Sub Stoppen()
