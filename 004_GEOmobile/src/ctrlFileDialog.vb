@@ -57,6 +57,7 @@ Public Class ctrlFileDialog
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        If Me.Tree_Verzeichnisse.SelectedNode Is Nothing Then Exit Sub
         _Gewählter_Dateiname = System.IO.Path.Combine(CStr(Me.Tree_Verzeichnisse.SelectedNode.Tag), txtDateiname.Text)
         ' Sets the same flag as cancel, so only a non-empty Gewählter_Dateiname tells OK apart
         ' from cancel.
@@ -239,6 +240,7 @@ Public Class ctrlFileDialog
             End If
             Me.Tree_Dateien.EndUpdate()
         Catch ex As Exception
+            Me.Tree_Dateien.EndUpdate()
             Funktionen.Fehlerdialog(ex, "Fehler bei der Ermittlung der Dateien im Verzeichnis '" & Verzeichnis & "'!")
         End Try
         Funktionen.Cursor_Default()
