@@ -284,7 +284,11 @@ Public Class ctrlGNSS_Internetzugang
 
     Private Sub vorheriges_Control()
 
-        If CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtProfilname Then
+        If Me.cmdOK.Focused Then
+            Me.txtKennwort.SetFocus()
+        ElseIf Me.cmdAbbrechen.Focused Then
+            Me.cmdOK.Focus()
+        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtProfilname Then
             Me.cmdAbbrechen.Focus()
         ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtAPN Then
             Me.txtProfilname.SetFocus()
@@ -294,10 +298,6 @@ Public Class ctrlGNSS_Internetzugang
             Me.txtPIN.SetFocus()
         ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtKennwort Then
             Me.txtBenutzername.SetFocus()
-        ElseIf Me.cmdOK.Focused Then
-            Me.txtKennwort.SetFocus()
-        ElseIf Me.cmdAbbrechen.Focused Then
-            Me.cmdOK.Focus()
         End If
 
     End Sub
