@@ -287,7 +287,7 @@ Partial Class ctrlGNSS_RTK_Profil
         Me.txtPort.LabelShortcutForeColor = System.Drawing.Color.Red
         Me.txtPort.LabelWidth = 140
         Me.txtPort.LineAlign = Resco.Controls.DetailView.VerticalAlignment.Middle
-        Me.txtPort.MaxLength = 4
+        Me.txtPort.MaxLength = 5
         Me.txtPort.Name = "txtPort"
         Me.txtPort.TextFont = New System.Drawing.Font("Tahoma", 10.0!, System.Drawing.FontStyle.Regular)
         '
