@@ -253,7 +253,12 @@ Public Class ctrlGNSS_allgemeine_Einstellungen
     End Sub
     Private Sub vorheriges_Control()
         ' Backwards from the first field wraps to Abbrechen.
-        If DetailView_MideVo1.SelectedItem Is cmbKQ Then
+        If cmdOK.Focused Then
+            cmbTransformationssatz.SetFocus()
+        ElseIf cmdAbbrechen.Focused Then
+            cmdOK.Focus()
+
+        ElseIf DetailView_MideVo1.SelectedItem Is cmbKQ Then
             cmdAbbrechen.Focus()
         ElseIf DetailView_MideVo1.SelectedItem Is txtKQ Then
             cmbKQ.SetFocus()
@@ -281,11 +286,6 @@ Public Class ctrlGNSS_allgemeine_Einstellungen
 
         ElseIf DetailView_MideVo1.SelectedItem Is cmbTransformationssatz Then
             txtMessung_auto_beenden_Epochen.SetFocus()
-
-        ElseIf cmdOK.Focused Then
-            cmbTransformationssatz.SetFocus()
-        ElseIf cmdAbbrechen.Focused Then
-            cmdOK.Focus()
 
         End If
     End Sub
