@@ -391,6 +391,7 @@ Public Class ctrlGPS_Bogenschnitt
                         Else
                             Call Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Datei '" & Pfad_GPS_Datei & "' ist nicht vorhanden!")
                             Me._Daten_aus_Datei_Testmodus = False
+                            GPS_Daten_werden_aus_Datei_eingelesen = False
 
                             GPS_Antenne = Nothing
                             GPS_Antenne = myfrmParameter.GPS_Antenne_aktivieren(Parameter.GPS_Antennentyp, Parameter.GPS_Schnittstelle)
@@ -1316,11 +1317,10 @@ Public Class ctrlGPS_Bogenschnitt
                 '| GGA holen:
                 Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten)
                 If Not GGA_ReferenzrichtungOLD Is Nothing Then
-                    ' NMEA GGA gives latitude as ddmm.mmmm. Dividing by 100 only moves the point
-                    ' and keeps the minutes packed in the fraction, e.g. 4807.038 becomes 48.07038
-                    ' (48° 07.038'), not decimal degrees.
-                    Punkt_oder_Sonne.GGA_Breite = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Breite) / 100
-                    Punkt_oder_Sonne.GGA_Länge = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Länge) / 100
+                    ' NMEA GGA gives latitude as ddmm.mmmm (kept with a comma). It is converted to
+                    ' decimal degrees, e.g. 4807,038 (48° 07.038') becomes 48.1173.
+                    Punkt_oder_Sonne.GGA_Breite = Global.NorbeTia.GPS.Funktionen.Breite_ToDouble(GGA_ReferenzrichtungOLD.Daten_GGA.Breite)
+                    Punkt_oder_Sonne.GGA_Länge = Global.NorbeTia.GPS.Funktionen.Länge_ToDouble(GGA_ReferenzrichtungOLD.Daten_GGA.Länge)
                 End If
                 '+--------------------------------------------------
                 Richtungswinkel_Sonne_zu_GPS = Funktionen.GPS.Absteckung_Sonnenwinkel(Punkt_oder_Sonne)
@@ -1473,8 +1473,8 @@ Public Class ctrlGPS_Bogenschnitt
                 '| GGA holen:
                 Dim GGA_ReferenzrichtungOLD As Global.NorbeTia.GPS.GPS_Datensatz = Global.NorbeTia.GPS.Funktionen.Hole_aktuellsten_Satz_aus_Cache(Me._GPS_Daten, Global.NorbeTia.GPS.GPS_Datensatz.mögliche_Arten.GGA_GPS_Positionsdaten)
                 If Not GGA_ReferenzrichtungOLD Is Nothing Then
-                    Punkt_oder_Sonne.GGA_Breite = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Breite) / 100
-                    Punkt_oder_Sonne.GGA_Länge = CDbl(GGA_ReferenzrichtungOLD.Daten_GGA.Länge) / 100
+                    Punkt_oder_Sonne.GGA_Breite = Global.NorbeTia.GPS.Funktionen.Breite_ToDouble(GGA_ReferenzrichtungOLD.Daten_GGA.Breite)
+                    Punkt_oder_Sonne.GGA_Länge = Global.NorbeTia.GPS.Funktionen.Länge_ToDouble(GGA_ReferenzrichtungOLD.Daten_GGA.Länge)
                 End If
                 '+--------------------------------------------------
                 Richtungswinkel_Sonne_zu_GPS = Funktionen.GPS.Absteckung_Sonnenwinkel(Punkt_oder_Sonne)
