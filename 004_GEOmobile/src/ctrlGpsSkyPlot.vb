@@ -356,7 +356,7 @@ Public Class ctrlGpsSkyPlot
             ' The portrait control is 240 wide, and the button moves to x 120 so that its 116
             ' width ends at 236. This keeps it to the right of the legend, which ends at 110 at
             ' scale 1.
-            Me.Size = New Size(240, 200)
+            Me.Size = New Size(240, 256)
             cmdSatellitenanzeige.Location = New Point(120, 3)
         End If
 
