@@ -231,7 +231,7 @@ Public Class ctrlInputbox
         DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
-    Private Sub ctrlInputbox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown, TextBox1.KeyDown, cmdOK.KeyDown, cmdAbbrechen.KeyDown
+    Private Sub ctrlInputbox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown, TextBox1.KeyDown, cmdOK.KeyDown, cmdAbbrechen.KeyDown, TextBox2.KeyDown, cmbAuswahl.KeyDown
         ' A device key mapped to TAB is turned into a real Tab, with Shift kept. A real Tab is
         ' excluded so it is not sent a second time.
         If e.KeyCode <> Keys.Tab AndAlso Globale_Objekte.Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Globale_Objekte.Tastaturbelegung.Taste_TAB Then
