@@ -39,8 +39,8 @@ Public Class ctrlInputbox_Liste
                 ' Presets are indexed like the captions, so the list needs at least as many
                 ' entries as there are captions.
                 Einzelfeld.Texteingabe = Text_Vorbelegungen(i)
-                Einzelfeld.TextBox1.Beschreibung_OnScreen_Tastatur = Text_Vorbelegungen(i)
             End If
+            Einzelfeld.TextBox1.Beschreibung_OnScreen_Tastatur = Feld_Beschriftungen(i)
             TouchPanel1.Controls.Add(Einzelfeld)
             ' Rows are stacked in unscaled pixels, for example row 3 at 3 * 30 = 90, before the
             ' scaling below.
