@@ -83,13 +83,15 @@ Public Class ctrlLibelle
                 Threading.Thread.Sleep(25)
                 Application.DoEvents()
                 If StoppUhr.ElapsedMilliseconds > 5000 Then 'Timeout nach 5 Sekunden
-                    _Thread_Neigungswinkel.Abort()
+                    If _Thread_Neigungswinkel IsNot Nothing Then _Thread_Neigungswinkel.Abort()
                     _ermittle_Neigungswinkel_läuft = False
                 End If
             Loop
             StoppUhr.Stop()
             _Thread_Neigungswinkel = Nothing
-            ' Redraw and event only on a change; identical readings raise nothing.
+            ' A failed reading is always redrawn; otherwise redraw and event only on a change, and
+            ' identical readings raise nothing.
+            If Not _ermittle_Neigungswinkel_ERFOLG Then Me.Invalidate()
             If _CrossIncline <> _CrossIncline_Thread OrElse _LengthIncline <> _LengthIncline_Thread Then 'geändert
                 _CrossIncline = _CrossIncline_Thread
                 _LengthIncline = _LengthIncline_Thread
