@@ -180,7 +180,7 @@ Public Class ctrlLinienerfassung_NurParalleleÄndern
         Try
             ' Empty or unparsable text throws in the conversion and is read as 0, so a blank field
             ' yields an offset of 0.
-            Return CType(txtbox.Text.Replace(".", ","), Double)
+            Return Double.Parse(txtbox.Text.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             Return 0
         End Try
