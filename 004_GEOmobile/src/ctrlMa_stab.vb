@@ -25,7 +25,7 @@ Public Class ctrlMaßstab
         Dim boolRed As Boolean = True
         ' With the default width of 150 the step is 30, so x runs 0, 30, ..., 150. Red segments
         ' start at 0, 60, 120 and 150 (the last is clipped), and a tick is drawn at each x.
-        For x As Integer = 0 To Me.Width Step Me.Width / 5
+        For x As Integer = 0 To Me.Width Step Math.Max(1, Me.Width / 5)
             If boolRed = True Then
                 GraphicsEx.DrawVistaGradient(e.Graphics, Color.Red, _
                        New Rectangle(x, Me.Height / 2, Me.Width / 5, Me.Height / 2), FillDirection.Vertical)
