@@ -83,6 +83,7 @@ Public Class ctrlMenü
     End Sub
 
     Private Sub Tastendruck_in_nächste_Zeile_springen(ByVal Rückwärts As Boolean)
+        If AdvancedList1.SelectedRow Is Nothing Then Return
         Dim alte_Zeile As Integer = AdvancedList1.SelectedRow.Index
         Dim neue_Zeile As Integer = alte_Zeile + CInt(IIf(Rückwärts, -1, 1))
         ' Up and Down stop at the first and last row and do not wrap.
@@ -108,9 +109,9 @@ Public Class ctrlMenü
         _Menüwechsel_läuft = True
         _Menüwechsel_weitergesprungen = weiterspringen
         _Hauptmenüpunkt_Index += CInt(IIf(Not weiterspringen, -1, 1))
-        ' Paging wraps around in both directions. With an empty menu list the index ends at -1,
+        ' Paging wraps around in both directions. With an empty menu list the index ends at 0,
         ' and Zeichne_Hauptmenüpunkt draws nothing.
-        If _Hauptmenüpunkt_Index < 0 Then _Hauptmenüpunkt_Index = _Hauptmenüpunkte.Count - 1
+        If _Hauptmenüpunkt_Index < 0 Then _Hauptmenüpunkt_Index = Math.Max(_Hauptmenüpunkte.Count - 1, 0)
         If _Hauptmenüpunkt_Index > _Hauptmenüpunkte.Count - 1 Then _Hauptmenüpunkt_Index = 0
 
         Zeichne_Hauptmenüpunkt()
@@ -258,9 +259,9 @@ Public Class ctrlMenü
                 If Untermenüpunkte(I1) <> String.Empty Then
                     'einfügen
                     Dim x_Untermenüpunkt As New MenüPunkt
-                    ' The number shown comes from the position in the argument list. An empty
-                    ' entry is skipped but still uses up its number.
-                    x_Untermenüpunkt.Bezeichnung = (I1 + 1) & " - " & Untermenüpunkte(I1)
+                    ' The number shown comes from the position among the kept entries. An empty
+                    ' entry is skipped and uses up no number.
+                    x_Untermenüpunkt.Bezeichnung = (x_Menüpunkt.Untermenüpunkte.Count + 1) & " - " & Untermenüpunkte(I1)
                     x_Untermenüpunkt.Index = I1
                     ' Taken before the Add below, so it equals the position this main menu gets.
                     x_Untermenüpunkt.Index_Obermenüpunkt = Me._Hauptmenüpunkte.Count
