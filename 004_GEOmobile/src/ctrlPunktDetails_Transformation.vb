@@ -28,8 +28,8 @@ Public Class ctrlPunktDetails_Transformation
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        ' The only place the flag is set, and it is never reset, so a reused panel keeps reporting
-        ' True after the first confirm.
+        ' The only place the flag is set to True; initialisiere_Punkte resets it when the panel
+        ' is reused for another run.
         _ist_Abgebrochen = True
     End Sub
 
@@ -37,6 +37,8 @@ Public Class ctrlPunktDetails_Transformation
 
         ' Three decimals in the current culture, e.g. 5432101.23456 gives "5432101.235".
         Dim formatstring As String = "0.000"
+
+        _ist_Abgebrochen = False
 
         txtPNR.Text = PNR1
         If OA1 = String.Empty Then
