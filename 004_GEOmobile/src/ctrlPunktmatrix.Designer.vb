@@ -14,6 +14,7 @@ Partial Class ctrlPunktmatrix
                 If pen_1_A IsNot Nothing Then pen_1_A.Dispose()
                 If brush_A IsNot Nothing Then brush_A.Dispose()
                 If bmp IsNot Nothing Then bmp.Dispose()
+                If tmr_Position IsNot Nothing Then tmr_Position.Dispose()
             End If
         Finally
             MyBase.Dispose(disposing)
