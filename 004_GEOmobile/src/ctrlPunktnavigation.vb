@@ -92,7 +92,7 @@ Public Class ctrlPunktnavigation
 
     Public Sub Setze_Fokus()
         Me.GridPunkte.Focus()
-        If Me.GridPunkte.SelectedCell.RowIndex >= 0 Then
+        If Not Me.GridPunkte.SelectedCell Is Nothing AndAlso Me.GridPunkte.SelectedCell.RowIndex >= 0 Then
             Me.GridPunkte.ActivateCell(Me.GridPunkte.SelectedCell.RowIndex, Me.GridPunkte.SelectedCell.ColumnIndex)
         End If
         Aktiviere_MDI_Hauptfenster_x86()
