@@ -158,12 +158,12 @@ Private Sub txtRichtung_LostFocus(ByVal sender As System.Object, ByVal e As Syst
 End Sub
 
 ''' <summary>
-''' Text is kept with a decimal point, which is turned into a comma before CDbl parses it. Empty or
+''' Text is kept with a decimal point, which is parsed independently of the current culture. Empty or
 ''' unparsable text gives 0, so S, R and Z never throw.
 ''' </summary>
 Private Shared Function TextBox_getDouble(ByVal txtbox As MideVo_Controls.Textbox_MideVo) As Double
     Try
-        TextBox_getDouble = CDbl(txtbox.Text.Replace(".", ","))
+        TextBox_getDouble = Double.Parse(txtbox.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
     Catch ex As Exception
         TextBox_getDouble = 0
     End Try
