@@ -79,7 +79,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
             ' Values beyond ±0.5 are ignored, but the rest of the setter still runs and resends
             ' the unchanged speed. At 0.025 per click that allows 20 clicks in each direction.
             If Math.Abs(value) <= 0.5 Then
-                _HzSpeed = value
+                _HzSpeed = Math.Round(value, 6)
             End If
 
             ' _Joystick_Aktiv works as a gate: only while it is True is the instrument contacted.
@@ -162,7 +162,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
             ' Same rules as HzSpeed: ±0.5 limit, gate on _Joystick_Aktiv, restore on failed
             ' activation.
             If Math.Abs(value) <= 0.5 Then
-                _VSpeed = value
+                _VSpeed = Math.Round(value, 6)
             End If
 
             If _Joystick_Aktiv = True Then
