@@ -225,7 +225,10 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_ALRINOR_TPS_TS
 
         ' If the user declines releasing the lock, the handler exits before the controls are
         ' disabled, so nothing needs re-enabling.
-        If Not Lock_aufheben_Abfrage() Then Exit Sub
+        If Not Lock_aufheben_Abfrage() Then
+            Winkelmessung()
+            Exit Sub
+        End If
 
         Ctrl_Enabled(False, "deaktiviere Joystick...")
 
