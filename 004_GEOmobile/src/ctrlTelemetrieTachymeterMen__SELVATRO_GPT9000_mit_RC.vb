@@ -119,6 +119,8 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_GPT9000_mit_RC
         'AutoLogin
         Zeige_AutoLogin_Status(Parameter.Tachymeter_automatisch_Einloggen)
         'Tracklight ausschalten
+        Tachymetertreiber.Tracklight_An_Aus(False)
+        _Tracklight_ein = False
         Zeige_Tracklight_Status(False)
         'I-Lage
         Zeige_Lagenwechsel_Status(False)
