@@ -537,8 +537,8 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_PS
     Private Sub cmdPowersearch_R_Clicked(sender As Object, e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdPowersearch_R.Clicked
 
         Dim ret As Integer
-        Ctrl_Enabled(False, "suche Prisma...")
         Winkelmessung_auf_Abschluss_warten(False)
+        Ctrl_Enabled(False, "suche Prisma...")
 
         Deaktiviere_Joystick() 'ggf. deaktivieren
 
