@@ -576,7 +576,7 @@ Nicht_überspringen:
     txtBogenlänge.Value = _Berechnung.Bogenlänge.ToString("0.000")
 
     _Letzte_Anzahl = _Berechnung.Zwischenpunktanzahl
-    _Letzte_Bogenlänge = _Berechnung.Bogenlänge
+    _Letzte_Bogenlänge = CDbl(_Berechnung.Bogenlänge.ToString("0.000"))
 
     GoTo Exit_Berechnung_läuft
 
