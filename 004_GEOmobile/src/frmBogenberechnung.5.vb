@@ -19,12 +19,12 @@ Partial Public Class frmBogenberechnung
             'Neupunktbereich aufgefrischt: bitte vorhandene PNR checken!
 
             Dim Anzahl_Bogenpunkte As Integer = txtAnzahlBogenpunkte.Value
-            Dim Startpunktnummer As Integer = txtPNR_N.Value
+            Dim Startpunktnummer As Decimal = Convert.ToDecimal(CStr(txtPNR_N.Value).Replace(".", ","))
 
             ' The range includes both ends, so Anzahl+1 numbers are checked. Start 100 with 5 arc
             ' points checks 100 to 105.
-            For Nummer As Integer = Startpunktnummer To Startpunktnummer + Anzahl_Bogenpunkte
-                If GEO_mobile.Funktionen.ist_PNR_vorhanden(Nummer) Then
+            For Nummer As Integer = 0 To Anzahl_Bogenpunkte
+                If GEO_mobile.Funktionen.ist_PNR_vorhanden((Startpunktnummer + Nummer).ToString.Replace(",", ".")) Then
                     blnBereits_vorhanden = True
                     Exit For
                 End If
@@ -312,12 +312,12 @@ Partial Public Class frmBogenberechnung
                                     ' stored minus computed is passed on. Computed X 1000.20 and
                                     ' stored X 1000.00 give -0.20. The arguments are passed in Y,
                                     ' X, Z order.
-                                    Dim myDiffX As Double = _Berechnung.Zwischenpunkte(i).X
-                                    If aktLage_Alt IsNot Nothing Then myDiffX -= aktLage_Alt.X
-                                    Dim myDiffY As Double = _Berechnung.Zwischenpunkte(i).Y
-                                    If aktLage_Alt IsNot Nothing Then myDiffY -= aktLage_Alt.Y
-                                    Dim myDiffZ As Double = _Berechnung.Zwischenpunkte(i).Z
-                                    If aktHöhe_Alt IsNot Nothing Then myDiffZ -= aktHöhe_Alt.ci
+                                    Dim myDiffX As Double = 0
+                                    If aktLage_Alt IsNot Nothing Then myDiffX = _Berechnung.Zwischenpunkte(i).X - aktLage_Alt.X
+                                    Dim myDiffY As Double = 0
+                                    If aktLage_Alt IsNot Nothing Then myDiffY = _Berechnung.Zwischenpunkte(i).Y - aktLage_Alt.Y
+                                    Dim myDiffZ As Double = 0
+                                    If aktHöhe_Alt IsNot Nothing Then myDiffZ = _Berechnung.Zwischenpunkte(i).Z - aktHöhe_Alt.ci
 
                                     myDiffX *= -1
                                     myDiffY *= -1
