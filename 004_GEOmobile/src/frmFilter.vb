@@ -374,7 +374,7 @@ Public Class frmFilter
             ' With no match the dialog stays open and the last filter is kept, so the next opening
             ' shows the previous successful criteria.
             If Filter_Punkte.Count = 0 Then
-                Messagebox_mit_Standardbuttons_anzeigen("Keine den Filterkriterien entsprechenden Punkte gefunden.", MessageBoxButtons.OK, CType(MessageBoxIcon.Asterisk, MessageBoxDefaultButton), MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+                Messagebox_mit_Standardbuttons_anzeigen("Keine den Filterkriterien entsprechenden Punkte gefunden.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Asterisk, CType(-1, MessageBoxDefaultButton))
                 cmdOK.Focus()
             Else
                 Letzter_Ausgeführter_Filter = Filter
@@ -443,7 +443,7 @@ Public Class frmFilter
 
             ' An empty or blank number beeps and skips the search, so Ermittle_Ähnliche_PNR is
             ' never called with an empty ending.
-            If PNR Is Nothing OrElse PNR.Trim = "" Then
+            If PNR Is Nothing OrElse PNR.Trim.Replace("%", "") = "" Then
                 Erfolgreich_vervollständigt = False
                 Beep()
             End If
