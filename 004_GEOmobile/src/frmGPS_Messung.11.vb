@@ -419,7 +419,7 @@ Partial Public Class frmGPS_Messung
       cmdSeiteWechseln.Height = 22 * Skalierungsfaktor_Y 'Button
       cmbTransformationssatz.Visible = False
       cmdTransformationssatz_Info.Visible = False
-      Item49.Visible = True
+      Item49.Visible = False
     End If
   End Sub
 
@@ -476,6 +476,7 @@ Partial Public Class frmGPS_Messung
   ''' <remarks></remarks>
   Private Function Prüfe_fortgesetzte_Messung() As Boolean
     'Neuer Eintrag (Automatische Suche der letzten Eingaben)
+    Dim BitteWarten As ctrlBitteWarten = Nothing
     Try
 
       Dim Berechnung_fortgesetzte_Messung As Berechnung
@@ -484,7 +485,7 @@ Partial Public Class frmGPS_Messung
       If Berechnung_fortgesetzte_Messung IsNot Nothing Then
         _Berechnung_zum_Bearbeiten = Berechnung_fortgesetzte_Messung
 
-        Dim BitteWarten As ctrlBitteWarten = Nothing
+        BitteWarten = Nothing
         Dim Schritte As Integer
         Dim MaxStep As Integer = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritteAnzahl(_Berechnung_zum_Bearbeiten.ID, Berechnungsschritt.Typdefinitionen_BS.GPS_erfassen)
         ' The wait form is shown only for more than 100 stored steps. For smaller calculations it
@@ -530,6 +531,7 @@ Partial Public Class frmGPS_Messung
         If BitteWarten IsNot Nothing Then
           BitteWarten.Stoppen()
           BitteWarten.Dispose()
+          BitteWarten = Nothing
         End If
 
         'GPS_Punkte mit gleicher PNR zusammenfassen:
@@ -565,6 +567,10 @@ Partial Public Class frmGPS_Messung
       End If
       Return False
     Catch ex As Exception
+      If BitteWarten IsNot Nothing Then
+        BitteWarten.Stoppen()
+        BitteWarten.Dispose()
+      End If
       ' Clearing the edit target keeps Load from treating a half-read calculation as a continued
       ' one.
       _Berechnung_zum_Bearbeiten = Nothing
