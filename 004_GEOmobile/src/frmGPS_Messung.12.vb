@@ -73,7 +73,7 @@ Partial Public Class frmGPS_Messung
             Beep()
             Dim Ergebnis = Messagebox_mit_Standardbuttons_anzeigen("Höhe < 0m!" & Environment.NewLine & Environment.NewLine & _
                                                     "Möchten Sie trotzdem fortfahren?", MessageBoxButtons.OKCancel, _
-                                                    CType(MessageBoxIcon.Question, MessageBoxDefaultButton), MessageBoxIcon.None, _
+                                                    MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, _
                                                     MessageBoxDefaultButton.Button2)
             If Ergebnis = MsgBoxResult.Cancel Then
                 Me.txtPNR_N.SetFocus()
@@ -571,7 +571,7 @@ Partial Public Class frmGPS_Messung
 
                     ' The hour is shifted back by 2 during daylight saving time and by 1
                     ' otherwise. For example, 14:05:09 local summer time gives "120509.00".
-                    Dim Zeitstempel = Now.Hour - If(Now.IsDaylightSavingTime, 2, 1)    'Zeitzone nach unten verschieben, damit kein "Gestern" entsteht
+                    Dim Zeitstempel = Now.AddHours(-If(Now.IsDaylightSavingTime, 2, 1)).Hour    'Zeitzone nach unten verschieben, damit kein "Gestern" entsteht
                     Dim Stunde = Zeitstempel.ToString.PadLeft(2, CChar("0"))
                     Dim Minuten = Now.Minute.ToString.PadLeft(2, CChar("0"))
                     Dim Sekunden = Now.Second.ToString.PadLeft(2, CChar("0"))
