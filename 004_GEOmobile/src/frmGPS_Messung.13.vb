@@ -54,7 +54,7 @@ Partial Public Class frmGPS_Messung
             If sMeldung <> "" Then
                 ' The selected item, or else the active control, is remembered so focus can return
                 ' to it after the message box.
-                Using aktLstItem As Resco.Controls.DetailView.Item = DetailView1.SelectedItem
+                Dim aktLstItem As Resco.Controls.DetailView.Item = DetailView1.SelectedItem
                     Dim hActControl As Windows.Forms.Control = Nothing
                     If aktLstItem Is Nothing Then
                         hActControl = Funktionen.ActiveControl(Me)
@@ -84,7 +84,6 @@ Partial Public Class frmGPS_Messung
                         ' nichts machen 
                     End Try
 
-                End Using
             End If
         End If
 
