@@ -112,6 +112,7 @@ Partial Public Class frmGPS_Messung
             End If
 
         Catch Ex
+            Me.Enabled = True
             Fehlerdialog(Ex, "Fehler beim Verbindungsaufbau!")
         End Try
         ' Reached after success or after a caught error. The early Exit Sub paths return before
