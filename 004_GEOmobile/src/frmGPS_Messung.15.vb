@@ -282,6 +282,7 @@ Partial Public Class frmGPS_Messung
                         Neuauswertung_wurde_abgebrochen = True
                         ' Double.MinValue signals a cancelled evaluation to the caller;
                         ' Neuauswertung_wurde_abgebrochen is set as well.
+                        If Not cursor_default_gesetzt Then Cursor_Default()
                         Return Double.MinValue
                     End If
                     Form_Dispose_x86(myfrmGPSMessung_Referenzhöhen)
