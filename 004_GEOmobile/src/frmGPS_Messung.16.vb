@@ -192,7 +192,10 @@ start:
                     'ob automatisch oder per Maus eingegeben hier eingesetzte PNR übernehmen
                     txtSG_Punkt_N.Value = _zuletzt_gemessene_PNR_Achsabsteckung
 
-                    Aktuelle_Achsabsteckung_zu_Zielpunkten_übertragen(True)
+                    If Not Aktuelle_Achsabsteckung_zu_Zielpunkten_übertragen(True) Then
+                        txtSG_Punkt_N.Value = PNR_aktuell
+                        Exit Sub
+                    End If
 
                     txtSG_Punkt_N.Value = PNR_aktuell
 
