@@ -253,8 +253,6 @@ End Sub
         Try
             _GNSS_allgemeine_Einstellungen_werden_angezeigt = True
 
-            _ctrlGNSS_allgemeine_Einstellungen = New ctrlGNSS_allgemeine_Einstellungen
-
             Cursor_Waitcursor()
             Application.DoEvents()
 
@@ -324,7 +322,7 @@ End Sub
                     Else
                         Globale_Objekte.Transformationssatz_für_GPS = Nothing
                     End If
-                Else
+                ElseIf Globale_Objekte.Parameter.GPS_Transformationssatz = String.Empty OrElse Globale_Objekte.Parameter.GPS_Transformationssatz = Text_kein_Transformationssatz Then
                     Globale_Objekte.Transformationssatz_für_GPS = Nothing
                 End If
 
