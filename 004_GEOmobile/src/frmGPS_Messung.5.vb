@@ -196,7 +196,9 @@ Partial Public Class frmGPS_Messung
                         ' stored antenna type and interface parameters.
                         Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Datei '" & Dateipfad & "' ist nicht vorhanden!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
                         _Daten_aus_Datei_Testmodus = False
+                        Globale_Objekte.GPS_Daten_werden_aus_Datei_eingelesen = False
                         'Test der Vorhandensein der gps.txt in der Klasse, da hier die Antennen aktiviert werden
+                        If Globale_Objekte.GPS_Antenne IsNot Nothing Then If Globale_Objekte.GPS_Antenne.Antenne_verbunden = True Then Globale_Objekte.GPS_Antenne.Antenne_trennen(False)
                         Globale_Objekte.GPS_Antenne = Nothing
                         Globale_Objekte.GPS_Antenne = Globale_Objekte.myfrmParameter.GPS_Antenne_aktivieren(Globale_Objekte.Parameter.GPS_Antennentyp, Globale_Objekte.Parameter.GPS_Schnittstelle)
                     End If
@@ -406,6 +408,8 @@ Partial Public Class frmGPS_Messung
                                 Exit Sub
                             ElseIf cmdAGDialog.Focused Then
                                 cmdLinksNeu.Focus()
+                                e.Handled = True
+                                Exit Sub
                             ElseIf cmdMessung_StartStop.Focused Then
                                 'Nur Focus neu setzen, damit erstes Feld angesprochen wird
                                 DetailView1.Focus()
