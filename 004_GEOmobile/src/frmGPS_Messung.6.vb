@@ -488,13 +488,13 @@ Partial Public Class frmGPS_Messung
             Dim PNR_neu, PNR_zuletzt As String
 
             ' The new number is the last point's PNR plus Parameter.PN_Inkrement. Both are parsed
-            ' as decimals after '.' is turned into ','. With a comma decimal culture, "100.1" plus
+            ' as invariant decimals after ',' is turned into '.'. In any culture, "100.1" plus
             ' "1" gives 101.1, which is written back as "101.1". A PNR that does not parse throws
             ' here, before the list is changed.
             PNR_zuletzt = _GPS_Punkte.Item(_GPS_Punkte.Count - 1).PNR
 
             ' die GPS_Punktnummer (PNR) sollte immer hochgezählt werden
-            PNR_neu = (Convert.ToDecimal(PNR_zuletzt.Replace(".", ",")) + Convert.ToDecimal(Parameter.PN_Inkrement.Replace(".", ","))).ToString.Replace(",", ".")
+            PNR_neu = (Convert.ToDecimal(PNR_zuletzt.Replace(",", "."), CultureInfo.InvariantCulture) + Convert.ToDecimal(Parameter.PN_Inkrement.Replace(",", "."), CultureInfo.InvariantCulture)).ToString(CultureInfo.InvariantCulture).Replace(",", ".")
 
             Punkt_neu.PNR = PNR_neu
 
