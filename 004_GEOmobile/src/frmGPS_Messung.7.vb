@@ -14,10 +14,9 @@ Partial Public Class frmGPS_Messung
     ''' One handler serves ABM, GST, DES and KST.
     ''' </summary>
     Private Sub txtABM_LostFocus(sender As Object, e As Resco.Controls.DetailView.ItemEventArgs) Handles txtABM.LostFocus, txtGST.LostFocus, txtDES.LostFocus, txtKST.LostFocus
-        Using comp = CType(sender, ItemNumeric_MideVo)
-            ' A value of 0 counts as no entry, so the field is cleared instead of showing 0.
-            If comp.Value = 0 Then comp.Value = Nothing
-        End Using
+        Dim comp = CType(sender, ItemNumeric_MideVo)
+        ' A value of 0 counts as no entry, so the field is cleared instead of showing 0.
+        If comp.Value = 0 Then comp.Value = Nothing
     End Sub
 #End Region
 
@@ -218,7 +217,7 @@ Partial Public Class frmGPS_Messung
                 Dim Token As String
                 Token = Auswahlhilfe.Gewählte_Kennung()
 
-                Funktionen.Bemerkung_AUTOGRAF_Vorlage_prüfen_und_ggf_ausführen(Token, txtSY.Value)
+                Funktionen.Bemerkung_AUTOGRAF_Vorlage_prüfen_und_ggf_ausführen(Token, If(_Auswahlhilfe_Item Is txtAbsteckung_Bemerkung, txtAbsteckung_SY.Value, If(_Auswahlhilfe_Item Is txtAchsabsteckung_Bemerkung, txtAchsabsteckung_SY.Value, txtSY.Value)))
                 Funktionen.Eigenschaftsfeld_Variablen_abfragen(Token)
 
                 ' The remark is stored only after the template check and the variable query have
