@@ -238,6 +238,7 @@ Public Class frmGPS_Messung_Mittelung
         ' dialog stays open.
         If Gewählte_Indizes().Count < 1 Then
             Messagebox_mit_Standardbuttons_anzeigen("Bitte wählen Sie mindestens eine Messung für die Mittelung aus!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            _Escape_gedrückt = False
             Exit Sub
         End If ' Gewählte_Indizes.Count < 1
 
@@ -485,7 +486,8 @@ Public Class frmGPS_Messung_Mittelung
                                 Datum_Zeit_Min = .Datum
                                 VRS_Min = .VRS
                                 Index_Min = _Punkt_Indizes(Index)
-                            ElseIf .Datum > Datum_Zeit_Max Then
+                            End If
+                            If .Datum > Datum_Zeit_Max Then
                                 Datum_Zeit_Max = .Datum
                                 VRS_Max = .VRS
                                 Index_Max = _Punkt_Indizes(Index)
