@@ -314,7 +314,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
             mytextbox = txtPNR_4
         End If
 
-        If myPunktliste.Count > 0 Then
+        If myPunktliste.Count > myPNR_Matrix Then
             ' The dialog was seeded with the earlier points in order 1 to 4, so the point for this
             ' button is read at index myPNR_Matrix (1 to 3), not at index 0.
             mytextbox.Value = myPunktliste.Item(myPNR_Matrix).bn.Punktnummer
