@@ -369,6 +369,9 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
 
                 Call Funktionen.PNR_Eingabefeld_PunktInfo(Header3Pkt_Y, False, _XY_Maximale_Anzahl_Zeichen, _Punkt_Lagen(2))
                 Call Funktionen.PNR_Eingabefeld_PunktInfo(Header3Pkt_X, True, _XY_Maximale_Anzahl_Zeichen, _Punkt_Lagen(2))
+
+                Call Funktionen.PNR_Eingabefeld_PunktInfo(Header4Pkt_Y, False, _XY_Maximale_Anzahl_Zeichen, _Punkt_Lagen(3))
+                Call Funktionen.PNR_Eingabefeld_PunktInfo(Header4Pkt_X, True, _XY_Maximale_Anzahl_Zeichen, _Punkt_Lagen(3))
             End If
 
             Me.DetailView1.Focus()
