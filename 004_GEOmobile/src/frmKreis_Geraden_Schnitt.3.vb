@@ -395,6 +395,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
             'Parallelpunkt suchen 
             If Char.ToLower(e.KeyChar) = "p" AndAlso DetailView1.Focused _
             AndAlso DetailView1.SelectedItem Is txtRaute1 Then
+                e.Handled = True
                 ' "p" on txtRaute1 asks for a point through which the parallel runs. Blank input
                 ' leaves the parallel point unchanged and skips the recalculation.
                 Dim PNR_neu As String
