@@ -295,6 +295,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
     Private Sub Berechnung_Ausgangswerte_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
         ' An existing start-values step is reused so it is updated rather than stored a second
         ' time.
@@ -333,6 +334,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
     Private Sub Berechnung_zu_aktuellem_Punkt_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
         ' Start values are saved before the first new point so the calculation always has its
         ' reference step.
