@@ -77,6 +77,7 @@ Partial Public Class frmMain
     ''' attempt asks again and keeps changes unless the discard option is chosen again.
     ''' </summary>
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        Dim TouchScrolling_vorher As Boolean = CtrlMenü1.AdvancedList1.TouchScrolling
         CtrlMenü1.AdvancedList1.TouchScrolling = False
         Application.DoEvents()
         Dim result As MsgBoxResult
@@ -91,6 +92,7 @@ Partial Public Class frmMain
         If result <> MsgBoxResult.Ok Then
             Beenden_ohne_Nachfrage = False
             Beenden_Änderungen_Verwerfen = False
+            CtrlMenü1.AdvancedList1.TouchScrolling = TouchScrolling_vorher
             e.Cancel = True
         Else
             ' The Geo8 exchange checks are switched off on confirmed exit only. A cancelled
