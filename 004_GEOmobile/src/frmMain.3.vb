@@ -214,7 +214,7 @@ Partial Public Class frmMain
         ' Compares the date text only, so this check runs at most once per calendar day.
         If datum_letzte_Abfrage <> Now.ToString("dd.MM.yyyy") Then 'bei >= funktioniert vorhergehender Arbeitstag nicht (irgendein Bug in VB)
           Dim Datei_Projektdatenbank As New FileInfo(Globale_Objekte.Datenbank_Projekt_Pfad)
-          If Datei_Projektdatenbank.LastWriteTime.Day <> Now.Day Then 'die Anfrageroutine für die ZÜ (First UpDate) und das eigene Dateidatum kann nicht mitgezählt werden!
+          If Datei_Projektdatenbank.LastWriteTime.Date <> Now.Date Then 'die Anfrageroutine für die ZÜ (First UpDate) und das eigene Dateidatum kann nicht mitgezählt werden!
             'wenn der Meßstapel vom selben Projekt ist:
             Dim letzter_Bearbeitungstag As DateTime
             ' The project file's time is the fallback. The working copy's time is used instead
