@@ -121,6 +121,7 @@ Partial Public Class frmMain
 
       'Importdateien auf .pkt und .s überprüfen
       Dim Ueberlauf_Fenster As MideVo_Controls.NorbeTia_OverlayForm = Nothing
+      Dim Aktuelle_Importdatei As String = Nothing
 
       Try
 
@@ -130,6 +131,7 @@ Partial Public Class frmMain
 
         For Zähler As Integer = 0 To Geo8_Importdateien.Length - 1
           Dim Datei As New IO.FileInfo(Geo8_Importdateien(Zähler))
+          Aktuelle_Importdatei = Geo8_Importdateien(Zähler)
           ' The last character of the name is swapped for "pkt", e.g. "Baustelle.s" becomes
           ' "Baustelle.pkt". This relies on the extension being exactly "s".
           Dim PKT_Datei As String = Path.Combine(Globale_Objekte.ImportPfad, Datei.Name.Substring(0, Datei.Name.Length - 1) + "pkt")
@@ -179,8 +181,14 @@ Partial Public Class frmMain
         Next
       Catch ex As Exception
         ' After an error the rest of this tick's files are skipped. The .s file of the failed
-        ' import was not deleted, so it is tried again on the next tick.
+        ' import is deleted, so it is not tried again on the next tick; the .pkt file stays.
         Me.Enabled = True
+        Fehler_Log_Datei_schreiben(ex, "Fehler beim automatischen GEO8-Import!", False)
+        Try
+          If Aktuelle_Importdatei IsNot Nothing Then File.Delete(Aktuelle_Importdatei)
+        Catch
+        End Try
+        Fehlerdialog(ex, "Fehler beim automatischen GEO8-Import!")
         If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
       End Try
 
@@ -334,7 +342,7 @@ Partial Public Class frmMain
     Do
       Projektname_neu = Funktionen.Inputbox("neues Projekt anlegen", True, Projektname_Vorgabe, "Projektname:", False, Nothing, 0, False)
 
-      If Projektname_neu.ToLower.Trim.EndsWith(".db") Then Projektname_neu = Projektname_neu.Substring(0, Projektname_neu.IndexOf(".db"))
+      If Projektname_neu.ToLower.Trim.EndsWith(".db") Then Projektname_neu = Projektname_neu.Substring(0, Projektname_neu.ToLower.IndexOf(".db"))
 
       If Global.NorbeTia.Basis.Funktionen.ist_gültiger_Dateiname(Projektname_neu) Then Exit Do
 
