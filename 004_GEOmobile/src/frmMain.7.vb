@@ -276,8 +276,8 @@ Partial Public Class frmMain
                             Dim Temp_Pfad As String = System.IO.Path.Combine(DatenPfad, Zu_löschende_Projekte(i) & ".db")
                             If IO.File.Exists(Temp_Pfad) Then
                                 ' The open project needs its own confirmation inside the loop.
-                                ' Deleting it is not added to Anzahl_Gelöschte_Projekte, so the
-                                ' final message can report fewer deletions than actually happened.
+                                ' Deleting it is counted in Anzahl_Gelöschte_Projekte like any
+                                ' other project.
                                 If Zu_löschende_Projekte(i) = Projektname Then
                                     ' The form is enabled only while this prompt is shown and is
                                     ' disabled again straight after, for the rest of the loop.
@@ -301,6 +301,7 @@ Partial Public Class frmMain
                                         GridProjekte.Focus()
                                         _Vorwahl_Dateiname = ""
                                         _Auftragsnummern_Wahl_Zwingen = True
+                                        Anzahl_Gelöschte_Projekte += 1
                                     End If
                                 Else
                                     '  Eigentlicher Löschvorgang
@@ -361,7 +362,7 @@ Partial Public Class frmMain
 
                 Dim neuer_Name As String = Inputbox("'" & Gewähltes_Projekt & "' umbenennen in:", True, Gewähltes_Projekt, "", False, Nothing, 0, False)
 
-                ' This character check runs only for a project that is not open.
+                ' The character check runs before any path is built from the name.
                 If Not ist_gültiger_Dateiname(neuer_Name) Then
                     Messagebox_mit_Standardbuttons_anzeigen("Der neue Projektname enthält unzulässige Zeichen!" & Environment.NewLine & Environment.NewLine & "Der Dateiname wird nicht geändert.", _
                                                             MessageBoxButtons.OK, _
@@ -401,6 +402,16 @@ Partial Public Class frmMain
             Else
                 ' Projekt ist geöffnet, kann also nur in Ausnahmefällen umbenannt werden
                 Dim neuer_Name As String = Inputbox("'" & Gewähltes_Projekt & "' umbenennen in:", True, Gewähltes_Projekt, "", False, Nothing, 0, False)
+
+                If Not ist_gültiger_Dateiname(neuer_Name) Then
+                    Messagebox_mit_Standardbuttons_anzeigen("Der neue Projektname enthält unzulässige Zeichen!" & Environment.NewLine & Environment.NewLine & "Der Dateiname wird nicht geändert.", _
+                                                            MessageBoxButtons.OK, _
+                                                            MessageBoxDefaultButton.Button1, _
+                                                            MessageBoxIcon.None, _
+                                                            CType(-1, MessageBoxDefaultButton))
+                    GridProjekte.Focus()
+                    Exit Sub
+                End If
 
                 If neuer_Name <> "" AndAlso neuer_Name <> Gewähltes_Projekt Then
                     ' Umbenennung durchführen
