@@ -126,7 +126,9 @@ Partial Public Class frmMesswerte_Editieren
                                         If pnr > Punktbereich_Max Then Punktbereich_Max = pnr
                                     Next
                                 End If
-                                If Punktbereich_Min = Punktbereich_Max Then
+                                If Punkteliste.Count = 0 Then
+                                    Punktbezeichnung = "-"
+                                ElseIf Punktbereich_Min = Punktbereich_Max Then
                                     Punktbezeichnung = Punktbereich_Min
                                 ElseIf Punktbereich_Min.ToString.Length + Punktbereich_Max.ToString.Length >= 16 Then
                                     If Punktbereich_Min.ToString.Length > 8 AndAlso Punktbereich_Max.ToString.Length > 8 Then
