@@ -369,19 +369,20 @@ Partial Public Class frmMesswerte_Editieren
 
         'Diese Funktion bestimmt die Anzahl Neupunkte, die berechnet werden sollen.
         Dim Berechnung_deaktivieren As Boolean
+        Dim Frage_gestellt As Boolean
         Neu_zu_berechnende_Punkte = New List(Of String)
 
         For Messung_in_Meßstapel = 0 To Meßstapel.Length - 1
-            If Not Meßstapel(Messung_in_Meßstapel) Is Nothing Then
+            If Not Meßstapel(Messung_in_Meßstapel) Is Nothing AndAlso Not Frage_gestellt Then
                 For Each Berechnung_in_Messung In Meßstapel(Messung_in_Meßstapel)
                     ' Berechnung_deaktivieren becomes True only when the selection returns 1.
                     ' Without deactivated calculations it stays False.
                     If Not Berechnung_in_Messung.Aktiv Then
                         'Die Punktnummern beibehalten oder löschen?
                         Berechnung_deaktivieren = (Messagebox_mit_Auswahlliste_anzeigen("Deaktivierte Berechnungen vorhanden:" & Environment.NewLine & Environment.NewLine & "Neupunkte aus diesen Berechnungen beibehalten oder löschen?", 0, New String() {"Beibehalten", "Löschen"}, 0) = 1)
-                        ' Exit For leaves only the inner loop. The question is therefore asked
-                        ' once per measurement holding a deactivated calculation, and the last
-                        ' answer decides.
+                        ' Exit For leaves only the inner loop; Frage_gestellt skips the remaining
+                        ' measurements, so the question is asked only once.
+                        Frage_gestellt = True
                         Exit For
                     End If
                 Next
