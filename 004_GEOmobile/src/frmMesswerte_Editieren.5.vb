@@ -123,6 +123,7 @@ Partial Public Class frmMesswerte_Editieren
                 ' Nothing has been deleted yet at this point, so cancelling leaves the stored
                 ' positions and heights unchanged.
                 If Antwort <> vbOK Then
+                    _Neuauswertung_läuft = False
                     Me.Enabled = False
                     Me.Enabled = True
                     Cursor_Default()
@@ -139,6 +140,7 @@ Partial Public Class frmMesswerte_Editieren
 
             'bereinige Punktspeicher, entferne zu ändernde Lagen/Höhen
             Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+            Try
             If Globale_Objekte.Punkte.Count > 0 Then
                 ' The loop runs backwards because RemoveAt shifts every later index. The same
                 ' applies to the position and height loops inside it.
@@ -178,7 +180,9 @@ Partial Public Class frmMesswerte_Editieren
                     End If
                 Next
             End If
+            Finally
             Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+            End Try
 
             'Besonderheit GPS:
             If Globale_Objekte.myfrmGPSMessung IsNot Nothing Then
@@ -281,6 +285,9 @@ Partial Public Class frmMesswerte_Editieren
             If _Fehler_Log.Count > 0 Then Log_anzeigen()
 
         Catch ex As Exception
+            _ctrlBitteWarten.Stoppen()
+            Me.Enabled = False : Me.Enabled = True
+            Cursor_Default()
             Fehlerdialog(ex, "Fehler bei der Neuauswertung!")
         End Try
         ' This is reset after the outer Catch, so an error during the run does not lock the
@@ -332,6 +339,7 @@ Partial Public Class frmMesswerte_Editieren
 
         'DB: BEGIN
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
 
         'Durchläuft die Berechnungsschritte
         If Liste_Berechnungsschritte.Count > 0 Then
@@ -448,8 +456,10 @@ Partial Public Class frmMesswerte_Editieren
             Next
         End If
 
+        Finally
         'DB: End
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
 
     End Sub
 
