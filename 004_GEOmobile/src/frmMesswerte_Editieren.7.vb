@@ -215,6 +215,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim PNR_Bereiche_Nummernliste As List(Of String)
         Dim Restklaffen_verteilen As Boolean = False
         Dim Neupunkt_erfolgreich_berechnet As Boolean
+        Dim Berechnung_überspringen As Boolean = False
 
         'Berechnungsschritte laden
         alle_Schritte = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritte(Berechnung_zum_Bearbeiten.ID)
@@ -290,9 +291,9 @@ Partial Public Class frmMesswerte_Editieren
                                             ' aborts the whole re-evaluation.
                                             Select Case Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Helmerttransformation" & Environment.NewLine & Environment.NewLine & "Keine NEU-Lage zu Paßpunkt " & LN_Ausgangspunkt.Punktnummer & " im Ursprungssystem gefunden!" & Environment.NewLine & Environment.NewLine, 0, New String() {"Berechnung überspringen", "Neuauswertung abbrechen"}, 1)
                                                 Case 0 'Optionsschaltfläche 0 = 1.Schaltfläche = Berechnung überspringen
-                                                    ' Skipping leaves the pair loop without setting a
-                                                    ' flag, so the transformation is still computed from
-                                                    ' the pairs collected before this one.
+                                                    ' Skipping sets a flag and leaves the pair loop; the
+                                                    ' step loop then ends without a transformation.
+                                                    Berechnung_überspringen = True
                                                     Exit For
                                                 Case Else
                                                     _Neuauswertung_Abbruch = True
@@ -345,6 +346,7 @@ Partial Public Class frmMesswerte_Editieren
                                             Fehlender_Punkt_Bescheibung_zu_Berechnung(alle_Schritte(Schritt_Index), 0, Ausgabe_Fehler_Meldung, Ausgabe_Fehler_Lagestatus, CStr(False))
                                             Select Case Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Helmerttransformation" & Environment.NewLine & Environment.NewLine & "Keine NEU-Lage zu Paßpunkt " & LN_Zielpunkt.Punktnummer & " im Zielsystem gefunden!" & Environment.NewLine & Environment.NewLine, 0, New String() {"Berechnung überspringen", "Neuauswertung abbrechen"}, 1)
                                                 Case 0 'Optionsschaltfläche 0 = 1.Schaltfläche = Berechnung überspringen
+                                                    Berechnung_überspringen = True
                                                     Exit For
                                                 Case Else
                                                     _Neuauswertung_Abbruch = True
@@ -370,6 +372,9 @@ Partial Public Class frmMesswerte_Editieren
                                 End If
                             End If
                         Next
+                    End If
+                    If Berechnung_überspringen = True Then
+                        Exit For
                     End If
 
                     'GST_Default should be the lowest possible number of the used PNTs
