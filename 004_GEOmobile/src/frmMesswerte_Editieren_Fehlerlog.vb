@@ -118,6 +118,9 @@ Public Class frmMesswerte_Editieren_Fehlerlog
             ' Selects the first entry so Enter or edit works at once.
             Me.SmartGrid1.ActiveRowIndex = 0
 
+        Else
+            Me.SmartGrid1.EndInit()
+            Me.SmartGrid1.ResumeLayout()
         End If
     End Sub
 
