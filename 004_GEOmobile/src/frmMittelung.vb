@@ -400,7 +400,11 @@ Public Class frmMittelung
         If Indizes.Count > 0 Then
             Me.itmMittel_Y.Text = Me._Mittel_Y.ToString("0.000")
             Me.itmMittel_X.Text = Me._Mittel_X.ToString("0.000")
-            Me.itmMittel_Z.Text = Me._Mittel_Z.ToString("0.000")
+            If Double.IsInfinity(Me._Mittel_Z) OrElse Double.IsNaN(Me._Mittel_Z) Then
+                Me.itmMittel_Z.Text = "-"
+            Else
+                Me.itmMittel_Z.Text = Me._Mittel_Z.ToString("0.000")
+            End If
         Else
             Me.itmMittel_Y.Text = "-"
             Me.itmMittel_X.Text = "-"
