@@ -445,6 +445,7 @@ Partial Public Class frmParameter
                         ' interface before connecting.
                         GPS_Antenne_initialisieren()
 
+                        If Not Globale_Objekte.GPS_Antenne Is Nothing Then
                         Globale_Objekte.GPS_Antenne.ParentForm = Me
                         Try
                             If Globale_Objekte.GPS_Antenne.Antenne_verbunden Then
@@ -464,6 +465,7 @@ Partial Public Class frmParameter
                         End Try
 
                         If Globale_Objekte.GPS_Antenne.Antenne_verbunden Then Globale_Objekte.GPS_Antenne.Antenne_trennen(True)
+                        End If
                     End If
                 End If
             End If
