@@ -320,6 +320,7 @@ Partial Public Class frmPolarpunktberechnung
         ' Set in MouseDown while stopping tracking, so that the same press does not also open the
         ' menu.
         If Me._cmd_Messung_MouseUp_ignorieren Then Exit Sub
+        If Tachymetertreiber Is Nothing Then Exit Sub
         If Tachymetertreiber.ist_Trimble_TPSDK_Treiber Then
             Zeige_TelemetrieTachymeter_Menü(Me, False, Nothing)
         Else
