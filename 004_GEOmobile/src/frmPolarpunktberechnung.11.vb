@@ -221,7 +221,7 @@ Partial Public Class frmPolarpunktberechnung
                     ' A rod point needs two measurements. The first one (lower prism) leads to the
                     ' prompt, and the run started there stores the upper prism and then comes back
                     ' here for evaluation.
-                    If Me.Punktcode_in_Combobox = Berechnungsschritt.mögliche_Punktcodes.Kanalprisma Then
+                    If Me.Punktcode_in_Combobox = Berechnungsschritt.mögliche_Punktcodes.Kanalprisma AndAlso _Messung_Fehler Is Nothing AndAlso (_Messung_Richtung <> 0 OrElse _Messung_Strecke <> 0 OrElse _Messung_Zenit <> 0) Then
                         If _Messung_Kanalpunkt_oberes_Prisma OrElse _Messung_Kanalpunkt_Korrektur_Einzelprisma Then
                             ' Both flags are cleared before the evaluation, so a full remeasure
                             ' chosen there starts again with the lower prism.
