@@ -481,6 +481,8 @@ Partial Public Class frmPolarpunktberechnung
 
     End Sub
     Private Sub txtPNR_Absteckung_Changed(ByVal sender As System.Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles txtPNR_Absteckung.Changed
+        ' Typed input is left for the lost-focus handler to complete.
+        If DetailView1.SelectedItem Is txtPNR_Absteckung Then Exit Sub
         If txtPNR_Absteckung.Value IsNot Nothing AndAlso txtPNR_Absteckung.Value.ToString.Trim <> String.Empty AndAlso txtPNR_Absteckung.Value.ToString.Trim <> "0" Then
             _letzte_PNR_Absteckung = txtPNR_Absteckung.Value.ToString.Trim
         Else
