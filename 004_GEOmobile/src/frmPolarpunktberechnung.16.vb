@@ -153,10 +153,10 @@ Partial Public Class frmPolarpunktberechnung
 
                     End If
 
-                    ' From here on a fresh entry with the default HST and the starting value 100
-                    ' is used. The search above only decides, through its flag, whether it
-                    ' replaces an existing entry or is appended.
-                    _Standpunkt_Höhe = New Höhe
+                    ' From here on the entry gets the default HST and the starting value 100.
+                    ' The search above decides, through its flag, whether a new entry replaces
+                    ' an existing one or is appended.
+                    If _Standpunkt_Höhe Is Nothing Then _Standpunkt_Höhe = New Höhe
                     _Standpunkt_Höhe.Höhenstatus = _Default_HST
                     _Standpunkt_Höhe.ci = 100
 
