@@ -184,9 +184,10 @@ Berechnen_ab_Anfang:
                                 With Temppolarpunkt_i
                                     ' A control point missing from the point store still becomes a
                                     ' fit point if its remark holds an HP= value that can be read.
-                                    ' Here that is accepted without checking for measurement data;
-                                    ' the continued-measurement branch below checks it.
-                                    If .Bemerkung IsNot Nothing AndAlso .Bemerkung.ToUpper.Contains("HP=") = True Then
+                                    ' As in the continued-measurement branch below, this needs code
+                                    ' Anschluss_Z and measurement data.
+                                    If .Punktcode_SelectedIndex = Berechnungsschritt.mögliche_Punktcodes.Anschluss_Z AndAlso .Messdaten_SRZ_vorhanden = True _
+                                        AndAlso .Bemerkung IsNot Nothing AndAlso .Bemerkung.ToUpper.Contains("HP=") = True Then
                                         Temp = HP_aus_Bemerkung(.Bemerkung)
                                         If Temp <> Double.MinValue Then
                                             Berechne_örtliche_Koordinaten(Temppolarpunkt_i, Double.MinValue, Double.MinValue, Double.MinValue, True, 0, False)
@@ -344,9 +345,8 @@ Berechnen_ab_Anfang:
                 End If
 
                 ' The stored list is replaced before the transformation runs. If the dialog is
-                ' cancelled (see the exit below), the next call therefore finds an unchanged set
-                ' and, outside automatic mode, does not offer the transformation again. The list
-                ' holds the same Polarpunkt objects, not copies.
+                ' cancelled (see the exit below), the list is emptied so the next call offers the
+                ' transformation again. The list holds the same Polarpunkt objects, not copies.
                 _letzte_Paßpunkte_freie_Stationierung.Clear()
                 _letzte_Paßpunkte_freie_Stationierung.TrimExcess()
                 _letzte_Paßpunkte_freie_Stationierung.AddRange(_letzte_Paßpunkte)
@@ -398,9 +398,10 @@ Berechnen_ab_Anfang:
                                 End If
                             End If
 
-                            ' A cancel leaves the station point and the _Trafo_ fields untouched,
-                            ' but the stored control list has already been replaced.
+                            ' A cancel leaves the station point and the _Trafo_ fields untouched
+                            ' and empties the stored control list.
                             If myfrmTransformation.Neuauswertung_wurde_abgebrochen = True Then
+                                _letzte_Paßpunkte_freie_Stationierung.Clear()
                                 Exit Sub
                             End If
 
