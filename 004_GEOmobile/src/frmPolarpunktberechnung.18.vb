@@ -229,6 +229,7 @@ Partial Public Class frmPolarpunktberechnung
             Dim Zielpunkt_Anzahl_Anschlusszeile_YX As Integer
 
             Dim Zielpunkt_Liste As New List(Of Zielpunkt_Berechnung)
+            Dim Indizes_ohne_Höhe As New List(Of Integer)
             If chkFortgesetzteMessung.Checked AndAlso _Fortgesetzte_Messung_BerechnungID > 0 Then
                 PP_Liste.AddRange(_Fortgesetzte_Messung_vorherige_Punkte)
             Else
@@ -314,6 +315,7 @@ Partial Public Class frmPolarpunktberechnung
                                 Dim TPH As Double
                                 If Not Standardhöhe Is Nothing Then TPH = Standardhöhe.ci
                                 If HP <> Double.MinValue Then TPH = HP
+                                If Standardhöhe Is Nothing AndAlso HP = Double.MinValue Then Indizes_ohne_Höhe.Add(Zielpunkt_Liste.Count)
 
                                 Dim Höhe_Anschlusspunkt As Double = TPH + PP_Liste(p).Reflektorhöhe - Cos(Z) * Strecke - txtInstrumentenhöhe.Value
                                 Zielpunktdatensatz.Höhe = fns(Höhe_Anschlusspunkt)
@@ -388,7 +390,7 @@ Partial Public Class frmPolarpunktberechnung
                     gewichtete_mittlere_Orientierung += Zielpunkt_Liste(p).Orientierung * Strecke_Gewicht
                     Summe_Strecken += Strecke_Gewicht
                 Next
-                mittlere_Orientierung = gewichtete_mittlere_Orientierung / Summe_Strecken
+                If Summe_Strecken > 0 Then mittlere_Orientierung = gewichtete_mittlere_Orientierung / Summe_Strecken
                 Anzahl_Höhen = 0
                 If chkMitHöhenberechnung.Checked Then
                     For p As Integer = 0 To Zielpunkt_Liste.Count - 1
@@ -397,10 +399,11 @@ Partial Public Class frmPolarpunktberechnung
                             Case Else
                                 Continue For
                         End Select
+                        If Indizes_ohne_Höhe.Contains(p) Then Continue For
                         mittlere_Höhe += Zielpunkt_Liste(p).Höhe
                         Anzahl_Höhen += 1
                     Next
-                    mittlere_Höhe /= Anzahl_Höhen
+                    If Anzahl_Höhen > 0 Then mittlere_Höhe /= Anzahl_Höhen
                 End If
             End If
 
@@ -418,7 +421,7 @@ Partial Public Class frmPolarpunktberechnung
                     ' The measured horizontal distance is taken here without the QStr factor used
                     ' for the coordinates.
                     Zielpunkt_Liste(p).dSx_Streckenabweichung = Zielpunkt_Liste(p).Strecke_aus_Koordinaten - Sin(Z) * Strecke
-                    If chkMitHöhenberechnung.Checked Then
+                    If chkMitHöhenberechnung.Checked AndAlso Not Indizes_ohne_Höhe.Contains(p) Then
                         Zielpunkt_Liste(p).dZx_Höhenabweichung = mittlere_Höhe - Zielpunkt_Liste(p).Höhe
                     End If
                 Next
