@@ -115,6 +115,7 @@ Partial Public Class frmPolarpunktberechnung
             'Punkt existiert ohne Lage - ggf. Lage neu erfassen
             _Verarbeite_Tastendruck = True
             If _Neuauswertung_keine_Meldung_ausgeben OrElse Not Abfrage_Punktdaten_jetzt_eingeben(CStr(txtPNR_Control.Value), Abfrage_Punktdaten_Art.Lage, Nothing) Then
+                Punkt_Objekt = Nothing
                 txtPNR_Control.Value = "0"
                 DetailView1.SelectedItem = txtPNR_Control
                 txtPNR_Control.SetFocus()
@@ -135,6 +136,7 @@ Partial Public Class frmPolarpunktberechnung
                 Punkt_Objekt_Lage = Neue_Lage
                 Punkt_Global_aktualisieren(Punkt_Objekt, False, False, -1)
             Else
+                Punkt_Objekt = Nothing
                 txtPNR_Control.Value = "0"
                 DetailView1.SelectedItem = txtPNR_Control
                 txtPNR_Control.SetFocus()
@@ -366,9 +368,9 @@ Partial Public Class frmPolarpunktberechnung
             RP_Berechnung.Rechnen()
             'Richtung auf den Bereich von 0 bis 400g bringen
             If RP_Berechnung.StreckeGer.Richtung < 0 Then
-                RP_Berechnung.StreckeGer.Richtung += 400
-            ElseIf RP_Berechnung.StreckeGer.Richtung >= 400 Then
-                RP_Berechnung.StreckeGer.Richtung -= 400
+                RP_Berechnung.StreckeGer.Richtung += 2 * Math.PI
+            ElseIf RP_Berechnung.StreckeGer.Richtung >= 2 * Math.PI Then
+                RP_Berechnung.StreckeGer.Richtung -= 2 * Math.PI
             End If
 
             'Werte in Anzeige zeigen
