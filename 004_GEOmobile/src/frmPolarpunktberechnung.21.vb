@@ -191,7 +191,7 @@ Partial Public Class frmPolarpunktberechnung
                             'Ermittelten Messwert anzeigen
                             Absteckung_Differenzen_anzeigen(True)
                             'Absteckwerte rechnen
-                            Absteckwerte_rechnen()
+                            Absteckwerte_rechnen(True)
                             'Warten und Anzeige aktualisieren
                             If myAktualisiere_InterfaceWatch.ElapsedMilliseconds > 500 Then
                                 ' Toggles the header text every 500 ms so it blinks "MESSUNG".
