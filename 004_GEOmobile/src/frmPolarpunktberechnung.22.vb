@@ -319,14 +319,14 @@ Partial Public Class frmPolarpunktberechnung
         ' A distance of 0 is the marker for "no measurement", as set by Messwerte_verwerfen.
         If _Messung_Strecke = 0 Then
             Call Beep()
-            Messagebox_mit_Standardbuttons_anzeigen("Keine Messwerte vorhanden, bitte zunächst Messung durchführen!", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            Messagebox_mit_Standardbuttons_anzeigen("Keine Messwerte vorhanden, bitte zunächst Messung durchführen!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Information, CType(-1, MessageBoxDefaultButton))
             Return False
         End If
 
         ' The demo limit counts every entry of _Polarpunkte, including the open one.
         If Demomodus AndAlso _Polarpunkte.Count >= Demomodus_Berechnungspunkte_maximal Then
             Call Beep()
-            Messagebox_mit_Standardbuttons_anzeigen("Das Limit von " & Demomodus_Berechnungspunkte_maximal & " Punkten je Berechnung in der Demoversion wurde erreicht!", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            Messagebox_mit_Standardbuttons_anzeigen("Das Limit von " & Demomodus_Berechnungspunkte_maximal & " Punkten je Berechnung in der Demoversion wurde erreicht!", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Information, CType(-1, MessageBoxDefaultButton))
             Return False
         End If
 
@@ -334,7 +334,7 @@ Partial Public Class frmPolarpunktberechnung
 
         If txtPNR_Absteckung.Value Is Nothing OrElse txtPNR_Absteckung.Value.ToString.Trim = "0" OrElse txtPNR_Absteckung.Value.ToString.Trim = "" Then
             Call Beep()
-            Messagebox_mit_Standardbuttons_anzeigen("Bitte erst eine Punktnummer für diesen Punkt eingeben.", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
+            Messagebox_mit_Standardbuttons_anzeigen("Bitte erst eine Punktnummer für diesen Punkt eingeben.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Information, CType(-1, MessageBoxDefaultButton))
             txtPNR_Absteckung.SetFocus()
             Return False
         Else
