@@ -64,11 +64,15 @@ Partial Public Class frmPolarpunktberechnung
             'Messungen vorliegen, dann soll zwangsweise P genommen werden.
             If _GW_Messdaten(0) Is Nothing OrElse _GW_Messdaten(1) Is Nothing Then
                 'Mindestens einer der Standpunkte wurde noch nicht gemessen, daher diesen Punkt auswählen
-                TouchRadioButton_HP1.Checked = True
-                TouchRadioButton_HP2.Checked = False
+                TouchRadioButton_HP1.Checked = (_GW_Messdaten(0) Is Nothing)
+                TouchRadioButton_HP2.Checked = (_GW_Messdaten(0) IsNot Nothing)
                 TouchRadioButton_P.Checked = False
                 'Focus setzen
-                TouchRadioButton_HP1.Focus()
+                If _GW_Messdaten(0) Is Nothing Then
+                    TouchRadioButton_HP1.Focus()
+                Else
+                    TouchRadioButton_HP2.Focus()
+                End If
             Else
                 'Beide Standpunkte wurden gemessen, daher P auswählen
                 TouchRadioButton_HP1.Checked = False
