@@ -15,11 +15,13 @@ Partial Public Class frmPolarpunktberechnung
         Set(ByVal value As Boolean)
             _Achsabsteckung_Modus = value
 
+            Dim alteSchrift As Font = ItemPageBreak3.TextFont
             If _Achsabsteckung_Modus Then
                 ItemPageBreak3.TextFont = New Font(ItemPageBreak3.TextFont.Name, ItemPageBreak4.TextFont.Size, FontStyle.Underline)
             Else
                 ItemPageBreak3.TextFont = New Font(ItemPageBreak3.TextFont.Name, ItemPageBreak4.TextFont.Size, FontStyle.Regular)
             End If
+            If Not alteSchrift Is Nothing AndAlso Not alteSchrift Is ItemPageBreak3.TextFont Then alteSchrift.Dispose()
 
             ' OK and Cancel are always in opposite states: OK only outside the mode, Cancel only
             ' inside it.
@@ -132,9 +134,19 @@ Partial Public Class frmPolarpunktberechnung
                 End If
 
                 Try
-                    Dim winbed As Boolean = False
+                    Dim winbed As Boolean = _Messung_läuft
                     If Not winbed Then
-                        _Thread_Messwerte_ermitteln.Abort()
+                        Dim Messthread As Threading.Thread = _Thread_Messwerte_ermitteln
+                        Dim Stopuhrthreadende As New Stopwatch
+                        Stopuhrthreadende.Start()
+                        While Not Messthread.Join(50)
+                            Application.DoEvents()
+                            If Stopuhrthreadende.ElapsedMilliseconds > 5000 Then Exit While
+                        End While
+                        Stopuhrthreadende.Stop()
+                        If Not Messthread.Join(0) Then
+                            Messthread.Abort()
+                        End If
                     End If
 
                 Catch ex As Exception
