@@ -96,9 +96,10 @@ Partial Public Class frmPolarpunktberechnung
 
                         End If
                     Catch ex As Exception
-                        ' Any exception inside the transaction only marks it failed; it is rolled
-                        ' back without an error dialog.
+                        ' Any exception inside the transaction is reported and marks it failed; it
+                        ' is then rolled back.
                         fehler = True
+                        Fehlerdialog(ex, "Fehler beim Speichern der Polarpunkte!")
                     End Try
 
 
