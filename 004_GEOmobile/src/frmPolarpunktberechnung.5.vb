@@ -80,6 +80,8 @@ Partial Public Class frmPolarpunktberechnung
                         cmdAchsabsteckung_Meßwerte_OK.Focus()
                     End If
 
+                ElseIf cmdAchsabsteckung_T.Focused Then
+                    cmdAchsabsteckung_Meßwerte_OK.Focus()
                 ElseIf cmdAchsabsteckung_Meßwerte_OK.Focused Then
                     cmdAchsabsteckung_Meßwerte_Abbrechen.Focus()
                 ElseIf cmdAchsabsteckung_Meßwerte_Abbrechen.Focused Then
@@ -665,12 +667,16 @@ VorherigesControl:
                             cmdAbsteckung_I.Focus()
                             DetailView1.SelectedItem = Nothing
                             Exit Sub
-                        ElseIf cmdAbsteckung_I.Focus() Then
+                        ElseIf cmdAbsteckung_I.Focused Then
                             If cmdAbsteckung_T.Visible Then
                                 cmdAbsteckung_T.Focus()
                             Else
                                 cmdAbsteckung_R.Focus()
                             End If
+                            DetailView1.SelectedItem = Nothing
+                            Exit Sub
+                        ElseIf cmdAbsteckung_T.Focused Then
+                            cmdAbsteckung_R.Focus()
                             DetailView1.SelectedItem = Nothing
                             Exit Sub
                         End If
@@ -725,10 +731,16 @@ VorherigesControl:
                         cmdAbsteckung_Abbrechen.Focus()
                     End If
                 ElseIf DetailView1.CurrentPageIndex = 3 Then
-                    If cmdAchsabsteckung_Meßwerte_OK.Enabled Then
-                        cmdAchsabsteckung_Meßwerte_OK.Focus()
+                    If pnlAchsabsteckung_Messwerte.Visible Then
+                        If cmdAchsabsteckung_Meßwerte_OK.Enabled Then
+                            cmdAchsabsteckung_Meßwerte_OK.Focus()
+                        Else
+                            cmdAchsabsteckung_Meßwerte_Abbrechen.Focus()
+                        End If
+                    ElseIf cmdSG_OK.Enabled Then
+                        cmdSG_OK.Focus()
                     Else
-                        cmdAchsabsteckung_Meßwerte_Abbrechen.Focus()
+                        cmdSG_Abbrechen.Focus()
                     End If
                 End If
 
