@@ -289,6 +289,7 @@ Partial Public Class frmPolarpunktberechnung
                 End If
             End If
         Catch ex As Exception
+            _Verarbeite_Tastendruck = False
             Funktionen.Fehlerdialog(ex, "Fehler beim Vervollständigen der PNR!")
         End Try
         _PNR_wird_vervollständigt = False
