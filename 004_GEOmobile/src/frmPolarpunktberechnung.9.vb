@@ -444,7 +444,7 @@ Partial Public Class frmPolarpunktberechnung
                     Code = Auswahlhilfe.Gewählte_Kennung
                     ' The template check and the variable query run on the chosen code before it
                     ' is written into the field.
-                    Bemerkung_AUTOGRAF_Vorlage_prüfen_und_ggf_ausführen(Code, txtSY.Value)
+                    Bemerkung_AUTOGRAF_Vorlage_prüfen_und_ggf_ausführen(Code, If(_Auswahlhilfe_Item Is txtAbsteckung_Bemerkung, txtAbsteckung_SY.Value, txtSY.Value))
                     Eigenschaftsfeld_Variablen_abfragen(Code)
                     _Auswahlhilfe_Item.Value = Code
                     If _Auswahlhilfe_Item Is txtBemerkungZielpunkt Then
