@@ -130,6 +130,7 @@ Public Class frmPolarpunktberechnung_Orientierung
         Dim max_dZ As Double = 0
         Dim Höhenabweichungen_vorhanden As Boolean = False
         For i As Integer = 0 To Zielpunkte.Count - 1 Step 1
+            If Zielpunkte(i).Polarpunkt_Objekt Is Nothing Then Continue For
             Select Case Zielpunkte(i).Polarpunkt_Objekt.Punktcode_SelectedIndex
                 Case Berechnungsschritt.mögliche_Punktcodes.Anschluss_YXZ, Berechnungsschritt.mögliche_Punktcodes.Anschluss_Z
                     Höhenabweichungen_vorhanden = True
@@ -277,15 +278,16 @@ Public Class frmPolarpunktberechnung_Orientierung
             'berechneten erlaubten Wert holen, wenn DataRow Soll-dQ oder Soll-dS darstellt:
             Dim erlaubt As Double, dXx As Double
             'identifiziere das Ziel
-            Dim ind As Integer
+            Dim ind As Integer, ziel As Integer = _Zielpunkte.Count
             ' The row index is found by counting only targets that have a Polarpunkt_Objekt. This
             ' is the same skip rule Liste_aufbauen uses when inserting rows, and both loops must
             ' stay in step or colours land on the wrong target.
             For i As Integer = 0 To _Zielpunkte.Count - 1 Step 1
                 If _Zielpunkte(i).Polarpunkt_Objekt Is Nothing Then Continue For
-                If ind = e.DataRow.Index Then Exit For
+                If ind = e.DataRow.Index Then ziel = i : Exit For
                 ind += 1
             Next
+            ind = ziel
             If ind > _Zielpunkte.Count - 1 Then Exit Sub 'zb. auch bei der Überschrift
             'Dem Ziel die zu rendernden Toleranzen zuweisen:
             If e.Data.ToString.Contains("S") Then
