@@ -628,7 +628,7 @@ tu_nix:
         Filterliste = New List(Of Punkt)
         Filterliste.AddRange(Globale_Objekte.Filter_Punkte)
         Filterliste = Punktliste_filtern_nach_ALT_NEU(Filterliste, Globale_Objekte.Letzter_Ausgeführter_Filter.PunktArt)
-        frmPunktübersicht.Punkte_Liste_zu_Grid_Liste(Filterliste, Me._Punkte_für_Grid_Filter, True, Punktfilter.mögliche_PunktArten.Neu_und_Alt)
+        frmPunktübersicht.Punkte_Liste_zu_Grid_Liste(Globale_Objekte.Filter_Punkte, Me._Punkte_für_Grid_Filter, Globale_Objekte.Letzter_Ausgeführter_Filter.nur_aktuelle_LSTs, Globale_Objekte.Letzter_Ausgeführter_Filter.PunktArt)
       End If
 
       If hinzugefüger_Punkt Is Nothing Then
@@ -940,19 +940,21 @@ zurück:
           Next
         End If
 
-        For i As Integer = 0 To Me.Punkte_für_Grid.Count - 1
-          If Me.Punkte_für_Grid.Item(i).PunktID = Löschpunkt.ID Then
-            If Punkt_ist_als_AltNeu_vorhanden = True Then
-              If zu_löschende_PNR_ist_Altpunkt = True Then
-                Me.Punkte_für_Grid.Item(i).Lage_ALT = Nothing
+        For Each Grid_Liste As List(Of GridPunkt) In New List(Of GridPunkt)() {Me._Punkte_für_Grid_Filter, Me._Punkte_für_Grid_aktuelle_LSTs}
+          For i As Integer = 0 To Grid_Liste.Count - 1
+            If Grid_Liste.Item(i).PunktID = Löschpunkt.ID Then
+              If Punkt_ist_als_AltNeu_vorhanden = True Then
+                If zu_löschende_PNR_ist_Altpunkt = True Then
+                  Grid_Liste.Item(i).Lage_ALT = Nothing
+                Else
+                  Grid_Liste.Item(i).Lage_NEU = Nothing
+                End If
               Else
-                Me.Punkte_für_Grid.Item(i).Lage_NEU = Nothing
+                Grid_Liste.RemoveAt(i)
               End If
-            Else
-              Me.Punkte_für_Grid.RemoveAt(i)
+              Exit For
             End If
-            Exit For
-          End If
+          Next
         Next
         For i As Integer = 0 To Me._Punkte_Liste_nur_mit_aktuellen_LSTs.Count - 1
           If Me._Punkte_Liste_nur_mit_aktuellen_LSTs.Item(i).ID = Löschpunkt.ID Then
