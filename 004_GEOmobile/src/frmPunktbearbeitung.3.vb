@@ -148,8 +148,8 @@ Partial Public Class frmPunktbearbeitung
             Position_Höhen = 0
 
             _zuletzt_angezeigte_PNR = Punkt_aktuell.Punktnummer
-            ' Requires at least one Lage; this flag is what the caller reads to tell old from new.
-            _zuletzt_angezeigte_PNR_ist_Altpunkt = Punkt_aktuell.Lagen(0).ist_Alt_Lage
+            ' Without any Lage the flag is False; this flag is what the caller reads to tell old from new.
+            _zuletzt_angezeigte_PNR_ist_Altpunkt = Punkt_aktuell.Lagen.Count > 0 AndAlso Punkt_aktuell.Lagen(0).ist_Alt_Lage
         End Set
 
     End Property
