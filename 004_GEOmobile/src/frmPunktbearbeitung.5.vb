@@ -201,6 +201,8 @@ Partial Public Class frmPunktbearbeitung
                     'Cursor in Combo HST setzen: 08.01.2015
                     cmbHST.SetFocus()
                     Exit Sub
+                ElseIf Auswahl = 1 Then 'Höhe verwerfen Seite 47.43
+                    txtZ.Value = Nothing
                 ElseIf Auswahl = 2 Then 'HST aus Parameter unter Seite 47.43 vorgeschlagen
                     ' If the default status is not among the entries, index 1 is selected instead.
                     ' With two or more entries, index 1 always exists.
@@ -405,10 +407,16 @@ Partial Public Class frmPunktbearbeitung
             ' The point's own position is skipped, so it never merges its own records into itself.
             If I <> Aktuelle_Position Then
                 If Punkte(I).Punktnummer = P.Punktnummer Then
-                    If Not Punkte(I).Lagen Is Nothing AndAlso Punkte(I).Lagen.Count > 0 Then _
-                        P.Lagen.AddRange(Punkte(I).Lagen)
-                    If Not Punkte(I).Höhen Is Nothing AndAlso Punkte(I).Höhen.Count > 0 Then _
-                        P.Höhen.AddRange(Punkte(I).Höhen)
+                    If Not Punkte(I).Lagen Is Nothing AndAlso Punkte(I).Lagen.Count > 0 Then
+                        For Each SL As Lage In Punkte(I).Lagen
+                            If Not P.Lagen.Contains(SL) Then P.Lagen.Add(SL)
+                        Next
+                    End If
+                    If Not Punkte(I).Höhen Is Nothing AndAlso Punkte(I).Höhen.Count > 0 Then
+                        For Each SH As Höhe In Punkte(I).Höhen
+                            If Not P.Höhen.Contains(SH) Then P.Höhen.Add(SH)
+                        Next
+                    End If
                     'Punkt speichern: 12.09.2014
                     If P.ID < 0 Then _
                         P.ID = Punkte(I).ID
