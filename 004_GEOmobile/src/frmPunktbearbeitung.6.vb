@@ -368,8 +368,8 @@ Partial Public Class frmPunktbearbeitung
                                     txtX.SetFocus()
                                     e.Handled = True
                                 Case "h"c ' Höhenstatus
-                                    If cmbHöhen_HST.Enabled Then
-                                        cmbHöhen_HST.SetFocus()
+                                    If cmbHST.Enabled Then
+                                        cmbHST.SetFocus()
                                         e.Handled = True
                                     End If
                                 Case "z"c ' Höhe
