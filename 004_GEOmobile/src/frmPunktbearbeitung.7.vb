@@ -190,15 +190,15 @@ Partial Public Class frmPunktbearbeitung
             End If
         End If
 
-        ' F1 is handled in view and edit mode. The help file follows DetailView1.TabIndex, and
+        ' F1 is handled in view and edit mode. The help file follows DetailView1.CurrentPageIndex, and
         ' values other than 0 to 2 show no help.
         If Globale_Objekte.Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_F1 Then
             e.Handled = True
-            If Me.DetailView1.TabIndex = 0 Then
+            If Me.DetailView1.CurrentPageIndex = 0 Then
                 Funktionen.RTF_anzeigen("Punktverwaltung_Punkt.rtf", Me, Nothing)
-            ElseIf Me.DetailView1.TabIndex = 1 Then
+            ElseIf Me.DetailView1.CurrentPageIndex = 1 Then
                 Funktionen.RTF_anzeigen("Punktverwaltung_Lage.rtf", Me, Nothing)
-            ElseIf Me.DetailView1.TabIndex = 2 Then
+            ElseIf Me.DetailView1.CurrentPageIndex = 2 Then
                 Funktionen.RTF_anzeigen("Punktverwaltung_Höhe.rtf", Me, Nothing)
             End If
         End If
@@ -475,7 +475,7 @@ Partial Public Class frmPunktbearbeitung
                 End If
                 'Der Fokus landet auf dem ersten änderbaren Element
                 Me.DetailView1.CurrentPageIndex = 1
-                Me.DetailView1.SelectedItem = Me.txtALKIS_Genauigkeit
+                Me.DetailView1.SelectedItem = Me.txtLagenALKIS_Genauigkeit
                 Me.txtLagenALKIS_Genauigkeit.SetFocus()
             ElseIf _Einzelmodus_P_L_H = 2 Then
                 'Höhenmodus, habe den Punkt nur im Hintergrund geladen
