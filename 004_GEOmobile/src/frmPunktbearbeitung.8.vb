@@ -272,7 +272,7 @@ Partial Public Class frmPunktbearbeitung
     Private Function LST_doppelt_Prüfung() As Boolean
 
         If _Bearbeiten_Modus Then
-            If Me.cmbLagen_LST.SelectedItem.ToString.Trim <> "" Then
+            If Me.cmbLagen_LST.SelectedItem IsNot Nothing AndAlso Me.cmbLagen_LST.SelectedItem.ToString.Trim <> "" Then
 
                 With _Punkt_aktuell.Lagen
                     For i = 0 To .Count - 1
