@@ -279,6 +279,12 @@ Partial Public Class frmPunktmatrix
                             _GPSDevice_Datenspeicher.Start()
                         Catch ex As Exception
                             If System.Diagnostics.Debugger.IsAttached Then Debugger.Break()
+                            If Not _GPSDevice_Datenspeicher Is Nothing Then
+                                Try
+                                    _GPSDevice_Datenspeicher.Dispose()
+                                Catch
+                                End Try
+                            End If
                             _GPSDevice_Datenspeicher = Nothing
                         End Try
                     End If
@@ -501,8 +507,7 @@ Partial Public Class frmPunktmatrix
                     If (e.KeyCode = Keys.Left OrElse e.KeyCode = Keys.Right) Then
                         If cmdEinstellungen_OK.Focused AndAlso cmdEinstellungen_Abbrechen.Enabled Then
                             cmdEinstellungen_Abbrechen.Focus()
-                        End If
-                        If cmdEinstellungen_Abbrechen.Focused AndAlso cmdEinstellungen_OK.Enabled Then
+                        ElseIf cmdEinstellungen_Abbrechen.Focused AndAlso cmdEinstellungen_OK.Enabled Then
                             cmdEinstellungen_OK.Focus()
                         End If
                     End If
