@@ -25,9 +25,8 @@ Partial Public Class frmPunktmatrix
             End If
 
             If e.KeyChar = Chr(13) Then ' Enter-Taste
-                ' cmdOK_Click is called directly, so Enter runs it even while cmdHinzu is
-                ' disabled.
-                If _Punktwahl_Modus Then
+                ' cmdOK_Click is called directly, but only while cmdHinzu is enabled.
+                If _Punktwahl_Modus AndAlso Me.cmdHinzu.Enabled Then
                     'Punktwahl-Modus
                     ' Punkt auswählen = "Hinzu"-Button drücken
                     cmdOK_Click(Me.cmdHinzu, Nothing)
