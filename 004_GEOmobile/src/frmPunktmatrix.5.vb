@@ -430,6 +430,7 @@ Partial Public Class frmPunktmatrix
         ' A right click does not toggle the button itself, so Checked is flipped here before
         ' asking whether to follow the position.
         cmdPositionAktuell.Checked = Not cmdPositionAktuell.Checked
+        picGrafik.CtrlPunktmatrix1.aktuelle_Position_anzeigen() = cmdPositionAktuell.Checked
         Dim msgbxRes As MsgBoxResult
         Dim startLocation As New Point(CInt(picGrafik.Panel1.Scrolling_X), CInt(picGrafik.Panel1.Scrolling_Y))
 
