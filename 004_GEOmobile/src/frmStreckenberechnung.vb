@@ -121,7 +121,7 @@ Public Class frmStreckenberechnung
         Else
             If e.KeyData = System.Windows.Forms.Keys.Tab AndAlso Me.DetailView1.Focused Then
                 'prüft, ob Feld mit PNRn neu vervollständigt (weitergesprungen) werden muss
-                If Me.DetailView1.SelectedItem Is txtPNR_1 OrElse Me.DetailView1.SelectedItem Is txtPNR_2 Then Me.PNR_Vervollständigen(True, False, True)
+                If Me.DetailView1.SelectedItem Is txtPNR_1 OrElse Me.DetailView1.SelectedItem Is txtPNR_2 Then e.Handled = True : Me.PNR_Vervollständigen(True, False, True) : Exit Sub
             End If
             If Me.DetailView1.Focused AndAlso (e.KeyCode = Keys.Down OrElse (e.KeyCode = Keys.Tab AndAlso Not e.Shift)) Then
                 e.Handled = True
