@@ -98,7 +98,7 @@ Public Class frmTaschenrechner
 
         str = displayLabel.Text
 
-        If str.Length = 0 Then
+        If str.Length = 0 OrElse str = "-" Then
 
             displayLabel.Text = "0"
 
@@ -145,7 +145,7 @@ Public Class frmTaschenrechner
         Try
             ' After = this is false and Num2 keeps the last right operand, so repeated =
             ' continues: 2 + 3 = 5, = 8, = 11.
-            If doOperation Then Num2 = CDec(displayLabel.Text)
+            If doOperation Then Num2 = CDec(displayLabel.Text) Else Num1 = CDec(displayLabel.Text)
 
             Select Case Operation
 
@@ -163,7 +163,7 @@ Public Class frmTaschenrechner
                     displayLabel.Text = (Num1 * Num2).ToString
 
                 Case "^"
-                    displayLabel.Text = (Num1 ^ Num2).ToString
+                    displayLabel.Text = CDec(Num1 ^ Num2).ToString
 
                 Case "sqrt"
                     rootButton_Click(Nothing, Nothing)
@@ -216,6 +216,11 @@ Public Class frmTaschenrechner
 
     Private Sub decimalButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles decimalButton.Click
 
+        If EraseNext Then
+            displayLabel.Text = "0"
+            EraseNext = False
+        End If
+
         If Not IsDecimal Then displayLabel.Text &= ","
 
     End Sub
@@ -224,9 +229,10 @@ Public Class frmTaschenrechner
 
         Num2 = CDec(displayLabel.Text)
 
-        If Num2 <> 0 Then
+        If Num2 > 0 Then
             displayLabel.Text = Math.Sqrt(CDbl(Num2)).ToString
         End If
+        EraseNext = True
 
     End Sub
 
@@ -238,6 +244,7 @@ Public Class frmTaschenrechner
         If Num2 <> 0 Then
             displayLabel.Text = (1 / Num2).ToString
         End If
+        EraseNext = True
 
     End Sub
 
