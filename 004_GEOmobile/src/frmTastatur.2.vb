@@ -306,7 +306,7 @@ Partial Public Class frmTastatur
             ' the fifth key moves 4 pixels. Reihe restarts when the next key lies in another row.
             For i As Integer = 3 To Me.CustomKeyboard_1.KeyboardLayouts.Item(0).KeyDescriptors.Count - 1
                 Me.CustomKeyboard_1.KeyboardLayouts.Item(0).KeyDescriptors.Item(i).Bounds = New Rectangle(Me.CustomKeyboard_1.KeyboardLayouts.Item(0).KeyDescriptors.Item(i).Bounds.Left - Reihe, Me.CustomKeyboard_1.KeyboardLayouts.Item(0).KeyDescriptors.Item(i).Bounds.Top, 24, 40)
-                If i < Me.CustomKeyboard_1.KeyboardLayouts(2).KeyDescriptors.Count - 1 Then
+                If i < Me.CustomKeyboard_1.KeyboardLayouts(0).KeyDescriptors.Count - 1 Then
                     If Reihe > 0 AndAlso Me.CustomKeyboard_1.KeyboardLayouts(0).KeyDescriptors.Item(i + 1).Bounds.Top <> Me.CustomKeyboard_1.KeyboardLayouts(0).KeyDescriptors.Item(i).Bounds.Top Then
                         Reihe = 0
                         Continue For
