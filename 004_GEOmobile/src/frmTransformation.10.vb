@@ -158,6 +158,15 @@ Partial Public Class frmTransformation
 			End If
 		End If
 
+		' Kept so that cancelling a prompt below can put the control-point data back.
+		Dim alte_Punkte_Ursprung As New List(Of Punkt)(_Punkte_Ursprung)
+		Dim alte_Lagen_Ursprung As New List(Of Lage)(_Lagen_Ursprung)
+		Dim alte_Höhen_Ursprung As New List(Of Höhe)(_Höhen_Ursprung)
+		Dim alte_PNR_Paßpunkte As New List(Of String)
+		For j As Integer = 0 To Grid_Paßpunkte.Rows.Count - 1
+			alte_PNR_Paßpunkte.Add(Grid_Paßpunkte.Rows(j).StringData(1))
+		Next
+
 		' The per-row pass runs only if a control point lacks a position in the chosen reference
 		' system.
 		If Nb_Punkte_ohne_Lage_hat_noch_Lage.Count > 0 AndAlso _
@@ -224,6 +233,7 @@ Partial Public Class frmTransformation
 							' Cancelling restores the previous reference system and leaves the
 							' remaining rows unprocessed.
 							Case 1 'Abbrechen
+								Call Paßpunkte_zurücksetzen(alte_Punkte_Ursprung, alte_Lagen_Ursprung, alte_Höhen_Ursprung, alte_PNR_Paßpunkte)
 								cmbLST_alt.SelectedItem = _zuletzt_gewählter_LST
 
 								Grid_Paßpunkte.Refresh()
@@ -296,6 +306,7 @@ Partial Public Class frmTransformation
 										Lage_ermittelt = neue_Lage
 										Call Punkt_Global_aktualisieren(pt_NP_Ursprung, False, False, -1)
 									Else
+										Call Paßpunkte_zurücksetzen(alte_Punkte_Ursprung, alte_Lagen_Ursprung, alte_Höhen_Ursprung, alte_PNR_Paßpunkte)
 										cmbLST_alt.SelectedItem = _zuletzt_gewählter_LST
 										DetailView1.Focus()
 										DetailView1.SelectedItem = cmbLST_alt
@@ -304,6 +315,7 @@ Partial Public Class frmTransformation
 
 
 								Case 1 'Abbrechen
+									Call Paßpunkte_zurücksetzen(alte_Punkte_Ursprung, alte_Lagen_Ursprung, alte_Höhen_Ursprung, alte_PNR_Paßpunkte)
 									cmbLST_alt.SelectedItem = _zuletzt_gewählter_LST
 									DetailView1.Focus()
 									DetailView1.SelectedItem = cmbLST_alt
@@ -470,6 +482,10 @@ Partial Public Class frmTransformation
 						    Else
 							    'Die Berechnung kann jedoch gemäß bestehender Tabelle nur stattfinden, wenn es einen Ziel-Punkt bereits gibt. Anderenfalls wird die Objektvariable geleert.
 							    _Punkte_Ursprung.RemoveAt(_Punkte_Ursprung.Count - 1)
+							    _Lagen_Ursprung.RemoveAt(_Lagen_Ursprung.Count - 1)
+							    _Lagen_Ziel.RemoveAt(_Lagen_Ziel.Count - 1)
+							    _Höhen_Ursprung.RemoveAt(_Höhen_Ursprung.Count - 1)
+							    _Höhen_Ziel.RemoveAt(_Höhen_Ziel.Count - 1)
 						    End If
 
 						    If Not NB_Ziel Is Nothing Then
@@ -583,6 +599,24 @@ Partial Public Class frmTransformation
 		Dim myActiveRowIndex As Integer = Grid.ActiveRowIndex
 		Grid.EndEdit()
 		Grid.ActiveRowIndex = myActiveRowIndex
+	End Sub
+
+	Private Sub Paßpunkte_zurücksetzen(ByVal Punkte_alt As List(Of Punkt), ByVal Lagen_alt As List(Of Lage), _
+	ByVal Höhen_alt As List(Of Höhe), ByVal PNR_alt As List(Of String))
+		' Puts the source lists and the grid point numbers back to the given state.
+		For j As Integer = 0 To Punkte_alt.Count - 1
+			_Punkte_Ursprung(j) = Punkte_alt(j)
+		Next
+		For j As Integer = 0 To Lagen_alt.Count - 1
+			_Lagen_Ursprung(j) = Lagen_alt(j)
+		Next
+		For j As Integer = 0 To Höhen_alt.Count - 1
+			_Höhen_Ursprung(j) = Höhen_alt(j)
+		Next
+		For j As Integer = 0 To PNR_alt.Count - 1
+			Grid_Paßpunkte.Rows(j).StringData(1) = PNR_alt(j)
+		Next
+		Grid_Paßpunkte.Refresh()
 	End Sub
 
 #Region " Pagebreakdetails "
