@@ -69,6 +69,7 @@ Partial Public Class frmTransformation
                         Exit Property
                     End If
                 Next
+                value.PNR = value.PNR.Trim
                 Koordinaten_Liste.Add(value)
             End Set
         End Property
