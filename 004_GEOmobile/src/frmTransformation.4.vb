@@ -316,6 +316,7 @@ Partial Public Class frmTransformation
             ElseIf Grid_Ergebnisse.Focused AndAlso cmdTransformation.Enabled Then
                 e.Handled = True
                 cmdTransformation_Clicked(Nothing, New Resco.Controls.DetailView.ItemEventArgs)
+                Exit Sub
             End If
             ' Enter passes through to command items and to a closed combobox. Every other Enter is
             ' handled below for checking, advancing and clearing.
