@@ -130,8 +130,8 @@ Partial Public Class frmTransformation
 
         ' This applies only to a plain Tab with no modifiers, in single-point mode (index 0).
         ' There the list of matches is forced. For a new point with code Neubestimmung, numbers
-        ' are also listed when their LST does not match. The plain-Tab branch below then runs as
-        ' well.
+        ' are also listed when their LST does not match. The plain-Tab branch below is then
+        ' skipped.
         If e.KeyData = Keys.Tab Then
             If DetailView1.Focused Then
                 If DetailView1.SelectedItem Is txtPNR_alt OrElse DetailView1.SelectedItem Is txtPNR_neu Then
@@ -141,6 +141,8 @@ Partial Public Class frmTransformation
                         Else
                             PNR_Vervollständigen(True, False, True)
                         End If
+                        e.Handled = True
+                        Exit Sub
                     End If
                 End If
             End If
