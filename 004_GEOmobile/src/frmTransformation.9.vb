@@ -406,6 +406,7 @@ Partial Public Class frmTransformation
                     Grid_Paßpunkte.Refresh()
 
                     cmbRestklaffenVerteilen.SelectedIndex = CInt(BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Restklaffen_verteilen))
+                    Combobox_FindeWert(cmbMaßstab, BSe(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Transformation_Maßstab))
                     _Seite1_dirty = False
                 ElseIf BSe(BS).Typ = Berechnungsschritt.Typdefinitionen_BS.Transformation Then
                     Gefundener_Neupunkt = New Neupunkt
