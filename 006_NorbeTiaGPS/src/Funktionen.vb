@@ -322,16 +322,16 @@ Public NotInheritable Class Funktionen : Inherits NorbeTia.Basis.Funktionen
                     ' When field 10 is "10", one extra field is present, so every field read below
                     ' shifts by one.
                     If Werte(10) = "10" Then HDOP_Index += 1
-                    ' The dot is swapped for a comma so that CDbl, which follows the current
-                    ' culture, reads the decimals under a comma-decimal culture.
-                    Dim HDOP As Double = CDbl(Werte(HDOP_Index).Replace(".", ","))
+                    ' The values are parsed with the invariant culture, so the dot is read as
+                    ' the decimal point whatever the current culture.
+                    Dim HDOP As Double = Double.Parse(Werte(HDOP_Index), System.Globalization.CultureInfo.InvariantCulture)
 
                     'Standardabweichungen
-                    Dim SABN As Double = CDbl(Werte(HDOP_Index + 1).Replace(".", ","))
-                    Dim SABO As Double = CDbl(Werte(HDOP_Index + 4).Replace(".", ","))
+                    Dim SABN As Double = Double.Parse(Werte(HDOP_Index + 1), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim SABO As Double = Double.Parse(Werte(HDOP_Index + 4), System.Globalization.CultureInfo.InvariantCulture)
 
                     If Not nur_KQ2D_berechnen Then
-                        Dim SAHÖ As Double = CDbl(Werte(HDOP_Index + 6).Replace(".", ","))
+                        Dim SAHÖ As Double = Double.Parse(Werte(HDOP_Index + 6), System.Globalization.CultureInfo.InvariantCulture)
 
                         ' Formel für die 3D-Koordinatenqualität
                         KQ3D = HDOP * Math.Sqrt(SABN + SABO + SAHÖ)
