@@ -161,6 +161,7 @@ Public NotInheritable Class Funktionen_Trimble_TPSDK
                 summeLevel += p.Level
                 anzahl += 1
             Next
+            If anzahl = 0 Then Return -1
             ' "/" on two Integers yields a Double, so the average keeps its fraction.
             Return (summeLevel / anzahl) / 100.0
 
