@@ -146,11 +146,11 @@ Public Class GPS_Alrinor_GG02_03
 
             If Antenne_verbinden Then
 
-                ' NMEA logging is started before COM9 is opened. The result of opening COM9 does
-                ' not change the return value.
+                ' NMEA logging is started before COM9 is opened. The return value is False if
+                ' COM9 cannot be opened.
                 CType(_SurveyEngine.Device, ALRINOR.Zeno.GNSS.NMEA.INMEAMessagingSystem).StartLogging()
 
-                Schnittstelle_Öffnen()
+                Antenne_verbinden = Schnittstelle_Öffnen()
             End If
         End If
     End Function
@@ -218,13 +218,17 @@ Public Class GPS_Alrinor_GG02_03
     End Sub
     Public Overrides Sub Treiber_Initialisieren()
         Try
-            ' _SurveyEngine is assigned even if Startup throws. Only _SurveyEngine_verbunden
+            ' _SurveyEngine is cleared again if Startup throws. Only _SurveyEngine_verbunden
             ' records success.
             _SurveyEngine = New ALRINOR.Zeno.GNSS.GNSSSurveyEngineClass()
             _SurveyEngine.Startup()
             _SurveyEngine_verbunden = True
         Catch ex As Exception
-
+            Try
+                If _SurveyEngine IsNot Nothing Then _SurveyEngine.Shutdown()
+            Catch ex2 As Exception
+            End Try
+            _SurveyEngine = Nothing
         End Try
 
 
@@ -242,6 +246,7 @@ Public Class GPS_Alrinor_GG02_03
         CType(_SurveyEngine, ALRINOR.Zeno.ISurveyEngineUI).ShowSettingsDialog(ParentWindowHandle)
     End Sub
     Private _serielle_Schnittstelle As New Schnittstelle_Seriell
+    Private _NMEA_Rest As String = ""
 
     Public Overrides Function Hole_NMEA_Daten() As System.Collections.Generic.List(Of String)
 
@@ -251,13 +256,13 @@ Public Class GPS_Alrinor_GG02_03
         _serielle_Schnittstelle.Empfange_Daten(dataBuffer, -1, 200)
 
         If Not dataBuffer Is Nothing AndAlso dataBuffer <> "" Then
-            ' Lines are split on CR only, so with CRLF endings every line after the first keeps a
-            ' leading LF, and a trailing break leaves a final piece. Example: "A" & vbCrLf & "B" &
-            ' vbCrLf gives "A", vbLf & "B" and vbLf. Nothing is filtered or carried over to the
-            ' next call.
-            Dim nmealines() As String = Split(dataBuffer, vbCr)
-            For index As Integer = 0 To nmealines.Length - 1
-                myList.Add(nmealines(index))
+            ' Lines are split on CR, LF or CRLF and empty pieces are skipped. The piece after the
+            ' last line break is incomplete and is carried over to the next call.
+            dataBuffer = _NMEA_Rest & dataBuffer
+            Dim nmealines() As String = Split(dataBuffer.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr), vbCr)
+            _NMEA_Rest = nmealines(nmealines.Length - 1)
+            For index As Integer = 0 To nmealines.Length - 2
+                If nmealines(index) <> "" Then myList.Add(nmealines(index))
             Next
         End If
 
@@ -266,6 +271,7 @@ Public Class GPS_Alrinor_GG02_03
 
     Private Function Schnittstelle_Öffnen() As Boolean
         If _serielle_Schnittstelle Is Nothing Then _serielle_Schnittstelle = New Schnittstelle_Seriell
+        _NMEA_Rest = ""
 
         Return _serielle_Schnittstelle.Öffnen("COM9", 9600, Parity.None, 8, StopBits.One, Handshake.None, False)
     End Function
