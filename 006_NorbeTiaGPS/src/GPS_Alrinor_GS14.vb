@@ -514,6 +514,8 @@ Public Class GPS_Alrinor_GS14
           WarteDialogPerformStep(1)
 
           AutoReceive(True)
+        Else
+          Connect = False
         End If
 
       ElseIf Disconnect Then
@@ -537,6 +539,7 @@ Public Class GPS_Alrinor_GS14
       End If
 
     Catch ex As Exception
+      Connect = False
       Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
     End Try
 
@@ -555,8 +558,8 @@ Label_Finally:
 
     Cursor_Default()
 
-    ' The stored flag is only the final value of Connect: False after a cancel or an unanswered
-    ' Stop_NMEA, otherwise the value passed in.
+    ' The stored flag is only the final value of Connect: False after a cancel, an unanswered
+    ' Stop_NMEA, a failed position check or an exception, otherwise the value passed in.
     _Echtzeitkorrekturen_verbunden = Connect
 
   End Sub
