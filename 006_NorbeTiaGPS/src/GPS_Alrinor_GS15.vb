@@ -353,6 +353,10 @@ Public Class GPS_Alrinor_GS15
             If Not WarteDialogAbgebrochen() Then Funktionen.WarteDialogPerformStep(1)
 
         Catch ex As Exception
+            If Connect Then
+                Connect = False
+                AutoReceive(True)
+            End If
             Funktionen.Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
         End Try
 
