@@ -473,7 +473,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
 
                       ' The clip-type field is read only when bit 7 is set, and each of its clip
                       ' flags 0 to 3 adds three more fields.
-                      Dim Clip As Integer = CInt(Antwortzeilen(Offset))
+                      Dim Clip As Integer = If(Antwortzeilen.Length > Offset, CInt(Antwortzeilen(Offset)), 0)
                       Offset += 1
                       '       Flag for CCS Up - Parameter [0/1] + 2 Clips
                       If IsBitSet(Clip, 0) Then
@@ -500,7 +500,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
                       ' before any angle is read. The offset angle, tilt angle and back azimuth
                       ' then sit at Offset + 3, + 5 and + 7, so the fields between them are
                       ' skipped. With Offset 23 that is 26, 28 and 30.
-                      If Antwortzeilen(Offset + 1) = "1" Then
+                      If Antwortzeilen.Length > Offset + 7 AndAlso Antwortzeilen(Offset + 1) = "1" Then
 
 
                         ' Dots become commas before CDbl, so the parse expects a culture whose
@@ -1112,7 +1112,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
       Dim Daten As String = String.Empty
 
       Do While Not (Daten.Contains("$PLEIR") AndAlso Daten.Contains("*"))
-        Daten = Lese()
+        Daten &= Lese()
         ' nur max. 2 Sekunden warten
         If sw.ElapsedMilliseconds > 2000 Then
           Exit Do
