@@ -794,8 +794,8 @@ Public Class GPS_Altus_APS3_V2
                                 ' Scaled so the top reading 31 gives 1.0. For example, 20 gives
                                 ' 0.645, and values below 0.5 are logged as errors.
                                 _Signalstärke = strAntwort.Split(",")(0).Replace(",", ".") * 3.225806451612903 / 100
-                                Log_Verbindung.Log("Dämpfung = -" & _Power & " dBM", _Signalstärke < 0.5)
-                                Log_Verbindung.Log("Signalstärke = " & Runden(_Signalstärke, 0) * 100 & "%", _Signalstärke < 0.5)
+                                Log_Verbindung.Log("Dämpfung = " & _Power & " dBM", _Signalstärke < 0.5)
+                                Log_Verbindung.Log("Signalstärke = " & Runden(_Signalstärke * 100, 0) & "%", _Signalstärke < 0.5)
                             End If
                         End If
                         If sw.ElapsedMilliseconds >= 60000 Then
@@ -1170,10 +1170,10 @@ Check:
                     Log_Verbindung.Empfange_Rückgabe(strAntwort)
                     Return True
                 ElseIf strAntwort.Contains("$R?") Then
-                    ' A "$R?" reply makes the command be written again. Jumping back re-runs the
-                    ' Dim above, so the collected text and the timeout clock both start fresh for
-                    ' the resend.
-                    GoTo Check
+                    ' A "$R?" reply makes the command be written again. The collected text starts
+                    ' fresh for the resend, while the timeout clock keeps running.
+                    WriteToDevice(cmd)
+                    strAntwort = ""
                 Else
                     System.Threading.Thread.Sleep(50)
                     ' DoEvents lets UI events run while waiting, so event handlers can re-enter
