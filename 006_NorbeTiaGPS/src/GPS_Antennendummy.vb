@@ -199,11 +199,13 @@ Public Class GPS_Antennendummy
       ' cannot leave flags set.
       _KANN_GGA = False : _KANN_GGQ = False : _KANN_GSV = False : _KANN_GSA = False
       _KANN_GST = False : _KANN_LLQ = False : _KANN_RMC = False
+      GPGGA_vorhanden = False
 
       If IO.File.Exists(Dateiname) Then
 
         ' FileShare.ReadWrite keeps the open from failing when another process holds the file open
         ' for writing.
+        Antenne_trennen()
         _Daten_aus_Datei_FileStream = New System.IO.FileStream(Dateiname, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
         _Daten_aus_Datei_StreamReader = New System.IO.StreamReader(_Daten_aus_Datei_FileStream, System.Text.Encoding.Default)
 
@@ -387,7 +389,8 @@ Public Class GPS_Antennendummy
           If _Daten_aus_Datei_StreamReader.EndOfStream Then
             _Daten_aus_Datei_StreamReader.BaseStream.Seek(0, IO.SeekOrigin.Begin)
           End If
-          Ergebnisliste.Add(_Daten_aus_Datei_StreamReader.ReadLine)
+          Zeile = _Daten_aus_Datei_StreamReader.ReadLine
+          If Zeile IsNot Nothing Then Ergebnisliste.Add(Zeile)
         Next
 
         If Ergebnisliste.Count > 0 Then
@@ -425,7 +428,7 @@ Public Class GPS_Antennendummy
                   Case "GNGGA"
 
                     ' GNGGA is dropped once a GPGGA has been seen. The flag is a field and is
-                    ' never reset, so it persists across calls and reconnects.
+                    ' reset at each connect, so it persists across calls until the next reconnect.
                     Zeile_verwerfen = GPGGA_vorhanden
 
                   Case "GPGGA"
