@@ -167,11 +167,11 @@ Public NotInheritable Class GPS_Datensatz
     End Sub
 
     ''' <summary>
-    ''' Needs at least 9 characters and drops fractional seconds. "120002.00" gives "12:00:02",
-    ''' while "120002" gives an empty string.
+    ''' Needs at least 6 characters and drops fractional seconds. "120002.00" and "120002" both
+    ''' give "12:00:02", while a shorter string gives an empty string.
     ''' </summary>
     Private Shared Function Formatiere_UTC_Zeit(ByVal UTC_Zeit As String) As String
-        If UTC_Zeit.Length >= 9 Then
+        If UTC_Zeit.Length >= 6 Then
             Return UTC_Zeit.Substring(0, 2) & ":" & UTC_Zeit.Substring(2, 2) & ":" & UTC_Zeit.Substring(4, 2)
         Else
             Return String.Empty
@@ -369,8 +369,8 @@ Public NotInheritable Class GPS_Datensatz
                     Dim Sat As New verwendeter_Satellit(String_To_Integer(Felder(i)))
 
                     ' The talker overrides the range result. For GP and GN, numbers above 32
-                    ' become GLONASS, including the SBAS range. Other talkers keep the
-                    ' constructor's result.
+                    ' become GLONASS, except the SBAS range, which keeps the constructor's result.
+                    ' Other talkers keep the constructor's result.
                     Select Case TalkerID
                         Case eTalkerID.GL_GLONASS : Sat.Satelliten_Art = verwendeter_Satellit.mögliche_Satelliten_Arten.GLONASS
                         Case eTalkerID.GA_GALILEO : Sat.Satelliten_Art = verwendeter_Satellit.mögliche_Satelliten_Arten.GALILEO
@@ -378,7 +378,7 @@ Public NotInheritable Class GPS_Datensatz
                         Case eTalkerID.GN_GPS_und_GLONASS, eTalkerID.GP_GPS
                             If Sat.Satelliten_Nummer <= 32 Then
                                 Sat.Satelliten_Art = verwendeter_Satellit.mögliche_Satelliten_Arten.GPS
-                            Else
+                            ElseIf Sat.Satelliten_Art <> verwendeter_Satellit.mögliche_Satelliten_Arten.SBAS Then
                                 Sat.Satelliten_Art = verwendeter_Satellit.mögliche_Satelliten_Arten.GLONASS
                             End If
                     End Select
@@ -437,11 +437,11 @@ Public NotInheritable Class GPS_Datensatz
         End Function
 
         ''' <summary>
-        ''' The date comes from the device clock and only the time from the sentence. CDate must
+        ''' The date comes from the device clock in UTC and only the time from the sentence. CDate must
         ''' accept the dd.MM.yyyy form in the current culture.
         ''' </summary>
         Public Function getDatumUhrzeit() As DateTime
-            Return CDate(Now.ToString("dd.MM.yyyy") & " " & Formatiere_UTC_Zeit(UTC_Zeit))
+            Return CDate(DateTime.UtcNow.ToString("dd.MM.yyyy") & " " & Formatiere_UTC_Zeit(UTC_Zeit))
         End Function
 
         Public Breite As String
