@@ -256,8 +256,12 @@ Public Class GPS_Selvatro_GRIL
             ' before the checksum text and the closing period are appended.
             Dim Prüfsumme As String = Checksum8Bit(out.ToArray)
             out.AddRange(Encoding.UTF8.GetBytes(Prüfsumme & "."))
-            ' Frames go out through the Bluetooth send with a 400 ms timeout.
-            Bluetooth_sende_Daten(out.ToArray, 400, True)
+            ' Frames go out over the active connection; Bluetooth sends use a 400 ms timeout.
+            If Verbindungsart = mögliche_Verbindungsarten.serielle_Schnittstelle Then
+                Serial.SerialPort.Write(out.ToArray, 0, out.Count)
+            Else
+                Bluetooth_sende_Daten(out.ToArray, 400, True)
+            End If
         Catch ex As Exception
             ' Exceptions are kept inside this CorrectionsUpdate handler so that a failed frame
             ' does not reach the NTRIP controller. The debugger break happens only when a
@@ -354,10 +358,10 @@ Public Class GPS_Selvatro_GRIL
                     Dim Prozentzahl As String = getValue(AntwortZeile)
                     If IsNumeric(Prozentzahl) = True Then
                         _BatteryStatus_Prüfuhrzeit = Now
-                        ' The Replace assumes the current culture uses a comma as decimal
-                        ' separator, since Convert.ToSingle parses with the current culture.
+                        ' The value is parsed with the invariant culture, so a period is the
+                        ' decimal separator regardless of the current culture.
                         ' Dividing by 100 stores a fraction, for example "87.5" becomes 0.875.
-                        _BatteryStatus1 = Convert.ToSingle(Prozentzahl.Replace(".", ",")) / 100
+                        _BatteryStatus1 = Convert.ToSingle(Prozentzahl, Globalization.CultureInfo.InvariantCulture) / 100
                     End If
                 End If
             End If
@@ -454,6 +458,7 @@ Public Class GPS_Selvatro_GRIL
             End If
 
         Catch ex As Exception
+            Connect = False
             Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
         End Try
 #End Region
@@ -462,6 +467,7 @@ Public Class GPS_Selvatro_GRIL
         ' runs this routine again with Disconnect only.
         If WarteDialogAbgebrochen() = True Then
             Messagebox_mit_Standardbuttons_anzeigen("Verbindungsaufbau durch Benutzer abgebrochen.", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, MessageBoxDefaultButton.Button3)
+            Connect = False
             Antenne_trennen()
         End If
         WarteDialogSchließen()
@@ -783,7 +789,7 @@ Public Class GPS_Selvatro_GRIL
                 mySum = mySum Xor bytes(i)
             Next i
             mySum = (mySum << 2) Or (mySum >> 6)
-            Checksum8Bit = Hex(mySum)
+            Checksum8Bit = mySum.ToString("X2")
         Catch ex As Exception
             Checksum8Bit = String.Empty
         End Try
