@@ -284,14 +284,16 @@ Public Class GPS_South_Galaxy_G1
 
 
         Dim strBatterie As String = Schreibe_mit_Rückgabe("#sic,,get,device.power_level", Timeout, "power_level")
+        ' Antworten mit "@SIC" wie "$SIC" behandeln
+        strBatterie = strBatterie.Replace("@SIC", "$SIC")
 
-        If Not strBatterie.StartsWith("@SIC") Then
+        If Not strBatterie.StartsWith("$SIC") Then
             ' Antwort nach Fehlermeldung wie CMR-error bei Rover-Genauigkeitseinstellung aufbereiten
             Try
-                ' If "@SIC" is missing, IndexOf returns -1 and Substring throws. The empty
+                ' If "$SIC" is missing, IndexOf returns -1 and Substring throws. The empty
                 ' Catch then leaves the reply unchanged, the check below fails and no value is
                 ' stored.
-                strBatterie = strBatterie.Substring(strBatterie.IndexOf("@SIC"))
+                strBatterie = strBatterie.Substring(strBatterie.IndexOf("$SIC"))
                 If strBatterie.Contains(Environment.NewLine) Then
                     ' Splits on CR only (first character of NewLine) and keeps the first line.
                     strBatterie = strBatterie.Split(CType(Environment.NewLine, Char))(0)
@@ -302,18 +304,20 @@ Public Class GPS_South_Galaxy_G1
         End If
 
 
-        If strBatterie.StartsWith("@SIC") Then
+        If strBatterie.StartsWith("$SIC") Then
 
             ' 6 Teile: ";SIC,,get,device.power_level,66,20*30\r\n"
             ' Beispiel: $SIC,,get,device.power_level,65,-1*57
             ' $SIC, , get, device.power_level, 65% , extern|intern*CHKSUM
             Dim SICBat() = strBatterie.Split(","c)
-            ' Only a reply with exactly six comma fields is used. The number before the
-            ' asterisk in the sixth field is divided by 100, so 20 becomes 0.2.
+            ' Only a reply with exactly six comma fields is used. The number in the fifth
+            ' field is divided by 100, so 65 becomes 0.65.
             If SICBat.Length = 6 AndAlso SICBat(5).Contains("*") Then
 
-                '' Sternchen und Prüfsumme abschneiden
-                Dim strBatterieStatus As String = SICBat(5).Substring(0, SICBat(5).IndexOf("*"))
+                '' Prozentwert aus dem fünften Feld
+                Dim strBatterieStatus As String = SICBat(4).Trim
+                ' "@SIC,,GET,DEVICE.POWER_LEVEL,OK,80*hh": Prozentwert vor dem Sternchen im sechsten Feld
+                If Not IsNumeric(strBatterieStatus) Then strBatterieStatus = SICBat(5).Substring(0, SICBat(5).IndexOf("*"))
 
                 If IsNumeric(strBatterieStatus) Then
                     _BatteryStatus = Convert.ToSingle(strBatterieStatus) / 100
@@ -350,7 +354,7 @@ Public Class GPS_South_Galaxy_G1
 
                 ' zeilenweise durchsuchen
                 For i As Integer = 0 To Teile.Length - 1
-                    If Teile(i).Contains("@SIC") AndAlso Teile(i).Contains("CSQ") Then
+                    If (Teile(i).Contains("$SIC") OrElse Teile(i).Contains("@SIC")) AndAlso Teile(i).ToUpper.Contains("CSQ") Then
 
                         ' Antwort gefunden - "anzeigen"
                         Log_Verbindung.Log(Teile(i), False)
@@ -699,6 +703,7 @@ Public Class GPS_South_Galaxy_G1
             Funktionen.WarteDialogPerformStep(1)
 
         Catch ex As Exception
+            Connect = False
             Funktionen.Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
         End Try
 
@@ -709,7 +714,7 @@ Ende:
         ' Cursor verwenden
         Funktionen.Cursor_Default()
 
-        ' Connect is forced to False when Stop_NMEA gets no reply, and a disconnect passes
+        ' Connect is forced to False when Stop_NMEA gets no reply or a step throws, and a disconnect passes
         ' False, so in both cases the flag reports no correction link.
         _Echtzeitkorrekturen_verbunden = Connect
     End Sub
