@@ -304,6 +304,8 @@ Public Class GPS_South_S82_2013
     Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
         ' The flag is False during VerbindungAufbauen, where the stream is already stopped;
         ' afterwards it is True, so later calls stop and restart the stream around the query.
+        Dim bolLeser_lief As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If bolLeser_lief Then AutoReceive(False)
         If _CheckbatteryStatus_STOP_START_NMEA Then Stop_NMEA()
         Dim answer As String = Schreibe_mit_Rückgabe("#sic,,get,device.power_level", Timeout)
 
@@ -324,6 +326,7 @@ Public Class GPS_South_S82_2013
             End If
         End If
         If _CheckbatteryStatus_STOP_START_NMEA Then Start_NMEA()
+        If bolLeser_lief Then AutoReceive(True)
     End Sub
 
     Dim _CheckbatteryStatus_STOP_START_NMEA As Boolean = False
@@ -426,6 +429,7 @@ Public Class GPS_South_S82_2013
 
 Abbrechen:
         Catch ex As Exception
+            Connect = False
             Funktionen.Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
         End Try
         Funktionen.WarteDialogSchließen()
@@ -490,6 +494,7 @@ Abbrechen:
     End Function
 
     Private lesen As Boolean = True
+    Private _Leserthread As Thread = Nothing
 
     Private Sub AutoReceive(ByVal NMEA As Boolean)
         Try
@@ -499,6 +504,7 @@ Abbrechen:
             If lesen Then
                 Dim MyThread As Thread = New Thread(AddressOf AutoReceive2)
                 MyThread.IsBackground = True
+                _Leserthread = MyThread
                 MyThread.Start()
             Else
                 ' Gives the reader loop time to see the cleared flag before commands follow.
@@ -569,8 +575,10 @@ Abbrechen:
             End If
 
         Catch ex As Exception
-            ' Errors are swallowed; the text read so far, possibly empty, is returned.
+            ' On the reader thread errors are passed on; elsewhere they are swallowed and the
+            ' text read so far, possibly empty, is returned.
             If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
+            If Thread.CurrentThread Is _Leserthread Then Throw
         End Try
 
         Return strResult
@@ -636,6 +644,7 @@ Abbrechen:
                     'Alles bis zum letzten vollständigen Satz ausschließen.
                     If intIndex_VollstaendigerSatzEnde <> strNMeaSaetze.Length - 1 Then
                         For intIndex_Rest As Integer = intIndex_VollstaendigerSatzEnde + 1 To strNMeaSaetze.Length - 1
+                            If intIndex_Rest > intIndex_VollstaendigerSatzEnde + 1 Then strNMEA &= Environment.NewLine
                             strNMEA &= strNMeaSaetze(intIndex_Rest)
                         Next
                     End If
@@ -712,7 +721,10 @@ Abbrechen:
         If Antenne_verbunden Then Antenne_trennen()
         ' Five steps, matching the PerformStep calls below.
         WarteDialogAnzeigen(ParentForm, 5, Mountpointliste_ermitteln_Text_frmProgress, "Bitte warten...", False, False)
-        Antenne_verbinden(True)
+        If Antenne_verbinden(True) = False Then
+            WarteDialogSchließen()
+            Return New List(Of String)
+        End If
         Funktionen.WarteDialogPerformStep(1)
         Stop_NMEA()
         Funktionen.WarteDialogPerformStep(1)
