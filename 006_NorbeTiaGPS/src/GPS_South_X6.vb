@@ -124,7 +124,7 @@ Public Class GPS_South_X6
         ' shows its own messages.
         If _Antenne_verbunden Then
             Call Echtzeitkorrekturen_verbinden()
-            AutoReceive(True)
+            If Not _lesen Then AutoReceive(True)
             Libelle_initialisieren()
             Return True
         Else
@@ -497,7 +497,9 @@ Public Class GPS_South_X6
     Private Sub SendGGA(ByVal GGA As String)
         Select Case Platforminfo.Platforminfo.Gerätetyp
             Case Platforminfo.Platforminfo.mögliche_Gerätetypen.GNSSA20
-                gpsNtrip.SendMsg(GGA & Environment.NewLine)
+                If Not gpsNtrip Is Nothing Then
+                    gpsNtrip.SendMsg(GGA & Environment.NewLine)
+                End If
             Case Else
         End Select
     End Sub
