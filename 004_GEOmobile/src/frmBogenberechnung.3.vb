@@ -224,7 +224,7 @@ Partial Public Class frmBogenberechnung
             gewähltes_control = txtPNR_3
         End If
 
-        If gewählte_Punkte.Count > 0 Then
+        If gewählte_Punkte.Count > index_in_liste Then
             ' The entry at the slot's index is taken, not the first entry of the list.
             gewähltes_control.Value = gewählte_Punkte(index_in_liste).bn.Punktnummer
             gewähltes_control.Tag = gewählte_Punkte(index_in_liste).ist_Altpunkt

@@ -193,7 +193,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         Dim sender_txtPNR_x As ItemTextBox_MideVo
         If sender Is cmdPNR_2 Then sender_txtPNR_x = txtPNR_2 Else sender_txtPNR_x = txtPNR_3 ' cmdPNR_3
 
-        If gewählte_Punkte.Count > 0 Then
+        If gewählte_Punkte.Count > punktposition Then
             ' Index punktposition matches this field only because the earlier fields were
             ' preloaded into the picker in order. The order check above guarantees those fields
             ' are set.
