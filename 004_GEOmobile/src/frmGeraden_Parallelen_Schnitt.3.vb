@@ -351,6 +351,7 @@ lblWeiter:
         ' leaves the point unchanged and skips the recalculation.
         If Char.ToLower(e.KeyChar) = "p" AndAlso DetailView1.Focused AndAlso _
         (DetailView1.SelectedItem Is txtRaute1 OrElse DetailView1.SelectedItem Is txtRaute2) Then
+            e.Handled = True
             ' The selected item is kept because the input box and Berechnen can move the
             ' selection. It is restored afterwards.
             NrItem = DetailView1.SelectedItem
