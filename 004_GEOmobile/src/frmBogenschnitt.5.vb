@@ -496,6 +496,7 @@ Partial Public Class frmBogenschnitt
     Private Sub Berechnung_Ausgangswerte_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
 
         Dim Schritt As Berechnungsschritt = _Berechnung_Ausgangswerte

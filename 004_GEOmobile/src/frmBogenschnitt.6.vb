@@ -41,6 +41,7 @@ Partial Public Class frmBogenschnitt
         ' needs _Berechnung_zum_Bearbeiten.ID.
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
         If _Berechnung_Ausgangswerte Is Nothing Then
             Berechnung_Ausgangswerte_Speichern()

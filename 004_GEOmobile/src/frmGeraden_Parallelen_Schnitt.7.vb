@@ -137,6 +137,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
     Private Sub Berechnung_Ausgangswerte_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
 
         Dim BerechnungsschrittAuszulesen As Berechnungsschritt = _Berechnung_Ausgangswerte
@@ -184,6 +185,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
     Private Sub Berechnung_zu_aktuellem_Punkt_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then
             Berechnung_Anlegen()
+            If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         End If
 
         ' The initial-values step is written before the first per-point step, so both belong

@@ -424,6 +424,7 @@ Reset_Nei_Neu:
     ' ''' </summary>
     Private Sub Berechnung_Ausgangswerte_Speichern()
         If _Berechnung_zum_Bearbeiten Is Nothing Then Berechnung_Anlegen()
+        If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
 
         ' The step already created is reused, so repeated calls update one record of starting
         ' values instead of adding new ones.
@@ -461,6 +462,7 @@ Reset_Nei_Neu:
         ' The parent calculation and its starting values are saved first, because the step below
         ' is filed under the calculation ID.
         If _Berechnung_zum_Bearbeiten Is Nothing Then Berechnung_Anlegen()
+        If _Berechnung_zum_Bearbeiten Is Nothing Then Exit Sub
         If _Berechnung_Ausgangswerte Is Nothing Then Berechnung_Ausgangswerte_Speichern()
 
         Dim BS As Berechnungsschritt
