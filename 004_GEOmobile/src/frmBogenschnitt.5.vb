@@ -182,7 +182,7 @@ Partial Public Class frmBogenschnitt
                                         ' Each difference is first new minus stored, then negated,
                                         ' so stored minus new is passed on. Example: new X 100.00,
                                         ' stored X 100.03, passed 0.03. Without a stored position,
-                                        ' X and Y become the negated new values.
+                                        ' X and Y are 0.
                                         DifferenzX = aktuell_angezeigter_Neupunkt.X
                                         If AP_Lage IsNot Nothing Then
                                             DifferenzX += -AP_Lage.X
@@ -195,6 +195,7 @@ Partial Public Class frmBogenschnitt
                                         If AP_Höhe IsNot Nothing Then
                                             DifferenzZ += -AP_Höhe.ci
                                         End If
+                                        If AP_Lage Is Nothing Then DifferenzX = 0 : DifferenzY = 0
                                         DifferenzX *= -1
                                         DifferenzY *= -1
                                         DifferenzZ *= -1

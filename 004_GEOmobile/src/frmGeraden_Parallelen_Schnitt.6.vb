@@ -90,6 +90,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                                         If Not Lage1 Is Nothing Then DiffX = DiffX - Lage1.X
                                         Dim DiffY As Double = NP_neu.Y
                                         If Not Lage1 Is Nothing Then DiffY = DiffY - Lage1.Y
+                                        If Lage1 Is Nothing Then DiffX = 0 : DiffY = 0
                                         Dim DiffH As Double = NP_neu.Z
                                         If Not Höhe1 Is Nothing Then DiffH = DiffH - Höhe1.ci
                                         DiffX = DiffX * -1

@@ -416,6 +416,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
                             ' After the flip each difference is old minus new. For example, a new
                             ' X of 100.020 against a stored X of 100.000 gives -0.020.
+                            If pLage_ALTS Is Nothing Then Y_Differenz = 0 : X_Differenz = 0
                             Y_Differenz *= -1  'Vorzeichen tauschen
                             X_Differenz *= -1  'Vorzeichen tauschen
                             Z_Differenz *= -1  'Vorzeichen tauschen

@@ -140,6 +140,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
                                 If Lage_alt IsNot Nothing Then Delta_X_neu_alt -= Lage_alt.X
                                 Dim Delta_Y_neu_alt As Double = NP_neu.Y
                                 If Lage_alt IsNot Nothing Then Delta_Y_neu_alt -= Lage_alt.Y
+                                If Lage_alt Is Nothing Then Delta_X_neu_alt = 0 : Delta_Y_neu_alt = 0
                                 Dim Delta_Z_neu_alt As Double = NP_neu.Z
                                 If Höhe_alt IsNot Nothing Then Delta_Z_neu_alt -= Höhe_alt.ci
                                 ' The sign is flipped, so the reported values are old minus new.

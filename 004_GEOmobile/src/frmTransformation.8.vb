@@ -144,12 +144,13 @@ Partial Public Class frmTransformation
                                             ' The difference is the stored position minus the new
                                             ' coordinate. For example, with Koord.X = 100.05 and
                                             ' Lage.X = 100.00, the sign flip below gives dx =
-                                            ' -0.05. If there is no Lage or Höhe, that part of the
-                                            ' difference becomes the negated new coordinate.
+                                            ' -0.05. Without a Lage dx and dy are 0; without a Höhe dz
+                                            ' becomes the negated new height.
                                             Dim dx = Koord.X
                                             If Lage IsNot Nothing Then dx -= Lage.X
                                             Dim dy = Koord.Y
                                             If Lage IsNot Nothing Then dy -= Lage.Y
+                                            If Lage Is Nothing Then dx = 0 : dy = 0
                                             Dim dz = Koord.Z
                                             If Höhe IsNot Nothing Then dz -= Höhe.ci
                                             dx *= -1
