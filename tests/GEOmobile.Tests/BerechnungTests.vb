@@ -237,6 +237,14 @@ Public Class BerechnungTests
         Assert.Equal("0,0000", par("lbSchnittgüte"))
     End Sub
 
+    ' 17, 18, 20: the point picker for the last start point closed without a choice leaves the screen usable.
+    <Fact>
+    Public Sub Punktwahl_ohne_Auswahl()
+        Rechnen("Ber17w", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Klick("cmdPNR_4")))
+        Rechnen("Ber18w", 6, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Klick("cmdPNR_3")))
+        Rechnen("Ber20w", 8, Schritte(Ein("txtPNR_1", "2"), Ein("txtPNR_2", "1"), Klick("cmdPNR_3")))
+    End Sub
+
     ' 18: line 1-2 (Y = 100) and the circle of 125 m about 4: 100 / 275; 99 is no point.
     <Fact>
     Public Sub Gerade_Kreis_Schnitt()
@@ -326,6 +334,22 @@ Public Class BerechnungTests
         Next
         Rechnen("Ber24", 12, Schritte(tasten.ToArray))
         Assert.Equal({"60", "0"}, anzeige)
+    End Sub
+
+    ' 24: after 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root
+    ' leave a number for the sign key; 10 ^ 50 (beyond Decimal) gives 0.
+    <Fact>
+    Public Sub Taschenrechner_nach_Ergebnis()
+        Dim anzeige As New List(Of String)
+        Dim tasten As New List(Of Action(Of Form))
+        For Each k In {"two", "plus", "three", "equals", "seven", "equals", "*", "plus", "decimal", "five", "equals", "*",
+                       "clear", "five", "sign", "backspace", "sign", "*", "clear", "four", "sign", "root", "sign", "*",
+                       "clear", "one", "zero", "exponent", "five", "zero", "equals", "*"}
+            Dim n = k
+            tasten.Add(If(n = "*", Sub(f) anzeige.Add(It(f, "displayLabel").Text), Knopf(n & "Button")))
+        Next
+        Rechnen("Ber24n", 12, Schritte(tasten.ToArray))
+        Assert.Equal({"10", "10,5", "0", "4", "0"}, anzeige)
     End Sub
 
     ' 27: averaging as the import opens it (old 100/200/10, new 100.02/200.04/10.1): 100.01 / 200.02 / 10.05.

@@ -61,6 +61,16 @@ Public Class FormelnTests
         Assert.Equal(KreisGeradenschnitt.StatusCodes.RadiusKleinerNull, k.Status)
     End Sub
 
+    ' The line from (Y 10, X 0) to (Y -10, X 0) runs along -Y; its parallel 3 to the right (X 3)
+    ' cuts the circle of radius 5 about the origin at Y 4 (nearer PA) and Y -4.
+    <Fact>
+    Public Sub Kreis_Geradenschnitt_Parallele_zu_fallender_Geraden()
+        Dim k As New KreisGeradenschnitt With {.PA = P(10, 0), .PE = P(-10, 0), .PM = P(0, 0), .Radius = 5, .a1 = 3}
+        k.Rechnen()
+        Assert.Equal(4.0, k.PS1.Y, 3)
+        Assert.Equal(3.0, k.PS1.X, 3)
+    End Sub
+
     ' (-5,0), (0,5), (5,0) lie on the circle of radius 5 about the origin; points on a line give none.
     <Fact>
     Public Sub Kreis_aus_3_Punkten()
@@ -123,6 +133,21 @@ Public Class FormelnTests
         Dim schief As New ZwischenPunktberechnung With {.BA = P(0, 5), .BE = P(6, 0), .BM = P(0, 0)}
         schief.Init()
         Assert.Equal(ZwischenPunktberechnung.StatusCodes.RadiusTolleranzÜberschritten, schief.Status)
+    End Sub
+
+    ' Steps of 50 m on the quarter arc of radius 100 with the scale 0.9996: 3 points, each step 50 m.
+    <Fact>
+    Public Sub Bogenzwischenpunkte_nach_Bogenlänge_mit_Maßstab()
+        Dim z As New ZwischenPunktberechnung With {.BA = P(0, 100), .BE = P(100, 0), .BM = P(0, 0),
+            .Typ = ZwischenPunktberechnung.Typen.Bogenlänge, .Bogenlänge = 50}
+        Try
+            Rechenparameter.QStr = 0.9996
+            z.Init()
+        Finally
+            Rechenparameter.QStr = 1.0
+        End Try
+        Assert.Equal(3, z.Zwischenpunktanzahl)
+        Assert.Equal(50.0, z.Bogenlänge)
     End Sub
 
     ' Gauss-Krüger, mean easting 450 km, earth radius 6381 km, mean height 300 m:
