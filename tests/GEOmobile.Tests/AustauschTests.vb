@@ -117,6 +117,24 @@ Public Class AustauschTests
         Assert.Contains("1002", prj)
     End Sub
 
+    ' GEO8 file read by the automatic import: a label line of five fields (text, Y, X, angle; no
+    ' type, no target) is taken, and the point after it is imported too.
+    <Fact>
+    Public Sub GEO8_Datei_Beschriftung_ohne_Art()
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Txt39*") : IO.File.Delete(d) : Next
+        Dialoge.Starten()
+        Try
+            Öffnen()
+            IO.File.WriteAllLines(Pfad(Globale_Objekte.ImportPfad, "Txt39.pkt"), {"v4", "T|:|Mauer|:|4500005.000|:|5600005.000|:|0", "1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1"})
+            IO.File.WriteAllText(Pfad(Globale_Objekte.ImportPfad, "Txt39.s"), "")
+            Warten(Pfad(Globale_Objekte.ImportPfad, "Txt39.s"))
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal({"1001"}, Punkte("Txt39"))
+    End Sub
+
     ' 7: a request that cannot be read is removed and gets no response.
     <Fact>
     Public Sub GEO8_Anfrage_unlesbar()
@@ -380,6 +398,7 @@ Public Class AustauschTests
     <Theory>
     <InlineData("1~2001~4500100.5~5600100~99.5~BP~{0}~~", "1001|1002|2001:4500100,5:5600100", "")>
     <InlineData("keine~", "1001|1002", "Keine Punktanzahl durch GEO8 erhalten.")>
+    <InlineData("1~2001~x~5600100~99.5~BP~{0}~~", "1001|1002", "")>
     Public Sub Import_GEO8_seriell(daten As String, erwartet As String, meldung As String)
         Using geo8 As New GEO8_seriell()
             Dialoge.Starten()
@@ -395,6 +414,39 @@ Public Class AustauschTests
         End Using
         If meldung <> "" Then Assert.True(Dialoge.Texte.Any(Function(t) t.Contains(meldung)), String.Join("#", Dialoge.Texte))
         Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
+        ' a field that is no number ends the import, and the port is free again
+        Assert.False(Globale_Objekte.Schnittstelle_Seriell.Offen)
+    End Sub
+
+    ' 5: with "ask" as averaging option, a point number twice in the import with the same LST is
+    ' averaged (dialog confirmed); a third record of that number with another LST keeps its own
+    ' position.
+    <Fact>
+    Public Sub Import_GEO8_seriell_Mittelung_je_LST()
+        Using geo8 As New GEO8_seriell()
+            Dialoge.Starten()
+            Funktionen.RegWrite_MIDEVO("Datenaustausch", "Mittelung_Import", "2")
+            Try
+                Dim f As frmMain = Projekt("Imp13")
+                geo8.Senden(String.Format("3~2001~4500100~5600100~99.5~BP~{0}~~2001~4500102~5600102~99.5~BP~{0}~~2001~4500200~5600200~99.5~BP~150~~", Globale_Objekte.Parameter.LST))
+                Dialoge.Antworten(Gezeigt(Sub(d)
+                                              Dialoge.Gesteuert.Add(d)
+                                              Programmstart.Element(Of Resco.Controls.DetailView.ItemComboBox)(d, "cmbDatenaustauschTyp").SelectedIndex = 0
+                                              Dialoge.Antworten("mitteln")
+                                              Knopf(d, "cmdOK")
+                                              If d.Visible Then d.Close()
+                                          End Sub))
+                Menü(f, 4)
+                Beenden(f)
+            Finally
+                Funktionen.RegWrite_MIDEVO("Datenaustausch", "Mittelung_Import", "0")
+                Dialoge.Beenden()
+                Programmstart.frmMain_schließen()
+            End Try
+        End Using
+        Assert.Contains("frmMittelung", Dialoge.Fenster)
+        Assert.Contains("2001:4500101:5600101", Punkte("Imp13"))
+        Assert.Contains("2001:4500200:5600200", Punkte("Imp13"))
     End Sub
 
 End Class
