@@ -221,7 +221,7 @@ Partial Public Class frmMain
             ' when it is not from today.
             letzter_Bearbeitungstag = Datei_Projektdatenbank.LastWriteTime 'schlechte Alternative, wenn Projekttemp nicht existiert
             Dim Datei_Projekttempdatenbank As New FileInfo(Globale_Objekte.Datenbank_Temporär_Pfad)
-            If Datei_Projekttempdatenbank.LastWriteTime.Day <> Now.Day Then 'die Anfrageroutine für die ZÜ (First UpDate) und das eigene Dateidatum kann nicht mitgezählt werden!
+            If Datei_Projekttempdatenbank.LastWriteTime.Date <> Now.Date Then 'die Anfrageroutine für die ZÜ (First UpDate) und das eigene Dateidatum kann nicht mitgezählt werden!
               letzter_Bearbeitungstag = Datei_Projekttempdatenbank.LastWriteTime
             End If
             'aber: alte B-Dateien(transformierte B-Dateien) zählen als letzte Bearbeitung mit!
