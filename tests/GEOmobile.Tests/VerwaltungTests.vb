@@ -160,6 +160,50 @@ Public Class VerwaltungTests
         Assert.False(IO.File.Exists(Daten("a/b.db")))
     End Sub
 
+    ' A button of the form clicked (the button raises its Click).
+    Private Shared Sub Klicken(f As Control, name As String)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(f, name), {EventArgs.Empty})
+    End Sub
+
+    ' 1: a name typed with its extension in capitals ("Neu6.DB") gives the project "Neu6".
+    <Fact>
+    Public Sub Projekt_neu_Endung_groß()
+        For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu6*") : IO.File.Delete(d) : Next
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Öffnen()
+            Dialoge.Antworten(Eingabe("Neu6.DB"), Mit("cmdOK"))
+            Klicken(f, "cmdProjekt_neu")
+            Assert.Equal("Neu6", Globale_Objekte.Projektname)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.True(IO.File.Exists(Daten("Neu6.db")))
+    End Sub
+
+    ' 1: the open project renamed to a name with characters a file name cannot hold is refused; the
+    ' project stays as it is.
+    <Fact>
+    Public Sub Offenes_Projekt_umbenennen_ungültiger_Name()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Offen7")
+            Dim f As frmMain = Projekt_öffnen("Offen7")
+            Wählen(f, "Offen7")
+            Dialoge.Antworten(Eingabe("a/b"))
+            Klicken(f, "cmdProjekt_umbenennen")
+            Assert.Equal("Offen7", Globale_Objekte.Projektname)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Der neue Projektname enthält unzulässige Zeichen!"))
+        Assert.True(IO.File.Exists(Daten("Offen7.db")))
+    End Sub
+
     ' 1: rename and info of a closed project, then delete it.
     <Fact>
     Public Sub Projekt_umbenennen_Info_löschen()
@@ -247,6 +291,28 @@ Public Class VerwaltungTests
         End Try
         Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Im aktuellen Meßstapel sind noch keine Berechnungen vorhanden!"))
         Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & Integer.MinValue))
+    End Sub
+
+    ' 12: the point filter with a start number and a symbol code gives only the points that have both.
+    <Fact>
+    Public Sub Punktfilter_Nummer_und_Symbolcode()
+        Dim gefunden As List(Of Punkt) = Nothing
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Filter12")
+            Dim f As frmMain = Projekt_öffnen("Filter12")
+            For Each p In {"1 5", "21 9"}.Select(Function(z) z.Split(" "c))
+                Dim pk As New Punkt With {.Punktnummer = p(0), .Symbolcode = p(1)}
+                pk.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST : pk.Lagen(0).Y = 1000 : pk.Lagen(0).X = 2000
+                Assert.True(pk.Speichern())
+            Next
+            gefunden = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(New Punktfilter With {.PNR_von = "1", .SY = "9"})
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("21", Assert.Single(gefunden).Punktnummer)
     End Sub
 
     ' 11: exit and discard asks twice, then drops the working copy and keeps the project as it was.
