@@ -490,6 +490,25 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Point shift of two points moved 0.100 m north, one 0.010 m east and one 0.010 m west: the
+    ' mean direction is north, not south.
+    <Fact>
+    Public Sub Punktverschub_Richtung_um_Nord()
+        Projekt_öffnen()
+        Dim nr As Integer = 30
+        For Each Ost As Double In {0.01, -0.01}
+            nr += 1
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = CStr(nr)})
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = 1000 + Ost, .X = 2000.1, .Lagestatus = "-00", .ist_Alt_Lage = True}, id)
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = 1000, .X = 2000, .Lagestatus = "-00"}, id)
+        Next
+        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+        Dim dX, dY, Strecke, Richtung As Double
+        Funktionen.GPS.Punktverschub("31,32", dX, dY, Strecke, Richtung)
+        Dim Vollkreis As Double = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(2 * Math.PI)
+        Assert.InRange(Math.Cos(Richtung / Vollkreis * 2 * Math.PI), 0.99, 1.0)
+    End Sub
+
 End Class
 
 ''' <summary>Works the instrument menu once it is shown: laser pointer, then "Schließen".</summary>
