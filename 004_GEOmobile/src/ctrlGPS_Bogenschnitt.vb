@@ -393,6 +393,7 @@ Public Class ctrlGPS_Bogenschnitt
                             Me._Daten_aus_Datei_Testmodus = False
                             GPS_Daten_werden_aus_Datei_eingelesen = False
 
+                            If GPS_Antenne IsNot Nothing AndAlso GPS_Antenne.Antenne_verbunden Then Call GPS_Antenne.Antenne_trennen(False)
                             GPS_Antenne = Nothing
                             GPS_Antenne = myfrmParameter.GPS_Antenne_aktivieren(Parameter.GPS_Antennentyp, Parameter.GPS_Schnittstelle)
 
