@@ -526,7 +526,10 @@ Partial Public Class frmGPS_Messung
                     ' it. The entered number is restored afterwards.
                     Nebenpunkt_Nummer_zwischenspeicher = txtPNR_Absteckung.Text.Trim
                     txtPNR_Absteckung.Value = _zuletzt_gemessene_PNR_Absteckung
-                    Aktuelle_Absteckung_zu_Zielpunkten_übertragen(True)
+                    If Not Aktuelle_Absteckung_zu_Zielpunkten_übertragen(True) Then
+                        txtPNR_Absteckung.Value = Nebenpunkt_Nummer_zwischenspeicher
+                        Exit Sub
+                    End If
 
                     txtPNR_Absteckung.Value = Nebenpunkt_Nummer_zwischenspeicher
 
