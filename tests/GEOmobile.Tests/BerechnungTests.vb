@@ -352,6 +352,16 @@ Public Class BerechnungTests
         Assert.Equal({"10", "10,5", "0", "4", "0"}, anzeige)
     End Sub
 
+    ' UTM (zone 32) back to geographic, as the geoid heights of the GNSS screen are looked up:
+    ' 44 N / 11 E there and back stays 44 N / 11 E (a northing below 5,000,000 m is not shifted).
+    <Fact>
+    Public Sub UTM_südlich_45_Grad()
+        Dim Y, X, Breite, Länge As Double
+        Funktionen.Koordinatentransformation_Geografisch_UTM(44, 11, Y, X, False)
+        Funktionen.Koordinatentransformation_UTM_Geografisch(Y, X, Breite, Länge)
+        Assert.Equal({44.0, 11.0}, {Math.Round(Breite, 6), Math.Round(Länge, 6)})
+    End Sub
+
     ' 27: averaging as the import opens it (old 100/200/10, new 100.02/200.04/10.1): 100.01 / 200.02 / 10.05.
     <Fact>
     Public Sub Mittelung()
