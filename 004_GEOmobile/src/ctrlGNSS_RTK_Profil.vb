@@ -331,7 +331,11 @@ Public Class ctrlGNSS_RTK_Profil
     End Sub
     Private Sub vorheriges_Control()
         ' Backward cycle; from Profilname it wraps to Abbrechen.
-        If DetailView_MideVo1.SelectedItem Is txtProfilname Then
+        If cmdOK.Focused Then
+            cmbKorrektursignal.SetFocus()
+        ElseIf cmdAbbrechen.Focused Then
+            cmdOK.Focus()
+        ElseIf DetailView_MideVo1.SelectedItem Is txtProfilname Then
             cmdAbbrechen.Focus()
         ElseIf DetailView_MideVo1.SelectedItem Is cmbProfilart Then
             txtProfilname.SetFocus()
@@ -355,10 +359,6 @@ Public Class ctrlGNSS_RTK_Profil
             Else
                 txtBenutzername.SetFocus()
             End If
-        ElseIf cmdOK.Focused Then
-            cmbKorrektursignal.SetFocus()
-        ElseIf cmdAbbrechen.Focused Then
-            cmdOK.Focus()
         End If
     End Sub
 #End Region
