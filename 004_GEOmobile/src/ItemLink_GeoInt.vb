@@ -337,7 +337,7 @@ Public NotInheritable Class ItemLink_MideVo
                                             gr.FillRectangle(bkBrush, labelBounds.X + offs - 1, labelBounds.Y, wue + 1, If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight))
                                         End If
 
-                                        If Not sforeBrush.Color = Color.Transparent Then
+                                        If Not und OrElse Not sforeBrush.Color = Color.Transparent Then
                                             If und Then
                                                 gr.DrawString(Me.Label.Chars(i), undeBrush, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             Else
