@@ -490,6 +490,7 @@ Partial Public Class ctrlTelemetrieTachymeterMenü_SOKKIA
 						PPM_aktualisieren(False)
 					End If
 				Catch ex As Exception
+					Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Fehler (Luftdruck): " & ex.Message, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, CType(-1, MessageBoxDefaultButton))
 				End Try
 				ctrlLibelle_mit_Werten.Aktiv = True
 			End If
