@@ -260,6 +260,22 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Manual entry on a device whose culture writes a decimal point (en-US): the entry dialogs
+    ' (ctrlSRZ, the axis stake-out measures, the line offset) give back the values they show.
+    <Fact>
+    Public Sub Eingabedialoge_mit_Dezimalpunkt()
+        Programmstart.Verbinden()
+        Dim Kultur As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Using srz As New ctrlSRZ(12.345, 234.5678, 101), Maße As New ctrlAchsabsteckung_Maße(1.25, 26.24, Double.MinValue), Linie As New ctrlLinienerfassung_NurParalleleÄndern With {.Parallelmaß = 1.5}
+                Assert.Equal({12.345, 234.5678, 101.0, 1.25, 26.24, 1.5}, {srz.S, srz.R, srz.Z, Maße.Anlegemaß, Maße.Endmaß, Linie.Parallelmaß})
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Kultur
+        End Try
+    End Sub
+
     ''' <summary>A socat pty pair: the program opens A, the stand-in B (started here, ended by its id).</summary>
     Private Shared Function Pty_Paar(name As String) As Process
         Dim a As String = Pty(name & "_a"), b As String = Pty(name & "_b")

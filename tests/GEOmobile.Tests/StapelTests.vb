@@ -125,6 +125,21 @@ Public Class StapelTests
         Assert.Equal({"2200"}, Funktionen.Auswahlhilfe_zuletzt_gewählte_Werte(Funktionen_Auswahlhilfe.Typ.Genauigkeitsstufe))
     End Sub
 
+    ' 28: the symbol-code list shown again as the screens call it (Stelle -1) keeps the Stelle of
+    ' its pressed button (Kataster, 1) in the registry.
+    <Fact>
+    Public Sub Auswahlhilfe_Symbolcode_zweimal()
+        Programmstart.Verbinden()
+        Funktionen.RegWrite_MIDEVO("Auswahlhilfe", "SY_ZuständigeStelle", "1")
+        Using f As New Form, a As New ctrlAuswahlhilfe
+            f.Show()
+            For i As Integer = 1 To 2
+                a.Init(Funktionen_Auswahlhilfe.Typ.Symbolcode, Nothing, f, -1, "", "Symbolcode")
+            Next
+        End Using
+        Assert.Equal("1", Funktionen.RegRead_MIDEVO("Auswahlhilfe", "SY_ZuständigeStelle"))
+    End Sub
+
     ' 29: the on-screen keyboard (scroll-lock key in the symbol field of the arc intersection) types
     ' into its own input field; OK takes the text into the field, Abbrechen leaves it as it was.
     <Fact>
