@@ -31,6 +31,7 @@ Partial Public Class frmMesswerte_Editieren
         ' only leave the loop, so the commit below still runs and keeps whatever was written
         ' before.
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
 
         If Berechnungsschritte.Count > 0 Then
 
@@ -209,7 +210,9 @@ Partial Public Class frmMesswerte_Editieren
             Globale_Objekte.NeuAuswertung_Anzahl_Punkte_neu_berechnet += 1
         End If
 
+        Finally
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
 
     End Sub
 
@@ -236,6 +239,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Ausgangspunkt_Höhen(Anzahl_Ausgangspunkte) As Höhe
 
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
 
         If Berechnungsschritte.Count > 0 Then
 
@@ -393,7 +397,9 @@ Partial Public Class frmMesswerte_Editieren
 
         End If
 
+        Finally
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
 
     End Sub
 
@@ -425,6 +431,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim Ausgangspunkt_Höhen(Anzahl_Ausgangspunkte) As Höhe
 
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
 
         If Berechnungsschritte.Count > 0 Then
 
@@ -581,7 +588,9 @@ Partial Public Class frmMesswerte_Editieren
 
         End If
 
+        Finally
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
 
     End Sub
 

@@ -45,6 +45,7 @@ Partial Public Class frmMesswerte_Editieren
         Ausgabe_Fehler_Statuscode = 0
         'Berechnungsschritte durchlaufen und Kreis-Geradenschnitt berechnen
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
         If alle_Schritte.Count > 0 Then
             For Schritt_Index = 0 To alle_Schritte.Count - 1
                 If alle_Schritte(Schritt_Index).Typ = Berechnungsschritt.Typdefinitionen_BS.Kreis_Geradenschnitt_Ausgangswerte Then
@@ -173,7 +174,9 @@ Partial Public Class frmMesswerte_Editieren
                 End If
             Next
         End If
+        Finally
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
     End Sub
 
     ''' <summary>
@@ -231,6 +234,7 @@ Partial Public Class frmMesswerte_Editieren
         PN_Zielhöhen = New List(Of Höhe)
         'Berechnungsschritte durchlaufen und Helmerttransformation starten
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+        Try
         If alle_Schritte.Count > 0 Then
             For Schritt_Index = 0 To alle_Schritte.Count - 1
                 If alle_Schritte(Schritt_Index).Typ = Berechnungsschritt.Typdefinitionen_BS.Transformation_Ausgangswerte Then
@@ -474,7 +478,9 @@ Partial Public Class frmMesswerte_Editieren
                 End If
             Next
         End If
+        Finally
         Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+        End Try
     End Sub
 
     ''' <summary>
