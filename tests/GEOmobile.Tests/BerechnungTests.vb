@@ -176,6 +176,26 @@ Public Class BerechnungTests
         Assert.Equal("300,000 400,000", Gespeichert("7"))
     End Sub
 
+    ' 12: 3 deleted from the filter 2-3 stays gone when the filter is cleared; point 1 saved with its
+    ' height status emptied and "Höhe verwerfen" keeps no height value.
+    <Fact>
+    Public Sub Punktverwaltung_Filter_löschen_und_Höhe_verwerfen()
+        Dim zeilen As New List(Of String)
+        Dim grid = Function(f As Form) Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridPunkte")
+        Dim werkzeug = Function(i As Integer) New Action(Of Form)(Sub(d) Programmstart.Element(Of Resco.Controls.CommonControls.ToolbarControl)(d, "ToolbarControl1").ItemEnter(i))
+        Dim suche As Action(Of Form) = Sub(f)
+                                           Ein("txtPNR_Suche", "1")(f)
+                                           GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(It(f, "txtPNR_Suche").Parent.GetControl(GetType(TextBox)), {New KeyEventArgs(Keys.Enter)})
+                                           Taste(ChrW(13))(f)
+                                       End Sub
+        Rechnen("Ber12f", 0, Schritte(Knopf("cmdFilter"), Sub(f) grid(f).ActivateCell(1, 0), Knopf("cmdLöschen"), Knopf("cmdFilter"),
+                                      Sub(f) zeilen.AddRange(grid(f).Rows.Cast(Of Resco.Controls.SmartGrid.Row).Select(Function(r) r.StringData(4))), suche),
+                Schritte(Ein("txtPNR", "2"), Ein("txtPNR_bis", "3"), Knopf("cmdOK")), "Punkt 3", Schritte(Knopf("cmdReset")),
+                Schritte(werkzeug(9), Sub(d) CType(It(d, "cmbHST"), ItemComboBox).SelectedIndex = 0, werkzeug(13)), "Höhe verwerfen")
+        Assert.Equal({"A 1", "A 2", "A 4"}, zeilen)
+        Assert.Equal("100,000 200,000 0,000", Gespeichert("1"))
+    End Sub
+
     ' 12: on a project with no points the overview opens with an empty list, its Load runs through.
     <Fact>
     Public Sub Punktübersicht_ohne_Punkte()
