@@ -503,11 +503,11 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
                       If Antwortzeilen.Length > Offset + 7 AndAlso Antwortzeilen(Offset + 1) = "1" Then
 
 
-                        ' Dots become commas before CDbl, so the parse expects a culture whose
-                        ' decimal separator is the comma.
-                        Dim Offset_Angle As Double = CDbl(Antwortzeilen(Offset + 3).Replace(".", ","))
-                        Dim Tilt_Angle As Double = CDbl(Antwortzeilen(Offset + 5).Replace(".", ","))
-                        Dim Back_Azimuth_BASE As Double = CDbl(Antwortzeilen(Offset + 7).Replace(".", ","))
+                        ' The values are parsed with the invariant culture, so the dot is read as
+                        ' the decimal point whatever the current culture.
+                        Dim Offset_Angle As Double = Double.Parse(Antwortzeilen(Offset + 3), System.Globalization.CultureInfo.InvariantCulture)
+                        Dim Tilt_Angle As Double = Double.Parse(Antwortzeilen(Offset + 5), System.Globalization.CultureInfo.InvariantCulture)
+                        Dim Back_Azimuth_BASE As Double = Double.Parse(Antwortzeilen(Offset + 7), System.Globalization.CultureInfo.InvariantCulture)
 
                         ' The direction is taken relative to the back azimuth and brought into 0
                         ' to 2π by a single add or subtract. For example, tilt 0.5 and azimuth
