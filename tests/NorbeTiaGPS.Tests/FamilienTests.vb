@@ -152,6 +152,7 @@ Public Class SicFamilieTests
             Dim a As New GPS_South_S82_2013
             Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
                 Assert.True(a.Antenne_verbinden())
+                Assert.True(a.Echtzeitkorrekturen_verbunden)
                 Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
@@ -208,6 +209,28 @@ Public Class Wiedergabe_Tests
             Dim e As GPS_Epoche = Epoche(a)
             Assert.Equal(48.1173, Funktionen.Breite_ToDouble(e.GGA.Daten_GGA.Breite), 4)
             Assert.Equal(0.05, Funktionen.Genauigkeit_Lage(New List(Of GPS_Datensatz) From {e.GST}), 3)
+            a.Antenne_trennen()
+        Finally
+            IO.File.Delete(Datei)
+        End Try
+    End Sub
+
+    ' An empty file gives no lines; a file with GNGGA only, played after one with GPGGA, still gives its GNGGA.
+    <Fact>
+    Public Sub Antennendummy_leere_Datei_und_Dateiwechsel()
+        Dim Datei As String = IO.Path.Combine(Globale_Objekte.ProgrammPfad, "gps.txt")
+        Try
+            Dim a As New GPS_Antennendummy
+            Globale_Objekte.GPS_Antenne = a
+            IO.File.WriteAllText(Datei, "")
+            Assert.True(a.Antenne_verbinden())
+            Assert.Empty(a.Hole_NMEA_Daten())
+            IO.File.WriteAllLines(Datei, {"$GPGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*6D"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.NotEmpty(a.Hole_NMEA_Daten())
+            IO.File.WriteAllLines(Datei, {"$GNGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*73"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.Contains(a.Hole_NMEA_Daten(), Function(z) z.StartsWith("$GNGGA"))
             a.Antenne_trennen()
         Finally
             IO.File.Delete(Datei)

@@ -15,6 +15,7 @@ Public Class NmeaTests
         Assert.Equal(545.4, d.Daten_GGA.Höhe_über_bzw_unter_Meeresspiegel, 6)
         Assert.Equal(46.9, d.Daten_GGA.Geoidundulation, 6)
         Assert.Equal("0031", Funktionen.VRS(New List(Of GPS_Datensatz) From {d}))
+        Assert.Equal("12:35:19", d.Daten_GGA.UTC_Zeit_interpretiert())
     End Sub
 
     ' A checksum that does not fit leaves the record unparsed.
