@@ -184,6 +184,23 @@ Public Class OwiFamilieTests
         c.Stop()
     End Sub
 
+    ' GS18: a POS card with the tilt mask but without the clip and tilt fields leaves the reader running.
+    <Fact>
+    Public Sub GS18_POS_Karte_ohne_Neigungsfelder()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Alrinor_GS18
+            Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                r.ExtraLines = Function(x) {Nmea.Sentence("PLEIR,POS,195506.20,5128.47478,N,01158.27347,E,1,12,0.9,10,0,384,0,0,0")}
+                Epoche(a)
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
     ' GS16 mount point list ("$PLEIQ,NET,0,200,103").
     <Fact>
     Public Sub GS16_Mountpointliste()
@@ -256,6 +273,23 @@ Public Class GreisFamilieTests
             Prüfe_Position(Epoche(a), r)
             Assert.Equal(0.8F, a.AkkuStatus1)
             a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    ' GREIS over a serial line with the controller's NTRIP link: the frames go out on the serial line.
+    <Fact>
+    Public Sub GCX3_seriell_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_SOKKIA_GCX3
+            Using r As Receiver = Über_Pty(a, New GreisDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Dim Kopf As Byte() = Text.Encoding.ASCII.GetBytes(">>" & (Korrektur.Length + 3).ToString("X3") & "c")
+                Assert.True(Angekommen(Function() r.Received, Kopf.Concat(Korrektur).ToArray()))
+                a.Antenne_trennen()
+            End Using
         End Using
         c.Stop()
     End Sub
