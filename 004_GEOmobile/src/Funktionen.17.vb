@@ -409,11 +409,9 @@ Partial Public NotInheritable Class Funktionen
                 Breite_Breite = GPS_Funktionen.Breite_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Breite)
                 Breite_Länge = GPS_Funktionen.Länge_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Länge)
                 Try
-                    ' A GGA value is packed as ddmm.mmmm, so dividing by 100 gives dd.mmmm, not
-                    ' decimal degrees: 4807.038 becomes 48.07038. Parse failures leave these two
-                    ' fields unset.
-                    gps_Punktdaten.GGA_Breite = CDbl(aktuellster_GGA_Extended.Daten_GGA.Breite) / 100
-                    gps_Punktdaten.GGA_Länge = CDbl(aktuellster_GGA_Extended.Daten_GGA.Länge) / 100
+                    ' Decimal degrees, as the sun angle of the stake-out reads them.
+                    gps_Punktdaten.GGA_Breite = Breite_Breite
+                    gps_Punktdaten.GGA_Länge = Breite_Länge
                 Catch ex As Exception
 
                 End Try
