@@ -155,6 +155,34 @@ Public Class PolarTests
         End Try
     End Sub
 
+    ' Axis start point 5 is stored without a position: the screen says so and clears the field;
+    ' end point 4 then leaves the axis uncomputed instead of reading the missing position.
+    <Fact>
+    Public Sub Achsabsteckung_Punkt_ohne_Lage()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000}, {"4", 1100, 2070})
+            Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = "5"})
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Dim f As New frmPolarpunktberechnung
+            Globale_Objekte.myfrmPolarPunktBerechnung = f
+            f.Show()
+            Warten(300)
+            Eingeben(f, "txtPNR_1", "1")
+            Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 3
+            Warten(200)
+            Eingeben(f, "txtSG_Punkt_A", "5")
+            Eingeben(f, "txtSG_Punkt_E", "4")
+            Dim A As String = Feld(Of Item)(f, "txtSG_Punkt_A").Text, Länge As String = Feld(Of Item)(f, "HeaderSG_Länge").Text
+            f.Close()
+            Assert.StartsWith("Keine Lage im aktuellen LST zu Punkt 5 vorhanden!", Dialoge.Texte(0))
+            Assert.Equal({"0", ""}, {A, Länge})
+            Assert.Empty(Dialoge.Ausnahmen)
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     ''' <summary>Opens the instrument menu as F6 does (Zeige_TelemetrieTachymeter_Menü waits in a loop of
     ''' its own); once the menu shows, a timer works it: the given item is clicked, then "Schließen".</summary>
     Private Shared Function Menü_bedienen(f As Form, Knopf As String, Optional vorher As Action = Nothing) As UserControl
