@@ -183,6 +183,57 @@ Public Class PolarTests
         End Try
     End Sub
 
+    ' Sights on 8 as position target (stored without a position, kept with "Ignorieren") and on 2
+    ' as height target (HP=50): no sight gives a position orientation, so no 0/0 mean. The axis
+    ' stake-out measurement (its orientation dialog accepted) shows numbers, not NaN.
+    <Fact>
+    Public Sub Orientierung_ohne_Lageziel()
+        Dialoge.Starten()
+        Try
+            Projekt_öffnen({"1", 1000, 2000}, {"2", 1000, 2100}, {"3", 1100, 1970}, {"4", 1100, 2070})
+            Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = "8"})
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Globale_Objekte.Parameter.Tachymetertyp = Global.NorbeTia.Tachymeter.Alrinor_TPS_1200.Tachymetername
+            Globale_Objekte.Parameter.Tachymeterschnittstelle = Pty("polar_ohne_lageziel")
+            Using Gerät As New Tachymeter(Protokoll.GeoCOM) With {.Hz = 50, .V = 100, .Strecke = 100}
+                Gerät.StartSeriell(Globale_Objekte.Parameter.Tachymeterschnittstelle)
+                Dim f As New frmPolarpunktberechnung
+                Globale_Objekte.myfrmPolarPunktBerechnung = f
+                f.Show()
+                Warten(300)
+                Eingeben(f, "txtPNR_1", "1")
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 1
+                Warten(200)
+                Eingeben(f, "txtPNR_N", "8")
+                Eingeben(f, "cmbPunktcode", 2)
+                Messen(f)
+                Dialoge.Antworten("Ignorieren")
+                Klicken(f, "cmdHinzu")
+                Eingeben(f, "txtPNR_N", "2")
+                Eingeben(f, "cmbPunktcode", 3)
+                Eingeben(f, "txtBemerkungZielpunkt", "HP=50")
+                Messen(f)
+                Klicken(f, "cmdHinzu")
+                Feld(Of DetailView)(f, "DetailView1").CurrentPageIndex = 3
+                Warten(200)
+                Eingeben(f, "txtSG_Punkt_A", "3")
+                Eingeben(f, "txtSG_Punkt_E", "4")
+                Eingeben(f, "txtSG_Sollwert_Y", 2.0)
+                Eingeben(f, "txtSG_Sollwert_X", 30.25)
+                Klicken(f, "cmdSG_OK")
+                Eingeben(f, "txtPNR_N", "12")
+                Dialoge.Antworten(New Action(Of Form)(Sub(d) Klicken(d, "cmdOK")))
+                Messen(f)
+                Dim Anzeige As String = String.Join(" ", From n In {"Header_pnl_SG_X", "Header_pnl_SG_Y", "Header_pnl_SG_dX", "Header_pnl_SG_dY"} Select Feld(Of Item)(f, n).Text)
+                f.Close()
+                Assert.Matches("^-?\d+,\d{3}( -?\d+,\d{3}){3}$", Anzeige)
+                Assert.Empty(Dialoge.Ausnahmen)
+            End Using
+        Finally
+            Dialoge.Beenden()
+        End Try
+    End Sub
+
     ''' <summary>Opens the instrument menu as F6 does (Zeige_TelemetrieTachymeter_Menü waits in a loop of
     ''' its own); once the menu shows, a timer works it: the given item is clicked, then "Schließen".</summary>
     Private Shared Function Menü_bedienen(f As Form, Knopf As String, Optional vorher As Action = Nothing) As UserControl
