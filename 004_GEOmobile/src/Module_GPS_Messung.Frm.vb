@@ -390,7 +390,7 @@ Partial Public Class frmGPS_Messung
                 If Anzahl < 0 Then
                     ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(0)
                 Else
-                    ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(ImageList_Sat_S.Images.Count - 1)
+                    ItemPic_Satelliten_Summe.Image = ImageList_Sat_S64.Images(ImageList_Sat_S64.Images.Count - 1)
                 End If
             End If
         End If
@@ -526,7 +526,10 @@ Partial Public Class frmGPS_Messung
                     ' it. The entered number is restored afterwards.
                     Nebenpunkt_Nummer_zwischenspeicher = txtPNR_Absteckung.Text.Trim
                     txtPNR_Absteckung.Value = _zuletzt_gemessene_PNR_Absteckung
-                    Aktuelle_Absteckung_zu_Zielpunkten_übertragen(True)
+                    If Not Aktuelle_Absteckung_zu_Zielpunkten_übertragen(True) Then
+                        txtPNR_Absteckung.Value = Nebenpunkt_Nummer_zwischenspeicher
+                        Exit Sub
+                    End If
 
                     txtPNR_Absteckung.Value = Nebenpunkt_Nummer_zwischenspeicher
 

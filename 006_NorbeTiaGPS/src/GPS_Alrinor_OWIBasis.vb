@@ -473,7 +473,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
 
                       ' The clip-type field is read only when bit 7 is set, and each of its clip
                       ' flags 0 to 3 adds three more fields.
-                      Dim Clip As Integer = CInt(Antwortzeilen(Offset))
+                      Dim Clip As Integer = If(Antwortzeilen.Length > Offset, CInt(Antwortzeilen(Offset)), 0)
                       Offset += 1
                       '       Flag for CCS Up - Parameter [0/1] + 2 Clips
                       If IsBitSet(Clip, 0) Then
@@ -500,14 +500,14 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
                       ' before any angle is read. The offset angle, tilt angle and back azimuth
                       ' then sit at Offset + 3, + 5 and + 7, so the fields between them are
                       ' skipped. With Offset 23 that is 26, 28 and 30.
-                      If Antwortzeilen(Offset + 1) = "1" Then
+                      If Antwortzeilen.Length > Offset + 7 AndAlso Antwortzeilen(Offset + 1) = "1" Then
 
 
-                        ' Dots become commas before CDbl, so the parse expects a culture whose
-                        ' decimal separator is the comma.
-                        Dim Offset_Angle As Double = CDbl(Antwortzeilen(Offset + 3).Replace(".", ","))
-                        Dim Tilt_Angle As Double = CDbl(Antwortzeilen(Offset + 5).Replace(".", ","))
-                        Dim Back_Azimuth_BASE As Double = CDbl(Antwortzeilen(Offset + 7).Replace(".", ","))
+                        ' The values are parsed with the invariant culture, so the dot is read as
+                        ' the decimal point whatever the current culture.
+                        Dim Offset_Angle As Double = Double.Parse(Antwortzeilen(Offset + 3), System.Globalization.CultureInfo.InvariantCulture)
+                        Dim Tilt_Angle As Double = Double.Parse(Antwortzeilen(Offset + 5), System.Globalization.CultureInfo.InvariantCulture)
+                        Dim Back_Azimuth_BASE As Double = Double.Parse(Antwortzeilen(Offset + 7), System.Globalization.CultureInfo.InvariantCulture)
 
                         ' The direction is taken relative to the back azimuth and brought into 0
                         ' to 2π by a single add or subtract. For example, tilt 0.5 and azimuth
@@ -1112,7 +1112,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
       Dim Daten As String = String.Empty
 
       Do While Not (Daten.Contains("$PLEIR") AndAlso Daten.Contains("*"))
-        Daten = Lese()
+        Daten &= Lese()
         ' nur max. 2 Sekunden warten
         If sw.ElapsedMilliseconds > 2000 Then
           Exit Do

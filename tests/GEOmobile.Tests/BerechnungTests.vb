@@ -176,6 +176,26 @@ Public Class BerechnungTests
         Assert.Equal("300,000 400,000", Gespeichert("7"))
     End Sub
 
+    ' 12: 3 deleted from the filter 2-3 stays gone when the filter is cleared; point 1 saved with its
+    ' height status emptied and "Höhe verwerfen" keeps no height value.
+    <Fact>
+    Public Sub Punktverwaltung_Filter_löschen_und_Höhe_verwerfen()
+        Dim zeilen As New List(Of String)
+        Dim grid = Function(f As Form) Programmstart.Element(Of Resco.Controls.SmartGrid.SmartGrid)(f, "GridPunkte")
+        Dim werkzeug = Function(i As Integer) New Action(Of Form)(Sub(d) Programmstart.Element(Of Resco.Controls.CommonControls.ToolbarControl)(d, "ToolbarControl1").ItemEnter(i))
+        Dim suche As Action(Of Form) = Sub(f)
+                                           Ein("txtPNR_Suche", "1")(f)
+                                           GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(It(f, "txtPNR_Suche").Parent.GetControl(GetType(TextBox)), {New KeyEventArgs(Keys.Enter)})
+                                           Taste(ChrW(13))(f)
+                                       End Sub
+        Rechnen("Ber12f", 0, Schritte(Knopf("cmdFilter"), Sub(f) grid(f).ActivateCell(1, 0), Knopf("cmdLöschen"), Knopf("cmdFilter"),
+                                      Sub(f) zeilen.AddRange(grid(f).Rows.Cast(Of Resco.Controls.SmartGrid.Row).Select(Function(r) r.StringData(4))), suche),
+                Schritte(Ein("txtPNR", "2"), Ein("txtPNR_bis", "3"), Knopf("cmdOK")), "Punkt 3", Schritte(Knopf("cmdReset")),
+                Schritte(werkzeug(9), Sub(d) CType(It(d, "cmbHST"), ItemComboBox).SelectedIndex = 0, werkzeug(13)), "Höhe verwerfen")
+        Assert.Equal({"A 1", "A 2", "A 4"}, zeilen)
+        Assert.Equal("100,000 200,000 0,000", Gespeichert("1"))
+    End Sub
+
     ' 12: on a project with no points the overview opens with an empty list, its Load runs through.
     <Fact>
     Public Sub Punktübersicht_ohne_Punkte()
@@ -235,6 +255,14 @@ Public Class BerechnungTests
         Assert.Equal("100,0000", w("lbSchnittwinkel"))
         Assert.Equal("100,000 200,000", w("Pkt 1"))
         Assert.Equal("0,0000", par("lbSchnittgüte"))
+    End Sub
+
+    ' 17, 18, 20: the point picker for the last start point closed without a choice leaves the screen usable.
+    <Fact>
+    Public Sub Punktwahl_ohne_Auswahl()
+        Rechnen("Ber17w", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Klick("cmdPNR_4")))
+        Rechnen("Ber18w", 6, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Klick("cmdPNR_3")))
+        Rechnen("Ber20w", 8, Schritte(Ein("txtPNR_1", "2"), Ein("txtPNR_2", "1"), Klick("cmdPNR_3")))
     End Sub
 
     ' 18: line 1-2 (Y = 100) and the circle of 125 m about 4: 100 / 275; 99 is no point.
@@ -326,6 +354,32 @@ Public Class BerechnungTests
         Next
         Rechnen("Ber24", 12, Schritte(tasten.ToArray))
         Assert.Equal({"60", "0"}, anzeige)
+    End Sub
+
+    ' 24: after 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root
+    ' leave a number for the sign key; 10 ^ 50 (beyond Decimal) gives 0.
+    <Fact>
+    Public Sub Taschenrechner_nach_Ergebnis()
+        Dim anzeige As New List(Of String)
+        Dim tasten As New List(Of Action(Of Form))
+        For Each k In {"two", "plus", "three", "equals", "seven", "equals", "*", "plus", "decimal", "five", "equals", "*",
+                       "clear", "five", "sign", "backspace", "sign", "*", "clear", "four", "sign", "root", "sign", "*",
+                       "clear", "one", "zero", "exponent", "five", "zero", "equals", "*"}
+            Dim n = k
+            tasten.Add(If(n = "*", Sub(f) anzeige.Add(It(f, "displayLabel").Text), Knopf(n & "Button")))
+        Next
+        Rechnen("Ber24n", 12, Schritte(tasten.ToArray))
+        Assert.Equal({"10", "10,5", "0", "4", "0"}, anzeige)
+    End Sub
+
+    ' UTM (zone 32) back to geographic, as the geoid heights of the GNSS screen are looked up:
+    ' 44 N / 11 E there and back stays 44 N / 11 E (a northing below 5,000,000 m is not shifted).
+    <Fact>
+    Public Sub UTM_südlich_45_Grad()
+        Dim Y, X, Breite, Länge As Double
+        Funktionen.Koordinatentransformation_Geografisch_UTM(44, 11, Y, X, False)
+        Funktionen.Koordinatentransformation_UTM_Geografisch(Y, X, Breite, Länge)
+        Assert.Equal({44.0, 11.0}, {Math.Round(Breite, 6), Math.Round(Länge, 6)})
     End Sub
 
     ' 27: averaging as the import opens it (old 100/200/10, new 100.02/200.04/10.1): 100.01 / 200.02 / 10.05.

@@ -260,6 +260,22 @@ Public Class MessungTests
         End Try
     End Sub
 
+    ' Manual entry on a device whose culture writes a decimal point (en-US): the entry dialogs
+    ' (ctrlSRZ, the axis stake-out measures, the line offset) give back the values they show.
+    <Fact>
+    Public Sub Eingabedialoge_mit_Dezimalpunkt()
+        Programmstart.Verbinden()
+        Dim Kultur As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Using srz As New ctrlSRZ(12.345, 234.5678, 101), Maße As New ctrlAchsabsteckung_Maße(1.25, 26.24, Double.MinValue), Linie As New ctrlLinienerfassung_NurParalleleÄndern With {.Parallelmaß = 1.5}
+                Assert.Equal({12.345, 234.5678, 101.0, 1.25, 26.24, 1.5}, {srz.S, srz.R, srz.Z, Maße.Anlegemaß, Maße.Endmaß, Linie.Parallelmaß})
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Kultur
+        End Try
+    End Sub
+
     ''' <summary>A socat pty pair: the program opens A, the stand-in B (started here, ended by its id).</summary>
     Private Shared Function Pty_Paar(name As String) As Process
         Dim a As String = Pty(name & "_a"), b As String = Pty(name & "_b")
@@ -488,6 +504,25 @@ Public Class MessungTests
             Dialoge.Beenden()
             If socat IsNot Nothing AndAlso Not socat.HasExited Then socat.Kill()
         End Try
+    End Sub
+
+    ' Point shift of two points moved 0.100 m north, one 0.010 m east and one 0.010 m west: the
+    ' mean direction is north, not south.
+    <Fact>
+    Public Sub Punktverschub_Richtung_um_Nord()
+        Projekt_öffnen()
+        Dim nr As Integer = 30
+        For Each Ost As Double In {0.01, -0.01}
+            nr += 1
+            Dim id As Integer = Globale_Objekte.SQL_Datenbankzugriff.setPunkt(New Punkt With {.Punktnummer = CStr(nr)})
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = 1000 + Ost, .X = 2000.1, .Lagestatus = "-00", .ist_Alt_Lage = True}, id)
+            Globale_Objekte.SQL_Datenbankzugriff.setLage(New Lage With {.Y = 1000, .X = 2000, .Lagestatus = "-00"}, id)
+        Next
+        Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+        Dim dX, dY, Strecke, Richtung As Double
+        Funktionen.GPS.Punktverschub("31,32", dX, dY, Strecke, Richtung)
+        Dim Vollkreis As Double = Global.NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(2 * Math.PI)
+        Assert.InRange(Math.Cos(Richtung / Vollkreis * 2 * Math.PI), 0.99, 1.0)
     End Sub
 
 End Class

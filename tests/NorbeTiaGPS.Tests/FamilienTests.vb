@@ -152,6 +152,7 @@ Public Class SicFamilieTests
             Dim a As New GPS_South_S82_2013
             Using r As Receiver = Über_Pty(a, New SicDialect(), pty)
                 Assert.True(a.Antenne_verbinden())
+                Assert.True(a.Echtzeitkorrekturen_verbunden)
                 Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
@@ -176,6 +177,23 @@ Public Class OwiFamilieTests
             Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
                 Assert.True(a.Antenne_verbinden())
                 Assert.True(Angekommen(Function() r.ModemCorrections, Korrektur))
+                Prüfe_Position(Epoche(a), r)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+    ' GS18: a POS card with the tilt mask but without the clip and tilt fields leaves the reader running.
+    <Fact>
+    Public Sub GS18_POS_Karte_ohne_Neigungsfelder()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_Alrinor_GS18
+            Using r As Receiver = Über_Pty(a, New OwiDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                r.ExtraLines = Function(x) {Nmea.Sentence("PLEIR,POS,195506.20,5128.47478,N,01158.27347,E,1,12,0.9,10,0,384,0,0,0")}
+                Epoche(a)
                 Prüfe_Position(Epoche(a), r)
                 a.Antenne_trennen()
             End Using
@@ -214,6 +232,28 @@ Public Class Wiedergabe_Tests
         End Try
     End Sub
 
+    ' An empty file gives no lines; a file with GNGGA only, played after one with GPGGA, still gives its GNGGA.
+    <Fact>
+    Public Sub Antennendummy_leere_Datei_und_Dateiwechsel()
+        Dim Datei As String = IO.Path.Combine(Globale_Objekte.ProgrammPfad, "gps.txt")
+        Try
+            Dim a As New GPS_Antennendummy
+            Globale_Objekte.GPS_Antenne = a
+            IO.File.WriteAllText(Datei, "")
+            Assert.True(a.Antenne_verbinden())
+            Assert.Empty(a.Hole_NMEA_Daten())
+            IO.File.WriteAllLines(Datei, {"$GPGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*6D"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.NotEmpty(a.Hole_NMEA_Daten())
+            IO.File.WriteAllLines(Datei, {"$GNGGA,123519,4807.038,N,01131.000,E,4,08,0.9,545.4,M,46.9,M,1.2,0031*73"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.Contains(a.Hole_NMEA_Daten(), Function(z) z.StartsWith("$GNGGA"))
+            a.Antenne_trennen()
+        Finally
+            IO.File.Delete(Datei)
+        End Try
+    End Sub
+
 End Class
 
 <Collection("Antenne")>
@@ -233,6 +273,23 @@ Public Class GreisFamilieTests
             Prüfe_Position(Epoche(a), r)
             Assert.Equal(0.8F, a.AkkuStatus1)
             a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    ' GREIS over a serial line with the controller's NTRIP link: the frames go out on the serial line.
+    <Fact>
+    Public Sub GCX3_seriell_mit_Controller_NTRIP()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Using pty As New PtyPaar()
+            Dim a As New GPS_SOKKIA_GCX3
+            Using r As Receiver = Über_Pty(a, New GreisDialect(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Dim Kopf As Byte() = Text.Encoding.ASCII.GetBytes(">>" & (Korrektur.Length + 3).ToString("X3") & "c")
+                Assert.True(Angekommen(Function() r.Received, Kopf.Concat(Korrektur).ToArray()))
+                a.Antenne_trennen()
+            End Using
         End Using
         c.Stop()
     End Sub
