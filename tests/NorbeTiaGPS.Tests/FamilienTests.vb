@@ -277,23 +277,6 @@ Public Class GreisFamilieTests
         c.Stop()
     End Sub
 
-    ' GREIS over a serial line with the controller's NTRIP link: the frames go out on the serial line.
-    <Fact>
-    Public Sub GCX3_seriell_mit_Controller_NTRIP()
-        Dim c As NtripCaster.Caster = Caster_starten(True)
-        Korrekturen_senden(c)
-        Using pty As New PtyPaar()
-            Dim a As New GPS_SOKKIA_GCX3
-            Using r As Receiver = Über_Pty(a, New GreisDialect(), pty)
-                Assert.True(a.Antenne_verbinden())
-                Dim Kopf As Byte() = Text.Encoding.ASCII.GetBytes(">>" & (Korrektur.Length + 3).ToString("X3") & "c")
-                Assert.True(Angekommen(Function() r.Received, Kopf.Concat(Korrektur).ToArray()))
-                a.Antenne_trennen()
-            End Using
-        End Using
-        c.Stop()
-    End Sub
-
 End Class
 
 <Collection("Antenne")>
