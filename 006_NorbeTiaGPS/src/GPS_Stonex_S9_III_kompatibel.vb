@@ -30,6 +30,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
     ''' The reader thread loops while this is True.
     ''' </summary>
     Private lesen As Boolean = True
+    Private Lesethread As Thread
     ''' <summary>
     ''' Shared with the reader thread, so always access it under SyncLock.
     ''' </summary>
@@ -276,6 +277,8 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
         ' Fordert den aktuellen Akkuladestand vom GPS-Sensor an
         If DEBUG_aus_Datei_lesen Then Exit Sub
+        Dim Leser_aktiv As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If Leser_aktiv Then AutoReceive(False)
         If _CheckbatteryStatus_STOP_START_NMEA Then Stop_NMEA()
 
         Dim Antwort As String = Schreibe_mit_Rückgabe("GET,DEVICE.POWER_LEVEL", Timeout)
@@ -330,6 +333,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
             End If
         End If
         If _CheckbatteryStatus_STOP_START_NMEA Then Start_NMEA()
+        If Leser_aktiv Then AutoReceive(True)
     End Sub
 
     Public Overrides ReadOnly Property Unterstützt_Akkuabfrage() As Boolean
@@ -525,6 +529,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                         If WatchKorrekturdatenTimeout.ElapsedMilliseconds > 30000 Then
                             Log_Verbindung.Log("Timeout NTRIP-Verbindungsaufbau!", True)
                             _Echtzeitkorrekturen_verbunden = False
+                            Connect = False
                             Exit While
                         End If
                     End While
@@ -557,11 +562,13 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
             WarteDialogPerformStep(1)
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
+            Connect = False
         End Try
 
         WarteDialogSchließen()
         Cursor_Default()
-        ' Connect is False for a disconnect and after a failed Stop_NMEA.
+        ' Connect is False for a disconnect, after a failed Stop_NMEA, a correction timeout or
+        ' an error.
         _Echtzeitkorrekturen_verbunden = Connect
     End Sub
 
@@ -676,8 +683,11 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                 Dim T As New System.Threading.Thread(AddressOf AutoReceive2)
                 T.IsBackground = True
                 T.Start()
+                Lesethread = T
             Else
-                Thread.Sleep(100)
+                ' Waits until the reader has ended, so a restart (as in Akkuabfrage) cannot leave
+                ' the old reader running beside the new one.
+                If Lesethread IsNot Nothing Then Lesethread.Join()
             End If
         Catch ex As Exception
 
@@ -790,7 +800,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
         Dim intNMEAStringBegin As Integer = strNMEA.IndexOf("$")
         Dim intNMEAStringBegin_Proprietär As Integer = strNMEA.IndexOf("@")
         Dim intNMEAStringBegin_irgendeiner As Integer
-        If intNMEAStringBegin < 0 AndAlso intNMEAStringBegin < 0 Then Return String.Empty
+        If intNMEAStringBegin < 0 AndAlso intNMEAStringBegin_Proprietär < 0 Then Return String.Empty
         If intNMEAStringBegin_Proprietär < 0 Then
             'nur Standard
             intNMEAStringBegin_irgendeiner = intNMEAStringBegin
@@ -835,8 +845,8 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                             Dim TiltArray() As String = NMEAZeilen(i).Split(","c)
                             If TiltArray.Length > 7 Then
                                 '1 Grad=5 Libellenblasen
-                                _Libelle_Winkel_Y = Convert.ToDouble(TiltArray(2).Replace(".", ",")) * 5.0
-                                _Libelle_Winkel_X = -Convert.ToDouble(TiltArray(3).Replace(".", ",")) * 5.0
+                                _Libelle_Winkel_Y = Convert.ToDouble(TiltArray(2), System.Globalization.CultureInfo.InvariantCulture) * 5.0
+                                _Libelle_Winkel_X = -Convert.ToDouble(TiltArray(3), System.Globalization.CultureInfo.InvariantCulture) * 5.0
                                 If Verwendet_Schrägmessung Then
                                     Dim Messverfügbar As String = TiltArray(6)
                                     Dim KorrekturInBetrieb As String = TiltArray(7)
@@ -844,8 +854,8 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                                     ' "1". Otherwise they become NaN, which switches off the
                                     ' GGA tilt extension.
                                     If Messverfügbar = "1" AndAlso KorrekturInBetrieb = "1" AndAlso Not String.IsNullOrEmpty(TiltArray(4)) Then
-                                        _TiltAngle = Convert.ToDouble(TiltArray(4).Replace(".", ","))
-                                        _TiltOrientation = Convert.ToDouble(TiltArray(5).Replace(".", ","))
+                                        _TiltAngle = Convert.ToDouble(TiltArray(4), System.Globalization.CultureInfo.InvariantCulture)
+                                        _TiltOrientation = Convert.ToDouble(TiltArray(5), System.Globalization.CultureInfo.InvariantCulture)
                                     Else
                                         _TiltAngle = Double.NaN
                                         _TiltOrientation = Double.NaN
