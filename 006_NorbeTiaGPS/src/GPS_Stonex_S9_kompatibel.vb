@@ -67,7 +67,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
             'Konfiguration einstellen (Antennenhöhe, Elevationswinkel, NMEA-Intervall)
 
-            Dim s As String = getString_sonstige_Einstellungen(0, 1, Einstellungen.ElevationsMaske, 10)
+            Dim s As String = getString_sonstige_Einstellungen(0, 1, Einstellungen.ElevationsMaske, 5)
             Dim s_hex As String = ""
             ' Turns "2429D6…" into "0x24 0x29 0xD6 …", the same format as the literal commands
             ' sent with alsHexString = True. A trailing space is left at the end.
@@ -250,6 +250,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei der Abfrage der Mountpointliste!")
+            If Antenne_verbunden Then Antenne_trennen(True)
         Finally
             WarteDialogSchließen()
         End Try
@@ -373,6 +374,8 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
         ' -1 means unknown until a valid CSQ reply arrives.
         _Signalstärke = -1.0
 
+        Dim alle_Befehle_gesendet As Boolean = False
+
         Try
 
             ' Six progress steps always run, plus one for each flag whose extra step runs. This
@@ -425,7 +428,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
             Else
                 Log_Verbindung.Log("Befehl konnte nicht gesendet werden!", True)
                 ' Exit Try jumps past the rest of the steps and the end logs. The dialog still
-                ' closes and the flag below is still set.
+                ' closes and the flag below is set to False.
                 Exit Try
             End If
 
@@ -527,6 +530,8 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
             End If
 
+            alle_Befehle_gesendet = True
+
         Catch ex As Exception
 
             Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
@@ -535,8 +540,9 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
         WarteDialogSchließen()
         Cursor_Default()
-        ' The flag follows the requested Connect value, not a reply from the receiver.
-        _Echtzeitkorrekturen_verbunden = Connect
+        ' The flag follows the requested Connect value if all commands were sent, not a reply
+        ' from the receiver.
+        _Echtzeitkorrekturen_verbunden = Connect AndAlso alle_Befehle_gesendet
 
     End Sub
 
