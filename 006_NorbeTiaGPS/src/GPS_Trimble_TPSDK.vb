@@ -148,10 +148,12 @@ Public MustInherit Class GPS_Trimble_TPSDK
         ' read after Verbindung_schließen would query a closed sensor.
         If Not _Positioning Is Nothing Then
             _Positioning.StopPositioning()
+            RemoveHandler _Positioning.NewPositioningObservations, AddressOf Ereignis_neue_Observationinfo
         End If
 
         If (_Satellites Is Nothing) = False Then
             _Satellites.StopSatelliteStreaming()
+            RemoveHandler _Satellites.SatellitesUpdate, AddressOf Ereignis_neue_Satelliteninfo
         End If
 
         Akkuabfrage()
@@ -867,7 +869,7 @@ Public MustInherit Class GPS_Trimble_TPSDK
             ' Geoid separation is always written as 0.
             GGA &= "0,M,"
             If (Not CorrectionAge Is Nothing) Then
-                GGA &= CorrectionAge.Age.Seconds.ToString("0.0").Replace(",", ".") & ","
+                GGA &= CorrectionAge.Age.TotalSeconds.ToString("0.0").Replace(",", ".") & ","
             Else
                 GGA &= ","
             End If
