@@ -29,6 +29,9 @@ Public Class GPS_externes_Tool
     'lesen
     Private _lesen As Boolean = True
 
+    ' Lesethread
+    Private _LeseThread As Thread
+
     ' Empfangene NMEA-Formate
     Private _KANN_GSV As Boolean
     Private _KANN_GSA As Boolean
@@ -179,11 +182,12 @@ Public Class GPS_externes_Tool
                 ' A background thread does not keep the application alive after the forms
                 ' close.
                 TH.IsBackground = True
+                _LeseThread = TH
                 TH.Start()
 
             Else
                 'warten bis der Prozess ausgelaufen ist
-                Thread.Sleep(100)
+                If _LeseThread IsNot Nothing AndAlso _LeseThread IsNot Thread.CurrentThread Then _LeseThread.Join()
 
                 SyncLock _NmeaLines
                     _NmeaLines.Clear()
@@ -243,7 +247,8 @@ Public Class GPS_externes_Tool
 
     End Sub
     ''' <summary>
-    ''' Returns an empty string when no bytes are waiting or a read fails.
+    ''' Returns an empty string when no bytes are waiting; a failed read marks the antenna as
+    ''' not connected and is passed on to the caller.
     ''' </summary>
     Private Function Lese() As String
         Dim result As String = String.Empty
@@ -257,8 +262,8 @@ Public Class GPS_externes_Tool
                 ' first AnzahlBytes are read and decoded.
                 Dim bytBuff(AnzahlBytes) As Byte
                 _Schnittstelle_seriell.SerialPort.ReadTimeout = 200
-                _Schnittstelle_seriell.SerialPort.Read(bytBuff, 0, AnzahlBytes)
-                result += System.Text.Encoding.ASCII.GetString(bytBuff, 0, AnzahlBytes)
+                Dim Gelesen As Integer = _Schnittstelle_seriell.SerialPort.Read(bytBuff, 0, AnzahlBytes)
+                result += System.Text.Encoding.ASCII.GetString(bytBuff, 0, Gelesen)
 
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
                 Dim sw As New Stopwatch
@@ -279,6 +284,8 @@ Public Class GPS_externes_Tool
 
         Catch ex As Exception
             If Debugger.IsAttached Then Debugger.Break()
+            _Antenne_verbunden = False
+            Throw
         End Try
 
         Return result
