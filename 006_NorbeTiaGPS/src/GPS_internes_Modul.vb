@@ -166,10 +166,11 @@ Public Class GPS_internes_Modul
     End Function
     Private _NmeaLines As New List(Of String)
     Private _lesen As Boolean = True
+    Private _Lesethread As Thread
 
     ''' <summary>
-    ''' True starts a background reader. False clears _lesen, waits briefly so the reader can see
-    ''' it, then drops all lines not yet collected.
+    ''' True starts a background reader. False clears _lesen, waits until the reader has ended,
+    ''' then drops all lines not yet collected.
     ''' </summary>
     Private Sub AutoReceive(Status As Boolean)
         Try
@@ -179,8 +180,9 @@ Public Class GPS_internes_Modul
                 Dim t As New Thread(AddressOf AutoReceive2)
                 t.IsBackground = True
                 t.Start()
+                _Lesethread = t
             Else
-                Thread.Sleep(100)
+                If _Lesethread IsNot Nothing Then _Lesethread.Join()
                 SyncLock _NmeaLines
                     _NmeaLines.Clear()
                     _NmeaLines.TrimExcess()
@@ -308,6 +310,7 @@ Continue_With_loop:
             ' Flags are set from the stored lines and never reset, so a type once seen stays
             ' reported. RMC and LLQ are never stored, so their flags stay False. Substring(3, 3)
             ' of "$GNGGA" is "GGA".
+            SyncLock _NmeaLines
             For Each Zeile As String In _NmeaLines
                 If Zeile.Length > 6 Then
                     If Zeile.Substring(3, 3).StartsWith("GGQ") Then
@@ -323,6 +326,7 @@ Continue_With_loop:
                     End If
                 End If
             Next
+            End SyncLock
 
             ' Only pieces after the last complete sentence are kept, joined without line breaks.
             ' Incomplete pieces in between are dropped.
