@@ -16,12 +16,12 @@ Public Class clsControllerNTRIP
   ''' </summary>
   Public Property MostRecentGGA() As String
     Get
-      SyncLock _MostRecentGGA
+      SyncLock _MostRecentGGALock
         Return _MostRecentGGA
       End SyncLock
     End Get
     Set(ByVal value As String)
-      SyncLock _MostRecentGGA
+      SyncLock _MostRecentGGALock
         If value IsNot Nothing Then
           Log("GGA: " & value)
         End If
@@ -30,6 +30,7 @@ Public Class clsControllerNTRIP
     End Set
   End Property
   Private _MostRecentGGA As String = String.Empty
+  Private ReadOnly _MostRecentGGALock As New Object
 
   Public Shared Event CorrectionsUpdate()
 
@@ -38,12 +39,12 @@ Public Class clsControllerNTRIP
   ''' </summary>
   Public Property MostRecentCorrections() As Byte()
     Get
-      SyncLock _MostRecentCorrections
+      SyncLock _MostRecentCorrectionsLock
         Return _MostRecentCorrections
       End SyncLock
     End Get
     Set(ByVal value As Byte())
-      SyncLock _MostRecentCorrections
+      SyncLock _MostRecentCorrectionsLock
         If value IsNot Nothing Then
           Log("RTK: " & Funktionen.ByteArrayToString(value))
         End If
@@ -59,6 +60,7 @@ Public Class clsControllerNTRIP
   ''' The field starts as a one-element array rather than Nothing.
   ''' </summary>
   Private _MostRecentCorrections As Byte() = New Byte(0) {}
+  Private ReadOnly _MostRecentCorrectionsLock As New Object
 
   Private Shared Sub Log(ByVal txt As String)
     ' Writes to the log file only while a debugger is attached.
