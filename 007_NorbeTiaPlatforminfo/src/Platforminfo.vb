@@ -266,9 +266,14 @@ Public Class Platforminfo
 
     Private Shared Function RegRead_LocalMachine(ByVal Pfad As String, ByVal Feldname As String, Optional ByVal DefaultWert As String = "") As String
 
-        ' CreateSubKey creates the key when it is missing instead of returning Nothing, so a
-        ' missing key or value yields DefaultWert. CStr converts non-string values.
-        Return CStr(Registry.LocalMachine.CreateSubKey(Pfad).GetValue(Feldname, DefaultWert))
+        ' OpenSubKey returns Nothing when the key is missing, so a missing key or value
+        ' yields DefaultWert. CStr converts non-string values.
+        Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(Pfad)
+            If key Is Nothing Then
+                Return DefaultWert
+            End If
+            Return CStr(key.GetValue(Feldname, DefaultWert))
+        End Using
 
     End Function
 
