@@ -147,6 +147,7 @@ Public NotInheritable Class Schnittstelle_Bluetooth
                 Threading.Thread.Sleep(10)
                 Application.DoEvents()
                 If stpw.ElapsedMilliseconds > Timeout Then
+                    _Timeout_aufgetreten = True
 
                     Try
                         ' Closing the client keeps Connected false, so the check after the loop
@@ -159,6 +160,10 @@ Public NotInheritable Class Schnittstelle_Bluetooth
                 End If
             End While
         Catch ex As Exception
+            Try
+                _BluetoothClient.Close()
+            Catch
+            End Try
             If TypeOf ex Is Threading.ThreadAbortException Then
             Else
                 Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Fehler beim Öffnen der Schnittstelle (Bluetooth)!" & _
@@ -241,7 +246,8 @@ Public NotInheritable Class Schnittstelle_Bluetooth
             _Timeout_aufgetreten = False
             If ist_verbunden() Then
                 FlushBuffer()
-
+            End If
+            If _BluetoothClient IsNot Nothing AndAlso _BluetoothClient.Client IsNot Nothing Then
                 ' The socket is closed before the client.
                 _BluetoothClient.Client.Close()
                 _BluetoothClient.Close()
@@ -522,6 +528,8 @@ Public NotInheritable Class Schnittstelle_Bluetooth
                             If Bytes_empfangen >= Bytes.Length - 1 Then
                                 ReDim Preserve Bytes(Bytes_empfangen + 256)
                             End If
+                        Else
+                            Throw New IO.IOException("Verbindung vom Gerät getrennt.")
                         End If
                     Loop While actByte <> _Thread_Endzeichen
                 End With
