@@ -61,7 +61,7 @@ Public MustInherit Class Alrinor_Basis
                             ' field 3 and Bezeichnung the rounded number from field 4. Type 9
                             ' entries below store the prism name in Additionskonstante, which
                             ' wähle_Prisma sends back as is.
-                            Prisma.Additionskonstante = Alrinor.Prismenbezeichnung_übersetzen(erg(3).Trim.Replace("""", String.Empty).Replace("\xb0", String.Empty).Trim)
+                            Prisma.Additionskonstante = Alrinor.Prismenbezeichnung_übersetzen(erg(3).Trim.Replace("""", String.Empty).Replace(ChrW(&HB0), String.Empty).Trim)
                             Prisma.Bezeichnung = erg(4).Trim
                             Prisma.ID = CStr(Prismentyp)
 
