@@ -274,12 +274,12 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
         Else
             Return False
         End If
-        Return True
+        Return Erfolg
     End Function
 
     Public Overrides Function Neigungssensor_ermittle_Position(ByRef CrossIncline As Double, ByRef LengthIncline As Double) As Boolean
         SchnittstellenManager_Öffnen(True)
-        If Not Schnittstelle_wurde_geöffnet Then Return True
+        If Not Schnittstelle_wurde_geöffnet Then Return False
 
         Dim Meldung As String = ""
         CrossIncline = 0
@@ -301,8 +301,8 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
                 If ary(2) <> "0:0" Then
                     Return False
                 End If
-                CrossIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(7).Replace(".", ",")))
-                LengthIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(8).Replace(".", ",")))
+                CrossIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(7), System.Globalization.CultureInfo.InvariantCulture))
+                LengthIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(8), System.Globalization.CultureInfo.InvariantCulture))
             Else
                 Return False
             End If
@@ -327,9 +327,9 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
         'aut_onoff = Automatisches abschalten: 0=Aus, 1=Ein
         'Wir gehen davon aus dass von 0 verschiedene Werte wie 2,3 nichts grundlegend anderes bedeuten wie 1, also Ein
         Try
-            ' Only the last comma field is checked: ",0" means off and anything else means on. A
-            ' reply without a comma makes Substring(-1) throw, which returns False.
-            If Meldung.Substring(Meldung.LastIndexOf(",")).StartsWith(",0") Then Return False Else Return True
+            ' Only the status field (fourth comma field) is checked: "0" means off and anything else
+            ' means on. A reply with fewer fields throws, which returns False.
+            If Meldung.Split(","c)(3).StartsWith("0") Then Return False Else Return True
         Catch ex As Exception
             Return False
         End Try
