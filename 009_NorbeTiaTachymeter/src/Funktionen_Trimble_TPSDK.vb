@@ -86,8 +86,8 @@ Public NotInheritable Class Funktionen_Trimble_TPSDK
                 count = count + 1
             Next
             ' Averages the battery levels and scales them to 0..1, e.g. levels 80 and 60 give 140
-            ' / 2 / 100 = 0.7. With no internal battery, count stays 0 and the result is NaN, not
-            ' -1.
+            ' / 2 / 100 = 0.7. With no internal battery, count stays 0 and the result is -1.
+            If count = 0 Then Return -1
             r = charge / count / 100
             Return r
         Catch ex As Exception
@@ -102,9 +102,10 @@ Public NotInheritable Class Funktionen_Trimble_TPSDK
                            Optional ByRef letzter_Fehler As Exception = Nothing) As Boolean
         Try
             ' Only COM1 to COM3 stay serial. Any other port name starting with "com" is treated as
-            ' a Bluetooth serial port, so "COM5" becomes Bluetooth port 5. The Select compares the
-            ' untrimmed, case-sensitive text, so " COM1" or "com1" also switch to Bluetooth.
+            ' a Bluetooth serial port, so "COM5" becomes Bluetooth port 5. The port name is trimmed
+            ' and upper-cased first, so " COM1" or "com1" stay serial.
             If Verbindungsart = ConnectionType.ComPort AndAlso Verbindungsparameter1.ToLower.Trim.StartsWith("com") Then
+                Verbindungsparameter1 = Verbindungsparameter1.Trim.ToUpper
                 Select Case Verbindungsparameter1
                     Case "COM1", "COM2", "COM3"
                     Case Else
