@@ -23,6 +23,8 @@ Public Class SELVATRO_PS
 
     Private _Trackingmodus_aktiv As Boolean = False
 
+    Private _Trackingthread As Thread
+
     Public Sub New()
 
         MyBase.New()
@@ -194,7 +196,7 @@ Public Class SELVATRO_PS
                     'nach IR-Messmodus - Prisma einloggen
                     If automatisch_Einloggen = True Then
                         Time_out = auf_Prisma_einloggen()
-                        If Time_out = 0 Then Time_out = 2
+                        If Time_out = 0 Then Time_out = 2 Else Time_out = 0
                     Else
                         Time_out = 2
                     End If
@@ -347,7 +349,7 @@ Fehlerbehandlung:
         If bErfolg = True Then bErfolg = SchnittstellenManager_empfange_Daten(r, 3, _Timeout_ms)
         If bErfolg = True Then bErfolg = SchnittstellenManager_empfange_Daten(r2, 3, _Timeout_ms)
         ' When sending or either read fails, the ACK "08" frame is still sent.
-        If bErfolg = False Then bErfolg = SchnittstellenManager_sende_Daten(Chr(2) & Chr(6) & "08" & hEndzS, 5000)
+        bErfolg = SchnittstellenManager_sende_Daten(Chr(2) & Chr(6) & "08" & hEndzS, 5000)
 
         ' Locked only when characters 3 and 4 of the second reply read as the number 2.
         Return Val(Mid(r2, 3, 2)) = "2"
@@ -560,6 +562,7 @@ Fehlerbehandlung:
         Dim trThread As Thread
         trThread = New Thread(AddressOf Trackingmodus)
         trThread.IsBackground = True
+        _Trackingthread = trThread
         trThread.Start()
 
         Dim sw As New Stopwatch
@@ -575,7 +578,13 @@ Fehlerbehandlung:
 
         sw.Stop()
 
-        Return Trackingmodus_S_lokal <> 0
+        Dim bGestartet As Boolean = Trackingmodus_S_lokal <> 0
+        If bGestartet = False Then
+            _Trackingmodus_aktiv = False
+            trThread.Join()
+        End If
+
+        Return bGestartet
 
     End Function
 
@@ -584,8 +593,8 @@ Fehlerbehandlung:
         If _Trackingmodus_aktiv = False Then Return True
 
         _Trackingmodus_aktiv = False
-        ' Gives the tracking thread time to see the cleared flag before the values are reset.
-        Thread.Sleep(250)
+        ' Waits for the tracking thread to end before the values are reset.
+        If _Trackingthread IsNot Nothing Then _Trackingthread.Join()
 
         Trackingmodus_S_lokal = 0
         Trackingmodus_R_lokal = 0
@@ -772,14 +781,14 @@ Fehlerbehandlung:
 
             'ATRLock einschalten (wird gedrückt)
             Dim bErfolg As Boolean
-            ' Returns -1 if the port is not open, 0 if T30 could not be sent, otherwise the result
-            ' of auf_Prisma_einloggen.
+            ' Returns -1 if the port is not open or the command could not be sent, otherwise the
+            ' result of auf_Prisma_einloggen.
             bErfolg = SchnittstellenManager_sende_Daten(SELVATRO.Generiere_Befehl("T31"), 5000)
             If bErfolg = True Then
                 'auf Prisma einloggen
                 Return auf_Prisma_einloggen()
             Else
-                Return 0
+                Return -1
             End If
 
         Else
