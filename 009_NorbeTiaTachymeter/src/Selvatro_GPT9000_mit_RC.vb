@@ -242,7 +242,7 @@ Public Class Selvatro_GPT9000_mit_RC
                 If Ergebnis <> ErrorCode Then
                     'aktuelle Richtung und Zenit messen
                     Ergebnis = Me.t_Selvatro_GTS_GPT_mit_RC(0, 30, MesMod, String.Empty, 0, 0, hDerReale, hDerAdd, String.Empty, String.Empty)
-                    If Ergebnis <> ErrorCode Then
+                    If Ergebnis > 0 Then
                         Dim WDHRichtung, WDHZenit As Double, HZ1, HZ2, hInt_str As String
                         Dim hPrüfsumme As Int16
                         ' The direction difference is target minus current, but the zenith
