@@ -1,4 +1,5 @@
 Imports NorbeTia.Basis
+Imports System.Globalization
 
 Public Class Sokkia_IX_Robotik
     Inherits Sokkia_DX
@@ -41,10 +42,10 @@ Public Class Sokkia_IX_Robotik
 
         If Prisma IsNot Nothing AndAlso IsNumeric(Prisma.Additionskonstante) Then
             Try
-                ' Converts metres to millimetres, e.g. "0.0175" gives "17.5". The point is
-                ' swapped for a comma before parsing and swapped back for the device. If
-                ' parsing fails, the constant stays "0".
-                Additionskonstante_in_mm = ((CDbl(Prisma.Additionskonstante.Replace(".", ","))) * 1000.0).ToString.Replace(",", ".")
+                ' Converts metres to millimetres, e.g. "0.0175" gives "17.5". The value is
+                ' parsed and written with a point as decimal separator, whatever the system
+                ' settings. If parsing fails, the constant stays "0".
+                Additionskonstante_in_mm = (Double.Parse(Prisma.Additionskonstante.Replace(",", "."), CultureInfo.InvariantCulture) * 1000.0).ToString(CultureInfo.InvariantCulture)
             Catch ex As Exception
 
             End Try
@@ -100,6 +101,7 @@ Public Class Sokkia_IX_Robotik_mit_RC
         MyBase.New()
 
         Tachytyp = Tachymeter_Basis.eTachymetertypen.Sokkia_IX_Robotik_mit_RC
+        Tachyname = Tachymetername
 
     End Sub
 End Class
@@ -230,7 +232,7 @@ MustInherit Public Class Sokkia_Set_ABCF
                 erg_Messung = SchnittstellenManager_empfange_Daten(Antwort, 10, _Timeout_ms)
             End If
             ' Antwort: Zenit ab Stelle 9, Richtung ab Stelle 17
-            If InStr(Antwort, "E") = 0 Then
+            If erg_Messung = True AndAlso String.IsNullOrEmpty(Antwort) = False AndAlso InStr(Antwort, "E") = 0 Then
                 dStrecke = 0.0
                 dRichtung = Val(Mid(Antwort, 17, 7)) / 10000
                 dZenit = Val(Mid(Antwort, 9, 7)) / 10000
