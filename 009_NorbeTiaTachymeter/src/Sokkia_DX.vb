@@ -21,6 +21,7 @@ Public Class Sokkia_DX
 
     Private _Trackingmodus_deaktiviert As Boolean = False
     Private _Trackingmodus_aktiv As Boolean = False
+    Private _TrackingmodusThread As System.Threading.Thread
 
     Public Shared Tachymetername As String = "Sokkia DX/IX"
 
@@ -61,6 +62,8 @@ Public Class Sokkia_DX
                     bLesen = SchnittstellenManager_empfange_Daten(Datenstring, 10, _Timeout_ms)
                     If InStr(Datenstring, "E") = 0 Then
                         If bLesen = True Then strZenit = Mid$(Datenstring, 9, 7)
+                    Else
+                        bLesen = False
                     End If
                 End If
             End If
@@ -216,7 +219,7 @@ Public Class Sokkia_DX
 
     Public Function aktuell_eingestellter_Reflektormodus(Optional ByRef Prismenkonstante As String = "", Optional ByRef Prismenblende As String = "") As String
         Try
-            If SchnittstellenManager_Öffnen(True) = False Then Return False
+            If SchnittstellenManager_Öffnen(True) = False Then Return String.Empty
 
             Dim Antwort As String = String.Empty
 
@@ -491,7 +494,7 @@ Public Class Sokkia_DX
     Public Overrides Function Neigungssensor_ermittle_Position(ByRef CrossIncline As Double, ByRef LengthIncline As Double) As Boolean
         Try
             SchnittstellenManager_Öffnen(True)
-            If Me.Schnittstelle_wurde_geöffnet = False Then Return True
+            If Me.Schnittstelle_wurde_geöffnet = False Then Return False
 
             Dim Antwort As String = ""
             CrossIncline = 0
@@ -502,7 +505,7 @@ Public Class Sokkia_DX
                     'Beispiel
                     '>*004.01026,0145651.56,-003436.51,+00127.38,+00.0377,-00.2011!
                     Dim ws = Antwort.Split(","c)
-                    If ws.Length >= 7 Then
+                    If ws.Length >= 8 Then
                         CrossIncline = Convert.ToDouble(ws(7).Replace(".", ","))
                         LengthIncline = Convert.ToDouble(ws(6).Replace(".", ","))
 
@@ -563,7 +566,7 @@ Public Class Sokkia_DX
             _Trackingmodus_deaktiviert = False
 
             SchnittstellenManager_Öffnen(True)
-            If Me.Schnittstelle_wurde_geöffnet = False Then Return True
+            If Me.Schnittstelle_wurde_geöffnet = False Then Return False
 
             'Überprüfung ob Lockstatus
             Dim Datenstring As String = ""
@@ -601,6 +604,7 @@ Public Class Sokkia_DX
             Dim TrackingmodusThread = New System.Threading.Thread(AddressOf Trackingmodus)
             TrackingmodusThread.IsBackground = True
             TrackingmodusThread.Start()
+            _TrackingmodusThread = TrackingmodusThread
 
             'Auf erste Antwort warten
             Dim Stoppuhr = New Stopwatch
@@ -619,7 +623,7 @@ Public Class Sokkia_DX
 
             ' A distance of exactly 0 counts as "no reading yet". Tracking is then stopped again
             ' and False is returned.
-            If Trackingmodus_S_lokal = 0 Then Trackingmodus_deaktivieren()
+            If Trackingmodus_S_lokal = 0 Then Trackingmodus_ausschalten()
 
             Return Not Trackingmodus_S_lokal = 0
 
@@ -631,10 +635,10 @@ Public Class Sokkia_DX
 
     Public Overrides Function Trackingmodus_ausschalten() As Boolean
         ' The background loop sends *Q itself when it ends, through Trackingmodus_deaktivieren.
-        ' The 1 s sleep gives it time to leave the loop before the values are reset.
+        ' Join waits until it has left the loop before the values are reset.
         If _Trackingmodus_aktiv = False Then Return True
         _Trackingmodus_aktiv = False
-        System.Threading.Thread.Sleep(1000)
+        If _TrackingmodusThread IsNot Nothing Then _TrackingmodusThread.Join()
 
         Trackingmodus_S_lokal = 0
         Trackingmodus_R_lokal = 0
@@ -815,7 +819,7 @@ Public Class Sokkia_DX
 
                     'z.B. Di000.0,1013.25,50,000,+00.0!
                     Dim Werte() As String = Split(Antwort, ",")
-                    If Werte.Length >= 3 Then
+                    If Werte.Length >= 4 Then
                         Temperatur = Werte(0).Replace(".", ",")
                         Luftdruck = Werte(1).Replace(".", ",")
                         PPM = Werte(3).Replace(".", ",")
