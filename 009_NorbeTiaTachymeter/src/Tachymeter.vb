@@ -512,6 +512,8 @@ Public MustInherit Class Trimble_TPSDK_Tachymeter : Inherits Tachymeter_Basis
 
         SW.Stop()
 
+        If Trackingmodus_S_lokal = 0.0 Then Call Trackingmodus_ausschalten()
+
         Return Not (Trackingmodus_S_lokal = 0.0)
     End Function
 
@@ -654,21 +656,20 @@ Public Class Zeiss_CS : Inherits Tachymeter_Basis
             ' columns 39 to 50. "Hz" sits at 52 with 13 characters from 54. "V" sits at 68
             ' with 9 characters from 70.
             If Mid(Ausgabe, 37, 1) = "D" Then
-                ' The dot is turned into a comma before Convert.ToDecimal, which parses with
-                ' the current culture, so this expects a culture whose decimal separator is a
-                ' comma. A field that is not a number throws here, outside the Try, and
-                ' reaches the caller.
-                dStrecke = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 39, 12).Replace(".", ",")))
+                ' Convert.ToDecimal parses with the invariant culture, so the dot is read as
+                ' the decimal separator whatever the current culture. A field that is not a
+                ' number throws here, outside the Try, and reaches the caller.
+                dStrecke = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 39, 12), System.Globalization.CultureInfo.InvariantCulture))
                 Fehlercounter += 1
             End If
 
             If Mid(Ausgabe, 52, 2) = "Hz" Then
-                dRichtung = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 54, 13).Replace(".", ",")))
+                dRichtung = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 54, 13), System.Globalization.CultureInfo.InvariantCulture))
                 Fehlercounter += 2
             End If
 
             If Mid(Ausgabe, 68, 1) = "V" Then
-                dZenit = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 70, 9).Replace(".", ",")))
+                dZenit = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 70, 9), System.Globalization.CultureInfo.InvariantCulture))
                 Fehlercounter += 4
             End If
 
