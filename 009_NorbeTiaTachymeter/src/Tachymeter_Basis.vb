@@ -221,7 +221,7 @@ Public MustInherit Class Tachymeter_Basis
     ''' </summary>
     ''' <returns>Wert zwischen 0.0% und 100.0% bzw. -1 wenn Status nicht unterstützt wird</returns>
     Public Overridable Function Batteriestatus() As Double
-        Return 0
+        Return -1
     End Function
 
     ''' <summary>
