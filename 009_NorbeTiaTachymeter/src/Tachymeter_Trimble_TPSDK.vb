@@ -725,10 +725,10 @@ Public Class Tachymeter_Trimble_TPSDK
             If (Messmodus <> Tachymeter_Trimble_TPSDK.Messmodus.Reflektorlos) Then
                 Dim tmpPrisma As Parameter.Prisma_aus_XML = Treiber.gewähltes_Prisma()
                 If (IsNothing(tmpPrisma) = False) AndAlso (IsNumeric(tmpPrisma.Additionskonstante) = True) Then
-                    ' The stored constant uses a point, and CDbl parses with the current culture.
-                    ' Swapping to a comma makes "0.0344" read as 0.0344 only under a culture whose
-                    ' decimal separator is a comma.
-                    Dim tmpPRK As Double = CDbl(tmpPrisma.Additionskonstante.Replace(".", ","))
+                    ' The stored constant uses a point. A comma is swapped to a point and the value
+                    ' is parsed with the invariant culture, so "0.0344" reads as 0.0344 under any
+                    ' culture.
+                    Dim tmpPRK As Double = Double.Parse(tmpPrisma.Additionskonstante.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
                     Strecke_gemessen += tmpPRK
                     Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante = tmpPRK
                     Globale_Objekte.Tachymeter_letzte_Messung_Prismenname = tmpPrisma.Bezeichnung
@@ -765,16 +765,15 @@ Public Class Tachymeter_Trimble_TPSDK
                     System.Diagnostics.Debugger.Break()
                 End If
             End Try
-            ' Clearing the running flag here lets a new Messen start while the cancelled one is
-            ' still waiting for its callback.
-            _Messung_läuft = False
+            ' The running flag is left to Messen, which clears it once the cancelled measurement
+            ' has completed.
         End If
 
     End Sub
 
     ' Laserpointer an-/ausschalten
     Public Function Laserpointer_An_Aus(ByVal Einschalten As Boolean) As Integer
-        If (Verbindungsstatus() <> ConnectionState.Good) Then Return False
+        If (Verbindungsstatus() <> ConnectionState.Good) Then Return -1
 
         Try
             ' Target abrufen und Einstellung ändern
@@ -913,16 +912,17 @@ Public Class Tachymeter_Trimble_TPSDK
 
         Catch ex As Exception
             Me.letzter_Fehler = ex
+            Return False
         End Try
-        ' Returns False on every path.
-        Return Nothing
+        ' Returns True unless an error occurred.
+        Return True
 
     End Function
 
 
     ' Displaybeleuchtung an/ausschalten
     Public Function Tracklight_An_Aus(ByVal Einschalten As Boolean) As Integer
-        If (Verbindungsstatus() <> ConnectionState.Good) Then Return False
+        If (Verbindungsstatus() <> ConnectionState.Good) Then Return -1
 
         Try
             If (IsNothing(SensorInterface_Tracklight) = False) Then
@@ -1235,12 +1235,11 @@ Public Class Tachymeter_Trimble_TPSDK
         If (Verbindungsstatus() <> ConnectionState.Good) Then Return Nothing
         Dim tmpRefractiveIndex As Double = 274.41           ' Empfohlene Werte abhängig vom Messgerät bzw. Hersteller
         Dim tmpCarrierWavelength As Double = 79.39
-        ' Reads the field, not the lazy property. The SDK correction values are used only if the
-        ' interface was already fetched elsewhere; otherwise the fixed fallback pair below
-        ' applies.
-        If (IsNothing(_SensorInterface_PPMCorrectionParameter) = False) Then
-            tmpRefractiveIndex = _SensorInterface_PPMCorrectionParameter.RefractiveIndex
-            tmpCarrierWavelength = _SensorInterface_PPMCorrectionParameter.CarrierWaveLength
+        ' Reads the lazy property. The SDK correction values are used when the interface is
+        ' available; otherwise the fixed fallback pair below applies.
+        If (IsNothing(SensorInterface_PPMCorrectionParameter) = False) Then
+            tmpRefractiveIndex = SensorInterface_PPMCorrectionParameter.RefractiveIndex
+            tmpCarrierWavelength = SensorInterface_PPMCorrectionParameter.CarrierWaveLength
         End If
         ' Result in whole ppm, temperature in degrees Celsius. Example with the fallbacks: T = 30,
         ' Luftdruck = 1013.25 gives 274.41 - 79.39 * 1013.25 / 303.16 = 9.07, which rounds to 9.
@@ -1251,6 +1250,7 @@ Public Class Tachymeter_Trimble_TPSDK
 
     ' Tracking Modus
     Private WithEvents _SensorInterface_Tracking As TPSDKMeasurement.ISsiTracking
+    Private _Trackingmodus_Messmodus As Messmodus = Tachymeter_Trimble_TPSDK.Messmodus.Infrarot
     Public Function Trackingmodus_einschalten() As Boolean
         If (Verbindungsstatus() <> ConnectionState.Good) Then Return False
 
@@ -1261,6 +1261,17 @@ Public Class Tachymeter_Trimble_TPSDK
             If (IsNothing(_SensorInterface_Tracking) = True) Then
                 _SensorInterface_Tracking = _Sensor.GetInterface(Of TPSDKMeasurement.ISsiTracking)()
             End If
+            _Trackingmodus_Messmodus = Tachymeter_Trimble_TPSDK.Messmodus.Infrarot
+            Try
+                If (IsNothing(Me.SensorInterface_Target) = False) Then
+                    Dim tmpTrackingTarget As TPSDKTargets.ITarget = Me.SensorInterface_Target.GetTarget()
+                    If (IsNothing(tmpTrackingTarget) = False AndAlso (tmpTrackingTarget.TargetType = TPSDKTargets.TargetType.DirectReflex)) Then
+                        _Trackingmodus_Messmodus = Tachymeter_Trimble_TPSDK.Messmodus.Reflektorlos
+                    End If
+                End If
+            Catch ex As Exception
+
+            End Try
             _SensorInterface_Tracking.StartTracking(TPSDKMeasurement.TrackingMode.AnglesAndDistance)
 
         Catch ex As Exception
@@ -1285,16 +1296,16 @@ Public Class Tachymeter_Trimble_TPSDK
     End Function
 #Disable Warning BC40012 ' Die Member-Gruppe '_TrackingInterface_NewTrackingObservations' verdeckt das Event 'NewTrackingObservations' der Basisklasse des übergeordneten Elements. Verwenden Sie das Schlüsselwort 'Shadows', um zu verdeckende Member zu bezeichnen.
     ''' <summary>
-    ''' Tracking events reuse getStrecke with its default mode Infrarot. Each update therefore adds
-    ''' the selected prism constant and the ppm, and overwrites the global last-prism values just
-    ''' like a single measurement.
+    ''' Tracking events reuse getStrecke with the mode taken from the target when tracking started.
+    ''' With a prism target each update adds the selected prism constant and the ppm, and overwrites
+    ''' the global last-prism values just like a single measurement.
     ''' </summary>
     Private Sub _TrackingInterface_NewTrackingObservations(sender As Object, e As TPSDKMeasurement.TrackingObservationsEventArgs) Handles _SensorInterface_Tracking.NewTrackingObservations
 #Enable Warning BC40012 ' Die Member-Gruppe '_TrackingInterface_NewTrackingObservations' verdeckt das Event 'NewTrackingObservations' der Basisklasse des übergeordneten Elements. Verwenden Sie das Schlüsselwort 'Shadows', um zu verdeckende Member zu bezeichnen.
         ' Distance and angles are stored in separate fields, so a reader may see values from two
         ' consecutive updates.
         Dim tmpBeobachtungen As TPSDKMeasurement.IObservationContainer = e.GetMeasurement()
-        getStrecke(tmpBeobachtungen, Me._Trackingmodus_S)
+        getStrecke(tmpBeobachtungen, Me._Trackingmodus_S, Me._Trackingmodus_Messmodus)
         getWinkel(tmpBeobachtungen, Me._Trackingmodus_R, Me._Trackingmodus_Z)
     End Sub
     Private _Trackingmodus_S As Double = 0
