@@ -260,9 +260,9 @@ Public Class Funktionen
     Try
       Dim Version_Start As String = System.Windows.Forms.Application.StartupPath
       Dim Versionsverzeichnisse = Directory.GetFiles(Version_Start, "Ver*")
-      ' The sort compares text, not numbers, and the last name wins. "Ver_2.9" sorts after
-      ' "Ver_2.10", so 2.9 would be returned.
-      Array.Sort(Of String)(Versionsverzeichnisse)
+      ' Names that parse as versions are compared by number, others as text, and the last name
+      ' wins. "Ver_2.10" sorts after "Ver_2.9".
+      Array.Sort(Of String)(Versionsverzeichnisse, AddressOf Versionsname_Vergleich)
 
       If Versionsverzeichnisse.Length > 0 Then
         Return New DirectoryInfo(Versionsverzeichnisse(Versionsverzeichnisse.Length - 1)).Name.Replace("Ver_", String.Empty)
@@ -273,6 +273,16 @@ Public Class Funktionen
     Catch ex As Exception
       Return String.Empty
     End Try
+  End Function
+
+  Private Shared Function Versionsname_Vergleich(ByVal a As String, ByVal b As String) As Integer
+    Dim Version_A As System.Version = Nothing
+    Dim Version_B As System.Version = Nothing
+    If System.Version.TryParse(Path.GetFileName(a).Replace("Ver_", String.Empty), Version_A) AndAlso
+       System.Version.TryParse(Path.GetFileName(b).Replace("Ver_", String.Empty), Version_B) Then
+      Return Version_A.CompareTo(Version_B)
+    End If
+    Return String.Compare(a, b)
   End Function
 
   Public Shared Sub Versionsdatei_löschen()
@@ -324,7 +334,7 @@ Public Class Funktionen
 
       Device.Disconnect()
     Catch ex As Exception
-
+      If Device.Connected Then Device.Disconnect()
     End Try
 
     Return FrameworkInstalliert
@@ -622,11 +632,14 @@ Public Class Funktionen
 
     Try
       Dim tmpFile = Path.GetTempFileName()
-      If DownloadFile("http://www.software-updates.example/dl/GwNet/datum.php", tmpFile) Then
-        ' CDate parses with the current culture.
-        internetDatum = CDate(File.ReadAllText(tmpFile))
-      End If
-      File.Delete(tmpFile)
+      Try
+        If DownloadFile("http://www.software-updates.example/dl/GwNet/datum.php", tmpFile) Then
+          ' CDate parses with the current culture.
+          internetDatum = CDate(File.ReadAllText(tmpFile))
+        End If
+      Finally
+        File.Delete(tmpFile)
+      End Try
     Catch
     End Try
 
@@ -649,6 +662,9 @@ Public Class Funktionen
     'Skalierung des Bildes myImage um den Faktor Faktor_X bzw. Faktor_Y
     'Faktor_X, Faktor_Y > 1 ... Vergrößerung
     'Faktor_X, Faktor_Y < 1 ... Verkleinerung
+
+    If Faktor_X = 0 Then Faktor_X = 1
+    If Faktor_Y = 0 Then Faktor_Y = 1
 
     If Faktor_X = 1 AndAlso Faktor_Y = 1 Then
       Return myImage
@@ -907,7 +923,7 @@ Public Class Funktionen
   End Function
 
   Public Shared Sub DateiEntpacken(ByVal ZipDatei As String, ByVal ZielOrdner As String, Optional ByVal Filter As String = "")
-    Using zipToOpen As New FileStream(ZipDatei, FileMode.Open)
+    Using zipToOpen As New FileStream(ZipDatei, FileMode.Open, FileAccess.Read, FileShare.Read)
       ' Entry names are decoded with the OEM code page of the current culture.
       Using archive As New ZipArchive(zipToOpen, ZipArchiveMode.Read, False, System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.OEMCodePage))
 
@@ -1014,12 +1030,16 @@ Public Class Funktionen
       ' the default view below is read instead.
       If Environment.Is64BitProcess Then
         ' CreateSubKey creates the key even on a read. CStr turns non-string values into text.
-        Return CStr(Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32).CreateSubKey(Pfad).GetValue(Feldname, DefaultWert))
+        Using baseKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32), subKey = baseKey.CreateSubKey(Pfad)
+          Return CStr(subKey.GetValue(Feldname, DefaultWert))
+        End Using
       End If
     Catch ex As Exception
     End Try
 
-    Return CStr(Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad).GetValue(Feldname, DefaultWert))
+    Using subKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad)
+      Return CStr(subKey.GetValue(Feldname, DefaultWert))
+    End Using
   End Function
 
   Public Shared Sub RegWrite_CurrentUser(ByVal Pfad As String, ByVal Feldname As String, ByVal Wert As Object)
@@ -1029,9 +1049,13 @@ Public Class Funktionen
 
       Try
         If Environment.Is64BitProcess Then
-          Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32).CreateSubKey(Pfad).SetValue(Feldname, Wert)
+          Using baseKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32), subKey = baseKey.CreateSubKey(Pfad)
+            subKey.SetValue(Feldname, Wert)
+          End Using
         Else
-          Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad).SetValue(Feldname, Wert)
+          Using subKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad)
+            subKey.SetValue(Feldname, Wert)
+          End Using
         End If
 
       Catch ex As Exception
