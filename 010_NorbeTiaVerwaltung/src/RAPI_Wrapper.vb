@@ -248,12 +248,13 @@ Public Class RAPI_Wrapper
     ''' also be opened.
     ''' </summary>
     Private Function PrüfeIP(ByVal Gerät As Device_IP_Info) As Boolean
-        Dim p As New Ping
-        If p.Send(Gerät.IP, 2000).Status = IPStatus.Success AndAlso Directory.Exists(Gerät.Basispfad) Then
-            Return True
-        Else
-            Return False
-        End If
+        Using p As New Ping
+            If p.Send(Gerät.IP, 2000).Status = IPStatus.Success AndAlso Directory.Exists(Gerät.Basispfad) Then
+                Return True
+            Else
+                Return False
+            End If
+        End Using
     End Function
     Public ReadOnly Property Connected As Boolean
         Get
@@ -433,7 +434,7 @@ Public Class RAPI_Wrapper
                     ' Directory methods take these separately.
                     Dim Pfad As String = IO.Path.GetDirectoryName(FileName)
                     Dim Suchmuster As String = IO.Path.GetFileName(FileName)
-                    If Pfad.StartsWith("\") AndAlso Pfad.Length > 1 Then
+                    If Pfad.StartsWith("\") AndAlso Pfad.Length > 1 AndAlso Not Pfad.StartsWith("\SD Card") Then
                         Pfad = Pfad.Substring(1)
                     End If
 
