@@ -187,6 +187,10 @@ Partial Public Class frmMain
 
         Catch ex As Exception
             If th IsNot Nothing Then
+                Try
+                    Device.Disconnect()
+                Catch exDisconnect As Exception
+                End Try
                 Show_Progress_Marquee_Beenden(th)
             End If
             Fehlermeldung(ex, "Fehler bei der Übertragung der Geoidundulationstabelle zum mobilen Gerät!")
@@ -307,6 +311,10 @@ Partial Public Class frmMain
             Erfolg = True
 
         Catch ex As Exception
+            Try
+                Device.Disconnect()
+            Catch exDisconnect As Exception
+            End Try
             Fehlermeldung(ex, "Fehler bei der Installation der Windows Mobile Desktop-Verknüpfung!")
             Erfolg = False
         End Try
@@ -376,6 +384,10 @@ Partial Public Class frmMain
                 End If
             Catch ex As Exception
                 Fehlermeldung(ex, "Fehler beim Zugriff auf das Sicherungsverzeichnis!")
+                Try
+                    Device.Disconnect()
+                Catch exDisconnect As Exception
+                End Try
                 Exit Sub
             End Try
 
