@@ -64,6 +64,7 @@ Partial Public Class frmMain
                             Device.Connect()
                             verbunden = True
                         End If
+                        Try
                         Directory.CreateDirectory(tempVerzeichnis)
                         Dim geraetVerzeichnis As String = Path.Combine(CStr(cmbGEOINTInstallation_Einrichtung.SelectedValue), "Parameter")
                         ' Only one level of subfolders is descended into; each entry inside a
@@ -93,9 +94,11 @@ Partial Public Class frmMain
                             File.Delete(dlg.FileName)
                         End If
                         Funktionen.OrdnerPacken(tempVerzeichnis, dlg.FileName)
+                        Finally
                         If verbunden Then
                             Device.Disconnect()
                         End If
+                        End Try
                         Funktionen.Show_Progress_Marquee_Beenden(progressThread)
                     End If
                     GsMessageBox.Show("Einstellungen erfolgreich gesichert.", Programmname, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
@@ -201,6 +204,7 @@ Partial Public Class frmMain
                             Device.Connect()
                             verbunden = True
                         End If
+                        Try
                         Dim progressThread As New Thread(Sub(a) Funktionen.Show_Progress_Marquee(CStr(a)))
                         progressThread.IsBackground = True
                         progressThread.Start("Einstellungen werden importiert...")
@@ -243,10 +247,12 @@ Partial Public Class frmMain
                                 Device.CopyFileToDevice(quellDatei, zielDatei, True)
                             Next
                         Next
+                        Funktionen.Show_Progress_Marquee_Beenden(progressThread)
+                        Finally
                         If verbunden Then
                             Device.Disconnect()
                         End If
-                        Funktionen.Show_Progress_Marquee_Beenden(progressThread)
+                        End Try
                     End If
                     ' The imported files are reloaded so the form shows the new settings.
                     LadeDateien()
