@@ -135,6 +135,7 @@ Partial Public Class frmMain
     ' All validation exits happen above this line, so an early return never leaves the form
     ' disabled.
     Form_Enabled = False
+    _Fehler_gemeldet = False
 
 
     'vorher abgleichen, ob Linienarten zulässig sind ...
@@ -450,12 +451,12 @@ Partial Public Class frmMain
       End Try
     End If
 
-    Notify.Notify.ZeigeHinweis("Änderungen gespeichert!", "Bitte starten Sie NorbeTia ggf. neu, damit die Einstellungen berücksichtigt werden.", String.Empty, False, 5, Nothing, Nothing)
+    If Not _Fehler_gemeldet Then Notify.Notify.ZeigeHinweis("Änderungen gespeichert!", "Bitte starten Sie NorbeTia ggf. neu, damit die Einstellungen berücksichtigt werden.", String.Empty, False, 5, Nothing, Nothing)
 
     ' This runs even if copies failed, because every failure is caught above. Dirty is reset
-    ' regardless.
+    ' only if no error was reported.
     Form_Enabled = True
-    Dirty = False
+    If Not _Fehler_gemeldet Then Dirty = False
 
   End Sub
 
@@ -524,7 +525,10 @@ Partial Public Class frmMain
 
   End Sub
 
+  Private _Fehler_gemeldet As Boolean
+
   Private Sub Fehlermeldung(ex As Exception, Optional ZusatzInfo As String = "")
+    _Fehler_gemeldet = True
     ' The form is brought to the front so the error is not hidden behind other windows, for
     ' example during a transfer.
     Me.BringToFront()
@@ -559,7 +563,7 @@ Partial Public Class frmMain
     ' IsNumeric alone would accept "2.5", "2,5", "-3" or "+3". These are rejected explicitly, so
     ' only plain unsigned digits such as "3" remain. An empty field stays empty, and cmdOK_Click
     ' then shows its hint.
-    If Not IsNumeric(txtHilfspunkte_GST.Text) OrElse txtHilfspunkte_GST.Text.Contains(".") OrElse txtHilfspunkte_GST.Text.Contains(",") OrElse txtHilfspunkte_GST.Text.Contains("-") OrElse txtHilfspunkte_GST.Text.Contains("+") Then
+    If Not IsNumeric(txtHilfspunkte_GST.Text) OrElse txtHilfspunkte_GST.Text.Contains(".") OrElse txtHilfspunkte_GST.Text.Contains(",") OrElse txtHilfspunkte_GST.Text.Contains("-") OrElse txtHilfspunkte_GST.Text.Contains("+") OrElse Not System.Text.RegularExpressions.Regex.IsMatch(txtHilfspunkte_GST.Text, "\A[0-9]+\z") Then
       'wir können nich-zahlen, nicht-isnumerics und ähnlich unzulässige Werte nicht übernehmen ...
       '... und werden diesen 'löschen'
       txtHilfspunkte_GST.Text = String.Empty
