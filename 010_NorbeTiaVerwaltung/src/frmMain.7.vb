@@ -237,7 +237,10 @@ Partial Public Class frmMain
                                     Device.Disconnect()
                                 End If
                             Catch ex As Exception
-
+                                Try
+                                    Device.Disconnect()
+                                Catch
+                                End Try
                             End Try
                         End If
                     Else
@@ -496,24 +499,29 @@ Partial Public Class frmMain
         Dim o As Thread_Device_Datei_kopieren_Daten = _Thread_Device_Datei_kopieren_Obj
 
         If o.Überschreiben Then
-            ' The read-only attribute is cleared first so an existing file can be overwritten.
-            If Device.DeviceFileExists(o.DeviceDateiname) Then Device.SetDeviceFileAttributes(o.DeviceDateiname, RAPI.RAPIFileAttributes.Normal)
             Try
+                ' The read-only attribute is cleared first so an existing file can be overwritten.
+                If Device.DeviceFileExists(o.DeviceDateiname) Then Device.SetDeviceFileAttributes(o.DeviceDateiname, RAPI.RAPIFileAttributes.Normal)
                 Device.CopyFileToDevice(o.DI.FullName, o.DeviceDateiname, True)
+
+                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
+                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
             Catch ex As Exception
                 Thread_Device_Datei_kopieren_ex = ex
                 Exit Sub
             End Try
-
-            Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
-            Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
         Else
-            ' In non-overwrite mode an existing device file is left completely untouched.
-            If Not Device.DeviceFileExists(o.DeviceDateiname) Then
-                Device.CopyFileToDevice(o.DI.FullName, o.DeviceDateiname, True)
-                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
-                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
-            End If
+            Try
+                ' In non-overwrite mode an existing device file is left completely untouched.
+                If Not Device.DeviceFileExists(o.DeviceDateiname) Then
+                    Device.CopyFileToDevice(o.DI.FullName, o.DeviceDateiname, True)
+                    Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
+                    Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
+                End If
+            Catch ex As Exception
+                Thread_Device_Datei_kopieren_ex = ex
+                Exit Sub
+            End Try
         End If
 
         o = Nothing
