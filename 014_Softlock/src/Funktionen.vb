@@ -8,9 +8,10 @@ Public NotInheritable Class Funktionen
         ' Nothing counts as an empty string in VB, so both return the default without opening the
         ' registry.
         If Pfad = String.Empty Then Return DefaultWert
-        ' CreateSubKey opens with write access and creates a missing key, so even a read leaves
-        ' the key behind.
-        Using Key As RegistryKey = Registry.LocalMachine.CreateSubKey(Pfad)
+        ' OpenSubKey opens read-only and yields Nothing for a missing key, which returns the
+        ' default without creating the key.
+        Using Key As RegistryKey = Registry.LocalMachine.OpenSubKey(Pfad)
+            If Key Is Nothing Then Return DefaultWert
             ' A missing value yields DefaultWert, and CStr turns a numeric value into its decimal
             ' text.
             Return CStr(Key.GetValue(Feldname, DefaultWert))
