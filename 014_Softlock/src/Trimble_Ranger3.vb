@@ -86,6 +86,7 @@ Public Class Trimble_Ranger3
     Public Shared Sub CompassOpen(Optional ByVal Polling_Intervall As Integer = 1)
         ' Opens the compass driver. The handle is kept until CompassClose.
         _compasshandle = CreateFile("CMP1:", 0, 0, 0, 0, 0, 0)
+        If _compasshandle.ToInt32() = -1 Then Return
         ' The default polling interval is 1 second.
         CompassSetPolling(Polling_Intervall)
         _CompassOffen = True
