@@ -82,6 +82,20 @@ Public Class GetSetLogFamilieTests
         c.Stop()
     End Sub
 
+    ' S9 III with the controller's NTRIP link while the caster sends no corrections: after the
+    ' 30 s wait the correction link is not reported as connected.
+    <Fact>
+    Public Sub Stonex_S9_III_Controller_NTRIP_ohne_Korrekturdaten()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Dim a As New GPS_Stonex_S9_III
+        Using r As Receiver = Über_Bluetooth(a, New GnssDialect())
+            Assert.True(a.Antenne_verbinden())
+            Assert.False(a.Echtzeitkorrekturen_verbunden)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
     ' GeoMax Zenith35 over a serial line: the receiver's own modem gets the corrections.
     <Fact>
     Public Sub Zenith35_seriell_mit_Empfängermodem()
