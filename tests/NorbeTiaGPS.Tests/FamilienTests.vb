@@ -373,6 +373,7 @@ Public Class InternesModulTests
     End Function
 
     ' The controller's internal GNSS module: on a device it does not know the driver opens COM2.
+    ' The program collects the lines while the reader stores new ones: the reader keeps running.
     <Fact>
     Public Sub Internes_Modul_an_COM2()
         Using pty As New PtyPaar()
@@ -381,6 +382,10 @@ Public Class InternesModulTests
                 Dim a As New GPS_internes_Modul
                 Using r As Receiver = Über_Pty(a, New Dialect(), pty)
                     Assert.True(a.Antenne_verbinden())
+                    Dim sw As Stopwatch = Stopwatch.StartNew()
+                    While sw.ElapsedMilliseconds < 3000
+                        a.Hole_NMEA_Daten()
+                    End While
                     Prüfe_Position(Epoche(a), r)
                     a.Antenne_trennen()
                 End Using
