@@ -731,7 +731,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
         SerialPort.SerialPort.ReadTimeout = 5000
         ' Reads exactly what BytesToRead reported, so one call returns only what has arrived.
         ' Splitting into cards happens in GetNmeaString.
-        SerialPort.SerialPort.Read(Buffer, 0, Need_to_read) ' Increase SerialPort.ReadBufferSize if necessary
+        Need_to_read = SerialPort.SerialPort.Read(Buffer, 0, Need_to_read) ' Increase SerialPort.ReadBufferSize if necessary
         Antwort &= System.Text.Encoding.ASCII.GetString(Buffer, 0, Need_to_read)
       End If
 
@@ -748,7 +748,7 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
         Dim Need_to_read As Integer = Schnittstelle_Bluetooth.BluetoothClient.Client.Available
         If Need_to_read > 0 Then
           Dim Buffer((Need_to_read + 1) - 1) As Byte
-          Schnittstelle_Bluetooth.getBasisStream().Read(Buffer, 0, Need_to_read)
+          Need_to_read = Schnittstelle_Bluetooth.getBasisStream().Read(Buffer, 0, Need_to_read)
           Antwort &= System.Text.Encoding.ASCII.GetString(Buffer, 0, Need_to_read)
         End If
 
