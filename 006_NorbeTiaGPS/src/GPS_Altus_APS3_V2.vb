@@ -189,7 +189,7 @@ Public Class GPS_Altus_APS3_V2
                         ' VB array bounds are inclusive, so this holds bytesWaiting + 1 bytes.
                         ' Only the first bytesWaiting bytes are filled and decoded.
                         Dim array(bytesWaiting) As Byte
-                        serial.Read(array, 0, bytesWaiting)
+                        bytesWaiting = serial.Read(array, 0, bytesWaiting)
                         ' Partial sentences stay in the buffer until the next read completes them.
                         ' ASCII decoding turns bytes above 127 into "?".
                         strAntwort = strAntwort + System.Text.Encoding.ASCII.GetString(array, 0, bytesWaiting)
@@ -199,7 +199,7 @@ Public Class GPS_Altus_APS3_V2
                     If bytesWaiting > 0 Then
                         Dim array(bytesWaiting) As Byte
 
-                        Schnittstelle_Bluetooth.getBasisStream().Read(array, 0, bytesWaiting)
+                        bytesWaiting = Schnittstelle_Bluetooth.getBasisStream().Read(array, 0, bytesWaiting)
                         strAntwort = strAntwort + System.Text.Encoding.ASCII.GetString(array, 0, bytesWaiting)
                     End If
                 End If
@@ -1115,7 +1115,7 @@ Public Class GPS_Altus_APS3_V2
             Dim bytesWaiting As Int32 = serial.BytesToRead
             If bytesWaiting > 0 Then
                 Dim array(bytesWaiting) As Byte
-                serial.Read(array, 0, bytesWaiting)
+                bytesWaiting = serial.Read(array, 0, bytesWaiting)
                 tmp_Read = tmp_Read + System.Text.Encoding.ASCII.GetString(array, 0, bytesWaiting)
             End If
         ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
@@ -1123,7 +1123,7 @@ Public Class GPS_Altus_APS3_V2
             If bytesWaiting > 0 Then
                 Dim array(bytesWaiting) As Byte
 
-                Schnittstelle_Bluetooth.getBasisStream().Read(array, 0, bytesWaiting)
+                bytesWaiting = Schnittstelle_Bluetooth.getBasisStream().Read(array, 0, bytesWaiting)
                 tmp_Read = tmp_Read + System.Text.Encoding.ASCII.GetString(array, 0, bytesWaiting)
             End If
         End If
