@@ -81,14 +81,14 @@ Public Class GPS_Altus_APS_NR2
                         ' VB array bounds are inclusive, so this holds Count + 1 bytes. Only the
                         ' first Count are decoded.
                         Dim ByteBuffer(Count) As Byte
-                        serial.Read(ByteBuffer, 0, Count)
+                        Count = serial.Read(ByteBuffer, 0, Count)
                         tempstring = tempstring & Text.Encoding.ASCII.GetString(ByteBuffer, 0, Count)
                     End If
                 ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
                     Dim Count As Integer = Me.Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                     If Count > 0 Then
                         Dim ByteBuffer(Count) As Byte
-                        Me.Schnittstelle_Bluetooth.getBasisStream.Read(ByteBuffer, 0, Count)
+                        Count = Me.Schnittstelle_Bluetooth.getBasisStream.Read(ByteBuffer, 0, Count)
                         tempstring = tempstring & Text.Encoding.ASCII.GetString(ByteBuffer, 0, Count)
                     End If
                 End If
@@ -952,14 +952,14 @@ Public Class GPS_Altus_APS_NR2
             Dim count As Integer = serial.BytesToRead
             If count > 0 Then ' Daten empfangen
                 Dim receive(count) As Byte
-                serial.Read(receive, 0, count)
+                count = serial.Read(receive, 0, count)
                 rückgabe &= (System.Text.Encoding.ASCII.GetString(receive, 0, count))
             End If
         ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
             Dim count As Integer = Me.Schnittstelle_Bluetooth.BluetoothClient.Client.Available
             If count > 0 Then ' Daten empfangen
                 Dim receive(count) As Byte
-                Me.Schnittstelle_Bluetooth.getBasisStream.Read(receive, 0, count)
+                count = Me.Schnittstelle_Bluetooth.getBasisStream.Read(receive, 0, count)
                 rückgabe &= (System.Text.Encoding.ASCII.GetString(receive, 0, count))
             End If
         End If
