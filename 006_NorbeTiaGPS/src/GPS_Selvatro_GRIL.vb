@@ -609,7 +609,7 @@ Public Class GPS_Selvatro_GRIL
                     ' Only the first Anzahl bytes are read and decoded.
                     Dim BufferReceived(Anzahl) As Byte
                     Serial.SerialPort.ReadTimeout = 5000
-                    Serial.SerialPort.Read(BufferReceived, 0, Anzahl)
+                    Anzahl = Serial.SerialPort.Read(BufferReceived, 0, Anzahl)
                     Zeiloutlines += Encoding.ASCII.GetString(BufferReceived, 0, Anzahl)
                 End If
 
@@ -622,7 +622,7 @@ Public Class GPS_Selvatro_GRIL
                     Dim AnzahlVerfügbar As Integer = Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                     If AnzahlVerfügbar > 0 Then
                         Dim Byteerhalten(AnzahlVerfügbar) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(Byteerhalten, 0, AnzahlVerfügbar)
+                        AnzahlVerfügbar = Schnittstelle_Bluetooth.getBasisStream.Read(Byteerhalten, 0, AnzahlVerfügbar)
                         Zeiloutlines += Encoding.ASCII.GetString(Byteerhalten, 0, AnzahlVerfügbar)
                     End If
                 End While
