@@ -822,7 +822,7 @@ Ende:
                     ' Only anzahl bytes are read and decoded.
                     Dim readBuffer() As Byte = New Byte(anzahl) {}
                     Serial.SerialPort.ReadTimeout = 5000
-                    Serial.SerialPort.Read(readBuffer, 0, anzahl)
+                    anzahl = Serial.SerialPort.Read(readBuffer, 0, anzahl)
                     strReturn &= Encoding.ASCII.GetString(readBuffer, 0, anzahl)
                 End If
 
@@ -839,7 +839,7 @@ Ende:
                         ' Sized anzahl + 1 for the same upper-bound reason as the serial
                         ' buffer.
                         Dim readBuffer(anzahl) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(readBuffer, 0, anzahl)
+                        anzahl = Schnittstelle_Bluetooth.getBasisStream.Read(readBuffer, 0, anzahl)
                         strReturn &= Encoding.ASCII.GetString(readBuffer, 0, anzahl)
                     End If
                 End While
