@@ -1036,7 +1036,7 @@ Public Class GPS_South_Galaxy_G1_Plus
 
                     Serial.SerialPort.ReadTimeout = 5000
 
-                    Serial.SerialPort.Read(buffer, 0, Bytes)
+                    Bytes = Serial.SerialPort.Read(buffer, 0, Bytes)
 
                     Rückgabe += Text.Encoding.ASCII.GetString(buffer, 0, Bytes)
 
@@ -1055,7 +1055,7 @@ Public Class GPS_South_Galaxy_G1_Plus
                     If Bytes > 0 Then
 
                         Dim buffer(Bytes) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(buffer, 0, Bytes)
+                        Bytes = Schnittstelle_Bluetooth.getBasisStream.Read(buffer, 0, Bytes)
 
                         Rückgabe += Text.Encoding.ASCII.GetString(buffer, 0, Bytes)
 
