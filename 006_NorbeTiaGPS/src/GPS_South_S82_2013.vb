@@ -557,7 +557,7 @@ Abbrechen:
                     Dim Rec_Buffer(BufferLength) As Byte
                     ' Reads only what is already pending, so the 5 s timeout rarely applies.
                     Serial.SerialPort.ReadTimeout = 5000
-                    Serial.SerialPort.Read(Rec_Buffer, 0, BufferLength)
+                    BufferLength = Serial.SerialPort.Read(Rec_Buffer, 0, BufferLength)
                     strResult &= System.Text.Encoding.ASCII.GetString(Rec_Buffer, 0, BufferLength)
                 End If
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
@@ -568,7 +568,7 @@ Abbrechen:
                     Dim BufferLength As Integer = Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                     If BufferLength > 0 Then
                         Dim Rec_Buffer(BufferLength) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(Rec_Buffer, 0, BufferLength)
+                        BufferLength = Schnittstelle_Bluetooth.getBasisStream.Read(Rec_Buffer, 0, BufferLength)
                         strResult &= System.Text.Encoding.ASCII.GetString(Rec_Buffer, 0, BufferLength)
                     End If
                 End While
