@@ -204,7 +204,7 @@ Public Class GPS_South_X6
             If bytesAvailable > 0 Then
                 Dim readBytes(bytesAvailable) As Byte
                 _Schnittstelle_seriell.SerialPort.ReadTimeout = 200
-                _Schnittstelle_seriell.SerialPort.Read(readBytes, 0, bytesAvailable)
+                bytesAvailable = _Schnittstelle_seriell.SerialPort.Read(readBytes, 0, bytesAvailable)
                 returnNMEA &= Encoding.ASCII.GetString(readBytes, 0, bytesAvailable)
             End If
         Catch ex As Exception
