@@ -759,7 +759,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                     'Timeout settings so a ReadLine can end
                     Serial.SerialPort.ReadTimeout = 5000
                     'read the available bytes
-                    Serial.SerialPort.Read(Buffer, 0, bytData)
+                    bytData = Serial.SerialPort.Read(Buffer, 0, bytData)
 
                     'convert our array to a string
                     strData &= System.Text.Encoding.ASCII.GetString(Buffer, 0, bytData)
@@ -774,7 +774,7 @@ Public MustInherit Class GPS_Stonex_S9_III_kompatibel
                     bytData = Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                     If bytData > 0 Then
                         Dim Buffer((bytData + 1) - 1) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(Buffer, 0, bytData)
+                        bytData = Schnittstelle_Bluetooth.getBasisStream.Read(Buffer, 0, bytData)
                         'convert our array to a string
                         strData &= System.Text.Encoding.ASCII.GetString(Buffer, 0, bytData)
                     End If
