@@ -876,7 +876,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
                 If BytesToRead <= 0 Then Exit Try
                 Dim ByteBuffer(0 To BytesToRead) As Byte
                 Serial.SerialPort.ReadTimeout = 5000
-                Serial.SerialPort.Read(ByteBuffer, 0, BytesToRead)
+                BytesToRead = Serial.SerialPort.Read(ByteBuffer, 0, BytesToRead)
                 strNew &= System.Text.Encoding.ASCII.GetString(ByteBuffer, 0, BytesToRead)
 
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
@@ -890,7 +890,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
                     If Bytes_to_read > 0 Then
                         Dim ByteBuffer(0 To Bytes_to_read) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(ByteBuffer, 0, Bytes_to_read)
+                        Bytes_to_read = Schnittstelle_Bluetooth.getBasisStream.Read(ByteBuffer, 0, Bytes_to_read)
                         strNew &= System.Text.Encoding.ASCII.GetString(ByteBuffer, 0, Bytes_to_read)
                     End If
                 End While
