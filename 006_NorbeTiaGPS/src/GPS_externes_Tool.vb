@@ -276,7 +276,7 @@ Public Class GPS_externes_Tool
 
                     If AnzahlBytes > 0 Then
                         Dim bytBuff(AnzahlBytes) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(bytBuff, 0, AnzahlBytes)
+                        AnzahlBytes = Schnittstelle_Bluetooth.getBasisStream.Read(bytBuff, 0, AnzahlBytes)
                         result += System.Text.Encoding.ASCII.GetString(bytBuff, 0, AnzahlBytes)
                     End If
                 End While
