@@ -247,7 +247,7 @@ Public Class GPS_internes_Modul
                 _Schnittstelle_seriell.SerialPort.ReadTimeout = 200
 
                 ' $GPGGA,202943.000,5234.5518,N,01344.3850,E,1,07,1.8,29.0,M,42.8,M,,0000*71
-                _Schnittstelle_seriell.SerialPort.Read(ByteStream, 0, Anzahl)
+                Anzahl = _Schnittstelle_seriell.SerialPort.Read(ByteStream, 0, Anzahl)
                 Lese &= System.Text.Encoding.ASCII.GetString(ByteStream, 0, Anzahl)
             End If
         Catch ex As Exception
