@@ -233,8 +233,9 @@ Public Class GPS_internes_Modul
         End While
     End Sub
     ''' <summary>
-    ''' Returns only bytes already waiting, or an empty string when there are none or the read
-    ''' fails. Bytes outside ASCII decode as "?".
+    ''' Returns only bytes already waiting, or an empty string when there are none; a failed read
+    ''' marks the antenna as not connected and is passed on to the caller. Bytes outside ASCII
+    ''' decode as "?".
     ''' </summary>
     Private Function Lese() As String
         Lese = String.Empty
@@ -254,6 +255,8 @@ Public Class GPS_internes_Modul
             If Debugger.IsAttached Then
                 Debugger.Break()
             End If
+            _Antenne_verbunden = False
+            Throw
         End Try
 
     End Function
