@@ -909,13 +909,13 @@ Ende:
                             If strParts.Length > 5 Then
 
                                 ' horizontaler Winkel X: Sensor 4
-                                _Libelle_Winkel_Y = -Convert.ToDouble(strParts(3).Replace(".", ","))
+                                _Libelle_Winkel_Y = -Convert.ToDouble(strParts(3), System.Globalization.CultureInfo.InvariantCulture)
 
                                 ' vertikaler Winkel Y: Sensor 4
-                                _Libelle_Winkel_X = -Convert.ToDouble(strParts(4).Replace(".", ","))
+                                _Libelle_Winkel_X = -Convert.ToDouble(strParts(4), System.Globalization.CultureInfo.InvariantCulture)
 
                                 ' Richtungswinkel: Sensor 10= Tilt-Compensated-Compass
-                                _Richtungswinkel = Convert.ToDouble(strParts(5).Replace(".", ","))
+                                _Richtungswinkel = Convert.ToDouble(strParts(5), System.Globalization.CultureInfo.InvariantCulture)
 
                             End If
                         Catch ex As Exception
