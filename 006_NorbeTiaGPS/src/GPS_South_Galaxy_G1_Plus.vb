@@ -1110,9 +1110,9 @@ Public Class GPS_South_Galaxy_G1_Plus
                                 Dim Werte_Libelle_Richtungswinkel() As String = Zeile.Split(CType(",", Char))
                                 If Werte_Libelle_Richtungswinkel.Length > 5 Then
 
-                                    _Libelle_Winkel_Y = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(3).Replace(".", ",")) 'Winkelausgabe der G1 ist scheinbar um 180° gedreht
-                                    _Libelle_Winkel_X = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(4).Replace(".", ","))
-                                    _Richtungswinkel = Convert.ToDouble(Werte_Libelle_Richtungswinkel(5).Replace(".", ","))
+                                    _Libelle_Winkel_Y = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(3), System.Globalization.CultureInfo.InvariantCulture) 'Winkelausgabe der G1 ist scheinbar um 180° gedreht
+                                    _Libelle_Winkel_X = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(4), System.Globalization.CultureInfo.InvariantCulture)
+                                    _Richtungswinkel = Convert.ToDouble(Werte_Libelle_Richtungswinkel(5), System.Globalization.CultureInfo.InvariantCulture)
                                 End If
                             Catch ex As Exception
                             End Try
