@@ -876,6 +876,7 @@ Public Class GPS_South_Galaxy_G1_Plus
 
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
+            Connect = False
         End Try
 
         WarteDialogSchließen()
