@@ -775,6 +775,7 @@ Public Class GPS_Altus_APS_NR2
             End If
         Catch ex As Exception
             NorbeTia.Basis.Funktionen.Fehlerdialog(ex, "Fehler beim Verbindungsaufbau!")
+            _Echtzeitkorrekturen_verbunden = False
         End Try
         NorbeTia.Basis.Funktionen.WarteDialogSchließen()
         NorbeTia.Basis.Funktionen.Cursor_Default()
