@@ -26,6 +26,7 @@ Public Class GPS_South_Galaxy_G1_Plus
     ''' current pass.
     ''' </summary>
     Private lesen As Boolean = True
+    Private Lesethread As Threading.Thread
     ''' <summary>
     ''' The reader thread fills this list and Hole_NMEA_Daten empties it; every access is locked on
     ''' the list itself.
@@ -301,6 +302,8 @@ Public Class GPS_South_Galaxy_G1_Plus
     ''' </summary>
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
 
+        Dim Leser_aktiv As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If Leser_aktiv Then AutoReceive(False)
         If _CheckbatteryStatus_STOP_START_NMEA Then Stop_NMEA()
 
         Dim Rückgabe As String = Schreibe_mit_Rückgabe("#sic,,get,device.power_free", Timeout, "power_free")
@@ -341,6 +344,7 @@ Public Class GPS_South_Galaxy_G1_Plus
         End If
 
         If _CheckbatteryStatus_STOP_START_NMEA Then Start_NMEA()
+        If Leser_aktiv Then AutoReceive(True)
 
     End Sub
 
@@ -973,9 +977,10 @@ Public Class GPS_South_Galaxy_G1_Plus
                 Dim AutoReify As New Threading.Thread(AddressOf AutoReceive2)
                 AutoReify.IsBackground = True
                 AutoReify.Start()
+                Lesethread = AutoReify
 
             Else
-                System.Threading.Thread.Sleep(100)
+                If Lesethread IsNot Nothing Then Lesethread.Join()
             End If
 
         Catch ex As Exception
