@@ -318,7 +318,7 @@ Public Class Alrinor_TPS_1200
 
     Public Overrides Function Neigungssensor_ermittle_Position(ByRef CrossIncline As Double, ByRef LengthIncline As Double) As Boolean
         SchnittstellenManager_Öffnen(True)
-        If Not Schnittstelle_wurde_geöffnet Then Return True
+        If Not Schnittstelle_wurde_geöffnet Then Return False
 
         Dim OK As Boolean
         Dim sRC As String = ""
