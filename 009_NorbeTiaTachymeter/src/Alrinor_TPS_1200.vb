@@ -337,8 +337,8 @@ Public Class Alrinor_TPS_1200
 
             If arr.Length > 8 Then
                 If arr(2) = "0:0" Then
-                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(7).Replace(".", ",")))
-                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(8).Replace(".", ",")))
+                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(7), System.Globalization.CultureInfo.InvariantCulture))
+                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(8), System.Globalization.CultureInfo.InvariantCulture))
                 Else
                     Return False
                 End If
