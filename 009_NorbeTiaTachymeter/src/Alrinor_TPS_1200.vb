@@ -361,9 +361,9 @@ Public Class Alrinor_TPS_1200
         If OK Then OK = SchnittstellenManager_empfange_Daten(sRC, 10, _Timeout_ms)
 
         Try
-            ' Same rule as Tracklight_Status: the text after the last comma is read, and a reply
-            ' without a comma reads as off.
-            If sRC.Substring(sRC.LastIndexOf(",")).StartsWith(",0") Then
+            ' The status field (fourth comma field) is read; a reply with fewer fields throws, which
+            ' reads as off.
+            If sRC.Split(","c)(3).StartsWith("0") Then
                 Return False
             Else
                 Return True
