@@ -184,6 +184,7 @@ Public MustInherit Class Alrinor_TPS_TS_kompatibel
         Do While Trackingmodus_S_lokal = 0 AndAlso sw.ElapsedMilliseconds < 5000
             Threading.Thread.Sleep(50)
         Loop
+        If Trackingmodus_S_lokal = 0 Then Trackingmodus_ausschalten()
         Return Trackingmodus_S_lokal <> 0
     End Function
 
