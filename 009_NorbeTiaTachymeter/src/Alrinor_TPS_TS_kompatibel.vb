@@ -12,6 +12,7 @@ Public MustInherit Class Alrinor_TPS_TS_kompatibel
 
     Private _Timeout_ms As Integer = 25000
     Private _Trackingmodus_aktiv As Boolean = False
+    Private _Trackingthread As Threading.Thread
 
     Public Enum eCamResolution
         CAM_RES_2560x1920 = 0
@@ -179,6 +180,7 @@ Public MustInherit Class Alrinor_TPS_TS_kompatibel
         _Trackingmodus_aktiv = True
         Dim trThread As New Threading.Thread(AddressOf Trackingmodus)
         trThread.IsBackground = True
+        _Trackingthread = trThread
         trThread.Start()
         Dim sw As Stopwatch = Stopwatch.StartNew
         Do While Trackingmodus_S_lokal = 0 AndAlso sw.ElapsedMilliseconds < 5000
@@ -191,7 +193,7 @@ Public MustInherit Class Alrinor_TPS_TS_kompatibel
     Public Overrides Function Trackingmodus_ausschalten() As Boolean
         If Not _Trackingmodus_aktiv Then Return True
         _Trackingmodus_aktiv = False
-        Threading.Thread.Sleep(250)
+        If _Trackingthread IsNot Nothing Then _Trackingthread.Join()
         Dim Antwort As String = String.Empty
         GeoCOM_Anfrage("2008:0,1", Antwort)   'TMC_DoMeasure stop
         Trackingmodus_S_lokal = 0 : Trackingmodus_R_lokal = 0 : Trackingmodus_Z_lokal = 0
