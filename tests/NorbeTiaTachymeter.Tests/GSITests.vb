@@ -63,6 +63,19 @@ Public Class GSITests
         End Using
     End Sub
 
+    ' The instrument returns a distance of 0 (no reflection): the measurement fails.
+    <Fact>
+    Public Sub TPS1100_Strecke_0_ist_Fehler()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.GSI) With {.Strecke = 0}
+            Gerät.StartTcp()
+            Dim Treiber As New Alrinor_TPS_1100
+            Assert.False(Treiber.Messen(Parameter.Messmodus.IR_Standard_F, 0, 0, 0))
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Contains(Meldungen, Function(m) m.Contains("Strecke <= 0"))
+        End Using
+    End Sub
+
     ' A GSI error ("@W427") in the reply: no values, the message shows the reply.
     <Fact>
     Public Sub Fehlercode_in_der_Antwort()
