@@ -316,6 +316,10 @@ Partial Public Class frmMain
             Call Device.Disconnect()
             Installation_erfolgreich = True
         Catch ex As Exception
+            Try
+                Call Device.Disconnect()
+            Catch exDisconnect As Exception
+            End Try
             Call Fehlermeldung(ex, "Fehler bei der Installation des .NET - Compact Frameworks!")
             Installation_erfolgreich = False
         End Try
@@ -363,6 +367,10 @@ Partial Public Class frmMain
                 Call Device.Disconnect()
                 Installation_erfolgreich = True
             Catch ex As Exception
+                Try
+                    Call Device.Disconnect()
+                Catch exDisconnect As Exception
+                End Try
                 Call Fehlermeldung(ex, "Fehler bei der Installation der .NET - Compact Framework - Meldungen!")
                 Installation_erfolgreich = False
             End Try
