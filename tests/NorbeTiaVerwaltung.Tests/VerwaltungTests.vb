@@ -419,6 +419,18 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
+    Public Sub Speichern_mit_Kopierfehler_laesst_Aenderungen_ungespeichert()
+        Reiter("TabPage_SY_XML")
+        Ctl(Of DataGridView)("DataGridView_SY").Rows(0).Cells("Bezeichner").Value = "Laubbaum"
+        Directory.Delete(_Parameter, True)
+        Klick("cmdOK")
+        Assert.Contains(GsMessageBox.Meldungen, Function(m) m.StartsWith("Fehler beim Zurückkopieren der 'SY.xml'"))
+        ' The edits did not reach the device: a reload still asks before it discards them.
+        Klick("cmdHoleDateien")
+        Assert.Contains(GsMessageBox.Meldungen, Function(m) m.StartsWith("Sie haben die Dateien bereits bearbeitet"))
+    End Sub
+
+    <Fact>
     Public Sub fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
         Klick("cmdUpdate_Download")
         Assert.StartsWith("Update kann nicht durchgeführt werden: 'NorbeTia Update.exe' nicht gefunden!", LetzteMeldung())
