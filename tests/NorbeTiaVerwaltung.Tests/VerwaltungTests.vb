@@ -431,6 +431,17 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
+    Public Sub installierte_Version_nach_Versionsnummer()
+        Dim Dateien As String() = {Path.Combine(Application.StartupPath, "Ver_2.9"), Path.Combine(Application.StartupPath, "Ver_2.10")}
+        Try
+            For Each d As String In Dateien : File.WriteAllText(d, "") : Next
+            Assert.Equal("2.10", Funktionen.InstallierteVersion())
+        Finally
+            For Each d As String In Dateien : File.Delete(d) : Next
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub fehlender_Updater_und_fehlendes_Bildschirmprogramm_melden()
         Klick("cmdUpdate_Download")
         Assert.StartsWith("Update kann nicht durchgeführt werden: 'NorbeTia Update.exe' nicht gefunden!", LetzteMeldung())
