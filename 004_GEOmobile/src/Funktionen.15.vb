@@ -630,10 +630,11 @@ Partial Public NotInheritable Class Funktionen
             Return DefaultWert
         End If
 
-        ' CreateSubKey opens the key or creates it, so even a read needs write access and leaves
-        ' an empty key behind. A missing value returns DefaultWert, and a non-string value is
+        ' OpenSubKey opens read-only and yields Nothing for a missing key, which returns DefaultWert
+        ' without creating the key. A missing value returns DefaultWert, and a non-string value is
         ' converted to text by CStr.
-        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Pfad)
+        Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Pfad)
+            If Key Is Nothing Then Return DefaultWert
             Return CStr(Key.GetValue(Feldname, DefaultWert))
         End Using
 
@@ -682,7 +683,7 @@ Partial Public NotInheritable Class Funktionen
             Return DefaultWert
         End If
 
-        ' Same as the LocalMachine read: the key is created if missing, and DefaultWert is
+        ' Unlike the LocalMachine read, the key is created if missing; DefaultWert is
         ' returned for a missing value.
         Using Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Pfad)
             Return CStr(Key.GetValue(Feldname, DefaultWert))
