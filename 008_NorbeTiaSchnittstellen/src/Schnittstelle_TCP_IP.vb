@@ -31,6 +31,7 @@ Public NotInheritable Class Schnittstelle_TCP_IP
         Try
             _Schnittstelle.Connect(Hostname, Port)
         Catch ex As Exception
+            _Schnittstelle.Close()
             If TypeOf ex Is Threading.ThreadAbortException Then
                 '// Wird bei Debugmodus, kommt konnte nicht geöffnet werden und Debug wird nach "OK" nicht beendet, automatisch
                 '// ausgelöst.
