@@ -38,6 +38,29 @@ Public Class BluetoothTests
         Assert.False(New Schnittstelle_Bluetooth().Öffnen(New BluetoothAddress(&H1122334455L), "", "", 500))
     End Sub
 
+    ' The device ends the link before the end character: the receive stops and closes the link
+    ' instead of reading on until the time limit.
+    <Fact>
+    Public Sub Empfangen_Gerät_trennt_vor_Endzeichen()
+        Dim t As New Threading.Thread(Sub()
+                                          Using c As TcpClient = _listener.AcceptTcpClient()
+                                              Dim b As Integer
+                                              Do
+                                                  b = c.GetStream().ReadByte()
+                                              Loop Until b < 0 OrElse b = 13
+                                              c.GetStream().WriteByte(79)
+                                          End Using
+                                      End Sub)
+        t.IsBackground = True
+        t.Start()
+        Dim bt As New Schnittstelle_Bluetooth
+        Assert.True(bt.Öffnen(New BluetoothAddress(&HA3A58F310L), "TS16 LR", "", 5000))
+        Assert.True(bt.Sende_Daten("GET" & vbCr, 5000))
+        Dim Daten As String = ""
+        Assert.False(bt.Empfange_Daten(Daten, 13, 3000))
+        Assert.False(bt.Schnittstelle_Geöffnet)
+    End Sub
+
     ' Long-Range-Bluetooth: the device is found by its name and carries bytes both ways.
     <Fact>
     Public Sub LongRange_Suchen_und_über_Namen_verbinden()
