@@ -204,6 +204,8 @@ Public Class Selvatro_GPT9000_mit_RC
                                 fino = Mid(hEndung, 44, 5)
                                 Teilergebnis = 1
                             End If
+                        Else
+                            Teilergebnis = 0
                         End If
                     End If
                     Punktmessung_ausgeführt = True
