@@ -506,8 +506,8 @@ Public Class Sokkia_DX
                     '>*004.01026,0145651.56,-003436.51,+00127.38,+00.0377,-00.2011!
                     Dim ws = Antwort.Split(","c)
                     If ws.Length >= 8 Then
-                        CrossIncline = Convert.ToDouble(ws(7).Replace(".", ","))
-                        LengthIncline = Convert.ToDouble(ws(6).Replace(".", ","))
+                        CrossIncline = Convert.ToDouble(ws(7), System.Globalization.CultureInfo.InvariantCulture)
+                        LengthIncline = Convert.ToDouble(ws(6), System.Globalization.CultureInfo.InvariantCulture)
 
                         'Sokkia invertiert scheinbar die vorzeichen bei auf-/abwärts hängen.
                         CrossIncline = -CrossIncline
@@ -762,8 +762,7 @@ Public Class Sokkia_DX
                 If Not IsNumeric(Multiplikator) OrElse Multiplikator = "0" Then Multiplikator = "1"
 
                 ' Replacing "." with "," before CDbl assumes a culture whose decimal separator is
-                ' a comma. The same applies to the numeric parses in the tilt and atmosphere
-                ' methods.
+                ' a comma.
                 V *= Math.Floor(CDbl(Multiplikator.Replace(".", ",")))
                 If V > 16 Then V = 16
                 If V < -16 Then V = -16
@@ -820,9 +819,9 @@ Public Class Sokkia_DX
                     'z.B. Di000.0,1013.25,50,000,+00.0!
                     Dim Werte() As String = Split(Antwort, ",")
                     If Werte.Length >= 4 Then
-                        Temperatur = Werte(0).Replace(".", ",")
-                        Luftdruck = Werte(1).Replace(".", ",")
-                        PPM = Werte(3).Replace(".", ",")
+                        Temperatur = Convert.ToDouble(Werte(0), System.Globalization.CultureInfo.InvariantCulture)
+                        Luftdruck = Convert.ToDouble(Werte(1), System.Globalization.CultureInfo.InvariantCulture)
+                        PPM = Convert.ToDouble(Werte(3), System.Globalization.CultureInfo.InvariantCulture)
                         Return True
                     End If
                 End If
