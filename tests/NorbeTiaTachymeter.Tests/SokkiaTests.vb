@@ -33,4 +33,17 @@ Public Class SokkiaTests
         End Using
     End Sub
 
+    ' Zenith 100 keeps the vertical angle; when the angle cannot be read, the instrument is not turned.
+    <Fact>
+    Public Sub DX_Anfahren_ohne_lesbaren_Zenit()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.Sokkia) With {.Fehlerantwort = ",3,E13,"}
+            Gerät.StartTcp()
+            Dim Treiber As New Sokkia_DX
+            Treiber.Anfahren(100, 50, 0)
+            Treiber.SchnittstellenManager_schließen()
+            Assert.DoesNotContain(Gerät.Anfragen, Function(a) a.StartsWith("*DHA"))
+        End Using
+    End Sub
+
 End Class
