@@ -46,4 +46,18 @@ Public Class SokkiaTests
         End Using
     End Sub
 
+    ' On a system with a decimal point the prism constant -0.0344 m goes to the IX as -34.4 mm.
+    <Fact>
+    Public Sub IX_Prismenkonstante_bei_Dezimalpunkt()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Using Gerät As New Tachymeter(Protokoll.Sokkia)
+            Gerät.StartTcp()
+            Dim Treiber As New Sokkia_IX_Robotik
+            Treiber.Messen(Parameter.Messmodus.IR_Standard_I, 0, 0, 0)
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Contains("*/PG 0,-34.4,", Gerät.Anfragen)
+        End Using
+    End Sub
+
 End Class
