@@ -65,4 +65,17 @@ Public Class TrimbleTests
         Assert.Contains(Meldungen, Function(m) m.Contains("E_NoTarget"))
     End Sub
 
+    ' On a system with a decimal point the prism constant -0.0344 is still read as -0.0344 m.
+    <Fact>
+    Public Sub Mock_Prismenkonstante_bei_Dezimalpunkt()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        MockInstrument.SlopeDistance = 100.0
+        Dim Treiber As New Trimble_MOCK
+        Dim Hz, S, V As Double
+        Assert.True(Treiber.Messen(Parameter.Messmodus.IR_Standard_F, Hz, S, V))
+        Treiber.SchnittstellenManager_schließen()
+        Assert.Equal((100.0 - 0.0344) * 1.000004, S, 9)
+    End Sub
+
 End Class
