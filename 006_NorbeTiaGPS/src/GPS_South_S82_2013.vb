@@ -507,8 +507,9 @@ Abbrechen:
                 _Leserthread = MyThread
                 MyThread.Start()
             Else
-                ' Gives the reader loop time to see the cleared flag before commands follow.
-                System.Threading.Thread.Sleep(100)
+                ' Waits until the reader has ended, so a restart (as in the battery query) cannot
+                ' leave the old reader running beside the new one.
+                If _Leserthread IsNot Nothing Then _Leserthread.Join()
             End If
         Catch ex As Exception
         End Try
