@@ -30,6 +30,7 @@ Public Class GPS_South_Galaxy_G1
     Private Timeout As Integer = 30000
 
     Private lesen As Boolean = True
+    Private Lesethread As Threading.Thread
 
 
     ''' <summary>
@@ -277,6 +278,8 @@ Public Class GPS_South_Galaxy_G1
         End Get
     End Property
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
+        Dim Leser_aktiv As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If Leser_aktiv Then AutoReceive(False)
         ' NMEA aus
         If _CheckbatteryStatus_STOP_START_NMEA Then
             Stop_NMEA()
@@ -332,6 +335,7 @@ Public Class GPS_South_Galaxy_G1
         If _CheckbatteryStatus_STOP_START_NMEA Then
             Start_NMEA()
         End If
+        If Leser_aktiv Then AutoReceive(True)
     End Sub
     Public Overrides ReadOnly Property Unterstützt_Akkuabfrage() As Boolean
         Get
@@ -769,8 +773,9 @@ Ende:
                 ' A background thread does not keep the process alive on exit.
                 thr.IsBackground = True
                 thr.Start()
+                Lesethread = thr
             Else
-                Thread.Sleep(100)
+                If Lesethread IsNot Nothing Then Lesethread.Join()
             End If
 
         Catch ex As Exception
