@@ -30,6 +30,7 @@ Public Class GPS_South_Galaxy_G1
     Private Timeout As Integer = 30000
 
     Private lesen As Boolean = True
+    Private Lesethread As Threading.Thread
 
 
     ''' <summary>
@@ -277,6 +278,8 @@ Public Class GPS_South_Galaxy_G1
         End Get
     End Property
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
+        Dim Leser_aktiv As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If Leser_aktiv Then AutoReceive(False)
         ' NMEA aus
         If _CheckbatteryStatus_STOP_START_NMEA Then
             Stop_NMEA()
@@ -332,6 +335,7 @@ Public Class GPS_South_Galaxy_G1
         If _CheckbatteryStatus_STOP_START_NMEA Then
             Start_NMEA()
         End If
+        If Leser_aktiv Then AutoReceive(True)
     End Sub
     Public Overrides ReadOnly Property Unterstützt_Akkuabfrage() As Boolean
         Get
@@ -769,8 +773,9 @@ Ende:
                 ' A background thread does not keep the process alive on exit.
                 thr.IsBackground = True
                 thr.Start()
+                Lesethread = thr
             Else
-                Thread.Sleep(100)
+                If Lesethread IsNot Nothing Then Lesethread.Join()
             End If
 
         Catch ex As Exception
@@ -822,7 +827,7 @@ Ende:
                     ' Only anzahl bytes are read and decoded.
                     Dim readBuffer() As Byte = New Byte(anzahl) {}
                     Serial.SerialPort.ReadTimeout = 5000
-                    Serial.SerialPort.Read(readBuffer, 0, anzahl)
+                    anzahl = Serial.SerialPort.Read(readBuffer, 0, anzahl)
                     strReturn &= Encoding.ASCII.GetString(readBuffer, 0, anzahl)
                 End If
 
@@ -839,7 +844,7 @@ Ende:
                         ' Sized anzahl + 1 for the same upper-bound reason as the serial
                         ' buffer.
                         Dim readBuffer(anzahl) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(readBuffer, 0, anzahl)
+                        anzahl = Schnittstelle_Bluetooth.getBasisStream.Read(readBuffer, 0, anzahl)
                         strReturn &= Encoding.ASCII.GetString(readBuffer, 0, anzahl)
                     End If
                 End While
@@ -909,13 +914,13 @@ Ende:
                             If strParts.Length > 5 Then
 
                                 ' horizontaler Winkel X: Sensor 4
-                                _Libelle_Winkel_Y = -Convert.ToDouble(strParts(3).Replace(".", ","))
+                                _Libelle_Winkel_Y = -Convert.ToDouble(strParts(3), System.Globalization.CultureInfo.InvariantCulture)
 
                                 ' vertikaler Winkel Y: Sensor 4
-                                _Libelle_Winkel_X = -Convert.ToDouble(strParts(4).Replace(".", ","))
+                                _Libelle_Winkel_X = -Convert.ToDouble(strParts(4), System.Globalization.CultureInfo.InvariantCulture)
 
                                 ' Richtungswinkel: Sensor 10= Tilt-Compensated-Compass
-                                _Richtungswinkel = Convert.ToDouble(strParts(5).Replace(".", ","))
+                                _Richtungswinkel = Convert.ToDouble(strParts(5), System.Globalization.CultureInfo.InvariantCulture)
 
                             End If
                         Catch ex As Exception

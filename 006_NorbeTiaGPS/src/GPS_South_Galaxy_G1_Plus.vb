@@ -26,6 +26,7 @@ Public Class GPS_South_Galaxy_G1_Plus
     ''' current pass.
     ''' </summary>
     Private lesen As Boolean = True
+    Private Lesethread As Threading.Thread
     ''' <summary>
     ''' The reader thread fills this list and Hole_NMEA_Daten empties it; every access is locked on
     ''' the list itself.
@@ -301,6 +302,8 @@ Public Class GPS_South_Galaxy_G1_Plus
     ''' </summary>
     Public Overrides Sub Akkuabfrage(Optional ByVal mit_Progressbar As Boolean = False)
 
+        Dim Leser_aktiv As Boolean = _CheckbatteryStatus_STOP_START_NMEA AndAlso lesen
+        If Leser_aktiv Then AutoReceive(False)
         If _CheckbatteryStatus_STOP_START_NMEA Then Stop_NMEA()
 
         Dim Rückgabe As String = Schreibe_mit_Rückgabe("#sic,,get,device.power_free", Timeout, "power_free")
@@ -341,6 +344,7 @@ Public Class GPS_South_Galaxy_G1_Plus
         End If
 
         If _CheckbatteryStatus_STOP_START_NMEA Then Start_NMEA()
+        If Leser_aktiv Then AutoReceive(True)
 
     End Sub
 
@@ -876,6 +880,7 @@ Public Class GPS_South_Galaxy_G1_Plus
 
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei Antennenverbindung!")
+            Connect = False
         End Try
 
         WarteDialogSchließen()
@@ -972,9 +977,10 @@ Public Class GPS_South_Galaxy_G1_Plus
                 Dim AutoReify As New Threading.Thread(AddressOf AutoReceive2)
                 AutoReify.IsBackground = True
                 AutoReify.Start()
+                Lesethread = AutoReify
 
             Else
-                System.Threading.Thread.Sleep(100)
+                If Lesethread IsNot Nothing Then Lesethread.Join()
             End If
 
         Catch ex As Exception
@@ -1036,7 +1042,7 @@ Public Class GPS_South_Galaxy_G1_Plus
 
                     Serial.SerialPort.ReadTimeout = 5000
 
-                    Serial.SerialPort.Read(buffer, 0, Bytes)
+                    Bytes = Serial.SerialPort.Read(buffer, 0, Bytes)
 
                     Rückgabe += Text.Encoding.ASCII.GetString(buffer, 0, Bytes)
 
@@ -1055,7 +1061,7 @@ Public Class GPS_South_Galaxy_G1_Plus
                     If Bytes > 0 Then
 
                         Dim buffer(Bytes) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(buffer, 0, Bytes)
+                        Bytes = Schnittstelle_Bluetooth.getBasisStream.Read(buffer, 0, Bytes)
 
                         Rückgabe += Text.Encoding.ASCII.GetString(buffer, 0, Bytes)
 
@@ -1110,9 +1116,9 @@ Public Class GPS_South_Galaxy_G1_Plus
                                 Dim Werte_Libelle_Richtungswinkel() As String = Zeile.Split(CType(",", Char))
                                 If Werte_Libelle_Richtungswinkel.Length > 5 Then
 
-                                    _Libelle_Winkel_Y = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(3).Replace(".", ",")) 'Winkelausgabe der G1 ist scheinbar um 180° gedreht
-                                    _Libelle_Winkel_X = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(4).Replace(".", ","))
-                                    _Richtungswinkel = Convert.ToDouble(Werte_Libelle_Richtungswinkel(5).Replace(".", ","))
+                                    _Libelle_Winkel_Y = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(3), System.Globalization.CultureInfo.InvariantCulture) 'Winkelausgabe der G1 ist scheinbar um 180° gedreht
+                                    _Libelle_Winkel_X = -Convert.ToDouble(Werte_Libelle_Richtungswinkel(4), System.Globalization.CultureInfo.InvariantCulture)
+                                    _Richtungswinkel = Convert.ToDouble(Werte_Libelle_Richtungswinkel(5), System.Globalization.CultureInfo.InvariantCulture)
                                 End If
                             Catch ex As Exception
                             End Try

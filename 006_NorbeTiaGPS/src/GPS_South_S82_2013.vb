@@ -507,8 +507,9 @@ Abbrechen:
                 _Leserthread = MyThread
                 MyThread.Start()
             Else
-                ' Gives the reader loop time to see the cleared flag before commands follow.
-                System.Threading.Thread.Sleep(100)
+                ' Waits until the reader has ended, so a restart (as in the battery query) cannot
+                ' leave the old reader running beside the new one.
+                If _Leserthread IsNot Nothing Then _Leserthread.Join()
             End If
         Catch ex As Exception
         End Try
@@ -557,7 +558,7 @@ Abbrechen:
                     Dim Rec_Buffer(BufferLength) As Byte
                     ' Reads only what is already pending, so the 5 s timeout rarely applies.
                     Serial.SerialPort.ReadTimeout = 5000
-                    Serial.SerialPort.Read(Rec_Buffer, 0, BufferLength)
+                    BufferLength = Serial.SerialPort.Read(Rec_Buffer, 0, BufferLength)
                     strResult &= System.Text.Encoding.ASCII.GetString(Rec_Buffer, 0, BufferLength)
                 End If
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
@@ -568,7 +569,7 @@ Abbrechen:
                     Dim BufferLength As Integer = Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                     If BufferLength > 0 Then
                         Dim Rec_Buffer(BufferLength) As Byte
-                        Schnittstelle_Bluetooth.getBasisStream.Read(Rec_Buffer, 0, BufferLength)
+                        BufferLength = Schnittstelle_Bluetooth.getBasisStream.Read(Rec_Buffer, 0, BufferLength)
                         strResult &= System.Text.Encoding.ASCII.GetString(Rec_Buffer, 0, BufferLength)
                     End If
                 End While

@@ -166,10 +166,11 @@ Public Class GPS_internes_Modul
     End Function
     Private _NmeaLines As New List(Of String)
     Private _lesen As Boolean = True
+    Private _Lesethread As Thread
 
     ''' <summary>
-    ''' True starts a background reader. False clears _lesen, waits briefly so the reader can see
-    ''' it, then drops all lines not yet collected.
+    ''' True starts a background reader. False clears _lesen, waits until the reader has ended,
+    ''' then drops all lines not yet collected.
     ''' </summary>
     Private Sub AutoReceive(Status As Boolean)
         Try
@@ -179,8 +180,9 @@ Public Class GPS_internes_Modul
                 Dim t As New Thread(AddressOf AutoReceive2)
                 t.IsBackground = True
                 t.Start()
+                _Lesethread = t
             Else
-                Thread.Sleep(100)
+                If _Lesethread IsNot Nothing Then _Lesethread.Join()
                 SyncLock _NmeaLines
                     _NmeaLines.Clear()
                     _NmeaLines.TrimExcess()
@@ -231,8 +233,9 @@ Public Class GPS_internes_Modul
         End While
     End Sub
     ''' <summary>
-    ''' Returns only bytes already waiting, or an empty string when there are none or the read
-    ''' fails. Bytes outside ASCII decode as "?".
+    ''' Returns only bytes already waiting, or an empty string when there are none; a failed read
+    ''' marks the antenna as not connected and is passed on to the caller. Bytes outside ASCII
+    ''' decode as "?".
     ''' </summary>
     Private Function Lese() As String
         Lese = String.Empty
@@ -245,13 +248,15 @@ Public Class GPS_internes_Modul
                 _Schnittstelle_seriell.SerialPort.ReadTimeout = 200
 
                 ' $GPGGA,202943.000,5234.5518,N,01344.3850,E,1,07,1.8,29.0,M,42.8,M,,0000*71
-                _Schnittstelle_seriell.SerialPort.Read(ByteStream, 0, Anzahl)
+                Anzahl = _Schnittstelle_seriell.SerialPort.Read(ByteStream, 0, Anzahl)
                 Lese &= System.Text.Encoding.ASCII.GetString(ByteStream, 0, Anzahl)
             End If
         Catch ex As Exception
             If Debugger.IsAttached Then
                 Debugger.Break()
             End If
+            _Antenne_verbunden = False
+            Throw
         End Try
 
     End Function
@@ -308,6 +313,7 @@ Continue_With_loop:
             ' Flags are set from the stored lines and never reset, so a type once seen stays
             ' reported. RMC and LLQ are never stored, so their flags stay False. Substring(3, 3)
             ' of "$GNGGA" is "GGA".
+            SyncLock _NmeaLines
             For Each Zeile As String In _NmeaLines
                 If Zeile.Length > 6 Then
                     If Zeile.Substring(3, 3).StartsWith("GGQ") Then
@@ -323,6 +329,7 @@ Continue_With_loop:
                     End If
                 End If
             Next
+            End SyncLock
 
             ' Only pieces after the last complete sentence are kept, joined without line breaks.
             ' Incomplete pieces in between are dropped.

@@ -318,7 +318,7 @@ Public Class Alrinor_TPS_1200
 
     Public Overrides Function Neigungssensor_ermittle_Position(ByRef CrossIncline As Double, ByRef LengthIncline As Double) As Boolean
         SchnittstellenManager_Öffnen(True)
-        If Not Schnittstelle_wurde_geöffnet Then Return True
+        If Not Schnittstelle_wurde_geöffnet Then Return False
 
         Dim OK As Boolean
         Dim sRC As String = ""
@@ -337,8 +337,8 @@ Public Class Alrinor_TPS_1200
 
             If arr.Length > 8 Then
                 If arr(2) = "0:0" Then
-                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(7).Replace(".", ",")))
-                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(8).Replace(".", ",")))
+                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(7), System.Globalization.CultureInfo.InvariantCulture))
+                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(8), System.Globalization.CultureInfo.InvariantCulture))
                 Else
                     Return False
                 End If
@@ -361,9 +361,9 @@ Public Class Alrinor_TPS_1200
         If OK Then OK = SchnittstellenManager_empfange_Daten(sRC, 10, _Timeout_ms)
 
         Try
-            ' Same rule as Tracklight_Status: the text after the last comma is read, and a reply
-            ' without a comma reads as off.
-            If sRC.Substring(sRC.LastIndexOf(",")).StartsWith(",0") Then
+            ' The status field (fourth comma field) is read; a reply with fewer fields throws, which
+            ' reads as off.
+            If sRC.Split(","c)(3).StartsWith("0") Then
                 Return False
             Else
                 Return True
