@@ -357,21 +357,21 @@ Partial Public Class frmMain
         If Absoluter_Pfad <> "" Then
             Dim Gewähltes_Projekt As String = In_Grid_Gewähltes_Projekt(False)
 
+            Dim neuer_Name As String = Inputbox("'" & Gewähltes_Projekt & "' umbenennen in:", True, Gewähltes_Projekt, "", False, Nothing, 0, False)
+
+            ' The character check runs before any path is built from the name.
+            If Not ist_gültiger_Dateiname(neuer_Name) Then
+                Messagebox_mit_Standardbuttons_anzeigen("Der neue Projektname enthält unzulässige Zeichen!" & Environment.NewLine & Environment.NewLine & "Der Dateiname wird nicht geändert.", _
+                                                        MessageBoxButtons.OK, _
+                                                        MessageBoxDefaultButton.Button1, _
+                                                        MessageBoxIcon.None, _
+                                                        CType(-1, MessageBoxDefaultButton))
+                GridProjekte.Focus()
+                Exit Sub
+            End If
+
             If Gewähltes_Projekt <> Projektname Then
                 ' Projekt ist nicht geöffnet, kann also zu 100% umbenannt werden
-
-                Dim neuer_Name As String = Inputbox("'" & Gewähltes_Projekt & "' umbenennen in:", True, Gewähltes_Projekt, "", False, Nothing, 0, False)
-
-                ' The character check runs before any path is built from the name.
-                If Not ist_gültiger_Dateiname(neuer_Name) Then
-                    Messagebox_mit_Standardbuttons_anzeigen("Der neue Projektname enthält unzulässige Zeichen!" & Environment.NewLine & Environment.NewLine & "Der Dateiname wird nicht geändert.", _
-                                                            MessageBoxButtons.OK, _
-                                                            MessageBoxDefaultButton.Button1, _
-                                                            MessageBoxIcon.None, _
-                                                            CType(-1, MessageBoxDefaultButton))
-                    GridProjekte.Focus()
-                    Exit Sub
-                End If
 
                 ' An empty input or an unchanged name does nothing. From the next line on,
                 ' neuer_Name holds the full path, so the "bereits vorhanden" message shows the
@@ -401,17 +401,6 @@ Partial Public Class frmMain
 
             Else
                 ' Projekt ist geöffnet, kann also nur in Ausnahmefällen umbenannt werden
-                Dim neuer_Name As String = Inputbox("'" & Gewähltes_Projekt & "' umbenennen in:", True, Gewähltes_Projekt, "", False, Nothing, 0, False)
-
-                If Not ist_gültiger_Dateiname(neuer_Name) Then
-                    Messagebox_mit_Standardbuttons_anzeigen("Der neue Projektname enthält unzulässige Zeichen!" & Environment.NewLine & Environment.NewLine & "Der Dateiname wird nicht geändert.", _
-                                                            MessageBoxButtons.OK, _
-                                                            MessageBoxDefaultButton.Button1, _
-                                                            MessageBoxIcon.None, _
-                                                            CType(-1, MessageBoxDefaultButton))
-                    GridProjekte.Focus()
-                    Exit Sub
-                End If
 
                 If neuer_Name <> "" AndAlso neuer_Name <> Gewähltes_Projekt Then
                     ' Umbenennung durchführen
