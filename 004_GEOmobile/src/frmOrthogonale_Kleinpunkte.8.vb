@@ -502,8 +502,8 @@ Partial Public Class frmOrthogonale_Kleinpunkte
             e.Handled = True
             ' Alt plus a key switches tabs by the lower-case character of the key value, and the
             ' key is marked handled so the button does not act on it.
-            Dim c As String = ChrW(e.KeyValue).ToString.ToLower
-            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, c)
+            Dim Taste As String = ChrW(e.KeyValue).ToString.ToLower
+            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, Taste)
         End If
     End Sub
 

@@ -391,24 +391,24 @@ Partial Public Class frmParameter
 
     Private Sub Polare_Einstellungen_mit_Standardeinstellungen_vorbelegen()
         ' Defaultwerte nun lesen 
-        Dim sTemp As String = RegRead_MIDEVO("Polar_Einstellungen_Default", "Tachymeter", CStr(cmbTachymetertyp.Items(0)))
-        Combobox_FindeWert(cmbTachymetertyp, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "Schnittstelle", CStr(cmbTachymeterSchnittstelle.Items(0)))
+        Dim Standardwert As String = RegRead_MIDEVO("Polar_Einstellungen_Default", "Tachymeter", CStr(cmbTachymetertyp.Items(0)))
+        Combobox_FindeWert(cmbTachymetertyp, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "Schnittstelle", CStr(cmbTachymeterSchnittstelle.Items(0)))
         ' A default saved under this text is read back as Long Range Bluetooth.
-        If sTemp = Text_ALRINOR_CTR16_Bluetooth_ALT Then
-            sTemp = Text_ALRINOR_LongRange_Bluetooth
+        If Standardwert = Text_ALRINOR_CTR16_Bluetooth_ALT Then
+            Standardwert = Text_ALRINOR_LongRange_Bluetooth
         End If
-        Combobox_FindeWert(cmbTachymeterSchnittstelle, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_Linknummer", CStr(cmbFunkLinknummer.Items(0)))
-        Combobox_FindeWert(cmbFunkLinknummer, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_Kanal", CStr(cmbFunkKanal.Items(0)))
-        Combobox_FindeWert(cmbFunkKanal, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_NetzwerkID", CStr(cmbFunkNetzwerkID.Items(0)))
-        Combobox_FindeWert(cmbFunkNetzwerkID, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "LinExzArt", CStr(cmbLinExzArt.Items(0)))
-        Combobox_FindeWert(cmbLinExzArt, sTemp)
-        sTemp = RegRead_MIDEVO("Polar_Einstellungen_Default", "Sollwertabsteckung", CStr(cmbSollwertabsteckung.Items(0)))
-        Combobox_FindeWert(cmbSollwertabsteckung, sTemp)
+        Combobox_FindeWert(cmbTachymeterSchnittstelle, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_Linknummer", CStr(cmbFunkLinknummer.Items(0)))
+        Combobox_FindeWert(cmbFunkLinknummer, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_Kanal", CStr(cmbFunkKanal.Items(0)))
+        Combobox_FindeWert(cmbFunkKanal, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "Funk_NetzwerkID", CStr(cmbFunkNetzwerkID.Items(0)))
+        Combobox_FindeWert(cmbFunkNetzwerkID, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "LinExzArt", CStr(cmbLinExzArt.Items(0)))
+        Combobox_FindeWert(cmbLinExzArt, Standardwert)
+        Standardwert = RegRead_MIDEVO("Polar_Einstellungen_Default", "Sollwertabsteckung", CStr(cmbSollwertabsteckung.Items(0)))
+        Combobox_FindeWert(cmbSollwertabsteckung, Standardwert)
     End Sub
 #End Region
 

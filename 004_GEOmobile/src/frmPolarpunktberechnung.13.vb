@@ -235,10 +235,10 @@ Partial Public Class frmPolarpunktberechnung
                                                             ' Only a point already stored as a calculation step
                                                             ' gets its stored code changed.
                                                             If _Polarpunkte(iIndex_Loop).BerechnungsschrittID > 0 Then
-                                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(iIndex_Loop).BerechnungsschrittID)
-                                                                If Chemalige_BerechnungsschritteID_des_Punktes IsNot Nothing Then
-                                                                    Chemalige_BerechnungsschritteID_des_Punktes.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Punktcode_Index, 2)
-                                                                    Chemalige_BerechnungsschritteID_des_Punktes.Speichern(Nothing)
+                                                                Dim ehemaliger_Berechnungsschritt_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(_Polarpunkte(iIndex_Loop).BerechnungsschrittID)
+                                                                If ehemaliger_Berechnungsschritt_des_Punktes IsNot Nothing Then
+                                                                    ehemaliger_Berechnungsschritt_des_Punktes.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Punktcode_Index, 2)
+                                                                    ehemaliger_Berechnungsschritt_des_Punktes.Speichern(Nothing)
                                                                     ' Once a stored step was changed here, the follow-up
                                                                     ' handling below is skipped.
                                                                     eineMittelungReleased = False
@@ -258,9 +258,9 @@ Partial Public Class frmPolarpunktberechnung
                                             ' Only possible for a point that already has a stored
                                             ' calculation step.
                                             If Polar_neu.BerechnungsschrittID > 0 Then
-                                                Dim Chemalige_BerechnungsschritteID_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Polar_neu.BerechnungsschrittID)
-                                                If Chemalige_BerechnungsschritteID_des_Punktes IsNot Nothing Then
-                                                    frmMesswerte_Editieren.PNR_Neuberechnung_auf_Ignorieren_setzen(Polar_neu.PNR, Chemalige_BerechnungsschritteID_des_Punktes, letzer_Punkt_verworfen)
+                                                Dim ehemaliger_Berechnungsschritt_des_Punktes = Globale_Objekte.SQL_Datenbankzugriff.getBerechnungsschritt_einzeln(Polar_neu.BerechnungsschrittID)
+                                                If ehemaliger_Berechnungsschritt_des_Punktes IsNot Nothing Then
+                                                    frmMesswerte_Editieren.PNR_Neuberechnung_auf_Ignorieren_setzen(Polar_neu.PNR, ehemaliger_Berechnungsschritt_des_Punktes, letzer_Punkt_verworfen)
                                                 End If
                                             End If
                                         End If

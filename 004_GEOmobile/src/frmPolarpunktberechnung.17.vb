@@ -49,10 +49,10 @@ Berechnen_ab_Anfang:
             ' reset by its "= False".
             Dim Anzahl_Anschlusspunkte_durchsucht As Integer
 
-            Dim Temp As Double
+            Dim HP As Double
             Dim p As Integer
-            Dim TempPunkt_p As Punkt
-            Dim TempLage_p As Lage
+            Dim Anschlusspunkt As Punkt
+            Dim Anschlusspunkt_Lage As Lage
             Dim i As Integer
             Dim Temppolarpunkt_i As Polarpunkt
 
@@ -80,20 +80,20 @@ Berechnen_ab_Anfang:
                             End Select
 
                             If _Fortgesetzte_Messung_vorherige_Punkte.Item(p).Messdaten_SRZ_vorhanden = True Then
-                                TempPunkt_p = Ermittle_Punkt_zu_PNR(_Fortgesetzte_Messung_vorherige_Punkte.Item(p).PNR, -1)
-                                If Not TempPunkt_p Is Nothing Then
+                                Anschlusspunkt = Ermittle_Punkt_zu_PNR(_Fortgesetzte_Messung_vorherige_Punkte.Item(p).PNR, -1)
+                                If Not Anschlusspunkt Is Nothing Then
                                     ' Reset, so that a position found for the previous point is
                                     ' not counted for this one.
-                                    TempLage_p = Nothing
+                                    Anschlusspunkt_Lage = Nothing
                                     If _Fortgesetzte_Messung_vorherige_Punkte.Item(p).Ziel_ALT_Koordinaten = False Then
                                         ' The flag decides whether the old or the new coordinates
                                         ' of the target are used.
-                                        Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(TempPunkt_p, TempLage_p, Nothing, "", "", True, True, False)
+                                        Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(Anschlusspunkt, Anschlusspunkt_Lage, Nothing, "", "", True, True, False)
                                     Else
-                                        Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(TempPunkt_p, TempLage_p, Nothing, "", "", True, True, False)
+                                        Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(Anschlusspunkt, Anschlusspunkt_Lage, Nothing, "", "", True, True, False)
                                     End If
 
-                                    If Not TempLage_p Is Nothing Then
+                                    If Not Anschlusspunkt_Lage Is Nothing Then
                                         'ausreichende Anschlusspunkt-Koordinaten gefunden
                                         weitere_Standpunktberechnung = True
                                         Anzahl_Anschlusspunkte_durchsucht += 1
@@ -117,16 +117,16 @@ Berechnen_ab_Anfang:
                     End Select
 
                     If _Polarpunkte.Item(i).Messdaten_SRZ_vorhanden Then
-                        TempPunkt_p = Ermittle_Punkt_zu_PNR(_Polarpunkte.Item(i).PNR, -1)
-                        If Not TempPunkt_p Is Nothing Then
-                            TempLage_p = Nothing
+                        Anschlusspunkt = Ermittle_Punkt_zu_PNR(_Polarpunkte.Item(i).PNR, -1)
+                        If Not Anschlusspunkt Is Nothing Then
+                            Anschlusspunkt_Lage = Nothing
                             If _Polarpunkte.Item(i).Ziel_ALT_Koordinaten = False Then
-                                Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(TempPunkt_p, TempLage_p, Nothing, "", "", True, True, False)
+                                Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(Anschlusspunkt, Anschlusspunkt_Lage, Nothing, "", "", True, True, False)
                             Else
-                                Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(TempPunkt_p, TempLage_p, Nothing, "", "", True, True, False)
+                                Punkt_Standard_Lage_und_Höhe_ermitteln_nur_ALT(Anschlusspunkt, Anschlusspunkt_Lage, Nothing, "", "", True, True, False)
                             End If
 
-                            If Not TempLage_p Is Nothing Then
+                            If Not Anschlusspunkt_Lage Is Nothing Then
                                 'ausreichende Anschlusspunkt-Koordinaten gefunden
                                 weitere_Standpunktberechnung = True
                                 Anzahl_Anschlusspunkte_durchsucht += 1
@@ -179,8 +179,8 @@ Berechnen_ab_Anfang:
                             If Temppolarpunkt_i.PNR.Trim = "" Then Continue For
                             If Temppolarpunkt_i.PNR.Trim = "0" Then Continue For
 
-                            TempPunkt_p = Ermittle_Punkt_zu_PNR(_Polarpunkte.Item(i).PNR, -1)
-                            If TempPunkt_p Is Nothing Then
+                            Anschlusspunkt = Ermittle_Punkt_zu_PNR(_Polarpunkte.Item(i).PNR, -1)
+                            If Anschlusspunkt Is Nothing Then
                                 With Temppolarpunkt_i
                                     ' A control point missing from the point store still becomes a
                                     ' fit point if its remark holds an HP= value that can be read.
@@ -188,8 +188,8 @@ Berechnen_ab_Anfang:
                                     ' Anschluss_Z and measurement data.
                                     If .Punktcode_SelectedIndex = Berechnungsschritt.mögliche_Punktcodes.Anschluss_Z AndAlso .Messdaten_SRZ_vorhanden = True _
                                         AndAlso .Bemerkung IsNot Nothing AndAlso .Bemerkung.ToUpper.Contains("HP=") = True Then
-                                        Temp = HP_aus_Bemerkung(.Bemerkung)
-                                        If Temp <> Double.MinValue Then
+                                        HP = HP_aus_Bemerkung(.Bemerkung)
+                                        If HP <> Double.MinValue Then
                                             Berechne_örtliche_Koordinaten(Temppolarpunkt_i, Double.MinValue, Double.MinValue, Double.MinValue, True, 0, False)
                                             _letzte_Paßpunkte.Add(Temppolarpunkt_i)
                                         End If
@@ -197,7 +197,7 @@ Berechnen_ab_Anfang:
                                 End With
                             End If
 
-                            If Not TempPunkt_p Is Nothing Then
+                            If Not Anschlusspunkt Is Nothing Then
                                 If Not _Standpunkt_Höhe Is Nothing AndAlso freie_Stationierung = False Then
                                     Berechne_örtliche_Koordinaten(Temppolarpunkt_i, Double.MinValue, Double.MinValue, _Standpunkt_Höhe.ci, True, 0, False)
                                 Else
@@ -248,8 +248,8 @@ Berechnen_ab_Anfang:
                             Select Case _Fortgesetzte_Messung_vorherige_Punkte.Item(i).Punktcode_SelectedIndex
                                 Case Berechnungsschritt.mögliche_Punktcodes.Anschluss_YXZ, Berechnungsschritt.mögliche_Punktcodes.Anschluss_YX, Berechnungsschritt.mögliche_Punktcodes.Anschluss_Z
 
-                                    TempPunkt_p = Ermittle_Punkt_zu_PNR(_Fortgesetzte_Messung_vorherige_Punkte.Item(i).PNR, -1)
-                                    If Not TempPunkt_p Is Nothing Then
+                                    Anschlusspunkt = Ermittle_Punkt_zu_PNR(_Fortgesetzte_Messung_vorherige_Punkte.Item(i).PNR, -1)
+                                    If Not Anschlusspunkt Is Nothing Then
                                         If Not _Standpunkt_Höhe Is Nothing AndAlso freie_Stationierung = False Then
                                             Berechne_örtliche_Koordinaten(_Fortgesetzte_Messung_vorherige_Punkte.Item(i), Double.MinValue, Double.MinValue, _Standpunkt_Höhe.ci, True, 0, False)
                                         Else
@@ -270,8 +270,8 @@ Berechnen_ab_Anfang:
                                                     With _Fortgesetzte_Messung_vorherige_Punkte.Item(i)
                                                         If .Messdaten_SRZ_vorhanden = True Then
                                                             If .Bemerkung IsNot Nothing AndAlso .Bemerkung.ToUpper.Contains("HP=") = True Then
-                                                                Temp = HP_aus_Bemerkung(.Bemerkung)
-                                                                If Temp <> Double.MinValue Then
+                                                                HP = HP_aus_Bemerkung(.Bemerkung)
+                                                                If HP <> Double.MinValue Then
                                                                     Berechne_örtliche_Koordinaten(_Fortgesetzte_Messung_vorherige_Punkte.Item(i), Double.MinValue, Double.MinValue, Double.MinValue, True, 0, False)
                                                                     _letzte_Paßpunkte.Add(_Fortgesetzte_Messung_vorherige_Punkte.Item(i))
                                                                 End If

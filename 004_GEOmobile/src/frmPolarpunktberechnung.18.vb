@@ -479,8 +479,8 @@ Partial Public Class frmPolarpunktberechnung
         ' DetailView tab.
         If e.Alt Then
             e.Handled = True
-            Dim x As String = ChrW(e.KeyValue).ToString.ToLower
-            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, x)
+            Dim Taste As String = ChrW(e.KeyValue).ToString.ToLower
+            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, Taste)
         End If
     End Sub
 

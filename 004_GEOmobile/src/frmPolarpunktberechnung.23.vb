@@ -113,8 +113,8 @@ Partial Public Class frmPolarpunktberechnung
     ''' </summary>
     Private Sub Transformation_bzw_Orientierung_berechnen_SILENT()
         Dim org_Bearbeiten_Automatikmodus As Boolean = _Bearbeiten_Automatikmodus
-        Dim org_Modus_2 As Boolean = _Bearbeiten_Modus
-        Dim org_Modus_3 As Boolean = _Bearbeiten_Automatik_mit_Info
+        Dim org_Bearbeiten_Modus As Boolean = _Bearbeiten_Modus
+        Dim org_Bearbeiten_Automatik_mit_Info As Boolean = _Bearbeiten_Automatik_mit_Info
 
         _Bearbeiten_Modus = True
         _Bearbeiten_Automatikmodus = True
@@ -128,11 +128,11 @@ Partial Public Class frmPolarpunktberechnung
             Berechne_mittlere_Orientierung()
         End If
 
-        _Bearbeiten_Modus = org_Modus_2
+        _Bearbeiten_Modus = org_Bearbeiten_Modus
         _Bearbeiten_Automatikmodus = org_Bearbeiten_Automatikmodus
         ' Info mode is restored only if automatic mode was on before. Otherwise it ends up False
         ' regardless of its earlier value.
-        _Bearbeiten_Automatik_mit_Info = If(org_Bearbeiten_Automatikmodus, org_Modus_3, False)
+        _Bearbeiten_Automatik_mit_Info = If(org_Bearbeiten_Automatikmodus, org_Bearbeiten_Automatik_mit_Info, False)
         ' This flag is not saved and is always left False, even if it was True before the call.
         _Bearbeiten_Automatikmodus_ohne_Trafoanzeige = False
         ' The discard flag is cleared both before and after the computation, so a discard during

@@ -15,7 +15,7 @@ Partial Public Class frmPolarpunktberechnung
                     ' The previous key-handling state is saved here and restored at abbruch, which
                     ' is reached both after the normal flow and when the user declines the GPS
                     ' question.
-                    Dim intVT As Boolean = _Verarbeite_Tastendruck
+                    Dim Verarbeite_Tastendruck_vorher As Boolean = _Verarbeite_Tastendruck
                     _Verarbeite_Tastendruck = True
                     Select Case Punktcode_in_Combobox
                         Case Berechnungsschritt.mögliche_Punktcodes.Anschluss_YXZ, Berechnungsschritt.mögliche_Punktcodes.Anschluss_YX, Berechnungsschritt.mögliche_Punktcodes.Anschluss_Z
@@ -71,7 +71,7 @@ Partial Public Class frmPolarpunktberechnung
 
                     End Select
 abbruch:
-                    _Verarbeite_Tastendruck = intVT
+                    _Verarbeite_Tastendruck = Verarbeite_Tastendruck_vorher
                 End If
             End If
         End If

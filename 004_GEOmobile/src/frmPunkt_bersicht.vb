@@ -727,9 +727,9 @@ tu_nix:
           GST_Farbe = Farbe_zu_DES(e.Cell.Text)
         End If
         If Not GST_Farbe.IsEmpty Then
-          Dim style3 As New Resco.Controls.SmartGrid.Style(e.Cell.Style)
-          style3.BackColor = GST_Farbe : style3.ForeColor = Color.Black
-          e.Cell.Style = style3
+          Dim Zellstil As New Resco.Controls.SmartGrid.Style(e.Cell.Style)
+          Zellstil.BackColor = GST_Farbe : Zellstil.ForeColor = Color.Black
+          e.Cell.Style = Zellstil
         End If
       End If
     End If

@@ -69,7 +69,7 @@ Partial Public Class frmPunktbearbeitung
             HeaderPunkteVerwalten1.Label = "Punkte verwalten"
             If value Then HeaderPunkteVerwalten1.Label &= " [Filter aktiv]"
             Dim FoundIt As Boolean
-            Dim current_Punktnummer As Integer
+            Dim current_Punkt_ID As Integer
             Dim current_Punkt_ist_Altpunkt As Boolean
             ' With an empty list the ID stays 0 and the state stays False, so a point with ID 0
             ' can still be matched below.
@@ -77,7 +77,7 @@ Partial Public Class frmPunktbearbeitung
                 ' Remember ID and old/new state before the list is rebuilt. Both are needed
                 ' because after the split one ID can occur once as an old point and once as a new
                 ' point. Relies on the current point having at least one Lage.
-                current_Punktnummer = Punkte(Position_Punkt).ID
+                current_Punkt_ID = Punkte(Position_Punkt).ID
                 current_Punkt_ist_Altpunkt = Punkte(Position_Punkt).Lagen(0).ist_Alt_Lage
             End If
             If value Then
@@ -93,7 +93,7 @@ Partial Public Class frmPunktbearbeitung
             ' state also matches. Example: if old point 17 was shown and only new point 17
             ' remains, new 17 is shown.
             For i = 0 To Punkte.Count - 1
-                If Punkte(i).ID = current_Punktnummer Then
+                If Punkte(i).ID = current_Punkt_ID Then
                     Position_Punkt = i
                     FoundIt = True
                     If Punkte(i).Lagen(0).ist_Alt_Lage = current_Punkt_ist_Altpunkt Then

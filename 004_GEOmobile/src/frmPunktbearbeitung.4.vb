@@ -262,7 +262,7 @@ WEITER:
                 Dim neupunkt_vorhanden As Boolean = Punkt_als_ALT_und_NEU_Punkt_vorhanden(Punkt_aktuell.Punktnummer)
                 ' Read before anything is deleted, because it decides below which side is removed
                 ' from the filter and global lists.
-                Dim save_bool As Boolean = Punkt_aktuell.Lagen(0).ist_Alt_Lage
+                Dim ist_Altpunkt As Boolean = Punkt_aktuell.Lagen(0).ist_Alt_Lage
                 If Not neupunkt_vorhanden Then
                     Punkt_aktuell.Löschen()
                 Else
@@ -289,7 +289,7 @@ WEITER:
                                         ' All removal loops here run backwards so that RemoveAt
                                         ' does not shift items that have not been visited yet.
                                         For j = Filter_Punkte.Item(i).Lagen.Count - 1 To 0 Step -1
-                                            If save_bool Then
+                                            If ist_Altpunkt Then
                                                 If Filter_Punkte.Item(i).Lagen.Item(j).ist_Alt_Lage Then Filter_Punkte.Item(i).Lagen.RemoveAt(j)
                                             Else
                                                 If Not Filter_Punkte.Item(i).Lagen.Item(j).ist_Alt_Lage Then Filter_Punkte.Item(i).Lagen.RemoveAt(j)
@@ -298,7 +298,7 @@ WEITER:
                                     End If
                                     If Filter_Punkte.Item(i).Höhen.Count > 0 Then
                                         For j = Filter_Punkte.Item(i).Höhen.Count - 1 To 0 Step -1
-                                            If save_bool Then
+                                            If ist_Altpunkt Then
                                                 If Filter_Punkte.Item(i).Höhen.Item(j).ist_Alt_Höhe Then Filter_Punkte.Item(i).Höhen.RemoveAt(j)
                                             Else
                                                 If Not Filter_Punkte.Item(i).Höhen.Item(j).ist_Alt_Höhe Then Filter_Punkte.Item(i).Höhen.RemoveAt(j)
@@ -323,7 +323,7 @@ WEITER:
                             Else
                                 If Globale_Objekte.Punkte.Item(i).Lagen.Count > 0 Then
                                     For j = Globale_Objekte.Punkte.Item(i).Lagen.Count - 1 To 0 Step -1
-                                        If save_bool Then
+                                        If ist_Altpunkt Then
                                             If Globale_Objekte.Punkte.Item(i).Lagen.Item(j).ist_Alt_Lage Then Globale_Objekte.Punkte.Item(i).Lagen.RemoveAt(j)
                                         Else
                                             If Not Globale_Objekte.Punkte.Item(i).Lagen.Item(j).ist_Alt_Lage Then Globale_Objekte.Punkte.Item(i).Lagen.RemoveAt(j)
@@ -332,7 +332,7 @@ WEITER:
                                 End If
                                 If Globale_Objekte.Punkte.Item(i).Höhen.Count > 0 Then
                                     For j = Globale_Objekte.Punkte.Item(i).Höhen.Count - 1 To 0 Step -1
-                                        If save_bool Then
+                                        If ist_Altpunkt Then
                                             If Globale_Objekte.Punkte.Item(i).Höhen.Item(j).ist_Alt_Höhe Then Globale_Objekte.Punkte.Item(i).Höhen.RemoveAt(j)
                                         Else
                                             If Not Globale_Objekte.Punkte.Item(i).Höhen.Item(j).ist_Alt_Höhe Then Globale_Objekte.Punkte.Item(i).Höhen.RemoveAt(j)
@@ -394,10 +394,10 @@ WEITER:
                             If has_alt AndAlso has_neu Then
                                 ' Read from the form's own point, not the global one. Its first
                                 ' Lage tells which side, alt or new, is to be removed.
-                                Dim save_bool As Boolean = Me.Punkte.Item(i).Lagen(0).ist_Alt_Lage
+                                Dim ist_Altpunkt As Boolean = Me.Punkte.Item(i).Lagen(0).ist_Alt_Lage
                                 If Globale_Objekte.Punkte.Item(j).Lagen.Count > 0 Then
                                     For k = Globale_Objekte.Punkte.Item(j).Lagen.Count - 1 To 0 Step -1
-                                        If save_bool Then
+                                        If ist_Altpunkt Then
                                             If Globale_Objekte.Punkte.Item(j).Lagen.Item(k).ist_Alt_Lage Then
                                                 Globale_Objekte.Punkte.Item(j).Lagen.Item(k).Löschen()
                                                 Globale_Objekte.Punkte.Item(j).Lagen.RemoveAt(k)
@@ -412,7 +412,7 @@ WEITER:
                                 End If
                                 If Globale_Objekte.Punkte.Item(j).Höhen.Count > 0 Then
                                     For k = Globale_Objekte.Punkte.Item(j).Höhen.Count - 1 To 0 Step -1
-                                        If save_bool Then
+                                        If ist_Altpunkt Then
                                             If Globale_Objekte.Punkte.Item(j).Höhen.Item(k).ist_Alt_Höhe Then
                                                 Globale_Objekte.Punkte.Item(j).Höhen.Item(k).Löschen()
                                                 Globale_Objekte.Punkte.Item(j).Höhen.RemoveAt(k)

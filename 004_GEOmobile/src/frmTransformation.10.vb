@@ -582,8 +582,8 @@ Partial Public Class frmTransformation
 		If e.Alt Then
 			With e
 				.Handled = True
-				Dim T As String = ChrW(e.KeyValue).ToString.ToLower
-				Call Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, T)
+				Dim Taste As String = ChrW(e.KeyValue).ToString.ToLower
+				Call Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, Taste)
 			End With
 		End If
 

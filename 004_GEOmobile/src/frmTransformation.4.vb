@@ -117,15 +117,15 @@ Partial Public Class frmTransformation
         itmTrennerPaßpunktTrafo.Visible = _Polarpunkt_Transformation
 
         ' Bei Polarpunkt-Transformation muss der Paßpunktgrid hochgeschoben werden um den gesamten View am Schirm zu haben.
-        Dim LocTemp As New Point
-        LocTemp.X = Grid_Paßpunkte.Location.X
+        Dim Paßpunktgrid_Position As New Point
+        Paßpunktgrid_Position.X = Grid_Paßpunkte.Location.X
         ' In polar mode the grid moves up by 20 pixels, or 10 on portrait screens. With a start Y
         ' of 100 it lands at 80 in landscape and 90 in portrait.
-        LocTemp.Y = If(_Polarpunkt_Transformation, _GridPaßpunkte_Start_Location_Y - If(PreviewScreen_HF, 10, 20), _GridPaßpunkte_Start_Location_Y)
-        Grid_Paßpunkte.Location = LocTemp
+        Paßpunktgrid_Position.Y = If(_Polarpunkt_Transformation, _GridPaßpunkte_Start_Location_Y - If(PreviewScreen_HF, 10, 20), _GridPaßpunkte_Start_Location_Y)
+        Grid_Paßpunkte.Location = Paßpunktgrid_Position
         ' The height keeps the grid bottom level with the bottom of Grid_Ergebnisse. With
         ' Ergebnisse at Y 300 and height 150 and the grid at Y 80, the height becomes 370.
-        Grid_Paßpunkte.Height = Grid_Ergebnisse.Location.Y + Grid_Ergebnisse.Height - LocTemp.Y
+        Grid_Paßpunkte.Height = Grid_Ergebnisse.Location.Y + Grid_Ergebnisse.Height - Paßpunktgrid_Position.Y
         Grid_Paßpunkte.EditingTextBox.Font = Grid_Paßpunkte.Font ' EditingTextBox paßt sich bei TABLET3-defaultsetting sonst nicht an die Größe des grids an!
         Grid_Paßpunkte.Width = Bildschirm_width()
         Grid_Ergebnisse.Width = Bildschirm_width()
