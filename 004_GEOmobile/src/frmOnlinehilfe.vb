@@ -53,7 +53,7 @@ Public Class frmOnlinehilfe
         Me.Item2.Text += _letzte_Spur
     End Sub
 
-    Private Sub frmMesswerte_Editieren_Fehlerlog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmOnlinehilfe_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The form must see the keys before the focused control does.
         Me.KeyPreview = True
 
@@ -161,7 +161,7 @@ Public Class frmOnlinehilfe
         End If
     End Sub
 
-    Private Sub frmMesswerte_Editieren_Fehlerlog_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub frmOnlinehilfe_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
 
         If e.KeyChar = ChrW(Keys.Escape) Then
             cmdSchließen_Click(Me.cmdSchließen, New System.EventArgs)
