@@ -279,7 +279,7 @@ Partial Public Class frmPolarpunktberechnung
 
         ' Only with INI value "1" is the zenith angle taken over; otherwise the previous zenith
         ' stays.
-        If CStr(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Messung_E_Winkel)) = "1" Then
+        If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Messung_E_Winkel) = "1" Then
             txtZ.Value = _Messung_Zenit
         End If
 
@@ -360,7 +360,7 @@ Partial Public Class frmPolarpunktberechnung
 
                 ' With "1" the measured spacing is used as the scale, so a spacing error is spread
                 ' over the extrapolation. Otherwise the configured spacing is used.
-                If CStr(GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_FehlerVerteilen)) = "1" Then
+                If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Kanal_FehlerVerteilen) = "1" Then
                     'Fehler verteilen
                     reduzierte_Entfernung = Kanal_Messung_Entfernung
                 Else

@@ -281,7 +281,7 @@ Schleife_zurücksetzen:
                             Linienliste.Add(New Punktmatrix.Linie(_Polarpunkte(i).PNR, _Polarpunkte(i).PNR, "", "", "", "", _Polarpunkte(i).Punktcode_SelectedIndex))
                         End If
 
-                        Punktcodeliste.Add(New PNR_und_Punktcode(_Polarpunkte(i).PNR, CType(_Polarpunkte(i).Punktcode_SelectedIndex, Berechnungsschritt.mögliche_Punktcodes)))
+                        Punktcodeliste.Add(New PNR_und_Punktcode(_Polarpunkte(i).PNR, _Polarpunkte(i).Punktcode_SelectedIndex))
                     End If
                 End If
             Next

@@ -557,7 +557,7 @@ Partial Public Class frmPunktbearbeitung
         If e.Alt Then
             If e.KeyValue >= 65 AndAlso e.KeyValue <= 90 Then
                 'Den Wert des Keycodes mappen (immer Kleinbuchstaben)
-                Dim kleinbuchstabe As String = CChar(ChrW(e.KeyValue)).ToString.ToLower
+                Dim kleinbuchstabe As String = ChrW(e.KeyValue).ToString.ToLower
                 Funktionen.Detailview_Reiter_per_Tastendruck_wechseln(Me.DetailView1, kleinbuchstabe)
                 Exit Sub
             End If

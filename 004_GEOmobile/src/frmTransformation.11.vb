@@ -117,7 +117,7 @@ Partial Public Class frmTransformation
     Private Sub Grid_Ergebnisse_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Grid_Ergebnisse.MouseUp
         ' Only a press held longer than 750 ms counts as a long press and opens the details.
         ' Shorter taps do nothing here.
-        If CInt(Environment.TickCount) - _Grid_Ergebnisse_MouseDown_Start > 750 Then
+        If Environment.TickCount - _Grid_Ergebnisse_MouseDown_Start > 750 Then
             Try
 
                 Dim Quelle_Y_String As String = String.Empty
