@@ -5,8 +5,7 @@ Partial Public Class frmParameter
     ''' stays.
     ''' </summary>
     Private Sub Disto_Einstellungen_mit_Standardeinstellungen_vorbelegen()
-        Dim sTemp As String = RegRead_MIDEVO("Disto_Einstellungen_Default", "Distotyp", CStr(cmbDistotyp.Items(0)))
-        Combobox_FindeWert(cmbDistotyp, sTemp)
+        Combobox_FindeWert(cmbDistotyp, RegRead_MIDEVO("Disto_Einstellungen_Default", "Distotyp", CStr(cmbDistotyp.Items(0))))
     End Sub
 
     ''' <summary>

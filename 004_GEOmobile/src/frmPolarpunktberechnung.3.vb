@@ -134,8 +134,7 @@ Partial Public Class frmPolarpunktberechnung
                 End If
 
                 Try
-                    Dim winbed As Boolean = _Messung_läuft
-                    If Not winbed Then
+                    If Not _Messung_läuft Then
                         Dim Messthread As Threading.Thread = _Thread_Messwerte_ermitteln
                         Dim Stopuhrthreadende As New Stopwatch
                         Stopuhrthreadende.Start()
