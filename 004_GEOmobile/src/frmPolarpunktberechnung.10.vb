@@ -346,7 +346,7 @@ Partial Public Class frmPolarpunktberechnung
 
         ' A short press (under 750 ms) without ALT goes straight to the measurement. A long press
         ' or ALT opens the driver's special menu, or measures if the driver has none.
-        If Me._cmd_Messung_MouseDown.ElapsedMilliseconds < 750 AndAlso Not Me._KeyDown_ALT_gedrückt Then
+        If Me._cmd_Messung_MouseDown.ElapsedMilliseconds < MideVo_Controls.ImageButton_MideVo.Rechtsklick_Klickdauer AndAlso Not Me._KeyDown_ALT_gedrückt Then
         Else
             If Tachymetertreiber_unterstützt_Spezialmenü() Then Exit Sub
         End If

@@ -368,9 +368,9 @@ Partial Public Class frmPolarpunktberechnung
             RP_Berechnung.Rechnen()
             'Richtung auf den Bereich von 0 bis 400g bringen
             If RP_Berechnung.StreckeGer.Richtung < 0 Then
-                RP_Berechnung.StreckeGer.Richtung += 2 * Math.PI
-            ElseIf RP_Berechnung.StreckeGer.Richtung >= 2 * Math.PI Then
-                RP_Berechnung.StreckeGer.Richtung -= 2 * Math.PI
+                RP_Berechnung.StreckeGer.Richtung += Global.NorbeTia.Basis.Konstanten.PI_mal_2
+            ElseIf RP_Berechnung.StreckeGer.Richtung >= Global.NorbeTia.Basis.Konstanten.PI_mal_2 Then
+                RP_Berechnung.StreckeGer.Richtung -= Global.NorbeTia.Basis.Konstanten.PI_mal_2
             End If
 
             'Werte in Anzeige zeigen
