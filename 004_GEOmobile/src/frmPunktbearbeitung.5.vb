@@ -22,7 +22,7 @@ Partial Public Class frmPunktbearbeitung
                                                         MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
                 Exit Sub
             End If
-            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen Seite 47.47
+            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen
             If Punkt_aktuell_ist_Neupunkt() Then
                 Messagebox_mit_Standardbuttons_anzeigen("Neupunkte können nicht bearbeitet werden!" & Environment.NewLine & Environment.NewLine & "Bitte nehmen Sie Korrekturen direkt in der entsprechenden Berechnung im Meßstapel vor.", _
                                         MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
@@ -57,7 +57,7 @@ Partial Public Class frmPunktbearbeitung
                                                         MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
                 Exit Sub
             End If
-            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen Seite 47.47
+            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen
             If Punkt_aktuell_ist_Neupunkt() Then
                 Messagebox_mit_Standardbuttons_anzeigen("Neupunkte können nicht bearbeitet werden!" & Environment.NewLine & Environment.NewLine & "Bitte nehmen Sie Korrekturen direkt in der entsprechenden Berechnung im Meßstapel vor.", _
                                         MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
@@ -84,7 +84,7 @@ Partial Public Class frmPunktbearbeitung
                                                         MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
                 Exit Sub
             End If
-            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen Seite 47.47
+            'Neupunkte können nicht bearbeitet werden! -> Korrektur in der Berechnung vorzunehmen
             If Punkt_aktuell_ist_Neupunkt() Then
                 Messagebox_mit_Standardbuttons_anzeigen("Neupunkte können nicht bearbeitet werden!" & Environment.NewLine & Environment.NewLine & "Bitte nehmen Sie Korrekturen direkt in der entsprechenden Berechnung im Meßstapel vor.", _
                                         MessageBoxButtons.OK, MessageBoxIcon.Hand, MessageBoxDefaultButton.Button1, -1)
@@ -185,7 +185,7 @@ Partial Public Class frmPunktbearbeitung
             'Prüfung: Bei fehlendem Höhenstatus ist auch "Z" ohne Wert:
             If Höhe_nötig = 1 AndAlso Not txtZ.Value Is Nothing AndAlso Not txtZ.Value = 0 Then
                 'Da Höhenstatus fehlt, muss "Z" ohne Werte sein:Wenn nicht,
-                'dann muss User wählenb "HST Eintragen " oder "Höhe löschen" verlangen Seite 47.43
+                'dann muss User wählenb "HST Eintragen " oder "Höhe löschen" verlangen
                 Dim Auswahl As Integer
                 ' The third choice, entering the default height status, is offered only when a
                 ' default exists and the combo has at least two entries. This also guarantees that
@@ -197,13 +197,13 @@ Partial Public Class frmPunktbearbeitung
                     Auswahl = Messagebox_mit_Auswahlliste_anzeigen("Bitte wählen Sie entweder einen Höhenstatus aus oder leeren das Feld 'Z'.", _
                                                                    0, {"Korrektur", "Höhe verwerfen", "HST '" & Parameter.HST & "' eintragen"}, 1)
                 End If
-                If Auswahl = 0 Then 'Korrektur Seite 47.43
+                If Auswahl = 0 Then 'Korrektur
                     'Cursor in Combo HST setzen: 08.01.2015
                     cmbHST.SetFocus()
                     Exit Sub
-                ElseIf Auswahl = 1 Then 'Höhe verwerfen Seite 47.43
+                ElseIf Auswahl = 1 Then 'Höhe verwerfen
                     txtZ.Value = Nothing
-                ElseIf Auswahl = 2 Then 'HST aus Parameter unter Seite 47.43 vorgeschlagen
+                ElseIf Auswahl = 2 Then 'HST aus Parameter vorgeschlagen
                     ' If the default status is not among the entries, index 1 is selected instead.
                     ' With two or more entries, index 1 always exists.
                     If Not Combobox_FindeWert(cmbHST, Parameter.HST) Then
