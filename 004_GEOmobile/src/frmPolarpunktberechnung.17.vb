@@ -452,7 +452,7 @@ Berechnen_ab_Anfang:
                                     Else
                                         'die bestehenden abarbeiten, um Punkte zu erhalten, ohne gepatchte Alt- oder Neu-Bestandteile von Lage oder Höhe
                                         Dim Alterstatus_Lage As Lage = Nothing
-                                        Dim Temp_Höhe As Höhe = Nothing
+                                        Dim Alterstatus_Höhe As Höhe = Nothing
 
                                         ' The first non-old position with status LST is taken out
                                         ' and added again with the new values. The existing
@@ -471,7 +471,7 @@ Berechnen_ab_Anfang:
                                             ' status HST is replaced.
                                             For i = 0 To Standpunkt_Global.Höhen.Count - 1
                                                 If Standpunkt_Global.Höhen.Item(i).Höhenstatus = Parameter.HST AndAlso Standpunkt_Global.Höhen.Item(i).ist_Alt_Höhe = False Then
-                                                    Temp_Höhe = Standpunkt_Global.Höhen.Item(i)
+                                                    Alterstatus_Höhe = Standpunkt_Global.Höhen.Item(i)
                                                     Standpunkt_Global.Höhen.Remove(Standpunkt_Global.Höhen.Item(i))
                                                     Exit For
                                                 End If
@@ -490,8 +490,8 @@ Berechnen_ab_Anfang:
                                         Standpunkt_Global.Lagen.Add(TempLage)
 
                                         If chkMitHöhenberechnung.Checked = True Then
-                                            If Not Temp_Höhe Is Nothing Then
-                                                TempHöhe = Temp_Höhe
+                                            If Not Alterstatus_Höhe Is Nothing Then
+                                                TempHöhe = Alterstatus_Höhe
 
                                             Else
                                                 TempHöhe = New Höhe
@@ -607,30 +607,30 @@ Berechnen_ab_Anfang:
                         If chkMitHöhenberechnung.Checked = True AndAlso _Standpunkt_Höhenwert <> 0 Then
                             'den Standpunkt aktualisieren
                             If _Standpunkt_Höhe Is Nothing OrElse _Standpunkt_Höhe.ist_Alt_Höhe = True Then
-                                Dim tmp_Höhe As Höhe = Nothing
+                                Dim Standpunkt_Höhe_neu As Höhe = Nothing
                                 Dim bereits_vorhanden As Boolean = False
 
                                 For n = 0 To _Standpunkt.Höhen.Count - 1
                                     If _Standpunkt.Höhen.Item(n).ist_Alt_Höhe = False AndAlso _Standpunkt.Höhen.Item(n).Höhenstatus = Parameter.HST Then
-                                        tmp_Höhe = _Standpunkt.Höhen.Item(n)
+                                        Standpunkt_Höhe_neu = _Standpunkt.Höhen.Item(n)
                                         bereits_vorhanden = True
                                         Exit For
                                     End If
                                 Next
 
-                                If bereits_vorhanden = False Then tmp_Höhe = New Höhe
-                                tmp_Höhe.Höhenstatus = Parameter.HST
-                                tmp_Höhe.Punkt_ID = _Standpunkt.ID
+                                If bereits_vorhanden = False Then Standpunkt_Höhe_neu = New Höhe
+                                Standpunkt_Höhe_neu.Höhenstatus = Parameter.HST
+                                Standpunkt_Höhe_neu.Punkt_ID = _Standpunkt.ID
 
-                                tmp_Höhe.ci = _Standpunkt_Höhenwert
-                                tmp_Höhe.ist_Alt_Höhe = False
+                                Standpunkt_Höhe_neu.ci = _Standpunkt_Höhenwert
+                                Standpunkt_Höhe_neu.ist_Alt_Höhe = False
 
                                 If bereits_vorhanden = False Then
-                                    _Standpunkt.Höhen.Add(tmp_Höhe)
+                                    _Standpunkt.Höhen.Add(Standpunkt_Höhe_neu)
                                 End If
 
                                 Punkt_Global_aktualisieren(_Standpunkt, False, False, -1)
-                                _Standpunkt_Höhe = tmp_Höhe
+                                _Standpunkt_Höhe = Standpunkt_Höhe_neu
 
                             Else
                                 ' The store is written only when the value actually changed.
