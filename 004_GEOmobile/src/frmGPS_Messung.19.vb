@@ -351,7 +351,7 @@ Antennentest:
 
                         If _Antennentest_abbrechen = True Then
                             GoTo Antennentest_Ende
-                        ElseIf CLng(sWatch.ElapsedMilliseconds) > 120000 Then      'nach 120 Sekunden Neustart des nächsten Durchgangs
+                        ElseIf sWatch.ElapsedMilliseconds > 120000 Then      'nach 120 Sekunden Neustart des nächsten Durchgangs
                             Antennentest_Text_anhängen("Fix-Timeout (Koordinatenqualität > " & MIN_KQ & " m)!")
                             System.Threading.Thread.Sleep(2000)
                             GoTo Antennentest
@@ -514,7 +514,7 @@ Antennentest_Ende:
         Dim sWatch As New Stopwatch
         sWatch.Start()
 
-        Do Until CLng(sWatch.ElapsedMilliseconds) >= Dauer_in_Millisekunden
+        Do Until sWatch.ElapsedMilliseconds >= Dauer_in_Millisekunden
             System.Threading.Thread.Sleep(200)
             System.Windows.Forms.Application.DoEvents()
 

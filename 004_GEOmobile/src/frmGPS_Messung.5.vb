@@ -106,7 +106,7 @@ Partial Public Class frmGPS_Messung
                         ' This first pass only collects the distinct sentence types. The file is
                         ' rewound afterwards, so the replay starts again at the first line.
                         While _Daten_aus_Datei_StreamReader.EndOfStream = False
-                            Dim Ausgabedaten As String = CType(_Daten_aus_Datei_StreamReader.ReadLine(), String)
+                            Dim Ausgabedaten As String = _Daten_aus_Datei_StreamReader.ReadLine()
                             ' Cuts any text before the first "$" so the sentence type sits at a
                             ' fixed offset, e.g. "xyz $GPGGA,..." becomes "$GPGGA,...". A line
                             ' with "$" in the first position or with no "$" at all stays

@@ -121,7 +121,7 @@ Partial Public Class frmGPS_Messung
                              CStr(txtDES.Value), "Herkunft")
         ElseIf _Auswahlhilfe_Item Is txtBemerkungZielpunkt OrElse _Auswahlhilfe_Item Is txtAbsteckung_Bemerkung OrElse _Auswahlhilfe_Item Is txtAchsabsteckung_Bemerkung Then
             ' All three remark fields share one value list and pass their current text.
-            Auswahlhilfe.init_eigene_Werteliste(Me, Funktionen.Bemerkungen_für_Auswahlhilfe_ermitteln(), CStr(CType(_Auswahlhilfe_Item, Resco.Controls.DetailView.Item).Value),
+            Auswahlhilfe.init_eigene_Werteliste(Me, Funktionen.Bemerkungen_für_Auswahlhilfe_ermitteln(), CStr(_Auswahlhilfe_Item.Value),
                                                 "Bemerkung", False, Nothing, Nothing, Nothing, "", "", "", "")
         ElseIf _Auswahlhilfe_Item Is txtAntennenhöhe OrElse _Auswahlhilfe_Item Is txtAbsteckung_Antennenhöhe OrElse _Auswahlhilfe_Item Is txtAchsabsteckung_Antennenhöhe Then
             If _Auswahlhilfe_Item Is txtAntennenhöhe Then
