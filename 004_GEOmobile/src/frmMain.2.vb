@@ -119,7 +119,7 @@ Partial Public Class frmMain
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' A key that maps to TAB but is not the real Tab key (code 9) is re-sent as a real
         ' Tab. Handling stops here, so the original key triggers nothing else.
-        If e.KeyCode <> 9 AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
+        If e.KeyCode <> Keys.Tab AndAlso Tastaturbelegung.Bereinige_Keycode(e.KeyCode) = Tastaturbelegung.Taste_TAB Then
             'Normalerweise  keycode für tab 112, sonst das nummernblock Zeichen
             e.Handled = True 'verhindern, dass der TAB auch nochmal verarbeitet wird
             ' A "+" prefix in SendKeys means Shift, so Shift+key still moves focus backwards.
@@ -159,30 +159,30 @@ Partial Public Class frmMain
             End If
             'Projektverwaltung
             'Entfernen
-        ElseIf e.KeyCode = 46 Then
+        ElseIf e.KeyCode = Keys.Delete Then
             e.Handled = True 'über TAG erzeugte Events nicht doppelt ausführen 
             If cmdProjekt_löschen.Visible = True Then cmdProjekt_löschen_Click(cmdProjekt_löschen, New EventArgs)
             'Einfügen
-        ElseIf e.KeyCode = 45 Then
+        ElseIf e.KeyCode = Keys.Insert Then
             e.Handled = True ' über TAG erzeugte Events nicht doppelt ausführen 
             If cmdProjekt_neu.Visible = True Then cmdProjekt_neu_Click(cmdProjekt_neu, New EventArgs)
         End If
         'Grid
         If GridProjekte.Focused AndAlso GridProjekte.Rows.Count > 0 Then
             'Pos 1
-            If e.KeyCode = 36 Then
+            If e.KeyCode = Keys.Home Then
                 e.Handled = True
                 Me.GridProjekte.EnsureVisible(0, 0)
                 Me.GridProjekte.ActivateCell(0, 0)
                 'Ende
-            ElseIf e.KeyCode = 35 Then
+            ElseIf e.KeyCode = Keys.End Then
                 e.Handled = True  ' über TAG erzeugte Events nicht doppelt ausführen
                 Me.GridProjekte.EnsureVisible(Me.GridProjekte.Rows.Count - 1, 0)
                 Me.GridProjekte.ActivateCell(Me.GridProjekte.Rows.Count - 1, 0)
                 'Pfeil hoch bzw. runter
-            ElseIf e.KeyCode = 40 OrElse e.KeyCode = 38 Then
+            ElseIf e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.Up Then
                 e.Handled = True  ' über TAG erzeugte Events nicht doppelt ausführen
-                If e.KeyCode = 40 Then
+                If e.KeyCode = Keys.Down Then
                     'Pfeil runter
                     If Me.GridProjekte.ActiveRowIndex + 1 <= Me.GridProjekte.Rows.Count - 1 Then
                         Me.GridProjekte.ActiveRowIndex += 1
@@ -194,7 +194,7 @@ Partial Public Class frmMain
                     End If
 
                 End If
-            ElseIf e.KeyCode = 33 OrElse e.KeyCode = 34 Then
+            ElseIf e.KeyCode = Keys.PageUp OrElse e.KeyCode = Keys.PageDown Then
                 'Pagedown | Pageup
                 e.Handled = True  ' über TAG erzeugte Events nicht doppelt ausführen
                 Dim Zeilen_pro_Seite As Integer
@@ -203,7 +203,7 @@ Partial Public Class frmMain
                 ' Integer with rounding. Example: (200 - 20) / 18 = 10, and (190 - 20) / 18 =
                 ' 9.44, which gives 9.
                 Zeilen_pro_Seite = CType(((Me.GridProjekte.Height - Me.GridProjekte.ColumnHeaderHeight) / Me.GridProjekte.RowHeight), Integer)
-                If e.KeyCode = 34 Then
+                If e.KeyCode = Keys.PageDown Then
                     'Pagedown
                     If Me.GridProjekte.ActiveRowIndex + Zeilen_pro_Seite < Me.GridProjekte.Rows.Count - 1 Then
                         Me.GridProjekte.ActiveRowIndex += Zeilen_pro_Seite
@@ -219,7 +219,7 @@ Partial Public Class frmMain
                     End If
                 End If
                 'Leertaste (Auswahl togglen)
-            ElseIf e.KeyCode = 32 Then
+            ElseIf e.KeyCode = Keys.Space Then
                 e.Handled = True ' über TAG erzeugte Events nicht doppelt ausführen
                 If Me.GridProjekte.SelectedCell IsNot Nothing Then
                     If Me.GridProjekte.ActiveRowIndex >= 0 Then
