@@ -584,17 +584,13 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
     ''' Prüft, ob die Neupunktnummer bereits vorhanden ist, und färbt das Feld entsprechend
     ''' </summary>
     Private Sub Neupunktnummer_vorhanden_prüfen()
-        Dim PNR As String
-        Dim PvP As Punkt
         Dim Positionszähler As Integer
         Dim Neupunktnummer_vorhandend As Boolean = False
 
         ' "" and "0" are never looked up and always leave the label black.
         If txtPNR_N.Text <> "" AndAlso txtPNR_N.Text <> "0" Then
             Positionszähler = -1
-            PNR = txtPNR_N.Text
-            PvP = Funktionen.Ermittle_Punkt_zu_PNR(PNR, Positionszähler)
-            Neupunktnummer_vorhandend = (PvP IsNot Nothing)
+            Neupunktnummer_vorhandend = (Funktionen.Ermittle_Punkt_zu_PNR(txtPNR_N.Text, Positionszähler) IsNot Nothing)
         End If
 
         If Neupunktnummer_vorhandend = True Then

@@ -245,9 +245,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                 End If
             End If
 
-            Dim NP As Neupunkt
-            NP = New Neupunkt
-            Me._Neupunkte.Add(NP)
+            Me._Neupunkte.Add(New Neupunkt)
             Me.Position_aktuell = Me._Neupunkte.Count - 1
             Aktuellen_Neupunkt_anzeigen()
             txtRaute1.SetFocus()

@@ -440,8 +440,7 @@ Partial Public Class frmMain
                 ' stay quiet. At 2.8 MB a warning appears again and the threshold becomes 2.
                 If freierVirtuellerSpeicherMB < _Meldung_wenig_freier_Speicher_MB_nächste_Warnung Then
 
-                    Dim tmp_Ergebnis As _
-                        MsgBoxResult = Messagebox_mit_Standardbuttons_anzeigen("WARNUNG: nur noch sehr wenig freier Speicher verfügbar (" & Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(CLng(sMem.dwAvailVirtual)) & ")!" & Environment.NewLine &
+                    Messagebox_mit_Standardbuttons_anzeigen("WARNUNG: nur noch sehr wenig freier Speicher verfügbar (" & Global.NorbeTia.Basis.Funktionen.Dateigröße_String_anhand_Bytes(CLng(sMem.dwAvailVirtual)) & ")!" & Environment.NewLine &
                                                                                Environment.NewLine &
                                                                                "Bitte starten Sie NorbeTia umgehend neu, um Speicher freizugeben und unvorhersehbare Probleme zu vermeiden." & Environment.NewLine &
                                                                                Environment.NewLine,

@@ -271,7 +271,6 @@ Partial Public Class frmMain
         ' Auflistung der Auftragsnummern = Projektdateien in der Combobox
         ' Pfad wird aus dem Konfigurationseintrag ermittelt
 
-        Dim neueListe As System.IO.DirectoryInfo
         Dim Auftragsnr_erw As String, Auftragsnr_ungültig As String, Auftragsnr_params As String
         Dim i As Integer
         Dim Dateiname_temporär As String
@@ -321,11 +320,10 @@ Partial Public Class frmMain
 
         End If
 
-        neueListe = New System.IO.DirectoryInfo(DatenPfad)
         ' The "*.db" pattern also returns the "_tmp.db" working copies. They stay in
         ' _Vorhandene_Dateien, which Prüfen_ob_Arbeitsdatei_vorhanden and Projekt_ausgewählt
         ' search, but the loop below keeps them out of the combo box and the grid.
-        _Vorhandene_Dateien = neueListe.GetFiles("*.db")
+        _Vorhandene_Dateien = New System.IO.DirectoryInfo(DatenPfad).GetFiles("*.db")
 
         If _Vorhandene_Dateien.Length > 0 Then
 
@@ -681,11 +679,10 @@ Partial Public Class frmMain
                     myfrmParameter = New frmParameter(True)
                 End If
                 myfrmParameter.ReInit(True)
-                Dim tmpRes As System.Windows.Forms.DialogResult = myfrmParameter.ShowDialog()
                 ' Cancelling the parameters returns to the forced project manager. Clearing
                 ' Projektname and raising the changed event keeps the measurement-program
                 ' selection from being called again.
-                If tmpRes = System.Windows.Forms.DialogResult.Cancel Then
+                If myfrmParameter.ShowDialog() = System.Windows.Forms.DialogResult.Cancel Then
                     Cursor_Waitcursor()
 
                     Projektverwaltung_anzeigen(True)

@@ -242,15 +242,12 @@ Public Class frmMeßstapel
             Letztes_Bearbeitungsdatum = Convert.ToDateTime(Letztes_Bearbeitungsdatum).ToString("dd.MM.yyyy")
         End If
 
-        Dim Zeile As Resco.Controls.SmartGrid.Row
-
         Dim dat As New List(Of String)
         dat.Add(Stapel)
         dat.Add(Name)
         dat.Add(Anzahl_Berechnungen)
         dat.Add(Letztes_Bearbeitungsdatum)
-        Zeile = New Resco.Controls.SmartGrid.Row(dat)
-        GridBerechnungsdateien.Rows.Add(Zeile)
+        GridBerechnungsdateien.Rows.Add(New Resco.Controls.SmartGrid.Row(dat))
 
     End Sub
 

@@ -82,11 +82,9 @@ Partial Public Class frmMesswerte_Editieren
                             dy = Math.Sin(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / Global.NorbeTia.Formeln.Rechenparameter.QStr
                             dx = Math.Cos(Sollrichtungswinkel - Istrichtungswinkel) * sollstrecke / Global.NorbeTia.Formeln.Rechenparameter.QStr
                             dy = dy - _Kreis_Geradenschnitt.a1
-                            Dim tmpAusgabe As Integer
-                            tmpAusgabe = Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Schnitt, Gerade-Kreis" & Environment.NewLine & Environment.NewLine & "PNR 1 : " & Ausgangspunkte(0).Punktnummer & Environment.NewLine & "PNR 2 : " & Ausgangspunkte(1).Punktnummer & Environment.NewLine & "PNR KM: " & Ausgangspunkte(2).Punktnummer & Environment.NewLine & Environment.NewLine & "S 1-2: " & Strecke.ToString("0.000") & Environment.NewLine & Environment.NewLine & "ΔY: " & dy.ToString("0.000") & " / ΔX: " & dx.ToString("0.000"), 0, New String() {msgtxt_Button_OK, msgtxt_Button_OK_ohne_weitere_Abfragen}, -1)
                             ' Any answer other than the first button switches chkAusgabe off, so
                             ' later start-value steps stop showing intermediate results.
-                            If tmpAusgabe <> 0 Then
+                            If Funktionen.Messagebox_mit_Auswahlliste_anzeigen("Schnitt, Gerade-Kreis" & Environment.NewLine & Environment.NewLine & "PNR 1 : " & Ausgangspunkte(0).Punktnummer & Environment.NewLine & "PNR 2 : " & Ausgangspunkte(1).Punktnummer & Environment.NewLine & "PNR KM: " & Ausgangspunkte(2).Punktnummer & Environment.NewLine & Environment.NewLine & "S 1-2: " & Strecke.ToString("0.000") & Environment.NewLine & Environment.NewLine & "ΔY: " & dy.ToString("0.000") & " / ΔX: " & dx.ToString("0.000"), 0, New String() {msgtxt_Button_OK, msgtxt_Button_OK_ohne_weitere_Abfragen}, -1) <> 0 Then
                                 chkAusgabe.Checked = False
                             End If
                         Catch ex As Exception
