@@ -127,7 +127,7 @@ Partial Public Class frmBogenberechnung
         ' Kept as a string because point numbers may carry a decimal part. Each saved point adds
         ' the counter to it.
         Dim StartInt As String = txtPNR_N.Value
-        Dim ZählIfer As Integer = 0
+        Dim Zähler As Integer = 0
 
         If _Berechnung.Zwischenpunkte.Length > 0 Then
 
@@ -199,7 +199,7 @@ Partial Public Class frmBogenberechnung
                 ' Convert.ToDecimal uses the current culture, which is assumed to use a comma as
                 ' decimal separator; the result is converted back to a dot. With start "100.5" and
                 ' counter 2, the number is "102.5".
-                Dim aktPunktnummer As String = (Convert.ToDecimal(StartInt.Replace(".", ",")) + ZählIfer).ToString.Replace(",", ".")
+                Dim aktPunktnummer As String = (Convert.ToDecimal(StartInt.Replace(".", ",")) + Zähler).ToString.Replace(",", ".")
 
                 '2. Punktstamm ermitteln
                 '2.1. Punkt über Punktnummer ermitteln
@@ -421,7 +421,7 @@ Partial Public Class frmBogenberechnung
 
                 End If
 
-                ZählIfer += 1
+                Zähler += 1
 
                 _myctrlBitteWarten.PerformStep(1)
 

@@ -161,9 +161,9 @@ Partial Public Class frmBogenschnitt
             Dim vorhandener_Punkt As Punkt
             ' Only outside correction mode, and only when the second change check reports a
             ' change.
-            Dim Bestimmung_walzen As Boolean = _Bearbeiten_Modus = False AndAlso wurde_aktueller_Punkt_geändert(alter_Neupunkt, aktuell_angezeigter_Neupunkt, True) = True
+            Dim Mittelungsdialog_anzeigen As Boolean = _Bearbeiten_Modus = False AndAlso wurde_aktueller_Punkt_geändert(alter_Neupunkt, aktuell_angezeigter_Neupunkt, True) = True
             ' Differences to a stored point are only reported when Mittelung_prüfen returns False.
-            If Funktionen.Mittelung_prüfen(aktuell_angezeigter_Neupunkt.PNR, aktuell_angezeigter_Neupunkt.Berechnungsschritt_ID, aktuell_angezeigter_Neupunkt.Y, aktuell_angezeigter_Neupunkt.X, aktuell_angezeigter_Neupunkt.Z, Bestimmung_walzen, False, False) = False Then
+            If Funktionen.Mittelung_prüfen(aktuell_angezeigter_Neupunkt.PNR, aktuell_angezeigter_Neupunkt.Berechnungsschritt_ID, aktuell_angezeigter_Neupunkt.Y, aktuell_angezeigter_Neupunkt.X, aktuell_angezeigter_Neupunkt.Z, Mittelungsdialog_anzeigen, False, False) = False Then
                 If Dirty = True OrElse alle_Punkte_Prüfen = False Then
                     If aktuell_angezeigter_Neupunkt.PNR <> "" AndAlso aktuell_angezeigter_Neupunkt.PNR <> "0" Then
                         If aktuell_angezeigter_Neupunkt.Punktcode = Berechnungsschritt.mögliche_Punktcodes.Neubestimmung AndAlso _Bearbeiten_Modus = False Then

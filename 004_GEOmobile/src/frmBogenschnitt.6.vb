@@ -209,18 +209,18 @@ Partial Public Class frmBogenschnitt
         End If
         Globale_Objekte.myfrmPunktmatrix.Berechnungszoom_initialisiere_Punkte(PNRs)
 
-        Dim Platzhalter As List(Of Object)
-        Platzhalter = New List(Of Object)
+        Dim Radien As List(Of Object)
+        Radien = New List(Of Object)
         ' Radii are passed in the order Radius1, Radius2, matching the known points txtPNR_1 and
         ' txtPNR_2.
-        Platzhalter.Add(Me.txtRadius1.Value)
-        Platzhalter.Add(Me.txtRadius2.Value)
+        Radien.Add(Me.txtRadius1.Value)
+        Radien.Add(Me.txtRadius2.Value)
 
         Linien = New List(Of Punktmatrix.Linie)
         ' The only line drawn is the base between the two known points.
         Linien.Add(New Punktmatrix.Linie(Me.txtPNR_1.Text, Me.txtPNR_2.Text, "", "", "", "", Berechnungsschritt.mögliche_Punktcodes.Neubestimmung))
 
-        Globale_Objekte.myfrmPunktmatrix.Berechnungszoom_initialisiere_Linien(Linien, Berechnung.Typdefinitionen.Bogenschnitt, Platzhalter)
+        Globale_Objekte.myfrmPunktmatrix.Berechnungszoom_initialisiere_Linien(Linien, Berechnung.Typdefinitionen.Bogenschnitt, Radien)
 
         Globale_Objekte.myfrmPunktmatrix.Berechungszoom_initialisiere_Punktcodes(PNRs_und_Punktcodes)
     End Sub

@@ -416,8 +416,8 @@ Partial Public Class frmGPS_Messung
                     Dim _GPS_Punkte_nach_Mittelungsdialog As List(Of GPS_Punkt) = myfrmGPSMessung_Mittelung.GPS_Punkte_nach_Mittelungsdialog
                     ' A transaction is opened and committed here only if none was already active,
                     ' so that an outer caller keeps ownership of its own transaction.
-                    Dim Runde_1_von_Starteg As Boolean = Not Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
-                    If Runde_1_von_Starteg Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
+                    Dim eigene_Transaktion As Boolean = Not Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
+                    If eigene_Transaktion Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Begin()
                     For i = 0 To Doppelpunkte_Punktnummern.Count - 1
                         _GPS_Punkte(Doppelpunkte_Punktnummern(i)).Punktcode_SelectedIndex = _GPS_Punkte_nach_Mittelungsdialog(Doppelpunkte_Punktnummern(i)).Punktcode_SelectedIndex
                         ' The current point is changed only in memory here. Other points are
@@ -430,7 +430,7 @@ Partial Public Class frmGPS_Messung
                             bs.Speichern(Nothing)
                         End If
                     Next
-                    If Runde_1_von_Starteg Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
+                    If eigene_Transaktion Then Globale_Objekte.SQL_Datenbankzugriff.Transaction_Commit()
 
                     pNR_Koord.Y = myfrmGPSMessung_Mittelung.Mittel_Y
                     pNR_Koord.X = myfrmGPSMessung_Mittelung.Mittel_X

@@ -201,19 +201,19 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
 
         ' With at most one entry in the new-point list the question is never asked.
         If _Neupunkte.Count > 1 Then
-            Dim Ordner_1_ändern As Boolean = True
-            Dim Ordner_2_ändern As Boolean = True
-            Dim Ordner_3_ändern As Boolean = True
-            Dim Ordner_4_ändern As Boolean = True
+            Dim Punkt_1_ändern As Boolean = True
+            Dim Punkt_2_ändern As Boolean = True
+            Dim Punkt_3_ändern As Boolean = True
+            Dim Punkt_4_ändern As Boolean = True
 
             ' Point numbers are compared as text, and an empty slot always counts as changed. If
             ' all four still match, the user is not asked.
-            If _Punkt(0) IsNot Nothing AndAlso _Punkt(0).Punktnummer = txtPNR_1.Text Then Ordner_1_ändern = False
-            If _Punkt(1) IsNot Nothing AndAlso _Punkt(1).Punktnummer = txtPNR_2.Text Then Ordner_2_ändern = False
-            If _Punkt(2) IsNot Nothing AndAlso _Punkt(2).Punktnummer = txtPNR_3.Text Then Ordner_3_ändern = False
-            If _Punkt(3) IsNot Nothing AndAlso _Punkt(3).Punktnummer = txtPNR_4.Text Then Ordner_4_ändern = False
+            If _Punkt(0) IsNot Nothing AndAlso _Punkt(0).Punktnummer = txtPNR_1.Text Then Punkt_1_ändern = False
+            If _Punkt(1) IsNot Nothing AndAlso _Punkt(1).Punktnummer = txtPNR_2.Text Then Punkt_2_ändern = False
+            If _Punkt(2) IsNot Nothing AndAlso _Punkt(2).Punktnummer = txtPNR_3.Text Then Punkt_3_ändern = False
+            If _Punkt(3) IsNot Nothing AndAlso _Punkt(3).Punktnummer = txtPNR_4.Text Then Punkt_4_ändern = False
 
-            If Ordner_1_ändern = False AndAlso Ordner_2_ändern = False AndAlso Ordner_3_ändern = False AndAlso Ordner_4_ändern = False Then
+            If Punkt_1_ändern = False AndAlso Punkt_2_ändern = False AndAlso Punkt_3_ändern = False AndAlso Punkt_4_ändern = False Then
                 Return False
             End If
 

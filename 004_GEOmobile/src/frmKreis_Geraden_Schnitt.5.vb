@@ -265,24 +265,25 @@ Partial Public Class frmKreis_Geraden_Schnitt
         'Beginn
         Dim Si, DI, DY As Double
         Dim StrA As Double = 0
-        Dim ViA As Double = 0
-        Dim AVM1 As Double = 0
-        Dim EVX1 As Double = 0
+        Dim Richtungswinkel_PA_PE As Double = 0
+        Dim Strecke_PA_PM As Double = 0
+        Dim Richtungswinkel_PA_PM As Double = 0
         Dim pEF As Double
-        Funktionen.Richtungswinkel(AVM1, EVX1, _Berechnung.PA, _Berechnung.PM, False)
-        Funktionen.Richtungswinkel(StrA, ViA, _Berechnung.PA, _Berechnung.PE, False)
+        Funktionen.Richtungswinkel(Strecke_PA_PM, Richtungswinkel_PA_PM, _Berechnung.PA, _Berechnung.PM, False)
+        Funktionen.Richtungswinkel(StrA, Richtungswinkel_PA_PE, _Berechnung.PA, _Berechnung.PE, False)
 
-        ' Math.Sin and Math.Cos take radians, so EVX1 and ViA must come back from Richtungswinkel
-        ' in radians. The sine part lies across the PA→PE direction and the cosine part lies along
-        ' it. With equal directions, DI is 0 and Si is AVM1 / QStr.
-        DI = Math.Sin(EVX1 - ViA) * AVM1 / Global.NorbeTia.Formeln.Rechenparameter.QStr
-        Si = Math.Cos(EVX1 - ViA) * AVM1 / Global.NorbeTia.Formeln.Rechenparameter.QStr
+        ' Math.Sin and Math.Cos take radians, so Richtungswinkel_PA_PM and Richtungswinkel_PA_PE
+        ' must come back from Richtungswinkel in radians. The sine part lies across the PA→PE
+        ' direction and the cosine part lies along it. With equal directions, DI is 0 and Si is
+        ' Strecke_PA_PM / QStr.
+        DI = Math.Sin(Richtungswinkel_PA_PM - Richtungswinkel_PA_PE) * Strecke_PA_PM / Global.NorbeTia.Formeln.Rechenparameter.QStr
+        Si = Math.Cos(Richtungswinkel_PA_PM - Richtungswinkel_PA_PE) * Strecke_PA_PM / Global.NorbeTia.Formeln.Rechenparameter.QStr
 
         ' A parallel point overrides whatever offset is typed in. The offset derived from it is
         ' written back to txtRaute1 with three decimals before a1 is read.
         If _Berechnung.PP IsNot Nothing Then
             'Mit Hilfe des Parallelpunktes Laufmaß um den Schnitt in GON ermitteln
-            Funktionen.PktLinie(_Berechnung.PA, ViA, _Berechnung.PP, DY, pEF)
+            Funktionen.PktLinie(_Berechnung.PA, Richtungswinkel_PA_PE, _Berechnung.PP, DY, pEF)
             txtRaute1.Value = DY.ToString("0.000")
         End If
 

@@ -85,7 +85,7 @@ Partial Public Class frmMesswerte_Editieren
 #Region "Berechnungsfunktionen"
 
     Private Sub Berechnung_Bearbeiten(ByVal Berechnung_zum_Bearbeiten As Berechnung, ByVal Automatik As Boolean, Optional ByVal Grafikansicht As Boolean = False)
-        Dim chk_Hilfsvariable As Boolean
+        Dim Infos_Ausgeben As Boolean
 
 
         ' The current print choice is copied into the calculation first, so every dialog and
@@ -125,15 +125,15 @@ Partial Public Class frmMesswerte_Editieren
                     Form_Dispose_x86(myfrmFlächenberechnung)
                     If myfrmFlächenberechnung Is Nothing Then myfrmFlächenberechnung = New frmFlächenberechnung
                     With myfrmFlächenberechnung
-                        chk_Hilfsvariable = Berechnung_zum_Bearbeiten.Info_Ausgeben
+                        Infos_Ausgeben = Berechnung_zum_Bearbeiten.Info_Ausgeben
 
-                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, _Default_LST, _Default_HST, chk_Hilfsvariable)
+                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, _Default_LST, _Default_HST, Infos_Ausgeben)
 
                         ' The value passed to the initialisation is written back to chkAusgabe, so
                         ' a value changed there is shown in the checkbox. If this raises
                         ' chkAusgabe.Changed while _chkAusgabe_automatisch_gesetzt is False, the
                         ' flag is written for all stacks.
-                        chkAusgabe.Checked = chk_Hilfsvariable
+                        chkAusgabe.Checked = Infos_Ausgeben
 
                         If Automatik = False Then
                             If Not Grafikansicht Then
@@ -212,9 +212,9 @@ Partial Public Class frmMesswerte_Editieren
                     Form_Dispose_x86(myfrmStreckenberechnung)
                     If myfrmStreckenberechnung Is Nothing Then myfrmStreckenberechnung = New frmStreckenberechnung
                     With myfrmStreckenberechnung
-                        chk_Hilfsvariable = Berechnung_zum_Bearbeiten.Info_Ausgeben
-                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, chk_Hilfsvariable)
-                        chkAusgabe.Checked = chk_Hilfsvariable
+                        Infos_Ausgeben = Berechnung_zum_Bearbeiten.Info_Ausgeben
+                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, Infos_Ausgeben)
+                        chkAusgabe.Checked = Infos_Ausgeben
                         If Automatik = False Then
                             If Not Grafikansicht Then
                                 myfrmStreckenberechnung.ShowDialog()
@@ -235,9 +235,9 @@ Partial Public Class frmMesswerte_Editieren
                     Form_Dispose_x86(myfrmPolarPunktBerechnung)
                     If myfrmPolarPunktBerechnung Is Nothing Then myfrmPolarPunktBerechnung = New frmPolarpunktberechnung
                     With myfrmPolarPunktBerechnung
-                        chk_Hilfsvariable = Berechnung_zum_Bearbeiten.Info_Ausgeben
-                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, _Default_LST, _Default_HST, _Default_optionale_LSTs, chk_Hilfsvariable)
-                        chkAusgabe.Checked = chk_Hilfsvariable
+                        Infos_Ausgeben = Berechnung_zum_Bearbeiten.Info_Ausgeben
+                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, _Default_LST, _Default_HST, _Default_optionale_LSTs, Infos_Ausgeben)
+                        chkAusgabe.Checked = Infos_Ausgeben
                         ' Only point capture and GPS add to _Anzahl_Punkte_berechnet. The sum
                         ' grows across calls and is never reset in this form.
                         _Anzahl_Punkte_berechnet += .Anzahl_Punkte_berechnet
@@ -289,9 +289,9 @@ Partial Public Class frmMesswerte_Editieren
                     Form_Dispose_x86(myfrmGPSMessung)
                     If myfrmGPSMessung Is Nothing Then myfrmGPSMessung = New frmGPS_Messung
                     With myfrmGPSMessung
-                        chk_Hilfsvariable = Berechnung_zum_Bearbeiten.Info_Ausgeben
-                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, chk_Hilfsvariable)
-                        chkAusgabe.Checked = chk_Hilfsvariable
+                        Infos_Ausgeben = Berechnung_zum_Bearbeiten.Info_Ausgeben
+                        .Initialisiere_Berechnung(Berechnung_zum_Bearbeiten, Automatik, Infos_Ausgeben)
+                        chkAusgabe.Checked = Infos_Ausgeben
                         _Anzahl_Punkte_berechnet += .Anzahl_Punkte_berechnet
                         If Automatik = False Then
                             Cursor_Default()

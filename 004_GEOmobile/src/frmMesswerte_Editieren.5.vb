@@ -330,11 +330,11 @@ Partial Public Class frmMesswerte_Editieren
         Dim AP(Anzahl_Ausgangspunkte) As Punkt
         Dim AL(Anzahl_Ausgangspunkte) As Lage
         Dim AH(Anzahl_Ausgangspunkte) As Höhe
-        Dim Ausgabe_Strecke_seitlich As Double = 0
-        Dim Ausgabe_Strecke_ab_Anfangshöhe As Double = 0
-        Dim Ausgabe_Z As Double = 0
+        Dim Mass_A_seitl As Double = 0
+        Dim Mass_A As Double = 0
+        Dim Mass_E_seitl As Double = 0
         Dim Lin, Seit As Double
-        Dim Anfangshöhe As Double = 0
+        Dim Mass_E As Double = 0
         Dim Max_ALKIS_Genauigkeitsstufe As String = ""
 
         'DB: BEGIN
@@ -355,16 +355,16 @@ Partial Public Class frmMesswerte_Editieren
                     If _Berechnung_überspringen Then Exit For 'die Berechnung kann nur weitergehen, wenn alle Ausgangspunkte vorliegen
 
                     'Werte Kleinpunktberechnung ermitteln
-                    Ausgabe_Strecke_ab_Anfangshöhe = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.AMass)
-                    Ausgabe_Strecke_seitlich = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.AMass_seitlich)
-                    Anfangshöhe = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.EMass)
-                    Ausgabe_Z = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.EMass_seitlich)
+                    Mass_A = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.AMass)
+                    Mass_A_seitl = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.AMass_seitlich)
+                    Mass_E = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.EMass)
+                    Mass_E_seitl = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.EMass_seitlich)
 
                     If chkAusgabe.Checked Then
                         Try
                             ' The intermediate display calculates with line and offset 0, only to
                             ' get the measured end distance and PEX.
-                            Rechnen_Kleinpunktberechnung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Ausgabe_Strecke_seitlich, Ausgabe_Strecke_ab_Anfangshöhe, Ausgabe_Z, Anfangshöhe, 0, 0)
+                            Rechnen_Kleinpunktberechnung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Mass_A_seitl, Mass_A, Mass_E_seitl, Mass_E, 0, 0)
                             Dim gerEM As String = _KP_Berechnung.EndmaßGer.Strecke.ToString("0.000")
                             Dim Fehlerspanne As String = Fehlergrenzen.ermittle_Fehlergrenze(_KP_Berechnung.StreckeGer.Strecke, Fehlergrenzen.mögliche_Formelkennungen.Streckenvergleich, Fehlergrenzen.mögliche_Fehlergrenzen.nicht_definiert).ToString("0.###")
                             ' If PEX is 0 the difference would equal the measured end distance
@@ -373,8 +373,8 @@ Partial Public Class frmMesswerte_Editieren
                             Dim ISTEM As Double = _KP_Berechnung.EndmaßGer.Strecke - _KP_Berechnung.PEX : If ISTEM = _KP_Berechnung.EndmaßGer.Strecke Then ISTEM = 0
                             Dim Differenz As String = ISTEM.ToString("0.000")
                             Dim E As String = "orthogonale Kleinpunktberechnung" & Environment.NewLine & AP(0).Punktnummer & " - " & AP(1).Punktnummer & Environment.NewLine & Environment.NewLine _
-                                                              & "AMass: " & Ausgabe_Strecke_ab_Anfangshöhe.ToString("0.###") & " / seitl.: " & Ausgabe_Strecke_seitlich.ToString("0.###") & Environment.NewLine _
-                                                              & "EMass: " & Anfangshöhe.ToString("0.###") & " / seitl.: " & Ausgabe_Z.ToString("0.###") & Environment.NewLine & Environment.NewLine _
+                                                              & "AMass: " & Mass_A.ToString("0.###") & " / seitl.: " & Mass_A_seitl.ToString("0.###") & Environment.NewLine _
+                                                              & "EMass: " & Mass_E.ToString("0.###") & " / seitl.: " & Mass_E_seitl.ToString("0.###") & Environment.NewLine & Environment.NewLine _
                                                               & "gerEM: " & gerEM & Environment.NewLine & Environment.NewLine _
                                                               & "ΔsErl: " & Fehlerspanne & " / ΔsIst: " & Differenz
                             Dim Antwort As Integer = Messagebox_mit_Auswahlliste_anzeigen(E, 0, {msgtxt_Button_OK, msgtxt_Button_OK_ohne_weitere_Abfragen}, -1)
@@ -399,7 +399,7 @@ Partial Public Class frmMesswerte_Editieren
                     Lin = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Linie)
                     Seit = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Seitlich)
 
-                    Rechnen_Kleinpunktberechnung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Ausgabe_Strecke_seitlich, Ausgabe_Strecke_ab_Anfangshöhe, Ausgabe_Z, Anfangshöhe, Lin, Seit)
+                    Rechnen_Kleinpunktberechnung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Mass_A_seitl, Mass_A, Mass_E_seitl, Mass_E, Lin, Seit)
 
                     Dim p As New Punkt
                     With p
@@ -443,7 +443,7 @@ Partial Public Class frmMesswerte_Editieren
                     If chkAusgabe.Checked = False Then Continue For
                     Dim PNR As String = Liste_Berechnungsschritte(BS).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1)
                     Dim PNR_IstAltpunkt As Boolean = Liste_Berechnungsschritte(BS).hole_Wert_Boolean(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt)
-                    Dim Rechnungerfolgreich As Boolean = Rechnen_orthogonale_Absteckung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Ausgabe_Strecke_seitlich, Ausgabe_Strecke_ab_Anfangshöhe, Ausgabe_Z, Anfangshöhe, PNR, PNR_IstAltpunkt, Liste_Berechnungsschritte(BS))
+                    Dim Rechnungerfolgreich As Boolean = Rechnen_orthogonale_Absteckung(AP(0), AP(1), AL(0), AH(0), AL(1), AH(1), Mass_A_seitl, Mass_A, Mass_E_seitl, Mass_E, PNR, PNR_IstAltpunkt, Liste_Berechnungsschritte(BS))
                     If Rechnungerfolgreich Then
                         Dim E As String = "Absteckpunkt " & PNR & Environment.NewLine & Environment.NewLine _
                                                          & "Linie: " & _KP_Berechnung.X.ToString("0.###") & Environment.NewLine & "seit.: " & _KP_Berechnung.Y.ToString("0.###")
