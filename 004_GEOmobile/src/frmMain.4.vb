@@ -32,7 +32,7 @@ Partial Public Class frmMain
         Dim MenuIndex As ctrlMenü.MenüPunkt = Me.CtrlMenü1.Gewählter_Menüpunkt
         If MenuIndex IsNot Nothing Then
             Try
-                Dim tmp_Ergebnis As MsgBoxResult
+                Dim Antwort As MsgBoxResult
                 ' Only top-level menus 0 (calculation) and 1 (base data) are handled. Any other
                 ' index opens nothing.
                 Select Case MenuIndex.Index_Obermenüpunkt
@@ -266,14 +266,14 @@ Partial Public Class frmMain
                             Case 10
                                 ' Discarding needs two confirmations. Both default to Cancel
                                 ' (Button2), and the flags are set only after OK on both.
-                                tmp_Ergebnis = Messagebox_mit_Standardbuttons_anzeigen(Environment.NewLine &
+                                Antwort = Messagebox_mit_Standardbuttons_anzeigen(Environment.NewLine &
                                                                                        "NorbeTia beenden und alle am aktuellen Projekt '" & Projektname & "' gemachten Änderungen verwerfen?" & Environment.NewLine &
                                                                                        Environment.NewLine,
                                                                                        MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button2, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
-                                If tmp_Ergebnis = MsgBoxResult.Ok Then
-                                    tmp_Ergebnis = Messagebox_mit_Standardbuttons_anzeigen("Wirklich beenden und verwerfen?",
+                                If Antwort = MsgBoxResult.Ok Then
+                                    Antwort = Messagebox_mit_Standardbuttons_anzeigen("Wirklich beenden und verwerfen?",
                                                                                            MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button2, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
-                                    If tmp_Ergebnis = MsgBoxResult.Ok Then
+                                    If Antwort = MsgBoxResult.Ok Then
                                         ' Both flags must be set before Me.Close(), whose closing
                                         ' events run synchronously and would otherwise ask again
                                         ' or save.
@@ -489,7 +489,7 @@ Partial Public Class frmMain
     ''' after the overlay and the control have been disposed.
     ''' </summary>
     Private Sub Programminfo()
-        Dim tmp_Hilfe_anzeigen As Boolean = False
+        Dim Hilfe_anzeigen As Boolean = False
         Using myProgramminfo As New ctrlProgrammInfo
             ' These fields point to objects that are disposed at End Using. The key handlers must
             ' not be reached after this method returns.
@@ -514,14 +514,14 @@ Partial Public Class frmMain
                     If _ProgrammInfo.ist_Abgebrochen Then Exit Do
                 Loop
                 ' Read before the control is disposed at End Using.
-                tmp_Hilfe_anzeigen = myProgramminfo.Hilfe_anzeigen
+                Hilfe_anzeigen = myProgramminfo.Hilfe_anzeigen
                 ' Closed explicitly before End Using disposes the form, so it disappears before
                 ' the help dialog can open.
                 _Programminfo_OverlayForm.Close()
             End Using
         End Using
         Application.DoEvents()
-        If tmp_Hilfe_anzeigen Then
+        If Hilfe_anzeigen Then
             Try
                 Cursor_Waitcursor()
                 Using myOnlineHilfeDialog As New frmOnlinehilfe

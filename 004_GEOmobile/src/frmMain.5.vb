@@ -414,7 +414,7 @@ Partial Public Class frmMain
         Dim i As Integer
         Dim Dateiname_temporär As String
         Dim Result As MsgBoxResult
-        Dim Datenbankverbindung As SQL_Datenbank, tmpString As String
+        Dim Datenbankverbindung As SQL_Datenbank, gemerkter_Projektname As String
         Dim Berechnungsdateien As List(Of String)
 
         ' Guards against the handler running again while a project is being opened. The Finally
@@ -526,13 +526,13 @@ Partial Public Class frmMain
 
                             ElseIf Result = Microsoft.VisualBasic.MsgBoxResult.No Then
                                 ' Arbeitsdatei löschen
-                                tmpString = Projektname ' Logdatei sichern
+                                gemerkter_Projektname = Projektname ' Logdatei sichern
                                 ' Projektname is switched for a moment so the log entry goes to
                                 ' the log of the discarded working copy's project. It is restored
                                 ' right after.
                                 Projektname = System.IO.Path.GetFileName(Dateiname_temporär).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
-                                Projektname = tmpString
+                                Projektname = gemerkter_Projektname
                                 System.IO.File.Delete(Dateiname_temporär)
 
                             ElseIf Result = Microsoft.VisualBasic.MsgBoxResult.Cancel Then
@@ -769,7 +769,7 @@ Partial Public Class frmMain
         '   - falls Arbeitsdateimodus, dann die Arbeitsdatei verwerfen,
         '   - ansonsten wird das Projektfenster verborgen und auf den Zustand vor Aufruf des Dialogs gesetzt
 
-        Dim Result As MsgBoxResult, tmpString As String
+        Dim Result As MsgBoxResult, gemerkter_Projektname As String
 
         ' Kontrollen, ob die Projektwahl nicht noch als Arbeitsdatei im Hintergrund existiert bzw. durch unterbrochenes Programmverhalten
         ' (Absturz oder gewaltsames Beenden des Programmes) 
@@ -808,10 +808,10 @@ Partial Public Class frmMain
             ' The default button is No. Yes logs the discard for that project, deletes the working
             ' copy and shows the forced dialog again.
             If Result = Microsoft.VisualBasic.MsgBoxResult.Yes Then
-                tmpString = Projektname ' Logdatei sichern
+                gemerkter_Projektname = Projektname ' Logdatei sichern
                 Projektname = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
-                Projektname = tmpString
+                Projektname = gemerkter_Projektname
 
                 System.IO.File.Delete(_Arbeitsdateiname)
                 Auftragsnummern_Dialog(True)

@@ -118,8 +118,8 @@ Partial Public Class frmMain
                         ' result cancels.
                         If Löschfrage = 0 Then
 
-                            Dim Puffer As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Gewähltes_Projekt & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
-                            If Puffer = 0 Then
+                            Dim Antwort As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Gewähltes_Projekt & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
+                            If Antwort = 0 Then
                                 ' The backup runs before the delete. If the backup throws,
                                 ' File.Delete is never reached and the project file remains.
                                 Try
@@ -155,16 +155,16 @@ Partial Public Class frmMain
 
                 Else
                     ' Projekt ist geöffnet, kann also nur in Ausnahmefällen gelöscht werden
-                    Dim Puffer As Microsoft.VisualBasic.MsgBoxResult
-                    Puffer = Messagebox_mit_Standardbuttons_anzeigen("Das gewählte Projekt ist aktuell geöffnet - wirklich löschen?", _
+                    Dim Antwort As Microsoft.VisualBasic.MsgBoxResult
+                    Antwort = Messagebox_mit_Standardbuttons_anzeigen("Das gewählte Projekt ist aktuell geöffnet - wirklich löschen?", _
                                                                      MessageBoxButtons.YesNo, _
                                                                      MessageBoxDefaultButton.Button2, _
                                                                      MessageBoxIcon.Question, _
                                                                      CType(-1, MessageBoxDefaultButton))
 
-                    If Puffer = MsgBoxResult.Yes Then
-                        Dim Puffer_ As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Gewähltes_Projekt & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
-                        If Puffer_ = 0 Then
+                    If Antwort = MsgBoxResult.Yes Then
+                        Dim Antwort_endgültig As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Gewähltes_Projekt & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
+                        If Antwort_endgültig = 0 Then
                             Try
                                 ' Backup der ganzen Projektdaten durchführen:
                                 BACKUP_Projekt_löschen(System.IO.Path.GetFileNameWithoutExtension(Absoluter_Pfad))
@@ -241,8 +241,8 @@ Partial Public Class frmMain
                     ' the same "Löschen/Abbrechen" question as in single mode. Cancelling either
                     ' one leaves without deleting anything.
                     If Zu_löschende_Projekte.Count > 1 Then
-                        Dim Puffer As Microsoft.VisualBasic.MsgBoxResult
-                        Puffer = Messagebox_mit_Standardbuttons_anzeigen("Mit JA löschen Sie unwiderruflich " & CStr(Zu_löschende_Projekte.Count) & " Projekte." & _
+                        Dim Antwort As Microsoft.VisualBasic.MsgBoxResult
+                        Antwort = Messagebox_mit_Standardbuttons_anzeigen("Mit JA löschen Sie unwiderruflich " & CStr(Zu_löschende_Projekte.Count) & " Projekte." & _
                                                                          Environment.NewLine & _
                                                                          Environment.NewLine & _
                                                                          "Fortfahren?", _
@@ -251,14 +251,14 @@ Partial Public Class frmMain
                                                                          MessageBoxIcon.Question, _
                                                                          CType(-1, MessageBoxDefaultButton))
 
-                        If Puffer <> MsgBoxResult.Yes Then
+                        If Antwort <> MsgBoxResult.Yes Then
                             GridProjekte.Focus()
                             Exit Sub
                         End If
                     ElseIf Zu_löschende_Projekte.Count = 1 Then
 
-                        Dim Puffer As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Zu_löschende_Projekte(0) & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
-                        If Puffer <> 0 Then
+                        Dim Antwort As Integer = Messagebox_mit_Auswahlliste_anzeigen("Projekt '" & Zu_löschende_Projekte(0) & "' unwiderruflich löschen?", 1, {"Löschen", "Abbrechen"}, 1)
+                        If Antwort <> 0 Then
                             'Benutzerabbruch
                             GridProjekte.Focus()
                             Exit Sub
@@ -273,8 +273,8 @@ Partial Public Class frmMain
                         Try
                             ' The file path is rebuilt from the name shown in the grid plus ".db".
                             ' A name with no matching file is skipped silently and is not counted.
-                            Dim Temp_Pfad As String = System.IO.Path.Combine(DatenPfad, Zu_löschende_Projekte(i) & ".db")
-                            If IO.File.Exists(Temp_Pfad) Then
+                            Dim Absoluter_Pfad As String = System.IO.Path.Combine(DatenPfad, Zu_löschende_Projekte(i) & ".db")
+                            If IO.File.Exists(Absoluter_Pfad) Then
                                 ' The open project needs its own confirmation inside the loop.
                                 ' Deleting it is counted in Anzahl_Gelöschte_Projekte like any
                                 ' other project.
@@ -282,18 +282,18 @@ Partial Public Class frmMain
                                     ' The form is enabled only while this prompt is shown and is
                                     ' disabled again straight after, for the rest of the loop.
                                     Me.Enabled = True
-                                    Dim Puffer As Microsoft.VisualBasic.MsgBoxResult
-                                    Puffer = Messagebox_mit_Standardbuttons_anzeigen("Das Projekt '" & Zu_löschende_Projekte(i) & "' ist aktuell geöffnet - unwiderruflich löschen?", _
+                                    Dim Antwort As Microsoft.VisualBasic.MsgBoxResult
+                                    Antwort = Messagebox_mit_Standardbuttons_anzeigen("Das Projekt '" & Zu_löschende_Projekte(i) & "' ist aktuell geöffnet - unwiderruflich löschen?", _
                                                                                      MessageBoxButtons.YesNo, _
                                                                                      MessageBoxDefaultButton.Button2, _
                                                                                      MessageBoxIcon.Question, _
                                                                                      CType(-1, MessageBoxDefaultButton))
                                     Me.Enabled = False
-                                    If Puffer = MsgBoxResult.Yes Then
+                                    If Antwort = MsgBoxResult.Yes Then
                                         ' Backup der ganzen Projektdaten durchführen:
-                                        BACKUP_Projekt_löschen(System.IO.Path.GetFileNameWithoutExtension(Temp_Pfad))
+                                        BACKUP_Projekt_löschen(System.IO.Path.GetFileNameWithoutExtension(Absoluter_Pfad))
                                         ' Löschen durchführen:
-                                        System.IO.File.Delete(Temp_Pfad)
+                                        System.IO.File.Delete(Absoluter_Pfad)
                                         'Löschen der Projektdatei, Schließen des Projektes
                                         Globale_Objekte.SQL_Datenbank.Temporärdatei_Löschen()
                                         Projektname = ""
@@ -306,9 +306,9 @@ Partial Public Class frmMain
                                 Else
                                     '  Eigentlicher Löschvorgang
                                     ' Backup der ganzen Projektdaten durchführen:
-                                    BACKUP_Projekt_löschen(System.IO.Path.GetFileNameWithoutExtension(Temp_Pfad))
+                                    BACKUP_Projekt_löschen(System.IO.Path.GetFileNameWithoutExtension(Absoluter_Pfad))
                                     ' Löschen durchführen:
-                                    System.IO.File.Delete(Temp_Pfad)
+                                    System.IO.File.Delete(Absoluter_Pfad)
                                     Anzahl_Gelöschte_Projekte += 1
                                 End If
 
