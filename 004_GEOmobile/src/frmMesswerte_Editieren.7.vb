@@ -209,7 +209,7 @@ Partial Public Class frmMesswerte_Editieren
         Dim PN_Zielpunkte As List(Of Punkt)
         Dim PN_Zielagen As List(Of Lage)
         Dim PN_Zielhöhen As List(Of Höhe)
-        Dim kein_Altpunkt_Flag As Boolean
+        Dim ist_Altpunkt As Boolean
         Dim NeuPunkt As Punkt
         Dim PNR_1 As String
         Dim PNR_2 As String
@@ -273,14 +273,14 @@ Partial Public Class frmMesswerte_Editieren
                                 Else
                                     LN_Lage_Ausgangspunkt = Nothing
                                     LN_Höhe_Ausgangspunkt = Nothing
-                                    kein_Altpunkt_Flag = False
+                                    ist_Altpunkt = False
                                     If PNR_Ursprung_ist_Altpunkt_Liste.Count - 1 >= i Then
                                         ' CBool accepts "1"/"0" or "True"/"False". True leads to
                                         ' the ALT-Lage search, and False (also when the list has
                                         ' no entry at i) leads to the NEU-Lage search.
-                                        kein_Altpunkt_Flag = CBool(PNR_Ursprung_ist_Altpunkt_Liste(i))
+                                        ist_Altpunkt = CBool(PNR_Ursprung_ist_Altpunkt_Liste(i))
                                     End If
-                                    If kein_Altpunkt_Flag = False Then
+                                    If ist_Altpunkt = False Then
                                         'ermitteln NEU-Lage:
                                         'Nur für den Fall, das der Berechnungsschritt ohne Alt/Neu-Kennung ist, wird ein Neupunkt gesucht.
                                         Funktionen.Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(LN_Ausgangspunkt, LN_Lage_Ausgangspunkt, LN_Höhe_Ausgangspunkt, Lagestatus, _Default_HST, True, True, True)
@@ -308,7 +308,7 @@ Partial Public Class frmMesswerte_Editieren
                                     End If
                                     'Wenn immer noch keine Lage verfügbar ist, so wird nachgeprüft, ob ein Punktneuanfang durchgeführt werden kann:
                                     If LN_Lage_Ausgangspunkt Is Nothing Then
-                                        Fehlender_Punkt_Lage_Warnung(alle_Schritte(Schritt_Index), LN_Ausgangspunkt.Punktnummer, i, True, kein_Altpunkt_Flag)
+                                        Fehlender_Punkt_Lage_Warnung(alle_Schritte(Schritt_Index), LN_Ausgangspunkt.Punktnummer, i, True, ist_Altpunkt)
                                         LN_Lage_Ausgangspunkt = Fehlende_Lage_nachtragen(LN_Ausgangspunkt, Lagestatus)
                                     End If
                                     If LN_Lage_Ausgangspunkt Is Nothing Then
@@ -333,11 +333,11 @@ Partial Public Class frmMesswerte_Editieren
                                 Else
                                     LN_Lage_Zielpunkt = Nothing
                                     LN_Höhe_Zielpunkt = Nothing
-                                    kein_Altpunkt_Flag = False
+                                    ist_Altpunkt = False
                                     If PNR_Ziel_ist_Altpunkt_Liste.Count - 1 >= i Then
-                                        kein_Altpunkt_Flag = CBool(PNR_Ziel_ist_Altpunkt_Liste(i))
+                                        ist_Altpunkt = CBool(PNR_Ziel_ist_Altpunkt_Liste(i))
                                     End If
-                                    If kein_Altpunkt_Flag = False Then
+                                    If ist_Altpunkt = False Then
                                         'ermitteln NEU-Lage:
                                         'Nur für den Fall, das der Berechnungsschritt ohne Alt/Neu-Kennung ist, wird ein Neupunkt gesucht.
                                         Funktionen.Punkt_Standard_Lage_und_Höhe_ermitteln_nur_NEU(LN_Zielpunkt, LN_Lage_Zielpunkt, LN_Höhe_Zielpunkt, _Default_LST, _Default_HST, True, True, True)
@@ -361,7 +361,7 @@ Partial Public Class frmMesswerte_Editieren
                                     End If
                                     'Wenn immer noch keine Lage verfügbar ist, so wird nachgeprüft, ob ein Punktneuanfang durchgeführt werden kann:
                                     If LN_Lage_Zielpunkt Is Nothing Then
-                                        Fehlender_Punkt_Lage_Warnung(alle_Schritte(Schritt_Index), LN_Zielpunkt.Punktnummer, i, True, kein_Altpunkt_Flag)
+                                        Fehlender_Punkt_Lage_Warnung(alle_Schritte(Schritt_Index), LN_Zielpunkt.Punktnummer, i, True, ist_Altpunkt)
                                         LN_Lage_Zielpunkt = Fehlende_Lage_nachtragen(LN_Zielpunkt, "")
                                     End If
                                     If LN_Lage_Zielpunkt Is Nothing Then
@@ -408,7 +408,7 @@ Partial Public Class frmMesswerte_Editieren
                         ' result of 100 as point 200. Any other value expands the range
                         ' PNR_1..PNR_2, and each number is transformed and stored under itself.
                         Dim Einzelpunkt_oder_Punktgruppe As Integer = CInt(alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.Einzelpunkt_oder_Punktgruppe))
-                        kein_Altpunkt_Flag = alle_Schritte(Schritt_Index).hole_Wert_Boolean(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt)
+                        ist_Altpunkt = alle_Schritte(Schritt_Index).hole_Wert_Boolean(Berechnungsschritt.mögliche_Eigenschaften.PNR1_istAltpunkt)
 
                         'Helmerttransformation wird nun zumindest mit allen gültigen Passpunkte berechnet.
                         'Sollten jedoch manuelle Passpunkte fehlen / nicht vorhanden sein, so wird die Berechnung nicht durchgeführt!!!
@@ -420,11 +420,11 @@ Partial Public Class frmMesswerte_Editieren
                             PNR_Bereiche_Nummernliste = Funktionen.Nummernliste_anhand_Bereich(PNR_1, PNR_2, True, Nothing, False)
                         End If
 
-                        For Each Akt_Puffer_PNR As String In PNR_Bereiche_Nummernliste
+                        For Each Akt_PNR As String In PNR_Bereiche_Nummernliste
                             ' The dx, dy and h read below are the values present after this call.
                             ' The ALT flag from the step is passed only for a single point; for a
                             ' range it is always False.
-                            Neupunkt_erfolgreich_berechnet = Rechnen_Helmerttransformation_Schritt2(IIf(Einzelpunkt_oder_Punktgruppe = 0, PNR_1, Akt_Puffer_PNR), Lagestatus, Restklaffen_verteilen, CBool(IIf(Einzelpunkt_oder_Punktgruppe = 0, False, True)), alle_Schritte(Schritt_Index), dx, dy, h, IIf(Einzelpunkt_oder_Punktgruppe = 0, kein_Altpunkt_Flag, False))
+                            Neupunkt_erfolgreich_berechnet = Rechnen_Helmerttransformation_Schritt2(IIf(Einzelpunkt_oder_Punktgruppe = 0, PNR_1, Akt_PNR), Lagestatus, Restklaffen_verteilen, CBool(IIf(Einzelpunkt_oder_Punktgruppe = 0, False, True)), alle_Schritte(Schritt_Index), dx, dy, h, IIf(Einzelpunkt_oder_Punktgruppe = 0, ist_Altpunkt, False))
 
                             ' An abort stops the remaining numbers of a range; the check after the
                             ' step then ends the step loop.
@@ -437,7 +437,7 @@ Partial Public Class frmMesswerte_Editieren
                                 _Anzahl_Punkte_berechnet += 1
                                 NeuAuswertung_Anzahl_Punkte_neu_berechnet += 1
                                 NeuPunkt = New Punkt
-                                NeuPunkt.Punktnummer = Akt_Puffer_PNR
+                                NeuPunkt.Punktnummer = Akt_PNR
                                 NeuPunkt.ALKIS_Abmarkung = alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.ABM_Abmarkungsart)
                                 NeuPunkt.ALKIS_Objektart = alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.OA_Objektart)
                                 NeuPunkt.Symbolcode = alle_Schritte(Schritt_Index).hole_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode)
