@@ -368,19 +368,19 @@ Partial Public Class frmBogenschnitt : Inherits MideVo_Controls.Form
         If Me._Neupunkte.Count <= 1 Then Return False
 
         '*** Wenn beide Strahlenstartpunktnummern identisch geblieben sind, dann nicht antworten und immer weiter nachführen
-        Dim Pkt1_unverändert As Boolean = True
-        Dim Pkt2_unverändert As Boolean = True
+        Dim Pkt1_geändert As Boolean = True
+        Dim Pkt2_geändert As Boolean = True
         If Me._Punkt(0) IsNot Nothing Then
             If Me._Punkt(0).Punktnummer = Me.txtPNR_1.Text Then
-                Pkt1_unverändert = False
+                Pkt1_geändert = False
             End If
         End If
         If Me._Punkt(1) IsNot Nothing Then
             If Me._Punkt(1).Punktnummer = Me.txtPNR_2.Text Then
-                Pkt2_unverändert = False
+                Pkt2_geändert = False
             End If
         End If
-        If Not Pkt1_unverändert AndAlso Not Pkt2_unverändert Then
+        If Not Pkt1_geändert AndAlso Not Pkt2_geändert Then
             Return False
         End If
 

@@ -53,18 +53,18 @@ Partial Public Class frmKreis_Geraden_Schnitt
             _Berechnung_zum_Bearbeiten = Nothing
             _Berechnung_Ausgangswerte = Nothing
             Dim PNR1 As String = txtPNR_1.Text
-            Dim PNR1Bereits_geladen As Boolean = CBool(txtPNR_1.Tag)
+            Dim PNR1_ist_Altpunkt As Boolean = CBool(txtPNR_1.Tag)
             Dim PNR2 As String = txtPNR_2.Text
-            Dim PNR2Bereits_geladen As Boolean = CBool(txtPNR_2.Tag)
+            Dim PNR2_ist_Altpunkt As Boolean = CBool(txtPNR_2.Tag)
             Dim PNR3 As String = txtPNR_3.Text
-            Dim PNR3Bereits_geladen As Boolean = CBool(txtPNR_3.Tag)
-            ' Leeren clears all inputs, so the three point numbers and their loaded flags are
+            Dim PNR3_ist_Altpunkt As Boolean = CBool(txtPNR_3.Tag)
+            ' Leeren clears all inputs, so the three point numbers and their old-point flags are
             ' saved before it runs and restored after it.
             Leeren(True, 0)
             'Bisher verwendete PNS behalten
-            txtPNR_1.Text = PNR1 : txtPNR_1.Tag = PNR1Bereits_geladen
-            txtPNR_2.Text = PNR2 : txtPNR_2.Tag = PNR2Bereits_geladen
-            txtPNR_3.Text = PNR3 : txtPNR_3.Tag = PNR3Bereits_geladen
+            txtPNR_1.Text = PNR1 : txtPNR_1.Tag = PNR1_ist_Altpunkt
+            txtPNR_2.Text = PNR2 : txtPNR_2.Tag = PNR2_ist_Altpunkt
+            txtPNR_3.Text = PNR3 : txtPNR_3.Tag = PNR3_ist_Altpunkt
 
             Aktualisiere_Detailview_Werte(True)
 
