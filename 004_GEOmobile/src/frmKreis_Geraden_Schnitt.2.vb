@@ -153,11 +153,11 @@ Partial Public Class frmKreis_Geraden_Schnitt
         Dim Punktnummer2 As String = txtPNR_2.Value
         Dim Punktnummer3 As String = txtPNR_3.Value
         ' A field counts as set only when its value is not Nothing, not empty and not "0".
-        Dim besten_punktpositions_Punktnummer1 As Boolean = Punktnummer1 IsNot Nothing AndAlso Punktnummer1 <> "0" AndAlso Punktnummer1 <> String.Empty
+        Dim Punktnummer1_vorhanden As Boolean = Punktnummer1 IsNot Nothing AndAlso Punktnummer1 <> "0" AndAlso Punktnummer1 <> String.Empty
 
-        Dim besten_punktpositions_Punktnummer2 As Boolean = Punktnummer2 IsNot Nothing AndAlso Punktnummer2 <> "0" AndAlso Punktnummer2 <> String.Empty
+        Dim Punktnummer2_vorhanden As Boolean = Punktnummer2 IsNot Nothing AndAlso Punktnummer2 <> "0" AndAlso Punktnummer2 <> String.Empty
 
-        Dim besten_punktpositions_Punktnummer3 As Boolean = Punktnummer3 IsNot Nothing AndAlso Punktnummer3 <> "0" AndAlso Punktnummer3 <> String.Empty
+        Dim Punktnummer3_vorhanden As Boolean = Punktnummer3 IsNot Nothing AndAlso Punktnummer3 <> "0" AndAlso Punktnummer3 <> String.Empty
 
 
         ' Points must be chosen in order: field 2 needs field 1, and field 3 needs fields 1 and 2.
@@ -166,10 +166,10 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
         If sender Is cmdPNR_2 Then
             punktposition = 1
-            If besten_punktpositions_Punktnummer1 = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
+            If Punktnummer1_vorhanden = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
         ElseIf sender Is cmdPNR_3 Then
             punktposition = 2
-            If besten_punktpositions_Punktnummer1 = False OrElse besten_punktpositions_Punktnummer2 = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
+            If Punktnummer1_vorhanden = False OrElse Punktnummer2_vorhanden = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
         End If
 
         If Falsche_Reihenfolge_Punktnummern_festgelegt Then
@@ -182,9 +182,9 @@ Partial Public Class frmKreis_Geraden_Schnitt
         myfrmPunktmatrix.ReInit(Punkte, 1, True, False, False, New String() {"A", "E", "KM"}, punktposition, Berechnung.Typdefinitionen.Dateibeginn)
         ' Preloading the numbers already chosen keeps the picker's selection list in field order,
         ' so the edited point lands at index punktposition.
-        If besten_punktpositions_Punktnummer1 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer1)
-        If besten_punktpositions_Punktnummer2 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer2)
-        If besten_punktpositions_Punktnummer3 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer3)
+        If Punktnummer1_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer1)
+        If Punktnummer2_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer2)
+        If Punktnummer3_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer3)
         myfrmPunktmatrix.ShowDialog()
 
         _Verarbeite_Tastendruck = False
