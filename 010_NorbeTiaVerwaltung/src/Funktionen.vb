@@ -191,11 +191,11 @@ Public Class Funktionen
       If Dateiname.IndexOf("\") >= 0 Then Installation.Pfad = Dateiname.Substring(0, Dateiname.LastIndexOf("\") + 1)
 
       Installation.Version = "unbekannt"
-      Dim Versionsdateiname = Device.EnumFiles(Path.Combine(Installation.Pfad, "Ver_*"))
+      Dim Versionsdateien = Device.EnumFiles(Path.Combine(Installation.Pfad, "Ver_*"))
       ' Only exactly one Ver_ file gives a version. None or several leave "unbekannt" for the
       ' fallback below.
-      If Versionsdateiname.Count = 1 Then
-        Installation.Version = Versionsdateiname(0).FileName.Replace("Ver_", String.Empty)
+      If Versionsdateien.Count = 1 Then
+        Installation.Version = Versionsdateien(0).FileName.Replace("Ver_", String.Empty)
       End If
 
       'falls TabletPC ...
@@ -259,13 +259,13 @@ Public Class Funktionen
   Public Shared Function InstallierteVersion() As String
     Try
       Dim Version_Start As String = System.Windows.Forms.Application.StartupPath
-      Dim Versionsverzeichnisse = Directory.GetFiles(Version_Start, "Ver*")
+      Dim Versionsdateien = Directory.GetFiles(Version_Start, "Ver*")
       ' Names that parse as versions are compared by number, others as text, and the last name
       ' wins. "Ver_2.10" sorts after "Ver_2.9".
-      Array.Sort(Of String)(Versionsverzeichnisse, AddressOf Versionsname_Vergleich)
+      Array.Sort(Of String)(Versionsdateien, AddressOf Versionsname_Vergleich)
 
-      If Versionsverzeichnisse.Length > 0 Then
-        Return New DirectoryInfo(Versionsverzeichnisse(Versionsverzeichnisse.Length - 1)).Name.Replace("Ver_", String.Empty)
+      If Versionsdateien.Length > 0 Then
+        Return New DirectoryInfo(Versionsdateien(Versionsdateien.Length - 1)).Name.Replace("Ver_", String.Empty)
       Else
         Return String.Empty
       End If
@@ -319,12 +319,12 @@ Public Class Funktionen
 
       ' A missing key makes OpenSubKey yield Nothing. The resulting exception is swallowed, and
       ' the result is False.
-      Dim mySoftware() As String = OpenNETCF.Desktop.Communication.CERegistry.LocalMachine.OpenSubKey("Software\Microsoft\.NETCompactFramework").GetValueNames()
+      Dim Frameworkversionen() As String = OpenNETCF.Desktop.Communication.CERegistry.LocalMachine.OpenSubKey("Software\Microsoft\.NETCompactFramework").GetValueNames()
 
-      If mySoftware.Length > 0 Then
-        For Each str As String In mySoftware
+      If Frameworkversionen.Length > 0 Then
+        For Each Frameworkversion As String In Frameworkversionen
           ' Matches any value name beginning with "3.5", whatever build number follows.
-          If str.StartsWith("3.5") Then
+          If Frameworkversion.StartsWith("3.5") Then
             FrameworkInstalliert = True
             Exit For
           End If
@@ -804,9 +804,9 @@ Public Class Funktionen
 
   End Sub
   Public Shared Sub Logdatei_Ausgabe(ByVal Dateiname As String, ByVal Text As String, Optional ByVal Datum_und_Uhrzeit_voranstellen As Boolean = False)
-    Dim TmpText As New List(Of String)
-    TmpText.Add(Text)
-    Logdatei_Ausgabe(Dateiname, TmpText, Datum_und_Uhrzeit_voranstellen)
+    Dim Zeilen As New List(Of String)
+    Zeilen.Add(Text)
+    Logdatei_Ausgabe(Dateiname, Zeilen, Datum_und_Uhrzeit_voranstellen)
   End Sub
 
 #End Region
@@ -966,12 +966,12 @@ Public Class Funktionen
                 ' rethrown.
                 If TypeOf ex Is IOException Then
                   System.Threading.Thread.Sleep(100)
-                  Dim s As New System.Diagnostics.Stopwatch
-                  s.Start()
+                  Dim Wartezeit As New System.Diagnostics.Stopwatch
+                  Wartezeit.Start()
                   Do While FileInUse(newFile)
                     System.Threading.Thread.Sleep(100)
 
-                    If s.ElapsedMilliseconds > 500 Then
+                    If Wartezeit.ElapsedMilliseconds > 500 Then
                       'spätestens nach 500ms wird die Datei überschrieben
                       Exit Do
                     End If
@@ -1131,15 +1131,15 @@ Public Class Funktionen
       If File.Exists(myProxyDatei) Then
 
         Try
-          Dim myProxyXML = New Nini.Config.IniConfigSource(myProxyDatei)
-          myProxyXML.CaseSensitive = False
+          Dim myProxyINI = New Nini.Config.IniConfigSource(myProxyDatei)
+          myProxyINI.CaseSensitive = False
 
           'Daten lesen
           '===========
-          Dim myUID As String = (myProxyXML.Configs("Proxy")).GetString("uid", String.Empty)
-          Dim myPWD As String = (myProxyXML.Configs("Proxy")).GetString("pwd", String.Empty)
-          Dim myPROXY As String = (myProxyXML.Configs("Proxy")).GetString("adresse", String.Empty)
-          Dim myPort As Integer = (myProxyXML.Configs("Proxy")).GetInt("port", 80)
+          Dim myUID As String = (myProxyINI.Configs("Proxy")).GetString("uid", String.Empty)
+          Dim myPWD As String = (myProxyINI.Configs("Proxy")).GetString("pwd", String.Empty)
+          Dim myPROXY As String = (myProxyINI.Configs("Proxy")).GetString("adresse", String.Empty)
+          Dim myPort As Integer = (myProxyINI.Configs("Proxy")).GetInt("port", 80)
 
           Dim myWebProxy As New Net.WebProxy(myPROXY, myPort)
           Dim myCred As New Net.NetworkCredential(myUID, myPWD)

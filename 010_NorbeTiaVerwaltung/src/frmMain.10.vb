@@ -123,7 +123,7 @@ Partial Public Class frmMain
 
     Private Sub cmdGeoidtabelle_Übertragen_Click(sender As Object, e As EventArgs) Handles cmdGeoidtabelle_Übertragen.Click
         Dim th As Thread = Nothing
-        Dim s As String
+        Dim Installationspfad As String
         Dim Position As String
 
         Try
@@ -157,13 +157,13 @@ Partial Public Class frmMain
                     Form_Enabled = False
 
                     Device.Connect()
-                    s = cmbGEOINTInstallation_Einrichtung.SelectedValue
+                    Installationspfad = cmbGEOINTInstallation_Einrichtung.SelectedValue
 
                     Dim DI As FileInfo = New FileInfo(txtGeoidundulationsdatei.Text)
 
                     ' SelectedValue is the installation root on the device. For example, root
                     ' "\NorbeTia" and file "x.db" give "\NorbeTia\Parameter\x.db".
-                    Position = Path.Combine(s, "Parameter\" & DI.Name)
+                    Position = Path.Combine(Installationspfad, "Parameter\" & DI.Name)
                     Device.CopyFileToDevice(txtGeoidundulationsdatei.Text, Position, True)
                     ' The device file's LastAccessTime is set to the local file's CreationTime,
                     ' not to the copy time.

@@ -28,12 +28,12 @@ Partial Public Class frmMain
                 'Diese Bezeichnung wird als Fehlergrenze gespeichert! 
                 'Also hier das Gegenstück dazu, den Bezeichner in der Combobox suchen und zurückgeben.
 
-                Dim strTemp As String = If(Fehlergrenze, String.Empty).ToLower.Trim()
+                Dim Gesuchte_Fehlergrenze As String = If(Fehlergrenze, String.Empty).ToLower.Trim()
 
                 For i As Integer = 0 To colFehlergrenzeCombo.Items.Count - 1
                     ' The match ignores case and surrounding spaces, and the combo's own spelling
                     ' is returned, so stored values with other casing still find their entry.
-                    If colFehlergrenzeCombo.Items(i).ToString.ToLower.Trim() = strTemp Then
+                    If colFehlergrenzeCombo.Items(i).ToString.ToLower.Trim() = Gesuchte_Fehlergrenze Then
                         Return CStr(colFehlergrenzeCombo.Items(i))
                     End If
                 Next

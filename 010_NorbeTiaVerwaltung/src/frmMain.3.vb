@@ -218,10 +218,10 @@ Partial Public Class frmMain
             ' The count only sets how many numbered keys are read, from Linienarten_Startcode1 up
             ' to Linienarten_StartcodeN. Blank start codes are skipped, so the grid can hold fewer
             ' rows than the count. A count of 0 or less adds no rows.
-            Dim Startcheanzahl As Integer = CInt(Lese_INI_Wert(GEOINT_INI, "Linienarten_Anzahl_Startcodes", "5", True))
+            Dim Startcodeanzahl As Integer = CInt(Lese_INI_Wert(GEOINT_INI, "Linienarten_Anzahl_Startcodes", "5", True))
             ' The grid is emptied first so that loading again does not append duplicate rows.
             DataGridView_AUTOgraf.Rows.Clear()
-            For cnt As Integer = 1 To Startcheanzahl
+            For cnt As Integer = 1 To Startcodeanzahl
                 Dim Startcode As String = Lese_INI_Wert(GEOINT_INI, "Linienarten_Startcode" & cnt, String.Empty, False)
                 If Startcode.Trim <> String.Empty Then
                     Dim Linienart As String = Lese_INI_Wert(GEOINT_INI, "Linienarten_Art" & cnt, String.Empty, False)

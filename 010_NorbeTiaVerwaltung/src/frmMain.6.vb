@@ -22,14 +22,14 @@ Partial Public Class frmMain
     If INI.Configs.Count <= 0 Then Return Default_Wert
     ' The sentinel separates a missing key from a key that is present but empty. A stored value
     ' equal to the sentinel is also treated as missing.
-    Dim tempWert As String = INI.Configs(0).GetString(Key, _Wert_nicht_vorhanden)
+    Dim Gelesener_Wert As String = INI.Configs(0).GetString(Key, _Wert_nicht_vorhanden)
     ' With IsNumeric_Prüfen, a non-numeric entry such as "abc" falls back to Default_Wert instead
     ' of being passed on.
-    If tempWert = _Wert_nicht_vorhanden OrElse (IsNumeric_Prüfen AndAlso Not IsNumeric(tempWert)) Then Return Default_Wert
+    If Gelesener_Wert = _Wert_nicht_vorhanden OrElse (IsNumeric_Prüfen AndAlso Not IsNumeric(Gelesener_Wert)) Then Return Default_Wert
 
     'wenn die Einstellung bekannt war (und die notwendigen überprüfungen durchlaufen sind), können wir
     'den Wert weitergeben und als gesetzt betrachten
-    Return tempWert
+    Return Gelesener_Wert
   End Function
 
   Private Sub Speichere_INI_Wert(ByRef INI As IniConfigSource, Key As String, Wert As String, Optional DefaultWert As String = "")
@@ -103,7 +103,7 @@ Partial Public Class frmMain
     Dim INI_ok As Boolean = True
 
     Dim LinienartenKopieren As Boolean = True
-    Dim SY_kopieren, RH_kopieren, Prismen_kopieren, ABM_kopieren, DES_kopieren, GST_kopieren, KST_kopieren, LST_Kopieren, HST_kopieren, Bemerkungen_kopieren, Messtsapel_kopieren, Exzentren_kopieren As Boolean
+    Dim SY_kopieren, RH_kopieren, Prismen_kopieren, ABM_kopieren, DES_kopieren, GST_kopieren, KST_kopieren, LST_Kopieren, HST_kopieren, Bemerkungen_kopieren, Meßstapel_kopieren, Exzentren_kopieren As Boolean
 
     ' A backup target is checked only when automatic backup is enabled. The tablet version needs
     ' an existing folder, the handheld version a selected drive.
@@ -158,7 +158,7 @@ Partial Public Class frmMain
                             Case 9 : GST_kopieren = (Kopieren(i) <> -1)
                             Case 10 : KST_kopieren = (Kopieren(i) <> -1)
                             Case 11 : Bemerkungen_kopieren = (Kopieren(i) <> -1)
-                            Case 12 : Messtsapel_kopieren = (Kopieren(i) <> -1)
+                            Case 12 : Meßstapel_kopieren = (Kopieren(i) <> -1)
                           End Select
                         End Sub)
 
@@ -287,7 +287,7 @@ Partial Public Class frmMain
       End Try
 
       Try
-        If Messtsapel_kopieren Then
+        If Meßstapel_kopieren Then
           If Device.DeviceFileExists(_Device_Meßstapel_xml) Then Device.SetDeviceFileAttributes(_Device_Meßstapel_xml, RAPI.RAPIFileAttributes.Normal)
           Device.CopyFileToDevice(_lokal_Meßstapel_xml, _Device_Meßstapel_xml, True)
         End If
@@ -424,7 +424,7 @@ Partial Public Class frmMain
       End Try
 
       Try
-        If Messtsapel_kopieren Then
+        If Meßstapel_kopieren Then
           Funktionen.RemoveWriteProtection(_Device_Meßstapel_xml)
           File.Copy(_lokal_Meßstapel_xml, _Device_Meßstapel_xml, True)
         End If

@@ -390,11 +390,11 @@ Partial Public Class frmMain
                 ' end and shifts the files after it forward by one. Example: [a, geo mobile.exe,
                 ' b, c] becomes [a, b, c, geo mobile.exe].
                 If Path.GetFileName(Dateien(i)).ToLower = "geo mobile.exe" Then
-                    Dim temp = Dateien(i)
+                    Dim Programmdatei = Dateien(i)
 
                     For n As Integer = i To Dateien.Count - 1
                         If n = Dateien.Count - 1 Then
-                            Dateien(n) = temp
+                            Dateien(n) = Programmdatei
                         Else
                             Dateien(n) = Dateien(n + 1)
                         End If
@@ -417,16 +417,16 @@ Partial Public Class frmMain
                 Else
                     Try
                         ' ### Datei kopieren (neuen Thread starten damit es nicht bei Netzwerkinstallation mit Thread-Blockade abstürzt: Problem bleibt aber, wenn Kabelsalat defekt ist, denn dann ist kein Device mehr da!) ###
-                        Dim o As New Thread_Device_Datei_kopieren_Daten
-                        o.DI = DateiInfo
-                        o.DeviceDateiname = Path.Combine(Zielverzeichnis, o.DI.Name)
-                        o.Überschreiben = Überschreiben
-                        o.Device = Device
+                        Dim Kopierdaten As New Thread_Device_Datei_kopieren_Daten
+                        Kopierdaten.DI = DateiInfo
+                        Kopierdaten.DeviceDateiname = Path.Combine(Zielverzeichnis, Kopierdaten.DI.Name)
+                        Kopierdaten.Überschreiben = Überschreiben
+                        Kopierdaten.Device = Device
 
                         ' The thread start takes no argument, so the data is passed through this
                         ' field. The wait loop below finishes each copy before the next one sets
                         ' the field, so it is never overwritten while in use.
-                        _Thread_Device_Datei_kopieren_Obj = o
+                        _Thread_Device_Datei_kopieren_Obj = Kopierdaten
 
                         Dim Kopierthread As New Threading.Thread(AddressOf Thread_Device_Datei_kopieren)
                         Kopierthread.IsBackground = True
@@ -496,16 +496,16 @@ Partial Public Class frmMain
         ' The field is reset at the start so a failure from an earlier file does not carry over.
         Thread_Device_Datei_kopieren_ex = Nothing
 
-        Dim o As Thread_Device_Datei_kopieren_Daten = _Thread_Device_Datei_kopieren_Obj
+        Dim Kopierdaten As Thread_Device_Datei_kopieren_Daten = _Thread_Device_Datei_kopieren_Obj
 
-        If o.Überschreiben Then
+        If Kopierdaten.Überschreiben Then
             Try
                 ' The read-only attribute is cleared first so an existing file can be overwritten.
-                If Device.DeviceFileExists(o.DeviceDateiname) Then Device.SetDeviceFileAttributes(o.DeviceDateiname, RAPI.RAPIFileAttributes.Normal)
-                Device.CopyFileToDevice(o.DI.FullName, o.DeviceDateiname, True)
+                If Device.DeviceFileExists(Kopierdaten.DeviceDateiname) Then Device.SetDeviceFileAttributes(Kopierdaten.DeviceDateiname, RAPI.RAPIFileAttributes.Normal)
+                Device.CopyFileToDevice(Kopierdaten.DI.FullName, Kopierdaten.DeviceDateiname, True)
 
-                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
-                Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
+                Device.SetDeviceFileTime(Kopierdaten.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, Kopierdaten.DI.CreationTime)
+                Device.SetDeviceFileTime(Kopierdaten.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, Kopierdaten.DI.LastWriteTime)
             Catch ex As Exception
                 Thread_Device_Datei_kopieren_ex = ex
                 Exit Sub
@@ -513,10 +513,10 @@ Partial Public Class frmMain
         Else
             Try
                 ' In non-overwrite mode an existing device file is left completely untouched.
-                If Not Device.DeviceFileExists(o.DeviceDateiname) Then
-                    Device.CopyFileToDevice(o.DI.FullName, o.DeviceDateiname, True)
-                    Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, o.DI.CreationTime)
-                    Device.SetDeviceFileTime(o.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, o.DI.LastWriteTime)
+                If Not Device.DeviceFileExists(Kopierdaten.DeviceDateiname) Then
+                    Device.CopyFileToDevice(Kopierdaten.DI.FullName, Kopierdaten.DeviceDateiname, True)
+                    Device.SetDeviceFileTime(Kopierdaten.DeviceDateiname, RAPI.RAPIFileTime.LastAccessTime, Kopierdaten.DI.CreationTime)
+                    Device.SetDeviceFileTime(Kopierdaten.DeviceDateiname, RAPI.RAPIFileTime.LastWriteTime, Kopierdaten.DI.LastWriteTime)
                 End If
             Catch ex As Exception
                 Thread_Device_Datei_kopieren_ex = ex
@@ -524,7 +524,7 @@ Partial Public Class frmMain
             End Try
         End If
 
-        o = Nothing
+        Kopierdaten = Nothing
     End Sub
 
 #End Region

@@ -300,7 +300,7 @@ Partial Public Class frmMain
             Call Device.Connect()
 
             Dim Fehler_kopieren As Boolean = False
-            Call Parallel.For(0, 2, Sub(Zusatz_Info)
+            Call Parallel.For(0, 2, Sub(Durchlauf)
                                         If Fehler_kopieren = False Then
                                             Try
                                                 Device.CopyFileToDevice(benötigte_CAB_Datei, Datei.Name)

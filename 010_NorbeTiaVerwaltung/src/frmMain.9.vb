@@ -251,13 +251,13 @@ Partial Public Class frmMain
             ' Only one change-log window exists. It is reused while open and recreated after
             ' closing, because FormClosed disposes it and clears the field.
             If _frmÄnderungsliste Is Nothing Then
-                Dim _Input As String = Funktionen.InstallierteVersion()
-                Dim _strSpltArr() As String = _Input.Split(New Char() {"."c})
-                If _strSpltArr.Length = 4 Then
-                    _Input = _strSpltArr(0) + "." + _strSpltArr(1).PadLeft(2, "0"c) + "." + _
-                             _strSpltArr(2).PadLeft(2, "0"c) + "." + _strSpltArr(3).PadLeft(2, "0"c)
+                Dim _Version As String = Funktionen.InstallierteVersion()
+                Dim _Versionsteile() As String = _Version.Split(New Char() {"."c})
+                If _Versionsteile.Length = 4 Then
+                    _Version = _Versionsteile(0) + "." + _Versionsteile(1).PadLeft(2, "0"c) + "." + _
+                             _Versionsteile(2).PadLeft(2, "0"c) + "." + _Versionsteile(3).PadLeft(2, "0"c)
                 End If
-                _frmÄnderungsliste = New frmÄnderungsliste("http://www.vendor.example/changelog/?ClientVersion=" + _Input +
+                _frmÄnderungsliste = New frmÄnderungsliste("http://www.vendor.example/changelog/?ClientVersion=" + _Version +
                                                            "&programm=3")
             End If
             ' A minimized window is restored first, otherwise Show and BringToFront would leave it
@@ -446,15 +446,15 @@ Partial Public Class frmMain
             ' numeric, no line mappings are imported; a missing LIN key is skipped.
             If Not _strAnzahl Is Nothing AndAlso IsNumeric(_strAnzahl) Then
                 Dim _AnzDef As Integer = Convert.ToInt32(_strAnzahl)
-                For _902 As Integer = 1 To _AnzDef
-                    Dim _wert As String = _isect.GetValue("LIN" & _902)
+                For _LinNr As Integer = 1 To _AnzDef
+                    Dim _wert As String = _isect.GetValue("LIN" & _LinNr)
                     If Not _wert Is Nothing Then
                         Dim _werte() As String = _wert.Split(New Char() {","c})
                         ' Format "code,line type,...", with at least three fields; fields after
                         ' the second are ignored. For example, "100, Strich, 0" gives code "100"
                         ' and line type "Strich".
                         If _werte.Length >= 3 Then
-                            Dim _902L As String = _werte(0).Trim
+                            Dim _Startcode As String = _werte(0).Trim
                             Dim _LinArt As String = _werte(1).Trim
                             Dim _Gefunden As Boolean = False
                             ' The line type is matched case-insensitively against cLinienart and
@@ -471,7 +471,7 @@ Partial Public Class frmMain
                                 _blnMissMatch = True
                                 _LinArt = String.Empty
                             End If
-                            DataGridView_AUTOgraf.Rows.Add(New Object() {_902L, _LinArt, LinienartenVorschau(_LinArt)})
+                            DataGridView_AUTOgraf.Rows.Add(New Object() {_Startcode, _LinArt, LinienartenVorschau(_LinArt)})
                         End If
                     End If
                 Next

@@ -248,12 +248,12 @@ Partial Public Class frmMain
     End Sub
 
     Private Function LinienartenVorschau(ByVal Linienart As String) As Bitmap
-        Dim dies As Linienart_G8L = Nothing
+        Dim Gefundene_Linienart As Linienart_G8L = Nothing
         For Each l As Linienart_G8L In _Linienarten_G8L
             ' Exact, case-sensitive match. An unknown name yields a fully transparent 120×10
             ' bitmap, which the caller then owns.
             If l.Name = Linienart Then
-                dies = l
+                Gefundene_Linienart = l
                 Exit For
             End If
         Next
@@ -261,10 +261,10 @@ Partial Public Class frmMain
         Try
             Using Grafik As Graphics = Graphics.FromImage(bmp)
                 Grafik.Clear(Color.Transparent)
-                If Not dies Is Nothing AndAlso dies.Name <> "" Then
-                    Using Stift As New Pen(dies.Farbe, dies.Breite)
+                If Not Gefundene_Linienart Is Nothing AndAlso Gefundene_Linienart.Name <> "" Then
+                    Using Stift As New Pen(Gefundene_Linienart.Farbe, Gefundene_Linienart.Breite)
                         ' Only "0" draws a solid line; every other value draws dashed.
-                        If dies.DashStyle <> "0" Then Stift.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
+                        If Gefundene_Linienart.DashStyle <> "0" Then Stift.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
                         ' Centres the pen vertically. For example, width 2 gives y = 10/2 − 2/2 =
                         ' 4.
                         Grafik.DrawLine(Stift, New Point(0, bmp.Height / 2 - Stift.Width / 2), New Point(bmp.Width, bmp.Height / 2 - Stift.Width / 2))
