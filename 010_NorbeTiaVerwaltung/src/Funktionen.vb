@@ -209,9 +209,7 @@ Public Class Funktionen
             ' still deleted afterwards.
             Device.CopyFileFromDevice(tmpFile, Dateiname, True)
 
-            Dim fileVersion = FileVersionInfo.GetVersionInfo(tmpFile)
-
-            Installation.Version = fileVersion.FileVersion
+            Installation.Version = FileVersionInfo.GetVersionInfo(tmpFile).FileVersion
 
           Catch ex As Exception
             Installation.Version = "unbekannt"
@@ -258,8 +256,7 @@ Public Class Funktionen
 
   Public Shared Function InstallierteVersion() As String
     Try
-      Dim Version_Start As String = System.Windows.Forms.Application.StartupPath
-      Dim Versionsdateien = Directory.GetFiles(Version_Start, "Ver*")
+      Dim Versionsdateien = Directory.GetFiles(System.Windows.Forms.Application.StartupPath, "Ver*")
       ' Names that parse as versions are compared by number, others as text, and the last name
       ' wins. "Ver_2.10" sorts after "Ver_2.9".
       Array.Sort(Of String)(Versionsdateien, AddressOf Versionsname_Vergleich)
@@ -395,8 +392,7 @@ Public Class Funktionen
     Dim Pfad As String = String.Empty
 
     Try
-      Dim myStartupPath = System.Windows.Forms.Application.StartupPath
-      Dim myStartupPathInfo As New DirectoryInfo(myStartupPath)
+      Dim myStartupPathInfo As New DirectoryInfo(System.Windows.Forms.Application.StartupPath)
 
       'Existiert das übergeordnete Verzeichnis? Ist dies nicht der Fall wurde eventuell das Setup des GEO+ Managers auf diesem Gerät gestartet ...
       If IsNothing(myStartupPathInfo.Parent) Then
@@ -456,8 +452,7 @@ Public Class Funktionen
     Dim Pfad As String = String.Empty
 
     Try
-      Dim myStartupPath = System.Windows.Forms.Application.StartupPath
-      Dim myStartupPathInfo As New DirectoryInfo(myStartupPath)
+      Dim myStartupPathInfo As New DirectoryInfo(System.Windows.Forms.Application.StartupPath)
 
       'Existiert das übergeordnete Verzeichnis? Ist dies nicht der Fall wurde eventuell das Setup des GEO+ Managers auf diesem Gerät gestartet ...
       If IsNothing(myStartupPathInfo.Parent) Then
@@ -1100,8 +1095,7 @@ Public Class Funktionen
 
   Public Shared Function Administratorrechte_vorhanden() As Boolean
     Try
-      Dim principial = New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent())
-      Return principial.IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
+      Return New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent()).IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
     Catch ex As Exception
       Return False
     End Try
@@ -1142,8 +1136,7 @@ Public Class Funktionen
           Dim myPort As Integer = (myProxyINI.Configs("Proxy")).GetInt("port", 80)
 
           Dim myWebProxy As New Net.WebProxy(myPROXY, myPort)
-          Dim myCred As New Net.NetworkCredential(myUID, myPWD)
-          myWebProxy.Credentials = myCred
+          myWebProxy.Credentials = New Net.NetworkCredential(myUID, myPWD)
 
           myClient.Proxy = myWebProxy
 

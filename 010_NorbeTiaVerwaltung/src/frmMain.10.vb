@@ -109,8 +109,7 @@ Partial Public Class frmMain
                 opf.DefaultExt = ".db"
                 opf.Multiselect = False
                 opf.Filter = "Geoidundulationstabelle|*.db"
-                Dim res As DialogResult = opf.ShowDialog
-                If res = DialogResult.OK Then
+                If opf.ShowDialog = DialogResult.OK Then
                     txtGeoidundulationsdatei.Text = opf.FileName
                 End If
             End Using
@@ -366,9 +365,8 @@ Partial Public Class frmMain
             End If
         End If
 
-        Dim res As DialogResult = GsMessageBox.Show("Sie haben die automatische Sicherung von Projekten aktiviert." & vbNewLine & vbNewLine &
-                                                    "Möchten Sie nun bereits vorab eine Sicherungskopie aller vorhandenen Projekte erzeugen?" & If(Tablet_Version, String.Empty, vbNewLine & vbNewLine & "Dies kann je nach Datenspeicher und Projektanzahl bis zu mehreren Minuten dauern."), Programmname, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
-        If res = DialogResult.Yes Then
+        If GsMessageBox.Show("Sie haben die automatische Sicherung von Projekten aktiviert." & vbNewLine & vbNewLine &
+                                                    "Möchten Sie nun bereits vorab eine Sicherungskopie aller vorhandenen Projekte erzeugen?" & If(Tablet_Version, String.Empty, vbNewLine & vbNewLine & "Dies kann je nach Datenspeicher und Projektanzahl bis zu mehreren Minuten dauern."), Programmname, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
 
             Try
                 Device.Connect()
