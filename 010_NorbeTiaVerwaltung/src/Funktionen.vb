@@ -999,7 +999,7 @@ Public Class Funktionen
     ' An empty subpath yields an empty path, which makes reads return the default and writes do
     ' nothing. The base key itself cannot be addressed.
     If Pfad.Length > 0 Then
-      Return "Software\IXRITRA\GEOINT_Mobile\" & Pfad
+      Return _RegistryPfad_GEOINT & "\" & Pfad
     End If
 
     Return String.Empty

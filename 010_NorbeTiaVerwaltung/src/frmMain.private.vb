@@ -88,7 +88,7 @@ Partial Public Class frmMain
                 Handled = True
                 Exit Select
             ' Backspace always passes through.
-            Case Chr(8)
+            Case ControlChars.Back
                 Exit Select
             Case Else
                 Handled = True
