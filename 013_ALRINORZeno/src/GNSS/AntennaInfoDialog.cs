@@ -199,9 +199,9 @@ namespace ALRINOR.Zeno.GNSS
                 }
                 //set antenna info
                 IGNSSAntenna ant = dev.RoverAntenna;
-                // Antenna code 1000 hides the channel configuration and cut-off angle rows instead
-                // of filling them.
-                if ((int)ant.Code == 1000)
+                // The SiRF star antenna code hides the channel configuration and cut-off angle rows
+                // instead of filling them.
+                if (ant.Code == GNSSAntennaCode.SirfStarIV)
                 {
                     lblChannelConfig.Hide();
                     lblCutOffAngle.Hide();
