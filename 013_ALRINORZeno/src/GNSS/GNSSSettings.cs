@@ -1286,7 +1286,7 @@ namespace ALRINOR.Zeno.GNSS
 						// These types are passed to the formatter for the general, realtime, NMEA
 						// and coordinate system sections; a new nested settings type has to be
 						// added here or it cannot be read back.
-						Type[] types1 = new Type[] 
+						Type[] arrSectionTypes = new Type[] 
 							{
 								typeof(SoundDefinition),
 								typeof(GeneralSettings),
@@ -1300,7 +1300,7 @@ namespace ALRINOR.Zeno.GNSS
 								typeof(Dictionary<GeneralSettings.Warnings.Types, SoundDefinition>),
 								typeof(KeyValuePair<GeneralSettings.Warnings.Types, SoundDefinition>)
 							};
-						Type[] types2 = new Type[] 
+						Type[] arrDeviceSectionTypes = new Type[] 
 							{
 								typeof(PortSettings), 
 								typeof(COMPortSettings), 
@@ -1316,7 +1316,7 @@ namespace ALRINOR.Zeno.GNSS
 						// them. A section that comes back null keeps the default instance created
 						// in the field initializer, so a partial file leaves the missing sections
 						// at their defaults.
-						GeneralSettings gsAll = (GeneralSettings)formatter.Deserialize("GeneralSettings", types1);
+						GeneralSettings gsAll = (GeneralSettings)formatter.Deserialize("GeneralSettings", arrSectionTypes);
 						if (gsAll != null)
 						{
 							m_GeneralSettings = gsAll;
@@ -1324,22 +1324,22 @@ namespace ALRINOR.Zeno.GNSS
 						// Device settings use their own type list because the port types are
 						// polymorphic; COMPortSettings and USBPortSettings must be known here for
 						// a Port element to be read back as the right subclass.
-						DeviceSettings ds = (DeviceSettings)formatter.Deserialize("DeviceSettings", types2);
+						DeviceSettings ds = (DeviceSettings)formatter.Deserialize("DeviceSettings", arrDeviceSectionTypes);
 						if (ds != null)
 						{
 							m_DeviceSettings = ds;
 						}
-						RealtimeSettings rs = (RealtimeSettings)formatter.Deserialize("RealtimeSettings", types1);
+						RealtimeSettings rs = (RealtimeSettings)formatter.Deserialize("RealtimeSettings", arrSectionTypes);
 						if (rs != null)
 						{
 							m_RealtimeSettings = rs;
 						}
-						NMEASettings ns = (NMEASettings)formatter.Deserialize("NMEASettings", types1);
+						NMEASettings ns = (NMEASettings)formatter.Deserialize("NMEASettings", arrSectionTypes);
 						if (ns != null)
 						{
 							m_NMEASettings = ns;
 						}
-						CoordinateSystemSettings cs = (CoordinateSystemSettings)formatter.Deserialize("CoordinateSystemSettings", types1);
+						CoordinateSystemSettings cs = (CoordinateSystemSettings)formatter.Deserialize("CoordinateSystemSettings", arrSectionTypes);
 						if (cs != null)
 						{
 							m_CoordinateSystemSettings = cs;

@@ -77,10 +77,10 @@ namespace ALRINOR.Zeno.GNSS
         public override void Load(Stream stm)
         {
             m_stm = stm;
-            byte[] byTemp = new byte[8];
+            byte[] bySync = new byte[8];
 
-            Read(byTemp, 0, 2);
-            if (byTemp[0] != REC_SYNC_BYTE1 || byTemp[1] != REC_SYNC_BYTE2)
+            Read(bySync, 0, 2);
+            if (bySync[0] != REC_SYNC_BYTE1 || bySync[1] != REC_SYNC_BYTE2)
                 throw new Exception("Synchronization bytes not read");
 
             ushort unLen;

@@ -117,10 +117,10 @@ namespace ALRINOR.Zeno.GNSS.NMEA
             if (!double.IsNaN(dValue))
             {
                 // conversion from ddmm.mmmmm => ddd.ddddd
-                double dUTemp = 0.01 * dValue;
+                double dDegreesMinutes = 0.01 * dValue;
                 // The ddmm.mmmm value is split into degrees and minutes: 4807.038 gives 48 +
                 // 0.07038 / 0.6 = 48.1173 degrees.
-                dValue = (double)((int)dUTemp) + (dUTemp - (int)dUTemp) / 0.6;
+                dValue = (double)((int)dDegreesMinutes) + (dDegreesMinutes - (int)dDegreesMinutes) / 0.6;
                 // Any direction other than "N" or "E", including an empty one, makes the value
                 // negative.
                 dValue *= ((strDir == "N" || strDir == "E") ? 1.0 : -1.0);
