@@ -273,7 +273,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job43_Lizenzdatei_uebertragen_und_fehlende_Datei_melden()
+    Public Sub Lizenzdatei_uebertragen_und_fehlende_Datei_melden()
         Reiter("Tab_Lizenz")
         File.WriteAllText(Path.Combine(_Parameter, "..", "alt.gslic"), "")
         Ctl(Of TextBox)("txtLizenzdatei").Text = Datei("buero.gslic", "Lizenz=")
@@ -308,7 +308,7 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Job44_Softlock_auf_dem_Geraet_erzeugen_und_fehlendes_Programm_melden()
+    Public Sub Softlock_auf_dem_Geraet_erzeugen_und_fehlendes_Programm_melden()
         Reiter("Tab_Lizenz")
         Klick("cmdSoftlock")
         Assert.StartsWith("Die benötigte Datei 'Softlock.exe' wurde nicht", LetzteMeldung())
