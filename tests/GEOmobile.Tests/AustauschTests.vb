@@ -78,7 +78,7 @@ Public Class AustauschTests
         Programmstart.frmMain_schließen()
     End Sub
 
-    ' 7: GEO8 asks for the projects of the last day (request.gi), gets them with their batches
+    ' GEO8 asks for the projects of the last day (request.gi), gets them with their batches
     ' (response.gi), chooses one project and asks for its data (request_2.gi): the answer lists the
     ' _PRJ.xml and _M01.xml files written to Export\. Each request is removed.
     <Fact>
@@ -135,7 +135,7 @@ Public Class AustauschTests
         Assert.Equal({"1001"}, Punkte("Txt39"))
     End Sub
 
-    ' 7: a request that cannot be read is removed and gets no response.
+    ' A request that cannot be read is removed and gets no response.
     <Fact>
     Public Sub GEO8_Anfrage_unlesbar()
         Dim request As String = Pfad(Globale_Objekte.ProgrammPfad, "request.gi"), response As String = Pfad(Globale_Objekte.ProgrammPfad, "response.gi")
@@ -166,7 +166,7 @@ Public Class AustauschTests
         Menü(f, If(export, 5, 4))
     End Sub
 
-    ' 5: the import screen as the menu opens it at this screen's scale: each choice is drawn no larger
+    ' The import screen as the menu opens it at this screen's scale: each choice is drawn no larger
     ' than its caption (an item's text was scaled twice and covered the rows below).
     <Fact>
     Public Sub Import_Auswahl_in_Größe_der_Beschriftung()
@@ -188,7 +188,7 @@ Public Class AustauschTests
         Assert.Empty(größen)
     End Sub
 
-    ' 6: the project's points written to the remembered CSV (Trimble) or JXL file; with no file
+    ' The project's points written to the remembered CSV (Trimble) or JXL file; with no file
     ' remembered the export asks for one.
     <Theory>
     <InlineData(3, "Exp13.csv", "1001,4500000.123,5600000.456,100.500,|1002,4500010.000,5600020.000,101.000,")>
@@ -211,7 +211,7 @@ Public Class AustauschTests
         For Each zeile In erwartet.Split("|"c) : Assert.Contains(zeile, inhalt) : Next
     End Sub
 
-    ' 6 + 29: GEO8 export into a folder picked in the folder dialog, which lists the folders from
+    ' GEO8 export into a folder picked in the folder dialog, which lists the folders from
     ' "\" and starts in the export folder: the user picks its subfolder, and the project file is
     ' written there.
     <Fact>
@@ -264,7 +264,7 @@ Public Class AustauschTests
         Return l
     End Function
 
-    ' 5: points read from the remembered CSV file into the project (PUNKTE, LAGEN); a remembered
+    ' Points read from the remembered CSV file into the project (PUNKTE, LAGEN); a remembered
     ' file that no longer exists is refused.
     <Theory>
     <InlineData("Imp13.csv", "2001,4500100.000,5600100.500,99.5,BP~x,y~2002,4500110,5600110", "1001|1002|2001:4500100:5600100,5|2002:4500110:5600110", "")>
@@ -365,7 +365,7 @@ Public Class AustauschTests
         z.Speichern()
     End Sub
 
-    ' 6: to GEO8 over the serial line, each field ended by CR: "Punkte an GEO8 (seriell)" sends the
+    ' To GEO8 over the serial line, each field ended by CR: "Punkte an GEO8 (seriell)" sends the
     ' count, then number, Y, X, Z, code, LST and accuracy of each point; "polare Meßwerte" sends the
     ' count, then one fixed-width record a measurement of the batch. With no measurement in the
     ' batch nothing is sent.
@@ -393,7 +393,7 @@ Public Class AustauschTests
         End Using
     End Sub
 
-    ' 5: points from GEO8 over the serial line (import "Punkte aus GEO8 (seriell)"); a count that
+    ' Points from GEO8 over the serial line (import "Punkte aus GEO8 (seriell)"); a count that
     ' is no number is refused.
     <Theory>
     <InlineData("1~2001~4500100.5~5600100~99.5~BP~{0}~~", "1001|1002|2001:4500100,5:5600100", "")>
@@ -418,7 +418,7 @@ Public Class AustauschTests
         Assert.False(Globale_Objekte.Schnittstelle_Seriell.Offen)
     End Sub
 
-    ' 5: with "ask" as averaging option, a point number twice in the import with the same LST is
+    ' With "ask" as averaging option, a point number twice in the import with the same LST is
     ' averaged (dialog confirmed); a third record of that number with another LST keeps its own
     ' position.
     <Fact>

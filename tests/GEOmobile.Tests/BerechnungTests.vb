@@ -154,7 +154,7 @@ Public Class BerechnungTests
         Return l
     End Function
 
-    ' 12: search 3, edit it (Y 250), add 7, filter 2-3, delete 3 from the filter.
+    ' Search 3, edit it (Y 250), add 7, filter 2-3, delete 3 from the filter.
     <Fact>
     Public Sub Punktverwaltung()
         Dim werkzeug = Function(i As Integer) New Action(Of Form)(Sub(d) Programmstart.Element(Of Resco.Controls.CommonControls.ToolbarControl)(d, "ToolbarControl1").ItemEnter(i))
@@ -176,7 +176,7 @@ Public Class BerechnungTests
         Assert.Equal("300,000 400,000", Gespeichert("7"))
     End Sub
 
-    ' 12: 3 deleted from the filter 2-3 stays gone when the filter is cleared; point 1 saved with its
+    ' Point 3 deleted from the filter 2-3 stays gone when the filter is cleared; point 1 saved with its
     ' height status emptied and "Höhe verwerfen" keeps no height value.
     <Fact>
     Public Sub Punktverwaltung_Filter_löschen_und_Höhe_verwerfen()
@@ -196,7 +196,7 @@ Public Class BerechnungTests
         Assert.Equal("100,000 200,000 0,000", Gespeichert("1"))
     End Sub
 
-    ' 12: on a project with no points the overview opens with an empty list, its Load runs through.
+    ' On a project with no points the overview opens with an empty list, its Load runs through.
     <Fact>
     Public Sub Punktübersicht_ohne_Punkte()
         Dim zeilen As Integer = -1
@@ -211,7 +211,7 @@ Public Class BerechnungTests
         Assert.Equal(0, zeilen)
     End Sub
 
-    ' 13: line 1-2 measured 100 m; point 30 at 30 m, 20 m right: Y 120, X 230, H 10 + 0.3 * 2; stake-out of 3: 100 / 100.
+    ' Line 1-2 measured 100 m; point 30 at 30 m, 20 m right: Y 120, X 230, H 10 + 0.3 * 2; stake-out of 3: 100 / 100.
     <Fact>
     Public Sub Orthogonale_Kleinpunkte()
         Dim w As New Dictionary(Of String, String)
@@ -226,7 +226,7 @@ Public Class BerechnungTests
         Assert.Contains(Schritte_der_Berechnung(Berechnung.Typdefinitionen.orthogonale_Kleinpunktberechnung), Function(s) s.Contains("P1=30") AndAlso s.Contains("LIN=30") AndAlso s.Contains("SEIT=20"))
     End Sub
 
-    ' 16: square 1-2-3-4 = 10000 m², taken the other way round (1-4-3-2) the same; 9 is no point;
+    ' Square 1-2-3-4 = 10000 m², taken the other way round (1-4-3-2) the same; 9 is no point;
     ' with two corners left nothing is computed; the changed corners are saved over the first.
     <Fact>
     Public Sub Flächenberechnung()
@@ -243,7 +243,7 @@ Public Class BerechnungTests
         Assert.Equal({"P1=1", "P1=4", "P1=3", "P1=2"}, Schritte_der_Berechnung(Berechnung.Typdefinitionen.Flächenberechnung))
     End Sub
 
-    ' 17: diagonals 1-3 and 2-4 cross at 150/250 at right angles; 1-2 and 4-3 are parallel (quality 0).
+    ' Diagonals 1-3 and 2-4 cross at 150/250 at right angles; 1-2 and 4-3 are parallel (quality 0).
     <Fact>
     Public Sub Geradenschnitt()
         Dim w As New Dictionary(Of String, String), par As New Dictionary(Of String, String)
@@ -257,7 +257,7 @@ Public Class BerechnungTests
         Assert.Equal("0,0000", par("lbSchnittgüte"))
     End Sub
 
-    ' 17, 18, 20: the point picker for the last start point closed without a choice leaves the screen usable.
+    ' The point picker for the last start point closed without a choice leaves the screen usable.
     <Fact>
     Public Sub Punktwahl_ohne_Auswahl()
         Rechnen("Ber17w", 5, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "2"), Klick("cmdPNR_4")))
@@ -265,7 +265,7 @@ Public Class BerechnungTests
         Rechnen("Ber20w", 8, Schritte(Ein("txtPNR_1", "2"), Ein("txtPNR_2", "1"), Klick("cmdPNR_3")))
     End Sub
 
-    ' 18: line 1-2 (Y = 100) and the circle of 125 m about 4: 100 / 275; 99 is no point.
+    ' Line 1-2 (Y = 100) and the circle of 125 m about 4: 100 / 275; 99 is no point.
     <Fact>
     Public Sub Gerade_Kreis_Schnitt()
         Rechnen("Ber18", 6, Schritte(Ein("txtPNR_1", "1"), Ein("txtPNR_2", "2"), Ein("txtPNR_3", "4"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
@@ -275,7 +275,7 @@ Public Class BerechnungTests
         Assert.Contains(Dialoge.Texte, Function(t) t.Contains("99"))
     End Sub
 
-    ' 19: arcs of 100 m about 1 and 2 (100 m apart): 100 + 100·sin 60° = 186.603 / 250; no height taken.
+    ' Arcs of 100 m about 1 and 2 (100 m apart): 100 + 100·sin 60° = 186.603 / 250; no height taken.
     <Fact>
     Public Sub Bogenschnitt()
         Dim w As New Dictionary(Of String, String)
@@ -286,7 +286,7 @@ Public Class BerechnungTests
         Assert.Equal("0,000   0,000", w("lbYX"))
     End Sub
 
-    ' 20: quarter circle 2 - (centre 1) - 4, r 100: length 157.080; one arc point at 50 gon: 170.711 / 270.711.
+    ' Quarter circle 2 - (centre 1) - 4, r 100: length 157.080; one arc point at 50 gon: 170.711 / 270.711.
     <Fact>
     Public Sub Kreisbogenberechnung()
         Dim w As New Dictionary(Of String, String)
@@ -296,7 +296,7 @@ Public Class BerechnungTests
         Assert.Equal("170,711 270,711", Gespeichert("20"))
     End Sub
 
-    ' 21: control points 1-3 from LST -01 to -00 (shift 10/20): scale 1, no rotation, no residuals;
+    ' Control points 1-3 from LST -01 to -00 (shift 10/20): scale 1, no rotation, no residuals;
     ' point 5 transformed as 15 to 150/250; a set needs two control points (one: not saved).
     <Fact>
     Public Sub Helmerttransformation()
@@ -319,7 +319,7 @@ Public Class BerechnungTests
         Assert.Contains(Schritte_der_Berechnung(Berechnung.Typdefinitionen.Transformation), Function(s) s.Contains("P_LST_UR=1, 2, 3") AndAlso s.Contains("LST=-01"))
     End Sub
 
-    ' 22: 1 -> 3: 141.421 m, 50 gon, ΔH -10 (3 has no height); 9 is no point.
+    ' 1 -> 3: 141.421 m, 50 gon, ΔH -10 (3 has no height); 9 is no point.
     <Fact>
     Public Sub Richtungswinkel_und_Strecke()
         Dim w As New Dictionary(Of String, String)
@@ -330,7 +330,7 @@ Public Class BerechnungTests
         Assert.Equal("Punkt 9 nicht vorhanden!", Dialoge.Texte.Last)
     End Sub
 
-    ' 23: 3-4-5: α 40.9666, β 59.0334, γ 100 gon, 6 m²; a, b and γ 100 give c 5; 1-2-5 is no triangle.
+    ' 3-4-5: α 40.9666, β 59.0334, γ 100 gon, 6 m²; a, b and γ 100 give c 5; 1-2-5 is no triangle.
     <Fact>
     Public Sub Dreiecksberechnung()
         Dim w As New Dictionary(Of String, String), w2 As New Dictionary(Of String, String)
@@ -343,7 +343,7 @@ Public Class BerechnungTests
         Assert.Equal("Aus diesen Seiten lässt sich kein Dreieck bilden!", Dialoge.Texte.Last)
     End Sub
 
-    ' 24: (12 + 3) * 4 = 60; 5 / 0 gives 0.
+    ' (12 + 3) * 4 = 60; 5 / 0 gives 0.
     <Fact>
     Public Sub Taschenrechner()
         Dim anzeige As New List(Of String)
@@ -356,7 +356,7 @@ Public Class BerechnungTests
         Assert.Equal({"60", "0"}, anzeige)
     End Sub
 
-    ' 24: after 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root
+    ' After 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root
     ' leave a number for the sign key; 10 ^ 50 (beyond Decimal) gives 0.
     <Fact>
     Public Sub Taschenrechner_nach_Ergebnis()
@@ -382,7 +382,7 @@ Public Class BerechnungTests
         Assert.Equal({44.0, 11.0}, {Math.Round(Breite, 6), Math.Round(Länge, 6)})
     End Sub
 
-    ' 27: averaging as the import opens it (old 100/200/10, new 100.02/200.04/10.1): 100.01 / 200.02 / 10.05.
+    ' Averaging as the import opens it (old 100/200/10, new 100.02/200.04/10.1): 100.01 / 200.02 / 10.05.
     <Fact>
     Public Sub Mittelung()
         Dim m As frmMittelung = Nothing

@@ -344,7 +344,7 @@ Public Class MessungTests
         End Try
     End Sub
 
-    ' Job 15 with the GNSS module a valid licence carries (set in the in-memory licence only): the
+    ' With the GNSS module a valid licence carries (set in the in-memory licence only): the
     ' stand-in's epochs (48.1173 N, 11.5166667 E) are averaged and the point is stored; by hand
     ' (GRS80, UTM zone 32, Krüger series) E 687299.578, N 5332401.245, so Y 32687299.578 (zone in
     ' front). Height: GGA height + undulation, 545.4 + 46.9 = 592.3 m for the first n1 epochs,

@@ -3,8 +3,9 @@ Imports System.Windows.Forms
 Imports System.Reflection
 Imports Xunit
 
-' Jobs 3, 8, 28 and 29 behind the licence check, in a project opened as BerechnungTests opens it;
-' its helpers (Projekt_öffnen, Schritte, Ein, Fokus, Klick, Knopf, Lesen, Gespeichert) are reused.
+' Batches, pick lists, the on-screen keyboard and help texts behind the licence check, in a project
+' opened as BerechnungTests opens it; its helpers (Projekt_öffnen, Schritte, Ein, Fokus, Klick, Knopf,
+' Lesen, Gespeichert) are reused.
 Public Class StapelTests
 
     Private Shared Function B(Of T)(name As String, ParamArray a() As Object) As T
@@ -51,7 +52,7 @@ Public Class StapelTests
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(liste, {EventArgs.Empty})
     End Sub
 
-    ' 3: the line intersection 1-3 x 2-4 (point 10) computed on the calculation page is listed in
+    ' The line intersection 1-3 x 2-4 (point 10) computed on the calculation page is listed in
     ' batch 1 (menu "Messwerte editieren"); Space switches it off (BERECHNUNGEN.AKTIV 0), the
     ' re-evaluation deletes its new point when asked to; on again, re-evaluated with the old points
     ' the program offers, 10 is computed anew; Enter reopens its screen with the stored points.
@@ -86,7 +87,7 @@ Public Class StapelTests
         Assert.Equal({"1", "4"}, {r("txtPNR_1"), r("txtPNR_4")})
     End Sub
 
-    ' 28: F4 in a field of the arc intersection's new point shows the pick list of the catalogue
+    ' F4 in a field of the arc intersection's new point shows the pick list of the catalogue
     ' Parameter\GST.xml; Escape leaves the field as it was; the row chosen lands in the field and,
     ' with the point, in LAGEN.GST; it is remembered to be listed first next time.
     <Fact>
@@ -125,7 +126,7 @@ Public Class StapelTests
         Assert.Equal({"2200"}, Funktionen.Auswahlhilfe_zuletzt_gewählte_Werte(Funktionen_Auswahlhilfe.Typ.Genauigkeitsstufe))
     End Sub
 
-    ' 28: the symbol-code list shown again as the screens call it (Stelle -1) keeps the Stelle of
+    ' The symbol-code list shown again as the screens call it (Stelle -1) keeps the Stelle of
     ' its pressed button (Kataster, 1) in the registry.
     <Fact>
     Public Sub Auswahlhilfe_Symbolcode_zweimal()
@@ -140,7 +141,7 @@ Public Class StapelTests
         Assert.Equal("1", Funktionen.RegRead_MIDEVO("Auswahlhilfe", "SY_ZuständigeStelle"))
     End Sub
 
-    ' 29: the on-screen keyboard (scroll-lock key in the symbol field of the arc intersection) types
+    ' The on-screen keyboard (scroll-lock key in the symbol field of the arc intersection) types
     ' into its own input field; OK takes the text into the field, Abbrechen leaves it as it was.
     <Fact>
     Public Sub Bildschirmtastatur()
@@ -164,7 +165,7 @@ Public Class StapelTests
         Assert.Equal({"A", "", "A", "A"}, felder)
     End Sub
 
-    ' 8: help texts: the help button of the program info opens the help list of Parameter\Hilfetexte;
+    ' Help texts: the help button of the program info opens the help list of Parameter\Hilfetexte;
     ' "Anzeigen" on a group shows nothing, on a text it shows that text.
     <Fact>
     Public Sub Hilfetexte()

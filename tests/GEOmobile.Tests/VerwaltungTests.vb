@@ -122,7 +122,7 @@ Public Class VerwaltungTests
         Return l
     End Function
 
-    ' 1 + 11: a new project gets its schema and is opened as the working copy <name>_tmp.db; exit
+    ' A new project gets its schema and is opened as the working copy <name>_tmp.db; exit
     ' writes it back and removes the working copy.
     <Fact>
     Public Sub Projekt_neu_öffnen_und_beenden()
@@ -144,7 +144,7 @@ Public Class VerwaltungTests
         Assert.Contains("PUNKTE", Tabellen(Daten("Neu1.db")))
     End Sub
 
-    ' 1: a name with characters a file name cannot hold is refused, the input is asked again.
+    ' A name with characters a file name cannot hold is refused, the input is asked again.
     <Fact>
     Public Sub Projekt_neu_ungültiger_Name()
         Dialoge.Starten()
@@ -165,7 +165,7 @@ Public Class VerwaltungTests
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Programmstart.Element(Of Control)(f, name), {EventArgs.Empty})
     End Sub
 
-    ' 1: a name typed with its extension in capitals ("Neu6.DB") gives the project "Neu6".
+    ' A name typed with its extension in capitals ("Neu6.DB") gives the project "Neu6".
     <Fact>
     Public Sub Projekt_neu_Endung_groß()
         For Each d In IO.Directory.GetFiles(Globale_Objekte.DatenPfad, "Neu6*") : IO.File.Delete(d) : Next
@@ -183,7 +183,7 @@ Public Class VerwaltungTests
         Assert.True(IO.File.Exists(Daten("Neu6.db")))
     End Sub
 
-    ' 1: the open project renamed to a name with characters a file name cannot hold is refused; the
+    ' The open project renamed to a name with characters a file name cannot hold is refused; the
     ' project stays as it is.
     <Fact>
     Public Sub Offenes_Projekt_umbenennen_ungültiger_Name()
@@ -204,7 +204,7 @@ Public Class VerwaltungTests
         Assert.True(IO.File.Exists(Daten("Offen7.db")))
     End Sub
 
-    ' 1: rename and info of a closed project, then delete it.
+    ' Rename and info of a closed project, then delete it.
     <Fact>
     Public Sub Projekt_umbenennen_Info_löschen()
         Dialoge.Starten()
@@ -229,7 +229,7 @@ Public Class VerwaltungTests
         Assert.False(IO.File.Exists(Daten("Neu2.db")))
     End Sub
 
-    ' 1: a working copy left over from a crash is found at start and written back (Save).
+    ' A working copy left over from a crash is found at start and written back (Save).
     <Fact>
     Public Sub Arbeitsdatei_wiederherstellen()
         Dialoge.Starten()
@@ -270,7 +270,7 @@ Public Class VerwaltungTests
         Return f
     End Function
 
-    ' 2: batches: a further one is refused while the last one is still empty; the batch gets a name.
+    ' Batches: a further one is refused while the last one is still empty; the batch gets a name.
     <Fact>
     Public Sub Stapel_hinzu_benennen()
         Dialoge.Starten()
@@ -293,7 +293,7 @@ Public Class VerwaltungTests
         Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & Integer.MinValue))
     End Sub
 
-    ' 12: the point filter with a start number and a symbol code gives only the points that have both.
+    ' The point filter with a start number and a symbol code gives only the points that have both.
     <Fact>
     Public Sub Punktfilter_Nummer_und_Symbolcode()
         Dim gefunden As List(Of Punkt) = Nothing
@@ -315,7 +315,7 @@ Public Class VerwaltungTests
         Assert.Equal("21", Assert.Single(gefunden).Punktnummer)
     End Sub
 
-    ' 11: exit and discard asks twice, then drops the working copy and keeps the project as it was.
+    ' Exit and discard asks twice, then drops the working copy and keeps the project as it was.
     <Fact>
     Public Sub Beenden_und_verwerfen()
         Dim vorher As Date
@@ -336,7 +336,7 @@ Public Class VerwaltungTests
         Assert.Null(Wert(Daten("Verw5.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'marke'"))
     End Sub
 
-    ' 5: a GEO8 point file in Import\ taken into the project (menu "Projekt importieren", type
+    ' A GEO8 point file in Import\ taken into the project (menu "Projekt importieren", type
     ' "Projekt aus GEO8 (Datei)"); a file that is not GEO8 brings nothing.
     <Theory>
     <InlineData("Geo8a", "v4~1001|:|4500000.123|:|5600000.456|:|100.5|:||:||:||:|1|:||:||:||:|1~1002|:|4500010.000|:|5600000.456|:|101.000|:||:||:||:|1|:||:||:||:|1~L|:|1001|:|1002|:|1|:|0", 2L)>
@@ -382,7 +382,7 @@ Public Class VerwaltungTests
                End Sub
     End Function
 
-    ' 4: project settings (menu "Projekt- & Systemeinstellungen"), driven step by step with OK and
+    ' Project settings (menu "Projekt- & Systemeinstellungen"), driven step by step with OK and
     ' Abbrechen tapped on the screen: Abbrechen leaves the values as they were; an interface the chosen
     ' instrument does not support is refused; the point number step, the LST's mean easting and the
     ' GNSS antenna's serial number are stored in the PARAMETER table.
@@ -440,7 +440,7 @@ Public Class VerwaltungTests
         uhr.Start()
     End Sub
 
-    ' 8: program info shows the program's version, whole within its window (the overlay takes the main
+    ' Program info shows the program's version, whole within its window (the overlay takes the main
     ' window's size); its licence overview lists the modules of the licence (here the one a passed check
     ' leaves, with no module licensed).
     <Fact>
@@ -473,7 +473,7 @@ Public Class VerwaltungTests
         Assert.Equal("keine Lizenz", gps)
     End Sub
 
-    ' 9: map view (menu "Grafik"): the project's three points and the line 1-2 are drawn in the
+    ' Map view (menu "Grafik"): the project's three points and the line 1-2 are drawn in the
     ' window; the key "l" switches the lines off; the display setting is kept in the project.
     <Fact>
     Public Sub Grafik_Einstellung_gespeichert()
@@ -518,7 +518,7 @@ Public Class VerwaltungTests
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
     End Sub
 
-    ' 7: automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the
+    ' Automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the
     ' point file into a new project <name>.db; the request file is removed.
     <Fact>
     Public Sub GEO8_Austausch_automatisch()
@@ -540,7 +540,7 @@ Public Class VerwaltungTests
         Assert.Equal(1L, Wert(Daten("Auto7.db"), "SELECT COUNT(*) FROM PUNKTE"))
     End Sub
 
-    ' 30: automatic backup: with backup switched on in geoint.ini, the project's working copy is
+    ' Automatic backup: with backup switched on in geoint.ini, the project's working copy is
     ' copied into "<backup folder>\NorbeTia Sicherung" while it is worked on.
     <Fact>
     Public Sub Automatische_Sicherung()

@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class SoftlockTests
 
-    ' Job 64: the device ID as the licence check builds it (Funktionen.Prüfe_Lizenz): 20 bytes
+    ' The device ID as the licence check builds it (Funktionen.Prüfe_Lizenz): 20 bytes
     ' from the device and the application data (the resource when none is given), as a string and its MD5.
     <Fact>
     Public Sub Geräte_ID_und_MD5_wie_die_Lizenzprüfung_sie_vergleicht()
@@ -20,7 +20,7 @@ Public Class SoftlockTests
         Assert.Equal("900150983cd24fb0d6963f7d28e17f72", Geräteinformationen.GetMD5("abc"))
     End Sub
 
-    ' Job 65: a device type the list does not know gets no compass, brightness control or DBX access.
+    ' A device type the list does not know gets no compass, brightness control or DBX access.
     <Fact>
     Public Sub Unbekanntes_Gerät_hat_keine_Sonderfunktionen()
         Assert.True(Geräteinformationen.unterstützt_WaitCursor)
