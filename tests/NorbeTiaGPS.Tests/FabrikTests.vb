@@ -29,12 +29,12 @@ Public Class FabrikTests
             Assert.IsType(erwartet(Bezeichnung), a)
             Assert.True(init = Not (TypeOf a Is GPS_internes_Modul OrElse TypeOf a Is GPS_Alrinor_GG02_03), Bezeichnung)
         Next
-        Dim flag As Boolean = True
-        Assert.Null(GPS_Antenne_Basis.GNSS_Antenne_zu_Antennentyp("keine", flag))
-        Assert.False(flag)
-        flag = True
-        Assert.Null(GPS_Antenne_Basis.GNSS_Antenne_zu_Antennentyp("unbekannt", flag))
-        Assert.False(flag)
+        Dim Verbindungsart_initialisieren As Boolean = True
+        Assert.Null(GPS_Antenne_Basis.GNSS_Antenne_zu_Antennentyp("keine", Verbindungsart_initialisieren))
+        Assert.False(Verbindungsart_initialisieren)
+        Verbindungsart_initialisieren = True
+        Assert.Null(GPS_Antenne_Basis.GNSS_Antenne_zu_Antennentyp("unbekannt", Verbindungsart_initialisieren))
+        Assert.False(Verbindungsart_initialisieren)
     End Sub
 
 End Class
