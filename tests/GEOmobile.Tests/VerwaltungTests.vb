@@ -290,7 +290,7 @@ Public Class VerwaltungTests
             Programmstart.frmMain_schließen()
         End Try
         Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Im aktuellen Meßstapel sind noch keine Berechnungen vorhanden!"))
-        Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & Integer.MinValue))
+        Assert.Equal("Nordseite", Wert(Daten("Stapel4.db"), "SELECT BEMERKUNG FROM BERECHNUNGEN WHERE DATEI = '1' AND TYP = " & CInt(Berechnung.Typdefinitionen.Dateibeginn)))
     End Sub
 
     ' The point filter with a start number and a symbol code gives only the points that have both.
