@@ -275,9 +275,9 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property ProgrammPfad() As String
         Get
             If _ProgrammPfad_CACHE IsNot Nothing Then Return _ProgrammPfad_CACHE
-            Dim theValue As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
-            _ProgrammPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
+            _ProgrammPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _ProgrammPfad_CACHE As String
@@ -291,10 +291,10 @@ Public NotInheritable Class Globale_Objekte
             If _ExportPfad_CACHE IsNot Nothing Then Return _ExportPfad_CACHE
             ' The trailing backslash makes the result end with a separator, so file names can be
             ' appended directly.
-            Dim theValue As String = System.IO.Path.Combine(ProgrammPfad, "Export\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _ExportPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ProgrammPfad, "Export\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _ExportPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _ExportPfad_CACHE As String
@@ -302,10 +302,10 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property ImportPfad() As String
         Get
             If _ImportPfad_CACHE IsNot Nothing Then Return _ImportPfad_CACHE
-            Dim theValue As String = System.IO.Path.Combine(ProgrammPfad, "Import\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _ImportPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ProgrammPfad, "Import\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _ImportPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _ImportPfad_CACHE As String
@@ -314,10 +314,10 @@ Public NotInheritable Class Globale_Objekte
         Get
             If _HilfetextePfad_CACHE IsNot Nothing Then Return _HilfetextePfad_CACHE
             ' Lives under ParameterPfad, so the first read also creates the Parameter folder.
-            Dim theValue As String = System.IO.Path.Combine(ParameterPfad, "Hilfetexte\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _HilfetextePfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ParameterPfad, "Hilfetexte\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _HilfetextePfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _HilfetextePfad_CACHE As String
@@ -334,10 +334,10 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property TransformationsSätzePfad() As String
         Get
             If _TransformationsSätzePfad_CACHE IsNot Nothing Then Return _TransformationsSätzePfad_CACHE
-            Dim theValue As String = System.IO.Path.Combine(ParameterPfad, "Transformation\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _TransformationsSätzePfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ParameterPfad, "Transformation\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _TransformationsSätzePfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _TransformationsSätzePfad_CACHE As String
@@ -345,10 +345,10 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property DatenPfad() As String
         Get
             If _DatenPfad_CACHE IsNot Nothing Then Return _DatenPfad_CACHE
-            Dim theValue As String = System.IO.Path.Combine(ProgrammPfad, "Daten\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _DatenPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ProgrammPfad, "Daten\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _DatenPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _DatenPfad_CACHE As String
@@ -356,10 +356,10 @@ Public NotInheritable Class Globale_Objekte
     Public Shared ReadOnly Property ParameterPfad() As String
         Get
             If _ParameterPfad_CACHE IsNot Nothing Then Return _ParameterPfad_CACHE
-            Dim theValue As String = System.IO.Path.Combine(ProgrammPfad, "Parameter\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _ParameterPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(ProgrammPfad, "Parameter\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _ParameterPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _ParameterPfad_CACHE As String
@@ -368,10 +368,10 @@ Public NotInheritable Class Globale_Objekte
         Get
             If _FotoPfad_CACHE IsNot Nothing Then Return _FotoPfad_CACHE
             ' Nested in DatenPfad, so reading it creates both folders when missing.
-            Dim theValue As String = System.IO.Path.Combine(DatenPfad, "Fotos\")
-            If System.IO.Directory.Exists(theValue) = False Then System.IO.Directory.CreateDirectory(theValue)
-            _FotoPfad_CACHE = theValue
-            Return theValue
+            Dim Pfad As String = System.IO.Path.Combine(DatenPfad, "Fotos\")
+            If System.IO.Directory.Exists(Pfad) = False Then System.IO.Directory.CreateDirectory(Pfad)
+            _FotoPfad_CACHE = Pfad
+            Return Pfad
         End Get
     End Property
     Private Shared _FotoPfad_CACHE As String
@@ -1043,9 +1043,9 @@ Public NotInheritable Class Globale_Objekte
             Get
                 ' Stored in the GEOINT store, so it applies to the device, not the project. Empty
                 ' or non-numeric text yields 0.
-                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress", 0)
-                If IsNumeric(tempStr) Then
-                    Return CLng(tempStr)
+                Dim Registrywert As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress", 0)
+                If IsNumeric(Registrywert) Then
+                    Return CLng(Registrywert)
                 Else
                     Return 0
                 End If
@@ -1065,9 +1065,9 @@ Public NotInheritable Class Globale_Objekte
                 Funktionen.RegWrite_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_GPS", value)
             End Set
             Get
-                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_GPS", 0)
-                If IsNumeric(tempStr) Then
-                    Return CLng(tempStr)
+                Dim Registrywert As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_GPS", 0)
+                If IsNumeric(Registrywert) Then
+                    Return CLng(Registrywert)
                 Else
                     Return 0
                 End If
@@ -1088,9 +1088,9 @@ Public NotInheritable Class Globale_Objekte
             Get
                 ' IsNumeric also accepts negative values, and CULng throws OverflowException on
                 ' them.
-                Dim tempStr As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_Disto", 0)
-                If IsNumeric(tempStr) Then
-                    Return CULng(tempStr)
+                Dim Registrywert As String = Funktionen.RegRead_MIDEVO("Verbindungen", "Bluetooth_DeviceAddress_Disto", 0)
+                If IsNumeric(Registrywert) Then
+                    Return CULng(Registrywert)
                 Else
                     Return 0
                 End If
@@ -1107,16 +1107,16 @@ Public NotInheritable Class Globale_Objekte
         Public Property GPS_KQ_prüfen() As String
             Get
                 If _GPS_KQ_prüfen_CACHE Is Nothing Then
-                    Dim tempStr As String = String.Empty
+                    Dim Standardwert As String = String.Empty
                     ' The INI choice is turned into the database code "0" or "1" and used only as
                     ' the default when the project has no entry.
                     Select Case INI_Werte_Klasse.GPS_KQ_prüfen
                         Case INI_Werte_Klasse.enum_GPS_KQ_prüfen.nur_Pos
-                            tempStr = "0"
+                            Standardwert = "0"
                         Case INI_Werte_Klasse.enum_GPS_KQ_prüfen.Pos_und_Höhe
-                            tempStr = "1"
+                            Standardwert = "1"
                     End Select
-                    _GPS_KQ_prüfen_CACHE = SQL_Datenbankzugriff.getParameter("GPS_KQ_prüfen", tempStr)
+                    _GPS_KQ_prüfen_CACHE = SQL_Datenbankzugriff.getParameter("GPS_KQ_prüfen", Standardwert)
                 End If
                 Return _GPS_KQ_prüfen_CACHE
             End Get
@@ -1145,14 +1145,14 @@ Public NotInheritable Class Globale_Objekte
         Public Property GPS_DOP_prüfen() As String
             Get
                 If _GPS_DOP_prüfen_CACHE Is Nothing Then
-                    Dim tempStr As String = String.Empty
+                    Dim Standardwert As String = String.Empty
                     Select Case INI_Werte_Klasse.GPS_DOP_prüfen
                         Case INI_Werte_Klasse.enum_GPS_DOP_prüfen.HDOP
-                            tempStr = "0"
+                            Standardwert = "0"
                         Case INI_Werte_Klasse.enum_GPS_DOP_prüfen.PDOP
-                            tempStr = "1"
+                            Standardwert = "1"
                     End Select
-                    _GPS_DOP_prüfen_CACHE = SQL_Datenbankzugriff.getParameter("GPS_DOP_prüfen", tempStr)
+                    _GPS_DOP_prüfen_CACHE = SQL_Datenbankzugriff.getParameter("GPS_DOP_prüfen", Standardwert)
                 End If
                 Return _GPS_DOP_prüfen_CACHE
             End Get
@@ -1365,12 +1365,12 @@ Public NotInheritable Class Globale_Objekte
                 ' of "1" is copied into the database, so a "0" or empty INI value is read again
                 ' from the INI after every Reset.
                 If _Punktcode_Kontrollpunkt_anbieten Is Nothing Then
-                    Dim tempstr As String = SQL_Datenbankzugriff.getParameter("Punktcode_Kontrollpunkt", String.Empty)
-                    If tempstr = String.Empty Then
-                        tempstr = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktcode_Kontrollpunkt_anbieten)
-                        If tempstr = "1" Then SQL_Datenbankzugriff.setParameter("Punktcode_Kontrollpunkt", "1")
+                    Dim Parameterwert As String = SQL_Datenbankzugriff.getParameter("Punktcode_Kontrollpunkt", String.Empty)
+                    If Parameterwert = String.Empty Then
+                        Parameterwert = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Punktcode_Kontrollpunkt_anbieten)
+                        If Parameterwert = "1" Then SQL_Datenbankzugriff.setParameter("Punktcode_Kontrollpunkt", "1")
                     End If
-                    _Punktcode_Kontrollpunkt_anbieten = tempstr
+                    _Punktcode_Kontrollpunkt_anbieten = Parameterwert
                 End If
                 ' Only "1" means true; an empty or any other stored value reads as false.
                 Return _Punktcode_Kontrollpunkt_anbieten = "1"
@@ -1419,22 +1419,22 @@ Public NotInheritable Class Globale_Objekte
             Get
                 If GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.PNR_OA_Automatik_verschiedene_Nummernbereiche) = "1" Then
                     If _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index) Is Nothing Then
-                        Dim tempstr As String = SQL_Datenbankzugriff.getParameter("NEU_PNR_" & OA_Index, String.Empty)
-                        If tempstr = String.Empty Then
-                            tempstr = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_" & OA_Index, String.Empty)
+                        Dim PNR_Text As String = SQL_Datenbankzugriff.getParameter("NEU_PNR_" & OA_Index, String.Empty)
+                        If PNR_Text = String.Empty Then
+                            PNR_Text = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_" & OA_Index, String.Empty)
 
-                            If tempstr <> String.Empty Then
+                            If PNR_Text <> String.Empty Then
                                 ' Assigning through the property writes the seed into the project
                                 ' database. For example, an empty "NEU_PNR_2" with a stored
                                 ' default "nächste_PNR_2" of "5000" stores "5000" under
                                 ' "NEU_PNR_2" and returns it. Later reads then come from the
                                 ' database.
-                                Höchste_Neupunkt_PNR_bisher(OA_Index) = tempstr
+                                Höchste_Neupunkt_PNR_bisher(OA_Index) = PNR_Text
                             Else
                                 _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index) = "0"
                             End If
                         Else
-                            _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index) = tempstr
+                            _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index) = PNR_Text
                         End If
                     End If
                     Return _höchste_Neupunkt_PNR_bisher_je_Objektart(OA_Index)
@@ -1442,11 +1442,11 @@ Public NotInheritable Class Globale_Objekte
                     If _höchste_Neupunkt_PNR_bisher Is Nothing Then
                         _höchste_Neupunkt_PNR_bisher = SQL_Datenbankzugriff.getParameter("NEU_PNR", String.Empty)
                         If _höchste_Neupunkt_PNR_bisher = String.Empty Then
-                            Dim tempstr As String = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_0", String.Empty)
-                            If tempstr <> String.Empty Then
+                            Dim PNR_Text As String = Funktionen.RegRead_MIDEVO("Grundeinstellungen_Default", "nächste_PNR_0", String.Empty)
+                            If PNR_Text <> String.Empty Then
                                 ' In single-range mode the setter ignores the index, so writing
                                 ' index 0 stores the seed under "NEU_PNR".
-                                Höchste_Neupunkt_PNR_bisher(0) = tempstr
+                                Höchste_Neupunkt_PNR_bisher(0) = PNR_Text
                             Else
                                 _höchste_Neupunkt_PNR_bisher = "0"
                             End If
@@ -1495,9 +1495,9 @@ Public NotInheritable Class Globale_Objekte
                     Dim VorhandeneErfassungslinienarten() As String = Split(tstr, "|-|")
                     _Linienerfassung_Linienarten_in_DB_CACHE = New List(Of String)
 
-                    For Each temp As String In VorhandeneErfassungslinienarten
-                        If temp.Trim = String.Empty Then Continue For
-                        _Linienerfassung_Linienarten_in_DB_CACHE.Add(temp)
+                    For Each Linienart As String In VorhandeneErfassungslinienarten
+                        If Linienart.Trim = String.Empty Then Continue For
+                        _Linienerfassung_Linienarten_in_DB_CACHE.Add(Linienart)
                     Next
 
                     If _Linienerfassung_Linienarten_in_DB_CACHE.Count = 0 Then
@@ -1514,14 +1514,14 @@ Public NotInheritable Class Globale_Objekte
                 ' Only exactly empty entries are skipped here, whereas the getter also drops
                 ' whitespace-only ones. For example, {"Zaun", "", "Mauer"} is stored as
                 ' "Zaun|-|Mauer".
-                Dim tstr As String = String.Empty
-                For Each temp As String In value
-                    If temp = String.Empty Then Continue For
-                    If tstr <> String.Empty Then tstr += "|-|"
-                    tstr += temp
+                Dim Linienarten_Text As String = String.Empty
+                For Each Linienart As String In value
+                    If Linienart = String.Empty Then Continue For
+                    If Linienarten_Text <> String.Empty Then Linienarten_Text += "|-|"
+                    Linienarten_Text += Linienart
                 Next
 
-                SQL_Datenbankzugriff.setParameter("Linienerfassung_Linienarten", tstr)
+                SQL_Datenbankzugriff.setParameter("Linienerfassung_Linienarten", Linienarten_Text)
                 ' The cache keeps the caller's list object including any empty entries. Later
                 ' changes to that list show up in the cache but not in the database.
                 _Linienerfassung_Linienarten_in_DB_CACHE = value
@@ -1678,10 +1678,10 @@ Public NotInheritable Class Globale_Objekte
         ''' </summary>
         Public Shared ReadOnly Property TPS1100_BR() As Integer
             Get
-                Dim tstr As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TPS1100_BR).Trim
-                Select Case tstr
+                Dim INI_Wert As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.TPS1100_BR).Trim
+                Select Case INI_Wert
                     Case "2400", "4800", "9600", "19200"
-                        Return tstr
+                        Return INI_Wert
                     Case Else
                         Return 9600
                 End Select
@@ -1693,10 +1693,10 @@ Public NotInheritable Class Globale_Objekte
         ''' </summary>
         Public Shared ReadOnly Property TrafoRestVertArt() As Integer
             Get
-                Dim tstr As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Trafo_RestVertArt).Trim
-                Select Case tstr
+                Dim INI_Wert As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.Trafo_RestVertArt).Trim
+                Select Case INI_Wert
                     Case "0", "1", "2"
-                        Return tstr
+                        Return INI_Wert
                     Case Else
                         Return 0
                 End Select
@@ -1721,12 +1721,12 @@ Public NotInheritable Class Globale_Objekte
                 End Select
             End Get
             Set(ByVal value As enum_GPS_KQ_prüfen)
-                Dim tstr As String
+                Dim INI_Wert As String
                 Select Case value
-                    Case enum_GPS_KQ_prüfen.nur_Pos : tstr = "nur Pos."
-                    Case Else : tstr = "Pos. + Höhe"
+                    Case enum_GPS_KQ_prüfen.nur_Pos : INI_Wert = "nur Pos."
+                    Case Else : INI_Wert = "Pos. + Höhe"
                 End Select
-                GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.GPS_KQ_prüfen, tstr)
+                GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.GPS_KQ_prüfen, INI_Wert)
             End Set
         End Property
 
@@ -1744,12 +1744,12 @@ Public NotInheritable Class Globale_Objekte
                 End Select
             End Get
             Set(ByVal value As enum_GPS_DOP_prüfen)
-                Dim tstr As String
+                Dim INI_Wert As String
                 Select Case value
-                    Case enum_GPS_DOP_prüfen.PDOP : tstr = "PDOP"
-                    Case Else : tstr = "HDOP"
+                    Case enum_GPS_DOP_prüfen.PDOP : INI_Wert = "PDOP"
+                    Case Else : INI_Wert = "HDOP"
                 End Select
-                GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.GPS_DOP_prüfen, tstr)
+                GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.GPS_DOP_prüfen, INI_Wert)
             End Set
         End Property
 
