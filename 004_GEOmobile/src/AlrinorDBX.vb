@@ -194,11 +194,11 @@ Public NotInheritable Class AlrinorDBX
         ' Convert.ToInt64 rounds first. An 8-digit value gives its first two digits, e.g. 32512345
         ' gives 32. A 7-digit value gives "3" plus its first digit, e.g. 2512345 gives 32. Other
         ' lengths return 0.
-        Dim tmp As String = Convert.ToInt64(RW).ToString
-        If tmp.Length = 8 Then
-            Return CInt(tmp.Substring(0, 2))
-        ElseIf tmp.Length = 7 Then
-            Return CInt("3" & CInt(tmp.Substring(0, 1)))
+        Dim RW_Text As String = Convert.ToInt64(RW).ToString
+        If RW_Text.Length = 8 Then
+            Return CInt(RW_Text.Substring(0, 2))
+        ElseIf RW_Text.Length = 7 Then
+            Return CInt("3" & CInt(RW_Text.Substring(0, 1)))
         End If
         Return Nothing
     End Function
@@ -229,51 +229,51 @@ Public NotInheritable Class AlrinorDBX
         <CLSCompliant(False)>
         Public Epochen_in_ms As ULong = 0
         Public Shared Function Von_CSV_Zeile(line As String, Optional ByVal alle_Messdaten_einlesen As Boolean = False) As Punkte
-            Dim tmp() As String = line.Split(","c)
-            tmp(tmp.Length - 1) = tmp(tmp.Length - 1).Replace(";", String.Empty)
+            Dim Felder() As String = line.Split(","c)
+            Felder(Felder.Length - 1) = Felder(Felder.Length - 1).Replace(";", String.Empty)
             Dim punkt As New Punkte
-            punkt.ist_gemessen = (tmp(0) = "1")
-            punkt.Punktnummer = tmp(1)
+            punkt.ist_gemessen = (Felder(0) = "1")
+            punkt.Punktnummer = Felder(1)
             ' The file uses "." as decimal separator. Swapping it to "," lets CDbl parse it, which
             ' needs a current culture with "," as decimal separator.
-            Dim x As Double = CDbl(tmp(4).Replace(".", ","))
-            Dim y As Double = CDbl(tmp(5).Replace(".", ","))
-            Dim h As Double = CDbl(tmp(6).Replace(".", ","))
+            Dim x As Double = CDbl(Felder(4).Replace(".", ","))
+            Dim y As Double = CDbl(Felder(5).Replace(".", ","))
+            Dim h As Double = CDbl(Felder(6).Replace(".", ","))
             ' Column layout: 0 measured flag ("1"), 1 point number, 2 datum kind, 3 coordinate
             ' system kind, 4 to 6 ordinates, 7 onward quality data.
-            punkt.ETRSKoordinate = getKoordinate(CType(CInt(tmp(2)), GeodeticDatumKindT), CType(CInt(tmp(3)), CoordSystemKindT), x, y, h)
+            punkt.ETRSKoordinate = getKoordinate(CType(CInt(Felder(2)), GeodeticDatumKindT), CType(CInt(Felder(3)), CoordSystemKindT), x, y, h)
             ' The quality columns run up to index 16, so lines with fewer than 17 fields fail
             ' here. Empty or non-numeric fields keep the -1 or 0 defaults.
             If alle_Messdaten_einlesen Then
-                If tmp(7) <> String.Empty Then
-                    If IsNumeric(tmp(7)) Then punkt.PDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(7).Replace(".", ",")), 1)
+                If Felder(7) <> String.Empty Then
+                    If IsNumeric(Felder(7)) Then punkt.PDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(Felder(7).Replace(".", ",")), 1)
                 End If
-                If tmp(8) <> String.Empty Then
-                    If IsNumeric(tmp(8)) Then punkt.HDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(8).Replace(".", ",")), 1)
+                If Felder(8) <> String.Empty Then
+                    If IsNumeric(Felder(8)) Then punkt.HDOP = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(Felder(8).Replace(".", ",")), 1)
                 End If
-                If tmp(9) <> String.Empty Then
-                    If IsNumeric(tmp(9)) Then punkt.Antennenhöhe = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(9).Replace(".", ",")), 2)
+                If Felder(9) <> String.Empty Then
+                    If IsNumeric(Felder(9)) Then punkt.Antennenhöhe = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(Felder(9).Replace(".", ",")), 2)
                 End If
-                If tmp(10) <> String.Empty Then
-                    If IsNumeric(tmp(10)) Then punkt.Satelliten_Gesamt = CInt(tmp(10).Replace(".", ","))
+                If Felder(10) <> String.Empty Then
+                    If IsNumeric(Felder(10)) Then punkt.Satelliten_Gesamt = CInt(Felder(10).Replace(".", ","))
                 End If
-                If tmp(11) <> String.Empty Then
-                    If IsNumeric(tmp(11)) Then punkt.Satelliten_GPS = CInt(tmp(11).Replace(".", ","))
+                If Felder(11) <> String.Empty Then
+                    If IsNumeric(Felder(11)) Then punkt.Satelliten_GPS = CInt(Felder(11).Replace(".", ","))
                 End If
-                If tmp(12) <> String.Empty Then
-                    If IsNumeric(tmp(12)) Then punkt.KQ_2D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(12).Replace(".", ",")), 3)
+                If Felder(12) <> String.Empty Then
+                    If IsNumeric(Felder(12)) Then punkt.KQ_2D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(Felder(12).Replace(".", ",")), 3)
                 End If
-                If tmp(13) <> String.Empty Then
-                    If IsNumeric(tmp(13)) Then punkt.KQ_3D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(tmp(13).Replace(".", ",")), 3)
+                If Felder(13) <> String.Empty Then
+                    If IsNumeric(Felder(13)) Then punkt.KQ_3D = Global.NorbeTia.Basis.Funktionen.Runden(Convert.ToDouble(Felder(13).Replace(".", ",")), 3)
                 End If
-                If tmp(14) <> String.Empty Then
-                    If IsNumeric(tmp(14)) Then punkt.GPS_Zeit_seit_Wochenbeginn_in_ms = CULng(tmp(14).Replace(".", ","))
+                If Felder(14) <> String.Empty Then
+                    If IsNumeric(Felder(14)) Then punkt.GPS_Zeit_seit_Wochenbeginn_in_ms = CULng(Felder(14).Replace(".", ","))
                 End If
-                If tmp(15) <> String.Empty Then
-                    If IsNumeric(tmp(15)) Then punkt.GPS_Woche = CInt(tmp(15).Replace(".", ","))
+                If Felder(15) <> String.Empty Then
+                    If IsNumeric(Felder(15)) Then punkt.GPS_Woche = CInt(Felder(15).Replace(".", ","))
                 End If
-                If tmp(16) <> String.Empty Then
-                    If IsNumeric(tmp(16)) Then punkt.Epochen_in_ms = CULng(tmp(16).Replace(".", ","))
+                If Felder(16) <> String.Empty Then
+                    If IsNumeric(Felder(16)) Then punkt.Epochen_in_ms = CULng(Felder(16).Replace(".", ","))
                 End If
                 punkt.ETRSKoordinate.H += punkt.Antennenhöhe
             End If

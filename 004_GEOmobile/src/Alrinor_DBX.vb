@@ -78,15 +78,15 @@ Partial Public NotInheritable Class Datenaustausch
 
                 '''bei alphanum. Punktnummern alphanumerischen Teil entfernen
                 If Not IsNumeric(Punkt.PNR) Then
-                    Dim s_tmp As String = ""
+                    Dim PNR_Ziffern As String = ""
                     For ii As Integer = 0 To Punkt.PNR.Length - 1
                         ' Only digits and dots are kept. For example, "P12a.3" becomes "12.3", and
                         ' "ABC" becomes empty.
                         If IsNumeric(Punkt.PNR.Substring(ii, 1)) OrElse Punkt.PNR.Substring(ii, 1) = "." Then
-                            s_tmp += Punkt.PNR.Substring(ii, 1)
+                            PNR_Ziffern += Punkt.PNR.Substring(ii, 1)
                         End If
                     Next
-                    Punkt.PNR = s_tmp
+                    Punkt.PNR = PNR_Ziffern
                     _alphanumerische_Punktnummern_vorhanden = True
                 End If
 

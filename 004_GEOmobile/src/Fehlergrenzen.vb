@@ -100,13 +100,13 @@ Public NotInheritable Class Fehlergrenzen
 			' With 15 members this runs i from 0 to 14, which covers every member only while the
 			' values stay 0 to 14 without gaps.
 			Dim Anzahl_Fehlergrenzen As Integer = OpenNETCF.Enum2.GetValues(GetType(mögliche_Fehlergrenzen)).Length
-			Dim test As String
+			Dim Bezeichnung As String
 			For i As Integer = 0 To Anzahl_Fehlergrenzen - 1
-				test = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(CType(i, mögliche_Fehlergrenzen)).Trim.ToLower
+				Bezeichnung = Fehlergrenzen.Bezeichnung_zu_Fehlergrenze(CType(i, mögliche_Fehlergrenzen)).Trim.ToLower
 				' Skips index 0 and any value without a label. Otherwise an empty stored name
 				' would match an empty label and select nicht_definiert.
-				If Not String.IsNullOrEmpty(test) Then
-					If test = Bezeichnung_Fehlergrenze Then
+				If Not String.IsNullOrEmpty(Bezeichnung) Then
+					If Bezeichnung = Bezeichnung_Fehlergrenze Then
 						Fehlergrenze = CType(i, mögliche_Fehlergrenzen)
 						' The first matching label wins, so two members sharing a label would make
 						' the later one unreachable through the settings.

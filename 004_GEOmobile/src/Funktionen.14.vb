@@ -93,21 +93,21 @@ Partial Public NotInheritable Class Funktionen
     ''' connection is closed only if it was initialised and the user answers Yes.
     ''' </summary>
     Public Shared Sub Tachymeterverbindung_ggf_schließen(Optional ByVal ggf_mit_Abfrage As Boolean = True)
-        Dim mach_es As Boolean = False
+        Dim Verbindung_schließen As Boolean = False
         If Not Tachymetertreiber Is Nothing Then
             If Not ggf_mit_Abfrage Then
-                mach_es = True
+                Verbindung_schließen = True
             Else
                 If Not Tachymeterverbindung_offen_halten() Then
-                    mach_es = True
+                    Verbindung_schließen = True
                 Else
                     If Tachymetertreiber.SchnittstellenManager_Verbindung_wurde_initialisiert() AndAlso Messagebox_mit_Standardbuttons_anzeigen("Tachymeterverbindung trennen?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxIcon.Question, System.Windows.Forms.MessageBoxDefaultButton.Button2) = MsgBoxResult.Yes Then
-                        mach_es = True
+                        Verbindung_schließen = True
                     End If
                 End If
             End If
         End If
-        If mach_es Then
+        If Verbindung_schließen Then
             Cursor_Waitcursor()
             ' Lets the wait cursor paint before the close call blocks the UI thread.
             Application.DoEvents()

@@ -405,17 +405,17 @@ Partial Public NotInheritable Class Funktionen
             Dim gps_Punktdaten As New frmGPS_Messung.PNR_gemittelte_Koordinaten()
             Dim aktuellster_GGA_Extended As GPS_Datensatz = GPS_Funktionen.Hole_aktuellsten_Satz_aus_Cache(GPS_Daten, GPS_Datensatz.mögliche_Arten.GGA_String)
             If Not aktuellster_GGA_Extended Is Nothing Then
-                Dim Breite_Breite, Breite_Länge As Double
-                Breite_Breite = GPS_Funktionen.Breite_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Breite)
-                Breite_Länge = GPS_Funktionen.Länge_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Länge)
+                Dim Breite, Länge As Double
+                Breite = GPS_Funktionen.Breite_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Breite)
+                Länge = GPS_Funktionen.Länge_ToDouble(aktuellster_GGA_Extended.Daten_GGA.Länge)
                 Try
                     ' Decimal degrees, as the sun angle of the stake-out reads them.
-                    gps_Punktdaten.GGA_Breite = Breite_Breite
-                    gps_Punktdaten.GGA_Länge = Breite_Länge
+                    gps_Punktdaten.GGA_Breite = Breite
+                    gps_Punktdaten.GGA_Länge = Länge
                 Catch ex As Exception
 
                 End Try
-                Koordinatentransformation_Geografisch_UTM(Breite_Breite, Breite_Länge, gps_Punktdaten.Y, gps_Punktdaten.X, False)
+                Koordinatentransformation_Geografisch_UTM(Breite, Länge, gps_Punktdaten.Y, gps_Punktdaten.X, False)
                 Dim Korrektur As Double = 0.0
 
 

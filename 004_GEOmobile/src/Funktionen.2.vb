@@ -542,11 +542,11 @@ Partial Public NotInheritable Class Funktionen
                         End If
                     Next
                 End If
-                Dim GewstXstring As String = "Punktnummer"
+                Dim Spaltenüberschrift_PNR As String = "Punktnummer"
                 If ist_Hochformat_Bildschirm() Then
-                    GewstXstring = "PNR"
+                    Spaltenüberschrift_PNR = "PNR"
                 End If
-                myfrmAuswahlhilfe.init_eigene_Werteliste(IdentPNR, String.Empty, "Punkt wählen", IdentPkt_YKoord, IdentPkt_XKoord, Lagestatus_temp, GewstXstring, "Y", "X", "LST", IdentPkt_Objekte, IdentLagen, IdentPlage, Gefunden, True, "alle Punkte", "gefilterte Punkte")
+                myfrmAuswahlhilfe.init_eigene_Werteliste(IdentPNR, String.Empty, "Punkt wählen", IdentPkt_YKoord, IdentPkt_XKoord, Lagestatus_temp, Spaltenüberschrift_PNR, "Y", "X", "LST", IdentPkt_Objekte, IdentLagen, IdentPlage, Gefunden, True, "alle Punkte", "gefilterte Punkte")
                 myfrmAuswahlhilfe.TopMost = True
                 If myfrmAuswahlhilfe.ShowDialog() = DialogResult.OK Then
                     auswahlergebnis = myfrmAuswahlhilfe.Gewählte_Bezeichnung

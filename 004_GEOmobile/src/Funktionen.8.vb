@@ -537,9 +537,9 @@ Partial Public NotInheritable Class Funktionen
         Using ctrl As New ctrlInputbox(Titel, Pflichteingabe, Text_Vorbelegung, Feld_Beschriftung, Combobox_Werte, SelectionStart, numerischeEingabe)
             ' The wait cursor is swapped for the default while the dialog is open and restored
             ' afterwards.
-            Dim warTorte As Boolean = (Cursor.Current Is Cursors.WaitCursor)
+            Dim war_WaitCursor As Boolean = (Cursor.Current Is Cursors.WaitCursor)
             Using ovl As New MideVo_Controls.NorbeTia_OverlayForm
-                If warTorte = True Then
+                If war_WaitCursor = True Then
                     Cursor_Default()
                 End If
                 ctrl.Location = Funktionen.zentrierte_Location_für_Control(ctrl)
@@ -573,7 +573,7 @@ Partial Public NotInheritable Class Funktionen
             ' returned.
             ist_abgebrochen = (ctrl.DialogResult <> Windows.Forms.DialogResult.OK)
 
-            If warTorte Then
+            If war_WaitCursor Then
                 Cursor_Waitcursor()
             End If
             _Inputbox_wird_angezeigt = False

@@ -253,7 +253,7 @@ Partial Public NotInheritable Class Funktionen
             End If
         End If
 
-        Dim back As String
+        Dim Rückgabe As String
 
         Try
 
@@ -272,17 +272,17 @@ Partial Public NotInheritable Class Funktionen
             ' Only a dot after the first character counts as an extension. For example, "Job.txt"
             ' becomes "Job_2345_MMdd_HHmmss.XCF".
             If Dateiname_einfach.LastIndexOf(".") > 0 Then
-                back = Dateiname_einfach.Substring(0, Dateiname_einfach.LastIndexOf(".")) & "_"
+                Rückgabe = Dateiname_einfach.Substring(0, Dateiname_einfach.LastIndexOf(".")) & "_"
             Else
-                back = Dateiname_einfach & "_"
+                Rückgabe = Dateiname_einfach & "_"
             End If
-            back = back & punktname & "_"
+            Rückgabe = Rückgabe & punktname & "_"
 
-            back = back & Now.ToString("MMdd") & "_"
+            Rückgabe = Rückgabe & Now.ToString("MMdd") & "_"
 
-            back = back & Now.ToString("HHmmss")
+            Rückgabe = Rückgabe & Now.ToString("HHmmss")
 
-            back = back & ".XCF"
+            Rückgabe = Rückgabe & ".XCF"
 
         Catch ex As Exception
             Fehlerdialog(ex, "Fehler bei der Vervollständigung des Dateinamens (Eingangswert: '" & Dateiname_einfach & "')")
@@ -290,7 +290,7 @@ Partial Public NotInheritable Class Funktionen
             Return Dateiname_einfach
         End Try
 
-        Return back
+        Return Rückgabe
 
     End Function
 

@@ -161,8 +161,8 @@ Partial Public NotInheritable Class Funktionen
     Public Shared Function ActiveControl(ByVal Parent As Control) As Control
         If Parent.Focused Then Return Parent
         For i As Integer = 0 To Parent.Controls.Count - 1
-            Dim tmp As Control = ActiveControl(Parent.Controls.Item(i))
-            If tmp IsNot Nothing Then Return tmp
+            Dim aktives_Control As Control = ActiveControl(Parent.Controls.Item(i))
+            If aktives_Control IsNot Nothing Then Return aktives_Control
         Next
         Return Nothing
     End Function

@@ -353,7 +353,7 @@ Partial Public NotInheritable Class Funktionen
         Public Shared Function Messdaten_als_Berechnungsschritt_Eigenschaften(ByVal MD As String) As List(Of Global.NorbeTia.GPS.GPS_Datensatz)
 
             Dim Berechnungsschritt_GPS_Daten As List(Of Global.NorbeTia.GPS.GPS_Datensatz)
-            Dim temp() As String
+            Dim Datensatztexte() As String
 
             Berechnungsschritt_GPS_Daten = New List(Of Global.NorbeTia.GPS.GPS_Datensatz)
 
@@ -362,9 +362,9 @@ Partial Public NotInheritable Class Funktionen
                 ' Because of the trailing separator the last element is empty, and it is passed to
                 ' GPS_Datensatz like every other element. An empty MD also yields one empty
                 ' element.
-                temp = Split(MD, "|||")
-                For i As Integer = 0 To temp.Length - 1
-                    Berechnungsschritt_GPS_Daten.Add(New Global.NorbeTia.GPS.GPS_Datensatz(temp(i), False))
+                Datensatztexte = Split(MD, "|||")
+                For i As Integer = 0 To Datensatztexte.Length - 1
+                    Berechnungsschritt_GPS_Daten.Add(New Global.NorbeTia.GPS.GPS_Datensatz(Datensatztexte(i), False))
                 Next
             Catch ex As Exception
                 ' On error the records parsed so far are returned.

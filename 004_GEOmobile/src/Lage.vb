@@ -109,7 +109,7 @@ Public NotInheritable Class Lagestatus
         Public Abbildung As Abbildungen
 
         Public Sub MFaktorenBerechnen()
-            Dim Dum1, Dum2, Dum3, dum4 As Double
+            Dim Abstand_MRW, Höhe_Flächen, Höhe_Strecken, MRW_km As Double
 
             Dim isValid As Boolean = True
             ' An Integer compared with Nothing tests for 0, so a zero radius leaves both
@@ -137,32 +137,32 @@ Public NotInheritable Class Lagestatus
                 End If
             End If
 
-            ' Dum1 is the offset of MRW from 500, Dum2 the height used for areas, and Dum3 the
-            ' height used for distances.
-            If FlächenUeberMGH = False Then Dum2 = 0 Else Dum2 = MGH
+            ' Abstand_MRW is the offset of MRW from 500, Höhe_Flächen the height used for areas,
+            ' and Höhe_Strecken the height used for distances.
+            If FlächenUeberMGH = False Then Höhe_Flächen = 0 Else Höhe_Flächen = MGH
 
-            dum4 = MRW
-            If KooStreckenMGH = False Then Dum3 = 0 Else Dum3 = MGH
-            If dum4 = Nothing Then Dum1 = 0 Else Dum1 = 500 - dum4
+            MRW_km = MRW
+            If KooStreckenMGH = False Then Höhe_Strecken = 0 Else Höhe_Strecken = MGH
+            If MRW_km = Nothing Then Abstand_MRW = 0 Else Abstand_MRW = 500 - MRW_km
 
             ' From here on, any runtime error skips to the next statement, so a failed step
             ' leaves the earlier factor in place.
             On Error Resume Next
             If Abbildung = Abbildungen.UTM Then
                 'Berechnung von Qstr und QFlächen
-                QStr = 1 + ((Dum1 ^ 2 / (1.9984003200000002 * CDbl(Erdradius) ^ 2)) - Dum3 / 1000 / CDbl(Erdradius) - 0.0004) * 1000 / 1000
-                Qflaeche = 1 + ((Dum1 ^ 2 / (1.9984003200000002 * CDbl(Erdradius) ^ 2)) - (Dum2 / 1000) / CDbl(Erdradius) - 0.0004) * 1000 / 1000
+                QStr = 1 + ((Abstand_MRW ^ 2 / (1.9984003200000002 * CDbl(Erdradius) ^ 2)) - Höhe_Strecken / 1000 / CDbl(Erdradius) - 0.0004) * 1000 / 1000
+                Qflaeche = 1 + ((Abstand_MRW ^ 2 / (1.9984003200000002 * CDbl(Erdradius) ^ 2)) - (Höhe_Flächen / 1000) / CDbl(Erdradius) - 0.0004) * 1000 / 1000
                 Qflaeche = Qflaeche ^ 2
-                If dum4 = Nothing Then
+                If MRW_km = Nothing Then
                     QStr = 1
                     Qflaeche = QStr ^ 2
                 End If
             Else
-                ' Example: Erdradius 6381, MRW 400 and MGH 300 with both flags set give Dum1
+                ' Example: Erdradius 6381, MRW 400 and MGH 300 with both flags set give Abstand_MRW
                 ' 100 and QStr = 1 + 0.0001228 - 0.0000470 = 1.0000758, and Qflaeche about
                 ' 1.0001516.
-                QStr = 1 + ((Dum1 ^ 2 / (2 * (Erdradius / 1000) ^ 2)) - (Dum3 / (Erdradius / 1000))) / 1000000
-                Qflaeche = 1 + ((Dum1 ^ 2 / (2 * (Erdradius / 1000) ^ 2)) - (Dum2 / (Erdradius / 1000))) / 1000000
+                QStr = 1 + ((Abstand_MRW ^ 2 / (2 * (Erdradius / 1000) ^ 2)) - (Höhe_Strecken / (Erdradius / 1000))) / 1000000
+                Qflaeche = 1 + ((Abstand_MRW ^ 2 / (2 * (Erdradius / 1000) ^ 2)) - (Höhe_Flächen / (Erdradius / 1000))) / 1000000
                 Qflaeche = Qflaeche ^ 2
                 ' An MRW of 0 means no mean easting is known, so both factors become 1.
                 If MRW = Nothing Then
@@ -174,13 +174,13 @@ Public NotInheritable Class Lagestatus
             If Land = "TH" Then
                 ' These "TH" formulas replace the values above. For GK the area factor is not
                 ' 1 even when MRW is 0.
-                If Abbildung = Abbildungen.GaußKrüger Then Qflaeche = 1 / (1 - (Dum1 ^ 2 / CDbl(Erdradius) ^ 2) + (0.0000082399999999999996))
+                If Abbildung = Abbildungen.GaußKrüger Then Qflaeche = 1 / (1 - (Abstand_MRW ^ 2 / CDbl(Erdradius) ^ 2) + (0.0000082399999999999996))
                 If Abbildung = Abbildungen.UTM Then
-                    Dim Dum_M0 As Double = 0.9996
+                    Dim M0 As Double = 0.9996
                     ' Uses MGH regardless of KooStreckenMGH.
-                    Dum3 = MGH / 1000
-                    QStr = Dum_M0 * (1 - (Dum3 / Erdradius) + (Dum1 ^ 2 / (2 * CDbl(Erdradius) ^ 2)))
-                    Qflaeche = (Dum_M0 ^ 2) * (1 - (Dum3 / (Erdradius)) + (Dum1 ^ 2 / (2 * CDbl(Erdradius) ^ 2))) ^ 2
+                    Höhe_Strecken = MGH / 1000
+                    QStr = M0 * (1 - (Höhe_Strecken / Erdradius) + (Abstand_MRW ^ 2 / (2 * CDbl(Erdradius) ^ 2)))
+                    Qflaeche = (M0 ^ 2) * (1 - (Höhe_Strecken / (Erdradius)) + (Abstand_MRW ^ 2 / (2 * CDbl(Erdradius) ^ 2))) ^ 2
                 End If
             End If
             ' lokal always ends with both factors at 1, overriding everything above.

@@ -232,7 +232,7 @@ Public NotInheritable Class Auswertung
                                         ' VB array bounds are inclusive, so y - i + 1 slots are
                                         ' created. For i = 5 and y = 8 that is slots 0 to 3. Only
                                         ' the first punktanzahl slots are filled.
-                                        Dim tmpArray(y - i) As String
+                                        Dim Spline_PNRs(y - i) As String
                                         Dim punktanzahl As Integer = 0
 
                                         For p = i To y
@@ -241,18 +241,18 @@ Public NotInheritable Class Auswertung
                                                 If .SY = Optionen.SY_81_Linienpunkt _
                                                 OrElse (p = i OrElse p = y) Then
                                                     .verarbeitet = True
-                                                    tmpArray(punktanzahl) = .PNR : punktanzahl += 1
+                                                    Spline_PNRs(punktanzahl) = .PNR : punktanzahl += 1
                                                 End If
                                             End With
                                         Next p
-                                        ReDim Preserve tmpArray(punktanzahl - 1)
+                                        ReDim Preserve Spline_PNRs(punktanzahl - 1)
                                         Parallelmass = Parallelmaß_vom_Linienanfang_ermitteln(Linienerfassungen, i)
                                         LinienObjekt_hinzufügen(Ergebnisliste, New Linienerfassung_Basis.LinienObjekt(Linienerfassung_Basis.eObjektTyp.Spline, _
                                                                                                              .Linienart, .BerechnungID, Parallelmass, i, _
                                                                                                              False, _
                                                                                                              0, _
                                                                                                              False, _
-                                                                                                             tmpArray))
+                                                                                                             Spline_PNRs))
                                         ' A spline was built, so the three-point arc test below is
                                         ' skipped for this 82.
                                         Continue For

@@ -727,39 +727,39 @@ Public Class ctrlAuswahlhilfe
         SmartGrid1.Columns(4).Width = 0
         SmartGrid1.ColumnHeadersVisible = False
 
-        Dim check2 As Boolean
-        Dim check3 As Boolean
-        Dim check4 As Boolean
+        Dim Spalte2_belegt As Boolean
+        Dim Spalte3_belegt As Boolean
+        Dim Spalte4_belegt As Boolean
         If SmartGrid1.Rows.Count > 0 Then
             ' The cell count of row 0 decides how many text columns are shown: 3 cells give two, 4
             ' give three, and 5 give four.
             If SmartGrid1.Rows(0).StringData.Length = 3 Then
-                check2 = True
+                Spalte2_belegt = True
             ElseIf SmartGrid1.Rows(0).StringData.Length = 4 Then
-                check2 = True
-                check3 = True
+                Spalte2_belegt = True
+                Spalte3_belegt = True
             ElseIf SmartGrid1.Rows(0).StringData.Length = 5 Then
-                check2 = True
-                check3 = True
-                check4 = True
+                Spalte2_belegt = True
+                Spalte3_belegt = True
+                Spalte4_belegt = True
             End If
 
         End If
         ' Each layout adds up to 225 before scaling: 115+110, 105+60+60, and 100+50+50+25.
-        If check2 = True AndAlso check3 = False Then
+        If Spalte2_belegt = True AndAlso Spalte3_belegt = False Then
             SmartGrid1.Columns(1).Width = 115 * Skalierungsfaktor_X
             SmartGrid1.Columns(2).Width = 110 * Skalierungsfaktor_X
-        ElseIf check2 = True AndAlso check3 = True AndAlso check4 = False Then
+        ElseIf Spalte2_belegt = True AndAlso Spalte3_belegt = True AndAlso Spalte4_belegt = False Then
             SmartGrid1.Columns(1).Width = 105 * Skalierungsfaktor_X 'Bei 'Fixierungsartennummer ist dies zu gering.'
             SmartGrid1.Columns(2).Width = 60 * Skalierungsfaktor_X
             SmartGrid1.Columns(3).Width = 60 * Skalierungsfaktor_X
-        ElseIf check2 = True AndAlso check3 = True AndAlso check4 = True Then
+        ElseIf Spalte2_belegt = True AndAlso Spalte3_belegt = True AndAlso Spalte4_belegt = True Then
             SmartGrid1.Columns(1).Width = 100 * Skalierungsfaktor_X
             SmartGrid1.Columns(2).Width = 50 * Skalierungsfaktor_X
             SmartGrid1.Columns(3).Width = 50 * Skalierungsfaktor_X
             SmartGrid1.Columns(4).Width = 25 * Skalierungsfaktor_X
         End If
-        If check2 = True Then SmartGrid1.ColumnHeadersVisible = True
+        If Spalte2_belegt = True Then SmartGrid1.ColumnHeadersVisible = True
 
     End Sub
 

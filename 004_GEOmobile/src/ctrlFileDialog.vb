@@ -149,20 +149,20 @@ Public Class ctrlFileDialog
                         'es handelt sich gemäss Name um den ein Verzeichnis Teil des Pfads
                         Dim tn As TreeNode = Tree_Verzeichnisse.Nodes(0).Nodes(i)
                         'Navigieren in Sub-Verzeichnisse der Ebenen 2..n des Startpfads:
-                        Dim x1 As Integer = 1
+                        Dim Ebene As Integer = 1
                         While True
                             tn.Expand()
                             ' Each selection fires AfterSelect, so the files of every level on the
                             ' way are listed. The deepest matching folder stays selected.
                             Tree_Verzeichnisse.SelectedNode = tn
-                            If x1 >= Pfad_Gespalten.Length Then Exit While 'Abruch falls letzte Ebene erreicht
+                            If Ebene >= Pfad_Gespalten.Length Then Exit While 'Abruch falls letzte Ebene erreicht
                             Dim gefunden As Boolean = False
                             For y As Integer = 0 To tn.Nodes.Count - 1
                                 'Vgl(Node.Text_i mit Gespaltener Pfad an Stelle i):
-                                If (tn.Nodes(y).Text.ToLower = Pfad_Gespalten(x1).ToLower) Then
+                                If (tn.Nodes(y).Text.ToLower = Pfad_Gespalten(Ebene).ToLower) Then
                                     'es handelt sich gemäss Name um den ein Verzeichnis Teil des Pfads
                                     tn = tn.Nodes(y)
-                                    x1 += 1
+                                    Ebene += 1
                                     gefunden = True
                                     Exit For
                                 End If

@@ -65,21 +65,21 @@ Public Class ctrlFolderBrowseDialog
                     _StartPfad = _StartPfad.Substring(1)
                 End If
 
-                Dim tmps() As String = _StartPfad.Split(New Char() {"\"c})
+                Dim Pfadteile() As String = _StartPfad.Split(New Char() {"\"c})
                 For i As Integer = 0 To Tree_Verzeichnisse.Nodes(0).Nodes.Count - 1
-                    If Tree_Verzeichnisse.Nodes(0).Nodes(i).Text.ToLower = tmps(0).ToLower Then
-                        Dim tmp As TreeNode = Tree_Verzeichnisse.Nodes(0).Nodes(i)
+                    If Tree_Verzeichnisse.Nodes(0).Nodes(i).Text.ToLower = Pfadteile(0).ToLower Then
+                        Dim Knoten As TreeNode = Tree_Verzeichnisse.Nodes(0).Nodes(i)
                         Dim abwärts As Integer = 1
 ' Descends one level per matching segment, ignoring case; at the first segment with no match the
 ' deepest matched folder stays selected.
 weiter:
-                        tmp.Expand()
-                        Tree_Verzeichnisse.SelectedNode = tmp
-                        If abwärts >= tmps.Length Then Exit For
+                        Knoten.Expand()
+                        Tree_Verzeichnisse.SelectedNode = Knoten
+                        If abwärts >= Pfadteile.Length Then Exit For
 
-                        For unter As Integer = 0 To tmp.Nodes.Count - 1
-                            If tmp.Nodes(unter).Text.ToLower = tmps(abwärts).ToLower Then
-                                tmp = tmp.Nodes(unter)
+                        For unter As Integer = 0 To Knoten.Nodes.Count - 1
+                            If Knoten.Nodes(unter).Text.ToLower = Pfadteile(abwärts).ToLower Then
+                                Knoten = Knoten.Nodes(unter)
                                 abwärts += 1
                                 GoTo weiter
                             End If
@@ -122,10 +122,10 @@ weiter:
                 ' disabled panel while listing.
                 Liste_Verzeichnisse2(Verzeichnisse(i) & "\", TreeVerzeichnis)
                 Try
-                    Dim in2 As New System.IO.DirectoryInfo(Verzeichnisse(i))
-                    Dim test As Boolean = (in2.Attributes And System.IO.FileAttributes.Temporary) = System.IO.FileAttributes.Temporary
+                    Dim Verzeichnisinfo As New System.IO.DirectoryInfo(Verzeichnisse(i))
+                    Dim ist_temporär As Boolean = (Verzeichnisinfo.Attributes And System.IO.FileAttributes.Temporary) = System.IO.FileAttributes.Temporary
 
-                    If test Then
+                    If ist_temporär Then
                         ' Folders with the Temporary attribute get image 4; the others keep the
                         ' tree's default image 0.
                         TreeVerzeichnis.ImageIndex = 4
