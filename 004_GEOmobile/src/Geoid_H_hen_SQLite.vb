@@ -133,12 +133,9 @@ Public NotInheritable Class Geoid_Höhen_SQLite
 
         Using sr As StreamReader = New StreamReader(Dateiname, System.Text.Encoding.Default, True)
             Do While Not sr.EndOfStream
-                Dim str As String = sr.ReadLine
-
-
                 ' The first character of each line is dropped and fields must be separated by
                 ' single spaces. A "99.999" field adds no point but still advances the position.
-                Dim geoidertext_Zeilen() As String = str.Substring(1).Split(" "c)
+                Dim geoidertext_Zeilen() As String = sr.ReadLine.Substring(1).Split(" "c)
                 Dim i As Integer
                 For i = 0 To geoidertext_Zeilen.Length - 1
                     If geoidertext_Zeilen(i) <> "99.999" Then
@@ -185,8 +182,7 @@ Public NotInheritable Class Geoid_Höhen_SQLite
                 Do While Not sw.EndOfStream
                     ' Fields may be separated by one or two spaces. The order is latitude,
                     ' longitude, height, as in the sample line.
-                    Dim str As String = sw.ReadLine.Trim.Replace("  ", " ")
-                    Dim geoidertext_Zeilen() As String = str.Split(" "c)
+                    Dim geoidertext_Zeilen() As String = sw.ReadLine.Trim.Replace("  ", " ").Split(" "c)
                     Dim data As Gitterpunkt
                     data = New Gitterpunkt
                     data.Breite = CDbl(geoidertext_Zeilen(0).Replace(".", ","))

@@ -391,12 +391,10 @@ Public NotInheritable Class Globale_Objekte
     ''' </summary>
     Public Shared Property Linienerfassung_Standard_Linienarten() As List(Of String)
         Get
-            Dim tstr As String = Funktionen.RegRead_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", "")
-            Return Basis.Funktionen.String_zu_Generic_List(tstr, "|-|")
+            Return Basis.Funktionen.String_zu_Generic_List(Funktionen.RegRead_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", ""), "|-|")
         End Get
         Set(value As List(Of String))
-            Dim tstr As String = Basis.Funktionen.Generic_List_zu_String(value, "|-|")
-            Funktionen.RegWrite_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", tstr)
+            Funktionen.RegWrite_MIDEVO("Linienerfassung_Einstellungen_Default", "Linienarten", Basis.Funktionen.Generic_List_zu_String(value, "|-|"))
         End Set
     End Property
 
@@ -1490,9 +1488,7 @@ Public NotInheritable Class Globale_Objekte
                     ' Entries are split on "|-|" and whitespace-only entries are dropped, but kept
                     ' entries are not trimmed. A value that itself contains "|-|" comes back as
                     ' two entries after a reload.
-                    Dim tstr As String = SQL_Datenbankzugriff.getParameter("Linienerfassung_Linienarten")
-
-                    Dim VorhandeneErfassungslinienarten() As String = Split(tstr, "|-|")
+                    Dim VorhandeneErfassungslinienarten() As String = Split(SQL_Datenbankzugriff.getParameter("Linienerfassung_Linienarten"), "|-|")
                     _Linienerfassung_Linienarten_in_DB_CACHE = New List(Of String)
 
                     For Each Linienart As String In VorhandeneErfassungslinienarten
@@ -1714,8 +1710,7 @@ Public NotInheritable Class Globale_Objekte
         ''' </summary>
         Public Shared Property GPS_KQ_prüfen() As enum_GPS_KQ_prüfen
             Get
-                Dim tstr As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_KQ_prüfen).Trim
-                Select Case tstr
+                Select Case GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_KQ_prüfen).Trim
                     Case "nur Pos." : Return enum_GPS_KQ_prüfen.nur_Pos
                     Case Else : Return enum_GPS_KQ_prüfen.Pos_und_Höhe
                 End Select
@@ -1737,8 +1732,7 @@ Public NotInheritable Class Globale_Objekte
         Public Shared Property GPS_DOP_prüfen() As enum_GPS_DOP_prüfen
             Get
                 ' Only the exact text "PDOP" selects PDOP; anything else means HDOP.
-                Dim tstr As String = GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_DOP_prüfen).Trim
-                Select Case tstr
+                Select Case GEOINT_INI.INI_Wert_lesen(GEOINT_INI.INIWert.GPS_DOP_prüfen).Trim
                     Case "PDOP" : Return enum_GPS_DOP_prüfen.PDOP
                     Case Else : Return enum_GPS_DOP_prüfen.HDOP
                 End Select

@@ -1065,8 +1065,7 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 				' DATUM is stored as "yyyy-MM-dd HH:mm:ss", so MAX over the text is the latest
 				' time. With no matching row MAX gives NULL, CDate fails and Date.MinValue is
 				' returned.
-				Dim obj As Object = cmd.ExecuteScalar
-				Return CDate(obj)
+				Return CDate(cmd.ExecuteScalar)
 			Catch ex As Exception
 				Return Date.MinValue
 			End Try
