@@ -388,7 +388,7 @@ Partial Public NotInheritable Class Funktionen
                         ' Focus moves to the parent during the restyle and is then given back, so
                         ' a focused button stays focused.
                         Dim fo As Boolean = .Focused
-                        If fo = True Then CType(.Parent, Control).Focus()
+                        If fo = True Then .Parent.Focus()
                         .BorderStyle = Resco.Controls.RescoBorderStyle.FixedSingle
                         .BorderCornerSize = 0
                         ' The border width follows the X scaling factor, for example 2 pixels at a

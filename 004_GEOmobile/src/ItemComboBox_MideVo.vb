@@ -73,12 +73,12 @@ Public NotInheritable Class ItemCombobox_MideVo
         '------------------------------------
         Using labelBackgroundBrush As New SolidBrush(Me.LabelBackColor)
             Using labelShortcutBackgroundBrush As New SolidBrush(Me.LabelShortcutBackColor)
-                Using labelForegroundBrush As New SolidBrush(If(Me.Enabled AndAlso (DirectCast(Me.Parent, Control).Enabled), Me.LabelForeColor, Me.Parent.DisabledForeColor))
-                    Using labelShortcutForegroundBrush As New SolidBrush(If(Me.Enabled AndAlso (DirectCast(Me.Parent, Control).Enabled), Me.LabelShortcutForeColor, Me.Parent.DisabledForeColor))
+                Using labelForegroundBrush As New SolidBrush(If(Me.Enabled AndAlso (Me.Parent.Enabled), Me.LabelForeColor, Me.Parent.DisabledForeColor))
+                    Using labelShortcutForegroundBrush As New SolidBrush(If(Me.Enabled AndAlso (Me.Parent.Enabled), Me.LabelShortcutForeColor, Me.Parent.DisabledForeColor))
 
                         ' Underlined copy of the label font, used only for shortcut characters.
                         Using sonderfont As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
-                            If Not (labelBackgroundBrush.Color = Color.Transparent) AndAlso Me.Enabled AndAlso DirectCast(Me.Parent, Control).Enabled Then
+                            If Not (labelBackgroundBrush.Color = Color.Transparent) AndAlso Me.Enabled AndAlso Me.Parent.Enabled Then
                                 gr.FillRectangle(labelBackgroundBrush, labelBounds)
                             End If
 
@@ -106,7 +106,7 @@ Public NotInheritable Class ItemCombobox_MideVo
                                         Dim lbl_B As Single = gr.MeasureString(einzelLabelZeichen & einzelLabelZeichen, Me.LabelFont).Width ' Width + blank (im Sinne von Leerstelle)
                                         Dim lbl_einzeln As Single = gr.MeasureString(einzelLabelZeichen, Me.LabelFont).Width ' Width
                                         Dim lbl_B_b As Single = lbl_B - lbl_einzeln
-                                        If Me.Enabled = False OrElse (DirectCast(Me.Parent, Control).Enabled) = False Then
+                                        If Me.Enabled = False OrElse (Me.Parent.Enabled) = False Then
                                             'In Label-Shortcut-SPEZIAL-Fonts brauchen wir kein Disable malen, weil sonst viel zu unleserlich
                                             select_label_font = False
                                         End If

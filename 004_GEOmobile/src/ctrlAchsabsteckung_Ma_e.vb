@@ -142,7 +142,7 @@ Public Class ctrlAchsabsteckung_Maße
 
     ' An empty field stays empty instead of becoming 0.000.
     If txt.Text.Trim <> Nothing Then
-      txt.Text = ctrlAchsabsteckung_Maße.TextBox_Formatierung(ctrlAchsabsteckung_Maße.TextBox_getDouble(CType(txt, MideVo_Controls.Textbox_MideVo))).Replace(",", ".")
+      txt.Text = ctrlAchsabsteckung_Maße.TextBox_Formatierung(ctrlAchsabsteckung_Maße.TextBox_getDouble(txt)).Replace(",", ".")
     End If
   End Sub
 

@@ -267,15 +267,15 @@ Public Class ctrlGNSS_Internetzugang
             Me.cmdAbbrechen.Focus()
         ElseIf Me.cmdAbbrechen.Focused Then
             Me.txtProfilname.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtProfilname Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtProfilname Then
             Me.txtAPN.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtAPN Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtAPN Then
             Me.txtPIN.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtPIN Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtPIN Then
             Me.txtBenutzername.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtBenutzername Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtBenutzername Then
             Me.txtKennwort.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtKennwort Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtKennwort Then
             Me.cmdOK.Focus()
         End If
 
@@ -288,15 +288,15 @@ Public Class ctrlGNSS_Internetzugang
             Me.txtKennwort.SetFocus()
         ElseIf Me.cmdAbbrechen.Focused Then
             Me.cmdOK.Focus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtProfilname Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtProfilname Then
             Me.cmdAbbrechen.Focus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtAPN Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtAPN Then
             Me.txtProfilname.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtPIN Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtPIN Then
             Me.txtAPN.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtBenutzername Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtBenutzername Then
             Me.txtPIN.SetFocus()
-        ElseIf CType(Me.DetailView_MideVo1.SelectedItem, Resco.Controls.DetailView.Item) Is Me.txtKennwort Then
+        ElseIf Me.DetailView_MideVo1.SelectedItem Is Me.txtKennwort Then
             Me.txtBenutzername.SetFocus()
         End If
 

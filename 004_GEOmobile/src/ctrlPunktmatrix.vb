@@ -1739,7 +1739,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                                                 Dim fs_new As SizeF = g.MeasureString(t, myFont)
 
                                                 Pen.Color = Color.DimGray
-                                                g.DrawRectangle(Pen, New Rectangle(P2X, CSng(P2Y - fs.Height / 2), CSng(fs_new.Width), CSng(fs_new.Height)))
+                                                g.DrawRectangle(Pen, New Rectangle(P2X, CSng(P2Y - fs.Height / 2), fs_new.Width, fs_new.Height))
                                             End If
 
                                         Case Berechnungsschritt.mögliche_Punktcodes.Ignorieren
