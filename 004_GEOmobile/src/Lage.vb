@@ -176,7 +176,7 @@ Public NotInheritable Class Lagestatus
                 ' 1 even when MRW is 0.
                 If Abbildung = Abbildungen.GaußKrüger Then Qflaeche = 1 / (1 - (Abstand_MRW ^ 2 / CDbl(Erdradius) ^ 2) + (0.0000082399999999999996))
                 If Abbildung = Abbildungen.UTM Then
-                    Dim M0 As Double = 0.9996
+                    Dim M0 As Double = UTMUmrechner.UTMScaleFactor
                     ' Uses MGH regardless of KooStreckenMGH.
                     Höhe_Strecken = MGH / 1000
                     QStr = M0 * (1 - (Höhe_Strecken / Erdradius) + (Abstand_MRW ^ 2 / (2 * CDbl(Erdradius) ^ 2)))

@@ -1170,16 +1170,16 @@ Public NotInheritable Class SQL_Datenbankzugriff ' In anderen Programmierumgebun
 		If _Ausgangswerte_Typen = "" Then
 			' Built on first use and kept for the life of the instance. It is placed inside
 			' IN(...), so it must stay comma-separated without a trailing comma.
-			_Ausgangswerte_Typen = CStr(140) & "," &
-			CStr(9) & "," &
-			CStr(120) & "," &
-			CStr(130) & "," &
-			CStr(150) & "," &
-			CStr(60) & "," &
-			CStr(19) & "," &
-			CStr(170) & "," &
-			CStr(1030) & "," &
-			CStr(104)
+			_Ausgangswerte_Typen = CStr(Berechnungsschritt.Typdefinitionen_BS.Bogenschnitt_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Flächenberechnung) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Geraden_Parallelenschnitt_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Kreis_Geradenschnitt_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Kreisbogenberechnung_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.orthogonale_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Richtungswinkel_und_Entfernung) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Transformation_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen_Ausgangswerte) & "," &
+			CStr(Berechnungsschritt.Typdefinitionen_BS.GPS_erfassen)
 		End If
 		Using cmd As New SQLiteCommand("SELECT * FROM BERECHNUNGSSCHRITTE WHERE BERECHNUNG_ID = " & Berechnung_ID & " AND TYP IN(" & _Ausgangswerte_Typen & ") AND (NOT GELOESCHT=1)", _SQL.SQL_Connection)
 			Log(cmd.CommandText)
