@@ -328,13 +328,13 @@ Partial Public NotInheritable Class Funktionen
     ''' </summary>
     Public Shared Function Parent_Overlayform(ByVal Ctrl As Control) As MideVo_Controls.NorbeTia_OverlayForm
 
-        Dim Ausgang As Control = Ctrl.Parent
-        While Ausgang IsNot Nothing
-            If TypeOf Ausgang Is MideVo_Controls.NorbeTia_OverlayForm Then
-                Return Ausgang
+        Dim Elterncontrol As Control = Ctrl.Parent
+        While Elterncontrol IsNot Nothing
+            If TypeOf Elterncontrol Is MideVo_Controls.NorbeTia_OverlayForm Then
+                Return Elterncontrol
             End If
 
-            Ausgang = Ausgang.Parent
+            Elterncontrol = Elterncontrol.Parent
         End While
 
         Return Nothing

@@ -50,14 +50,14 @@ Partial Public NotInheritable Class Funktionen
             Ergebnis = Nothing
 
             Try
-                Dim BE1 As Boolean = False
+                Dim gestartet As Boolean = False
                 ' This loop stands in for a modal dialog: the overlay stays non-modal and DoEvents
                 ' keeps it responsive until it is cancelled or the control sets a DialogResult.
                 Do
                     ' Start runs once, only after the overlay is shown.
-                    If BE1 = False Then
+                    If gestartet = False Then
                         Funktionen.GPS._ctrl_BS.Start()
-                        BE1 = True
+                        gestartet = True
                     End If
                     Threading.Thread.Sleep(UserControls_Update_Intervall_ms) 'Gab bereits einmal Probleme mit fehlender Aktualisierung
                     Application.DoEvents()

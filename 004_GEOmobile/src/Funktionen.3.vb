@@ -340,8 +340,8 @@ Partial Public NotInheritable Class Funktionen
 
         ' A wait cursor would stay visible over the box. It is switched to the default cursor for
         ' the question and restored afterwards.
-        Dim BU As Boolean = (Cursor.Current Is Cursors.WaitCursor)
-        If BU = True Then Cursor_Default()
+        Dim war_WaitCursor As Boolean = (Cursor.Current Is Cursors.WaitCursor)
+        If war_WaitCursor = True Then Cursor_Default()
 
         ReDim rm(Items.Length - 1)
         For a As Integer = 0 To Items.Length - 1
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class Funktionen
         Resco.Controls.MessageBox.MessageBoxEx.Settings.TopMost = True
         Dim ret As Integer = Resco.Controls.MessageBox.MessageBoxEx.Show(Of Integer)(System.Windows.Forms.MessageBoxIcon.Question, True,
                                                                                      text, DefaultItem, CancelItem, rm)
-        If BU = True Then Cursor_Waitcursor()
+        If war_WaitCursor = True Then Cursor_Waitcursor()
         _Messagebox_wird_angezeigt = False
         Return ret
     End Function

@@ -327,10 +327,10 @@ Public Class ctrlTelemetrieTachymeterMenü_SELVATRO_PS
     Private Function Lock_aufheben_Abfrage() As Boolean
         ' Gibt True zurück, wenn die Operation durchgeführt werden soll
         If _Lockstatus_ein Then
-            Dim msB As MsgBoxResult
+            Dim Antwort As MsgBoxResult
 
-            msB = Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Prisma ist momentan eingeloggt!" & Environment.NewLine & Environment.NewLine & "Bindung aufheben?", MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
-            If msB <> MsgBoxResult.Ok Then
+            Antwort = Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Prisma ist momentan eingeloggt!" & Environment.NewLine & Environment.NewLine & "Bindung aufheben?", MessageBoxButtons.OKCancel, MessageBoxDefaultButton.Button1, MessageBoxIcon.Question, CType(-1, MessageBoxDefaultButton))
+            If Antwort <> MsgBoxResult.Ok Then
                 Return False
             Else
                 Lock_aufheben()
