@@ -255,32 +255,32 @@ Public NotInheritable Class ItemLink_MideVo
                     End Select
                     If Me.Text.Length > 0 Then
                         If Not wideList Is Nothing Then
-                            Dim und As Boolean = False
-                            Using undeBrush As New Font(Me.TextFont.Name, Me.TextFont.Size, CType(Me.TextFont.Style + FontStyle.Underline, FontStyle))
+                            Dim underline As Boolean = False
+                            Using underlineFont As New Font(Me.TextFont.Name, Me.TextFont.Size, CType(Me.TextFont.Style + FontStyle.Underline, FontStyle))
 
                                 Dim uoffs As Double = 0
                                 Dim ofii As Integer = 0
                                 While ofii < Me.Text.Length
                                     If Me.Text.Chars(ofii) <> "&" Then
-                                        If und AndAlso backBrush.Color <> Color.Transparent Then
+                                        If underline AndAlso backBrush.Color <> Color.Transparent Then
                                             ' The highlight spans from the top of textBounds. It
                                             ' uses the item height, or LabelHeight when the item
                                             ' height is not positive.
                                             gr.FillRectangle(backBrush, CSng(textBounds.X + offs + uoffs - 1), CSng(textBounds.Y), CSng(wideList(ofii) + 1), CSng(If(Me.Height <= 0, Me.LabelHeight, Me.Height)))
                                         End If
                                         If Not sforeBrush.Color = Color.Transparent Then
-                                            If und Then
-                                                gr.DrawString(Me.Text.Chars(ofii), undeBrush, If(und, sforeBrush, foreBrush),
+                                            If underline Then
+                                                gr.DrawString(Me.Text.Chars(ofii), underlineFont, If(underline, sforeBrush, foreBrush),
                                                     textBounds.X + offs + uoffs, textBounds.Y + briOffs)
                                             Else
-                                                gr.DrawString(Me.Text.Chars(ofii), Me.TextFont, If(und, sforeBrush, foreBrush),
+                                                gr.DrawString(Me.Text.Chars(ofii), Me.TextFont, If(underline, sforeBrush, foreBrush),
                                                     textBounds.X + offs + uoffs, textBounds.Y + briOffs)
                                             End If
                                         End If
                                         uoffs += wideList(ofii)
-                                        und = False
+                                        underline = False
                                     Else
-                                        und = True
+                                        underline = True
                                     End If
                                     ofii += 1
                                 End While
@@ -311,7 +311,7 @@ Public NotInheritable Class ItemLink_MideVo
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If(Me.Enabled AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
+                        Using underlineFont As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             If backBrush.Color <> Color.Transparent Then
                                 gr.FillRectangle(backBrush, labelBounds)
@@ -320,7 +320,7 @@ Public NotInheritable Class ItemLink_MideVo
 
                             If Me.Label.Length > 0 Then
 
-                                Dim und As Boolean = False
+                                Dim underline As Boolean = False
 
                                 For i As Integer = 0 To Me.Label.Length - 1
                                     If Me.Label.Chars(i) <> "&" Then
@@ -333,22 +333,22 @@ Public NotInheritable Class ItemLink_MideVo
                                         ' The marking stays when disabled, so the shortcut is
                                         ' still underlined but drawn in the parent's disabled
                                         ' color.
-                                        If und AndAlso bkBrush.Color <> Color.Transparent Then
+                                        If underline AndAlso bkBrush.Color <> Color.Transparent Then
                                             gr.FillRectangle(bkBrush, labelBounds.X + offs - 1, labelBounds.Y, wue + 1, If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight))
                                         End If
 
-                                        If Not und OrElse Not sforeBrush.Color = Color.Transparent Then
-                                            If und Then
-                                                gr.DrawString(Me.Label.Chars(i), undeBrush, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                        If Not underline OrElse Not sforeBrush.Color = Color.Transparent Then
+                                            If underline Then
+                                                gr.DrawString(Me.Label.Chars(i), underlineFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             Else
-                                                gr.DrawString(Me.Label.Chars(i), Me.LabelFont, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                                gr.DrawString(Me.Label.Chars(i), Me.LabelFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             End If
                                         End If
 
                                         offs += wue
-                                        und = False
+                                        underline = False
                                     Else
-                                        und = True
+                                        underline = True
                                     End If
                                 Next
                             End If

@@ -101,7 +101,7 @@ Public NotInheritable Class ItemNumeric_MideVo
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
+                        Using underlineFont As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             ' No background is filled while the item is disabled or read-only, or
                             ' while its parent is disabled.
@@ -112,7 +112,7 @@ Public NotInheritable Class ItemNumeric_MideVo
 
                             If Me.Label.Length > 0 Then
 
-                                Dim und As Boolean = False
+                                Dim underline As Boolean = False
 
                                 For i As Integer = 0 To Me.Label.Length - 1
                                     If Me.Label.Chars(i) <> "&" Then
@@ -129,27 +129,27 @@ Public NotInheritable Class ItemNumeric_MideVo
 
                                         ' A disabled or read-only item draws no shortcut marking.
                                         If (Not (Enabled AndAlso Not [ReadOnly]) OrElse Not Parent.Enabled) Then
-                                            und = False
+                                            underline = False
                                         End If
-                                        If und AndAlso bkBrush.Color <> Color.Transparent Then
+                                        If underline AndAlso bkBrush.Color <> Color.Transparent Then
                                             ' The highlight is one pixel wider than the advance
                                             ' and shifted one pixel left. It uses the item height
                                             ' when LabelHeight is not positive.
                                             gr.FillRectangle(bkBrush, CSng(labelBounds.X + offs - 1), CSng(labelBounds.Y), CSng(wue + 1), CSng(If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight)))
                                         End If
 
-                                        If Not und OrElse sforeBrush.Color <> Color.Transparent Then
-                                            If und Then
-                                                gr.DrawString(Me.Label.Chars(i), undeBrush, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                        If Not underline OrElse sforeBrush.Color <> Color.Transparent Then
+                                            If underline Then
+                                                gr.DrawString(Me.Label.Chars(i), underlineFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             Else
-                                                gr.DrawString(Me.Label.Chars(i), LabelFont, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                                gr.DrawString(Me.Label.Chars(i), LabelFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             End If
                                         End If
 
                                         offs += wue
-                                        und = False
+                                        underline = False
                                     Else
-                                        und = True
+                                        underline = True
                                     End If
                                 Next
 

@@ -130,7 +130,7 @@ Public NotInheritable Class ItemTextBox_MideVo
             Using bkBrush As New SolidBrush(LabelShortcutBackColor)
                 Using foreBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelForeColor, Me.Parent.DisabledForeColor))
                     Using sforeBrush As New SolidBrush(If((Enabled AndAlso Not [ReadOnly]) AndAlso Parent.Enabled, LabelShortcutForeColor, Me.Parent.DisabledForeColor))
-                        Using undeBrush As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
+                        Using underlineFont As New Font(Me.LabelFont.Name, Me.LabelFont.Size, CType(Me.LabelFont.Style + FontStyle.Underline, FontStyle))
 
                             ' The label background is only filled while item and parent are
                             ' enabled and the item is not read-only.
@@ -140,7 +140,7 @@ Public NotInheritable Class ItemTextBox_MideVo
 
                             If Me.Label.Length > 0 Then
                                 Dim offs As Double = 0
-                                Dim und As Boolean = False
+                                Dim underline As Boolean = False
 
                                 For i As Integer = 0 To Me.Label.Length - 1
                                     If Me.Label.Chars(i) <> "&" Then
@@ -158,27 +158,27 @@ Public NotInheritable Class ItemTextBox_MideVo
                                         ' When disabled or read-only, the shortcut is drawn like
                                         ' any other character in the disabled color.
                                         If (Not (Enabled AndAlso Not [ReadOnly]) OrElse Not Parent.Enabled) Then
-                                            und = False
+                                            underline = False
                                         End If
-                                        If und AndAlso bkBrush.Color <> Color.Transparent Then
+                                        If underline AndAlso bkBrush.Color <> Color.Transparent Then
                                             ' The highlight starts one pixel to the left and is
                                             ' one pixel wider. Its height is LabelHeight, or the
                                             ' item height when LabelHeight is zero or less.
                                             gr.FillRectangle(bkBrush, CSng(labelBounds.X + offs - 1), CSng(labelBounds.Y), CSng(wue + 1), CSng(If(Me.LabelHeight <= 0, Me.Height, Me.LabelHeight)))
                                         End If
 
-                                        If Not und OrElse sforeBrush.Color <> Color.Transparent Then
-                                            If und Then
-                                                gr.DrawString(Me.Label.Chars(i), undeBrush, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                        If Not underline OrElse sforeBrush.Color <> Color.Transparent Then
+                                            If underline Then
+                                                gr.DrawString(Me.Label.Chars(i), underlineFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             Else
-                                                gr.DrawString(Me.Label.Chars(i), LabelFont, If(und, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
+                                                gr.DrawString(Me.Label.Chars(i), LabelFont, If(underline, sforeBrush, foreBrush), labelBounds.X + offs, labelBounds.Y)
                                             End If
                                         End If
 
                                         offs += wue
-                                        und = False
+                                        underline = False
                                     Else
-                                        und = True
+                                        underline = True
                                     End If
                                 Next
 
