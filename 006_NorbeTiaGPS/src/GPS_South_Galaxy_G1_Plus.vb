@@ -335,7 +335,7 @@ Public Class GPS_South_Galaxy_G1_Plus
                 If Rückgabestrings(5).Contains("*") Then
                     Dim Akkustring As String = Rückgabestrings(5).Substring(0, Rückgabestrings(5).IndexOf("*"))
                     If IsNumeric(Akkustring) Then
-                        _BatteryStatus = CSng(Convert.ToSingle(Akkustring) / 100)
+                        _BatteryStatus = Convert.ToSingle(Akkustring) / 100
                         _BatteryStatus_Prüfuhrzeit = Now
                     End If
                 End If

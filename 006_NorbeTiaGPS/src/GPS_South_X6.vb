@@ -669,9 +669,9 @@ Public Class GPS_South_X6
     Private Shared Function Libellenwerte_Auswerten(ByVal data() As Integer, ByRef buffer() As Double, ByVal flag As Byte) As Integer
         Dim result As Double
         ' All three values zero gives 0 / 0, so both angles come out NaN.
-        Dim num As Double = Math.Sqrt(CType(data(0) * data(0) + data(1) * data(1) + data(2) * data(2), Double))
-        Dim num2 As Double = Math.Asin(CType(data(1), Double) / num)
-        Dim num3 As Double = Math.Asin(CType(data(0), Double) / num)
+        Dim num As Double = Math.Sqrt(data(0) * data(0) + data(1) * data(1) + data(2) * data(2))
+        Dim num2 As Double = Math.Asin(data(1) / num)
+        Dim num3 As Double = Math.Asin(data(0) / num)
         ' The swap makes buffer(0) come from data(1) and buffer(1) from data(0).
         Dim num4 As Double = num2
         num2 = num3
