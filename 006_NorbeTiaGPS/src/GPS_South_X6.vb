@@ -669,15 +669,15 @@ Public Class GPS_South_X6
     Private Shared Function Libellenwerte_Auswerten(ByVal data() As Integer, ByRef buffer() As Double, ByVal flag As Byte) As Integer
         Dim result As Double
         ' All three values zero gives 0 / 0, so both angles come out NaN.
-        Dim num As Double = Math.Sqrt(data(0) * data(0) + data(1) * data(1) + data(2) * data(2))
-        Dim num2 As Double = Math.Asin(data(1) / num)
-        Dim num3 As Double = Math.Asin(data(0) / num)
+        Dim Vektorlaenge As Double = Math.Sqrt(data(0) * data(0) + data(1) * data(1) + data(2) * data(2))
+        Dim Winkel_Y As Double = Math.Asin(data(1) / Vektorlaenge)
+        Dim Winkel_X As Double = Math.Asin(data(0) / Vektorlaenge)
         ' The swap makes buffer(0) come from data(1) and buffer(1) from data(0).
-        Dim num4 As Double = num2
-        num2 = num3
-        num3 = num4
-        buffer(0) = num3 * 180 / Math.PI
-        buffer(1) = num2 * 180 / Math.PI
+        Dim Tausch As Double = Winkel_Y
+        Winkel_Y = Winkel_X
+        Winkel_X = Tausch
+        buffer(0) = Winkel_X * 180 / Math.PI
+        buffer(1) = Winkel_Y * 180 / Math.PI
         ' buffer(2) is only the sign of the third value: -1 for zero or less, otherwise 1.
         If data(2) <= 0 Then
             buffer(2) = -1
