@@ -73,36 +73,36 @@ Public Class GPS_Alrinor_GS14
     _Koordinatenqualität_2D = 0
 
     Try
-      Dim Pause As Integer
+      Dim Anzahl_Schritte As Integer
       Dim AntwortString As String
       Dim NmeaSource As String
       Dim NtripPort As String
 
       ' The dialog value is 2, plus 6 for a connect and a further 7 for Internet or 10 for
       ' telephone, or plus 1 for a disconnect. An Internet connect gives 2 + 6 + 7 = 15.
-      Pause = 2
+      Anzahl_Schritte = 2
 
       If Connect Then
-        Pause += 6
+        Anzahl_Schritte += 6
         Einstellungen.Laden()
 
         Select Case Einstellungen.Verbindungsart
 
           Case RTK_Profil.mögliche_Profilarten.Internet
-            Pause += 7
+            Anzahl_Schritte += 7
 
           Case RTK_Profil.mögliche_Profilarten.Telefon
-            Pause += 10
+            Anzahl_Schritte += 10
 
           Case Else
             'nix machen
 
         End Select
 
-        WarteDialogAnzeigen(ParentForm, Pause, "verbinde NTRIP", "Bitte warten...", False, True)
+        WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "verbinde NTRIP", "Bitte warten...", False, True)
       ElseIf Disconnect Then
-        Pause += 1
-        WarteDialogAnzeigen(ParentForm, Pause, "trenne NTRIP", "Bitte warten...", False, False)
+        Anzahl_Schritte += 1
+        WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "trenne NTRIP", "Bitte warten...", False, False)
       End If
 
       AutoReceive(False)

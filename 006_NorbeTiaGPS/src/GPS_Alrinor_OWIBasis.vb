@@ -1198,9 +1198,9 @@ Public MustInherit Class GPS_Alrinor_OWIBasis
                                       Environment.NewLine & Environment.NewLine &
                                       "Möchten Sie nun weiter warten oder den Vorgang abbrechen?"
 
-            Dim cad As String() = {"Warten", "Abbrechen"}
+            Dim Auswahl As String() = {"Warten", "Abbrechen"}
 
-            Dim Result As Integer = Messagebox_mit_Auswahlliste_anzeigen(Nachricht, 1, cad, 1)
+            Dim Result As Integer = Messagebox_mit_Auswahlliste_anzeigen(Nachricht, 1, Auswahl, 1)
             ' Index 1 is "Abbrechen"; "Warten" restarts the 30 s count.
             If Result = 1 Then
               ' Abbrechen

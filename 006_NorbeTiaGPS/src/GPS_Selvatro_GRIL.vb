@@ -566,20 +566,20 @@ Public Class GPS_Selvatro_GRIL
         End Try
     End Sub
     Private Sub AutoReceive2()
-        Dim Zeiloutlines As String = ""
+        Dim Empfangen As String = ""
         ' LeseNmea is the only stop signal. AutoReceive(False) clears it, and the thread ends
         ' after its current sleep.
         While LeseNmea = True
             Try
-                Zeiloutlines += Lese()
+                Empfangen += Lese()
                 If LeseNmea = True Then
                     Dim oldStr As String = ""
                     ' Each GetNmeaString call removes at most one sentence. Repeating until
                     ' the text stops changing drains every complete sentence and leaves the
                     ' incomplete tail for the next read.
-                    While oldStr <> Zeiloutlines
-                        oldStr = Zeiloutlines
-                        Zeiloutlines = GetNmeaString(Zeiloutlines)
+                    While oldStr <> Empfangen
+                        oldStr = Empfangen
+                        Empfangen = GetNmeaString(Empfangen)
                     End While
                     ' wait for next line(s)
                     System.Threading.Thread.Sleep(200)
@@ -598,7 +598,7 @@ Public Class GPS_Selvatro_GRIL
     End Sub
 
     Private Function Lese() As String
-        Dim Zeiloutlines As String = ""
+        Dim Empfangen As String = ""
         Try
             If Verbindungsart = mögliche_Verbindungsarten.serielle_Schnittstelle Then
                 Dim Anzahl As Integer = Serial.SerialPort.BytesToRead
@@ -610,7 +610,7 @@ Public Class GPS_Selvatro_GRIL
                     Dim BufferReceived(Anzahl) As Byte
                     Serial.SerialPort.ReadTimeout = 5000
                     Anzahl = Serial.SerialPort.Read(BufferReceived, 0, Anzahl)
-                    Zeiloutlines += Encoding.ASCII.GetString(BufferReceived, 0, Anzahl)
+                    Empfangen += Encoding.ASCII.GetString(BufferReceived, 0, Anzahl)
                 End If
 
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
@@ -623,7 +623,7 @@ Public Class GPS_Selvatro_GRIL
                     If AnzahlVerfügbar > 0 Then
                         Dim Byteerhalten(AnzahlVerfügbar) As Byte
                         AnzahlVerfügbar = Schnittstelle_Bluetooth.getBasisStream.Read(Byteerhalten, 0, AnzahlVerfügbar)
-                        Zeiloutlines += Encoding.ASCII.GetString(Byteerhalten, 0, AnzahlVerfügbar)
+                        Empfangen += Encoding.ASCII.GetString(Byteerhalten, 0, AnzahlVerfügbar)
                     End If
                 End While
                 Uhr.Stop()
@@ -631,7 +631,7 @@ Public Class GPS_Selvatro_GRIL
         Catch ex As Exception
 
         End Try
-        Return Zeiloutlines
+        Return Empfangen
     End Function
 
     ''' <summary>
@@ -718,29 +718,29 @@ Public Class GPS_Selvatro_GRIL
     ''' string.
     ''' </summary>
     Private Function Lese_mit_Timeout(TimeOut As Integer, Optional warte_auf_bestimmte_Rückgabe As String = "") As String
-        Dim Zeiloutlines As String = ""
+        Dim Empfangen As String = ""
         Dim Uhr As New Stopwatch
         Uhr.Start()
         ' Application.DoEvents lets the UI process input during the wait, including a cancel
         ' in the wait dialog. Event handlers can therefore run while a command reply is
         ' pending.
         Do While Uhr.ElapsedMilliseconds <= TimeOut
-            Zeiloutlines += Lese()
+            Empfangen += Lese()
             If warte_auf_bestimmte_Rückgabe = "" Then
-                If Zeiloutlines <> "" Then
+                If Empfangen <> "" Then
                     Exit Do
                 End If
-            ElseIf Zeiloutlines.ToLower Like warte_auf_bestimmte_Rückgabe.ToLower Then
+            ElseIf Empfangen.ToLower Like warte_auf_bestimmte_Rückgabe.ToLower Then
                 ' warte, bis die zeile mit dem Teilstring gefunden wurde, damit die zeile auch vollständig empfangen wurde
-                Zeiloutlines += Lese()
+                Empfangen += Lese()
                 Exit Do
             End If
             Application.DoEvents()
         Loop
-        If Zeiloutlines <> "" OrElse TimeOut <> 0 Then
-            Log_Verbindung.Empfange_Rückgabe(Zeiloutlines)
+        If Empfangen <> "" OrElse TimeOut <> 0 Then
+            Log_Verbindung.Empfange_Rückgabe(Empfangen)
         End If
-        Return Zeiloutlines
+        Return Empfangen
     End Function
 
 #End Region

@@ -261,15 +261,15 @@ Public Class GPS_South_Galaxy_G1_Plus
 
     Public Overrides Function Hole_NMEA_Daten() As List(Of String)
 
-        Dim K_ALinien As New List(Of String)
+        Dim NMEA_Zeilen As New List(Of String)
         ' The whole buffer is swapped out under the lock, so each line is returned exactly once.
         ' TrimExcess releases the capacity built up between calls.
         SyncLock NmeaLines
-            K_ALinien.AddRange(NmeaLines)
+            NMEA_Zeilen.AddRange(NmeaLines)
             NmeaLines.Clear()
             NmeaLines.TrimExcess()
         End SyncLock
-        Return K_ALinien
+        Return NMEA_Zeilen
 
     End Function
 
@@ -974,10 +974,10 @@ Public Class GPS_South_Galaxy_G1_Plus
             If lesen Then
 
                 ' This is a background thread, so it never keeps the process alive on exit.
-                Dim AutoReify As New Threading.Thread(AddressOf AutoReceive2)
-                AutoReify.IsBackground = True
-                AutoReify.Start()
-                Lesethread = AutoReify
+                Dim Leser As New Threading.Thread(AddressOf AutoReceive2)
+                Leser.IsBackground = True
+                Leser.Start()
+                Lesethread = Leser
 
             Else
                 If Lesethread IsNot Nothing Then Lesethread.Join()
@@ -989,23 +989,23 @@ Public Class GPS_South_Galaxy_G1_Plus
     End Sub
 
     ''' <summary>
-    ''' This runs on its own thread until lesen is False. XX carries the unfinished last line
+    ''' This runs on its own thread until lesen is False. Empfangen carries the unfinished last line
     ''' between reads, so a sentence split over two reads is joined before parsing.
     ''' </summary>
     Private Sub AutoReceive2()
-        Dim XX As String = ""
+        Dim Empfangen As String = ""
 
         While lesen
 
             Try
-                XX = XX & Lese()
-                Dim Xold As String = ""
+                Empfangen = Empfangen & Lese()
+                Dim Empfangen_vorher As String = ""
 
                 ' This repeats until GetNmeaString returns its input unchanged, which happens once
                 ' no carriage return is left.
-                While Xold <> XX
-                    Xold = XX
-                    XX = GetNmeaString(XX)
+                While Empfangen_vorher <> Empfangen
+                    Empfangen_vorher = Empfangen
+                    Empfangen = GetNmeaString(Empfangen)
                 End While
                 Threading.Thread.Sleep(200)
             Catch ex As Exception

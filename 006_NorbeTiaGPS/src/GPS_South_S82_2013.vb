@@ -522,11 +522,11 @@ Abbrechen:
         While (lesen = True)
             Try
                 strAnswer &= Lese()
-                Dim strStringNachher As String = ""
+                Dim strAnswer_vorher As String = ""
                 ' Repeats until the buffer stops changing, so every complete sentence is moved
                 ' out in one pass.
-                While strStringNachher <> strAnswer
-                    strStringNachher = strAnswer
+                While strAnswer_vorher <> strAnswer
+                    strAnswer_vorher = strAnswer
                     strAnswer = GetNmeaString(strAnswer)
                 End While
 

@@ -380,13 +380,13 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
             ' Six progress steps always run, plus one for each flag whose extra step runs. This
             ' keeps the bar total equal to the number of PerformStep calls.
-            Dim nÖ As Integer = 6
+            Dim Anzahl_Schritte As Integer = 6
 
-            If Connect Then nÖ += 1
+            If Connect Then Anzahl_Schritte += 1
 
-            If Disconnect Then nÖ += 1
+            If Disconnect Then Anzahl_Schritte += 1
 
-            If Konfigurieren Then nÖ += 1
+            If Konfigurieren Then Anzahl_Schritte += 1
 
             ' Only the first set flag picks the dialog text and log section. Connect wins over
             ' Disconnect, and Disconnect wins over Konfigurieren.
@@ -395,17 +395,17 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
                 Log_Verbindung.Verbindung_Internet_Start()
                 Log_Verbindung.Verbindung_RTK_Start()
                 If Einstellungen.Verbindungsart = RTK_Profil.mögliche_Profilarten.Internet Then
-                    WarteDialogAnzeigen(ParentForm, nÖ, "verbinde NTRIP", "Bitte warten...", False, False)
+                    WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "verbinde NTRIP", "Bitte warten...", False, False)
                 Else
-                    WarteDialogAnzeigen(ParentForm, nÖ, "wähle '" + Einstellungen.NtripBenutzername + "'", "Bitte warten...", False, False)
+                    WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "wähle '" + Einstellungen.NtripBenutzername + "'", "Bitte warten...", False, False)
                 End If
             ElseIf Disconnect Then
                 Log_Verbindung.Verbindung_RTK_trennen_Start()
                 Log_Verbindung.Verbindung_Internet_trennen_Start()
-                WarteDialogAnzeigen(ParentForm, nÖ, "trenne NTRIP", "Bitte warten...", False, False)
+                WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "trenne NTRIP", "Bitte warten...", False, False)
             ElseIf Konfigurieren Then
                 Log_Verbindung.Konfigurieren_Start()
-                WarteDialogAnzeigen(ParentForm, nÖ, "konfiguriere Antenne", "Bitte warten...", False, False)
+                WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "konfiguriere Antenne", "Bitte warten...", False, False)
             End If
 
             WarteDialogPerformStep(1)

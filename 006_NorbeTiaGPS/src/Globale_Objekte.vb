@@ -12,10 +12,10 @@ Public Class Globale_Objekte
         Get
             If _ProgrammPfad_CACHE Is Nothing Then
 
-                Dim v As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
+                Dim Pfad As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
-                _ProgrammPfad_CACHE = v
-                Return v
+                _ProgrammPfad_CACHE = Pfad
+                Return Pfad
             Else
                 Return _ProgrammPfad_CACHE
             End If
@@ -31,12 +31,12 @@ Public Class Globale_Objekte
         Get
             If _ParameterPfad_CACHE Is Nothing Then
 
-                Dim v As String = System.IO.Path.Combine(ProgrammPfad, "Parameter\")
+                Dim Pfad As String = System.IO.Path.Combine(ProgrammPfad, "Parameter\")
 
-                If Not System.IO.Directory.Exists(v) Then System.IO.Directory.CreateDirectory(v)
+                If Not System.IO.Directory.Exists(Pfad) Then System.IO.Directory.CreateDirectory(Pfad)
 
-                _ParameterPfad_CACHE = v
-                Return v
+                _ParameterPfad_CACHE = Pfad
+                Return Pfad
             Else
                 Return _ParameterPfad_CACHE
             End If
