@@ -594,25 +594,13 @@ Public Class GPS_South_X6
         ' Disposition 3 is OPEN_EXISTING; the sensor device must already exist.
         _LibelleHandle = CType(CreateFile(dev, 0, 0, 0, 3, 0, 0), IntPtr)
 
-        Dim tmpint As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3006, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer() As Byte = Nothing
-        Dim tmpInSize As Integer = Nothing
-        Dim tmpOutbuffer() As Integer = Nothing
-        Dim tmpOutSize As Integer = Nothing
         Dim tmpInt2 As Integer = Nothing
         ' Codes 3006 and then 3016 are sent with no buffers, in that order, before the first
         ' reading.
-        Call DeviceIoControl(tmpint, tmpControlCode, tmpBuffer, tmpInSize, tmpOutbuffer, tmpOutSize, tmpInt2, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3006, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, Nothing, 0, tmpInt2, 0)
 
-        Dim tmpint2b As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode2 As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3016, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer2() As Byte = Nothing
-        Dim tmpInSize2 As Integer = Nothing
-        Dim tmpOutbuffer2() As Integer = Nothing
-        Dim tmpOutSize2 As Integer = Nothing
         Dim tmpInt22 As Integer = Nothing
-        Call DeviceIoControl(tmpint2b, tmpControlCode2, tmpBuffer2, tmpInSize2, tmpOutbuffer2, tmpOutSize2, tmpInt22, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3016, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, Nothing, 0, tmpInt22, 0)
 
         _LibelleOffen = True
     End Sub
@@ -646,14 +634,8 @@ Public Class GPS_South_X6
         ' Ten values are reserved; only the first three are evaluated.
         Dim data(9) As Integer
 
-        Dim tmpint3 As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode3 As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3002, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer3() As Byte = Nothing
-        Dim tmpInSize3 As Integer = Nothing
-        Dim tmpOutbuffer3() As Integer = data
-        Dim tmpOutSize3 As Integer = Nothing
         Dim tmpInt23 As Integer = Nothing
-        Call DeviceIoControl(tmpint3, tmpControlCode3, tmpBuffer3, tmpInSize3, tmpOutbuffer3, tmpOutSize3, tmpInt23, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3002, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, data, 0, tmpInt23, 0)
 
         Call Libellenwerte_Auswerten(data, buffer, 0)
         ' Example: data 0, 500, 866 gives buffer 30 and 0, so X = 30 * 0.8 = 24 and Y = (0 *
