@@ -549,14 +549,14 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
     Private Shared Function getString_sonstige_Einstellungen(ByVal Antennenhöhe As Double, ByVal NMEA_Intervall As Integer, ByVal Elevationswinkel As Double, ByVal max_PDOP As Double) As String
 
-        Dim s As String
+        Dim Antennenhöhe_hex As String
 
         'Hex-Werte können negativ sein, 4 Stellen belegen
-        s = Hex(Antennenhöhe * 1000).PadLeft(4, "0")
+        Antennenhöhe_hex = Hex(Antennenhöhe * 1000).PadLeft(4, "0")
 
         ' Swaps the two bytes so the low byte comes first, e.g. height 1.5 → 1500 → "05DC" →
         ' "DC05". The caller passes 0, which gives "0000".
-        s = s.Substring(2) + s.Substring(0, 2) 'Stonex will das so
+        Antennenhöhe_hex = Antennenhöhe_hex.Substring(2) + Antennenhöhe_hex.Substring(0, 2) 'Stonex will das so
 
         Dim NMEA_Intervall_hex As String = Hex(NMEA_Intervall).PadLeft(2, "0")
 
@@ -576,7 +576,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
         getSonstigeEinstellungen_String &= "61626364"
 
-        getSonstigeEinstellungen_String &= s '[Antennenhöhe]
+        getSonstigeEinstellungen_String &= Antennenhöhe_hex '[Antennenhöhe]
 
         getSonstigeEinstellungen_String &= NMEA_Intervall_hex '[NMEA_Intervall] = 01...14 (0,01...20 seconds)
 
