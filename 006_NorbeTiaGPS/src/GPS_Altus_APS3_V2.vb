@@ -1215,7 +1215,7 @@ Check:
                     SendWaitFor("setDataInOut,COM2,DC1,DC2", True) AndAlso
                     SendWaitFor("setDataInOut,COM3,DC2,DC1", True) Then
 
-                Dim _SendeFehler As Boolean = True
+                Dim erster_Versuch As Boolean = True
                 ' Up to 11 attempts. Each tries a plain "AT" first, then "+++AT" followed by ATE1,
                 ' with 1 s timeouts.
                 For i As Int32 = 0 To 10
@@ -1228,7 +1228,7 @@ Check:
                     ' Only while disconnecting with an open correction stream, and only on the
                     ' first try: waits up to 60 s for "OK" or "MIPSTAT" before the first AT test.
                     If Trennen_läuft AndAlso _Echtzeitkorrekturen_verbunden Then
-                        If _SendeFehler Then
+                        If erster_Versuch Then
                             Dim sw1 As New Stopwatch
                             sw1.Start()
                             Do Until strTMP.Contains("OK") OrElse strTMP.Contains("MIPSTAT")
@@ -1241,7 +1241,7 @@ Check:
                             Loop
                             sw1.Stop()
                             Log_Verbindung.Log(strTMP, False)
-                            _SendeFehler = False
+                            erster_Versuch = False
                         End If
                     End If
 
