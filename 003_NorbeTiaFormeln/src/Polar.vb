@@ -43,8 +43,7 @@ Public NotInheritable Class Polar
 
 	Public ReadOnly Property StreckeHor() As Double
 		Get
-			Dim Hilf As Double = (Strecke * Abs(Sin(Zenit)))
-			Return Hilf
+			Return (Strecke * Abs(Sin(Zenit)))
 		End Get
 	End Property
 End Class

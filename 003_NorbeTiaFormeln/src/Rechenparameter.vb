@@ -44,9 +44,7 @@ Public NotInheritable Class Rechenparameter
 		Dim obergrenze As Integer
 		Dim untergrenze As Integer
 		Dim Meldung As String
-		Dim Meldungstext As String
 		Dim aflaeche As Double
-		Dim nenner As Double
 		Dim RMgh As Double		  'Hilfsgrössen y = Rechtswerte, x = Hochwerte
 		Dim BerErdradius As Boolean = True
 
@@ -64,8 +62,7 @@ Public NotInheritable Class Rechenparameter
 
 		If BerErdradius = False Then
 			If Silent = False Then
-				Meldungstext = "Erdradius " & Erdradius.ToString & " nicht plausibel!" & System.Environment.NewLine & System.Environment.NewLine
-				Meldung = Meldungstext & "Bitte Einstellung in den Eigenschaften des Lagesystems prüfen."
+				Meldung = "Erdradius " & Erdradius.ToString & " nicht plausibel!" & System.Environment.NewLine & System.Environment.NewLine & "Bitte Einstellung in den Eigenschaften des Lagesystems prüfen."
 				Funktionen.Messagebox_mit_Standardbuttons_anzeigen(Meldung, _
 																	MessageBoxButtons.OK, _
 																	MessageBoxDefaultButton.Button1, _
@@ -187,8 +184,7 @@ Public NotInheritable Class Rechenparameter
 				aflaeche = 0.9996
 				RMgh = MGH / 1000.0
 				QStr = aflaeche * (1 - RMgh / Erdradius + B ^ 2 / (2 * Erdradius ^ 2))
-				nenner = (aflaeche ^ 2) * ((1 - RMgh / Erdradius + B ^ 2 / (2 * Erdradius ^ 2)) ^ 2)
-				Qflaeche = nenner
+				Qflaeche = (aflaeche ^ 2) * ((1 - RMgh / Erdradius + B ^ 2 / (2 * Erdradius ^ 2)) ^ 2)
 			End If
 		End If
 		' A local system always ends with both factors at 1, overriding everything above.

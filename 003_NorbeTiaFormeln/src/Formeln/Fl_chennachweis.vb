@@ -291,7 +291,6 @@ Namespace Formeln
 			Dim PktKrF1 As Ortho = New Ortho
 			Dim P12 As Ortho
 			Dim P23 As Ortho = New Ortho
-			Dim S_GSB_FlbRadius As Double
 			Dim PktKr As Ortho = New Ortho
 
 			PktKrF1.Y = (P1.Y + P2.Y) / 2
@@ -312,9 +311,7 @@ Namespace Formeln
 			PktKr.X = P23.X + KrStrecke * Math.Cos(PktKrF0.Richtung + Math.PI / 2)
 
 			'Radius berechnen
-			Dim FlbRadius As Double = PktKr.Delta(P2).StreckeOert
-			S_GSB_FlbRadius = FlbRadius
-			Return S_GSB_FlbRadius
+			Return PktKr.Delta(P2).StreckeOert
 		End Function
 		Public Sub FlächeRechnen()
 			Dim FlbRadius, Nachkomma As Double
@@ -409,9 +406,7 @@ Namespace Formeln
 					Bogenanteil = FlbRad(SchwerP, Fläche, FlbRadius, i, nb, YMinus, YPlus)
 					AnteilRad += Bogenanteil
 				Else
-					Dim XAkt As Double
-					XAkt = Eckpunkte(i).Punkt.X
-					Fläche += FlTeil(SchwerP, XAkt, YPlus, YMinus)
+					Fläche += FlTeil(SchwerP, Eckpunkte(i).Punkt.X, YPlus, YMinus)
 					YMinus = Eckpunkte(i).Punkt.Y
 
 				End If
@@ -466,8 +461,7 @@ Namespace Formeln
 		End Sub
 		Private Function FlbRad(ByVal Schwerp As Ortho, ByRef Fläche As Double, ByVal Drad As Double, ByVal Nba As Integer _
 		  , ByVal Nbe As Integer, ByRef Yminus As Double, ByRef Xminus As Double) As Double
-			Dim BogenStrecke, BsegFlG, BsegF As Double
-			Dim abst As Double
+			Dim BogenStrecke, BsegFlG As Double
 			Dim AnteilGrundfläche, BogenSegmentWinkel, SegmentFlaeche As Double
 			Dim SL0 As Double
 			Dim Xplus As Double
@@ -549,9 +543,7 @@ Namespace Formeln
 			' misses.
 			BogenStrecke = Radius * 2 * Math.PI / (2 * Math.PI / Math.Abs(BogenSegmentWinkel))
 			BsegFlG = BogenStrecke * Radius - SegmentFlaeche * (Radius - AnteilGrundfläche)
-			abst = BsegFlG / 2
-			BsegF = abst * anzsegmente * Math.Sign(Drad)
-			FlbRad += BsegF
+			FlbRad += BsegFlG / 2 * anzsegmente * Math.Sign(Drad)
 			Return FlbRad
 		End Function
 		Private Function FlTeil(ByVal Schwerp As Ortho, ByVal Xakt As Double, ByVal Yplus As Double _
@@ -624,8 +616,7 @@ Namespace Formeln
 						anzahlekr += 1
 					End If
 				Catch ex As Exception
-					Dim s_Fehler1 As String = "Flurstücksumring nicht ok"
-					Call Funktionen.Messagebox_mit_Standardbuttons_anzeigen(s_Fehler1, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Information, MessageBoxDefaultButton.Button3)
+					Call Funktionen.Messagebox_mit_Standardbuttons_anzeigen("Flurstücksumring nicht ok", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.Information, MessageBoxDefaultButton.Button3)
 				End Try
 
 			Next

@@ -236,19 +236,15 @@ Public NotInheritable Class Geradenschnitt
       If höheP1 Then
          Dim HO As New Ortho()
          Dim Strhoehe1 As Double = (PE1.Z - PA1.Z) / StrG1
-         Dim Strhoehe2 As Double
          HO = PktAbstecken(PA1, PE1, Werte, False)
-         Strhoehe2 = HO.X * Strhoehe1
-         hoP1 = PA1.Z + Strhoehe2
+         hoP1 = PA1.Z + HO.X * Strhoehe1
       End If
 
       If HöheP2 Then
          Dim HO As New Ortho()
          Dim Strhoehe1 As Double = (PE2.Z - PA2.Z) / StrG2
-         Dim Strhoehe2 As Double
          HO = PktAbstecken(PA2, PE2, Werte, False)
-         Strhoehe2 = HO.X * Strhoehe1
-         hoP2 = PA2.Z + Strhoehe2
+         hoP2 = PA2.Z + HO.X * Strhoehe1
       End If
 
       ' When both heights exist, the result is their mean rounded to NKStellenZ places.
@@ -342,14 +338,12 @@ Public NotInheritable Class Geradenschnitt
       Dim Pres As Ortho
       Dim Strecke As Ortho
       Dim Str As Double
-      Dim Winkel As Double
 
       RW_GES = New Polar()
       Pres = PA.Delta(PE)
       Str = Pres.Richtung
       Strecke = PA.Delta(Pabst)
-      Winkel = Strecke.Richtung
-      RW_GES.Richtung = Winkel - Str
+      RW_GES.Richtung = Strecke.Richtung - Str
       RW_GES.Strecke = Strecke.StreckeOert
 
       'Versatz auf Gerade

@@ -49,7 +49,6 @@ Public NotInheritable Class KreisGeradenschnitt
 	End Sub
 
 	Public Sub Rechnen()
-		Dim a As Double
 		Dim AbsteckPkt As Boolean
 		Dim dtanAlpha As Double
 		Dim dAlpha As Double
@@ -138,8 +137,7 @@ Public NotInheritable Class KreisGeradenschnitt
 		Else
 			' With PP set, the offset is PP's signed perpendicular distance and the parallel
 			' passes through PP itself.
-			a = PktAbstecken(PA, PE, PP)
-			Hilf = a
+			Hilf = PktAbstecken(PA, PE, PP)
 			Hilfspkt = PP
 		End If
 
@@ -224,9 +222,7 @@ Public NotInheritable Class KreisGeradenschnitt
 		Dim Beta As Double = DeltaAbst.Richtung
 		Dim Strecke As Double = DeltaAbst.StreckeOert
 
-		Dim Hilf As Double = (Math.Sin((Beta - Alpha)) * Strecke)
-
-		Return Hilf
+		Return (Math.Sin((Beta - Alpha)) * Strecke)
 	End Function
 
 

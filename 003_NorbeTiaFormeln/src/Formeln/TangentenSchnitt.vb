@@ -123,9 +123,7 @@ Namespace Formeln
             Dim Beta As Double = DeltaAbst.Richtung
             Dim Strecke As Double = DeltaAbst.StreckeOert
 
-            Dim Hilf As Double = (Sin((Beta - Alpha)) * Strecke)
-
-            Return Hilf
+            Return (Sin((Beta - Alpha)) * Strecke)
         End Function
     End Class
 
