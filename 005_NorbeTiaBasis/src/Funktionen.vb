@@ -951,19 +951,19 @@ Public Class Funktionen
             ' horizontal part, and distance and zenith angle are rebuilt.
             If dStrecke > 0 Then
 
-                Dim dTempX As Double
-                Dim dTempY As Double
-                Dim y As Double = Math.Sin(dZenit)
-                dTempX = Math.Abs(y) * dStrecke
-                dTempY = Math.Cos(dZenit) * dStrecke
+                Dim dHorizontal As Double
+                Dim dVertikal As Double
+                Dim dSinZenit As Double = Math.Sin(dZenit)
+                dHorizontal = Math.Abs(dSinZenit) * dStrecke
+                dVertikal = Math.Cos(dZenit) * dStrecke
                 ' The sign of sin z is +1 in face one and -1 in face two, so the zenith correction
                 ' is applied in the matching direction for both faces.
-                Dim iZVZ As Integer = Math.Sign(y)
+                Dim iZVZ As Integer = Math.Sign(dSinZenit)
                 ' Example: s = 10, z = π/2 and e = 0.5 give a vertical part of practically 0. The
                 ' distance becomes 10.5 and the zenith angle stays π/2.
-                dStrecke = Math.Sqrt((dTempX + Exz_linear) ^ 2 + dTempY ^ 2)
-                dZenit = dZenit + iZVZ * Math.Atan(dTempY / dTempX) - _
-                    iZVZ * Math.Atan(dTempY / (dTempX + Exz_linear))
+                dStrecke = Math.Sqrt((dHorizontal + Exz_linear) ^ 2 + dVertikal ^ 2)
+                dZenit = dZenit + iZVZ * Math.Atan(dVertikal / dHorizontal) - _
+                    iZVZ * Math.Atan(dVertikal / (dHorizontal + Exz_linear))
 
             End If
 
@@ -1321,7 +1321,7 @@ Public Class Funktionen
             Optional ByVal CheckInterval As Integer = 250) As Boolean
 
         ' Timeout-Stopwatch starten
-        Dim x As New System.Diagnostics.Stopwatch : x.Start()
+        Dim Stoppuhr As New System.Diagnostics.Stopwatch : Stoppuhr.Start()
 
         ' The timeout is checked before sleeping, so the wait can exceed Timeout by up to one
         ' CheckInterval. With the defaults that allows about 40 checks.
@@ -1329,7 +1329,7 @@ Public Class Funktionen
 
             ' Wenn Timeout als Endlos-Schleife geschaltet wird, ist die Entwicklung viel zu stark
             ' erschwert.
-            If x.ElapsedMilliseconds >= Timeout Then Exit Do
+            If Stoppuhr.ElapsedMilliseconds >= Timeout Then Exit Do
 
             Threading.Thread.Sleep(CheckInterval)
             ' DoEvents keeps the UI responsive, so other event handlers can run while this waits.
@@ -1338,7 +1338,7 @@ Public Class Funktionen
         Loop
 
         ' Timeout-Stopwatch stoppen
-        x.Stop()
+        Stoppuhr.Stop()
 
         ' Rückgabe
         Return Not FileInUse(sFile)
@@ -1588,13 +1588,13 @@ Public Class Funktionen
 
     Public Shared Function GetGreatestCommonDivisor(ByVal a As Integer, ByVal b As Integer) As Integer
 
-        Dim dum As Integer
+        Dim Rest As Integer
         ' This is Euclid's algorithm: (12, 18) → (18, 12) → (12, 6) → (6, 0) gives 6. With b zero
         ' or negative, a is returned unchanged.
         Do While b > 0
-            dum = a Mod b
+            Rest = a Mod b
             a = b
-            b = dum
+            b = Rest
         Loop
         Return a
 
@@ -1739,17 +1739,17 @@ Public Class Funktionen
 
     Public Shared Function ReadAllLines(ByVal Datei As String) As List(Of String)
 
-        Dim f As New List(Of String)
+        Dim Zeilen As New List(Of String)
         ' UTF-8 is the default, but a byte-order mark still switches the decoding. Exceptions such
         ' as a missing file reach the caller.
         Using istream As New StreamReader(Datei, System.Text.Encoding.UTF8)
-            Dim s As String
+            Dim Zeile As String
             Do
-                s = istream.ReadLine()
-                If s IsNot Nothing Then f.Add(s)
-            Loop While s IsNot Nothing
+                Zeile = istream.ReadLine()
+                If Zeile IsNot Nothing Then Zeilen.Add(Zeile)
+            Loop While Zeile IsNot Nothing
         End Using
-        Return f
+        Return Zeilen
 
     End Function
 
