@@ -1098,13 +1098,13 @@ Public Class Funktionen
         ' Assigning a Decimal to an Integer rounds half to even instead of truncating. So 10.75
         ' gives 11 here, the minutes below come out as -15, and the negative-minutes step turns
         ' this into 10:45.
-        Uhrzeit = Math.Abs(Convert.ToDecimal(Kommazahl))
+        Uhrzeit = Math.Abs(Kommazahl)
 
         Dim Minuten As Integer
         If Kommazahl - Uhrzeit = 0 Then
             Minuten = 0
         Else
-            Minuten = CInt((Convert.ToDecimal(Kommazahl) - Uhrzeit) * 60)
+            Minuten = CInt((Kommazahl - Uhrzeit) * 60)
         End If
 
         ' This step is needed because the hour was rounded, not truncated. The remaining fraction

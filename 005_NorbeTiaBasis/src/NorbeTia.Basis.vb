@@ -12,7 +12,7 @@ Public Class CRC32
             For count As Integer = 8 To 1 Step -1
 
                 If ([dword] And 1) = 1 Then
-                    [dword] = CType((([dword] >> 1) Xor kCrcPoly), UInt32)
+                    [dword] = (([dword] >> 1) Xor kCrcPoly)
                 Else
                     [dword] >>= 1
                 End If
