@@ -1658,13 +1658,9 @@ Public Class Funktionen
     ''' <returns> Zu einer Farbe (Farbe) gehöriger HTML-Wert (Format RRGGBB)</returns>
     Public Shared Function HTML_Farbe(ByVal Farbe As System.Drawing.Color) As String
 
-        Dim HTML_Wert As String
-
         ' Hex gives uppercase digits without padding, so each channel is padded to two digits. Red
         ' 255, green 0 and blue 5 give "FF0005". Alpha is ignored.
-        HTML_Wert = Hex(Farbe.R).ToString.PadLeft(2, "0"c) & Hex(Farbe.G).ToString.PadLeft(2, "0"c) & Hex(Farbe.B).ToString.PadLeft(2, "0"c)
-
-        Return HTML_Wert
+        Return Hex(Farbe.R).ToString.PadLeft(2, "0"c) & Hex(Farbe.G).ToString.PadLeft(2, "0"c) & Hex(Farbe.B).ToString.PadLeft(2, "0"c)
 
     End Function
 
