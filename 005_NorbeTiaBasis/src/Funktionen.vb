@@ -1440,8 +1440,8 @@ Public Class Funktionen
 
         ' This loop brings R into 0 to 2π. Example: dY = -1 and dX = 1 give -π/4, which becomes
         ' 7π/4 ≈ 5.49778714.
-        While R < 0 OrElse R > 6.283185307179586
-            R = R - (6.283185307179586 * Math.Sign(R))
+        While R < 0 OrElse R > Konstanten.PI_mal_2
+            R = R - (Konstanten.PI_mal_2 * Math.Sign(R))
         End While
 
         ' R is truncated, not rounded, to 8 decimals; R is never negative at this point.
