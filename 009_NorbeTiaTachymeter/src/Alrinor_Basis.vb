@@ -244,15 +244,15 @@ Public MustInherit Class Alrinor_Basis
                 '' Rückgabe from Alrinor:
                 '' %R1P,0,0:12,23,128
                 If SchnittstellenManager_empfange_Daten(Meldung, 10, 5000) Then
-                    Dim ary() As String = Meldung.Split(",")
+                    Dim Felder() As String = Meldung.Split(",")
                     ''"%R1P,0,0:12,23,128"
                     ''    rc  zeilennummer  rc, ppm, kennwort
-                    If ary.Length = 4 Then
+                    If Felder.Length = 4 Then
                         '' jetzt den verbleibende Text evtl. von CrLf befreien
-                        If ary(3).Contains(Environment.NewLine) Then
-                            Ret_val = Convert.ToDouble(ary(3).Split(Environment.NewLine)(0).Replace(".", ","))
+                        If Felder(3).Contains(Environment.NewLine) Then
+                            Ret_val = Convert.ToDouble(Felder(3).Split(Environment.NewLine)(0).Replace(".", ","))
                         Else
-                            Ret_val = Convert.ToDouble(ary(3).Replace(".", ","))
+                            Ret_val = Convert.ToDouble(Felder(3).Replace(".", ","))
                         End If
                     End If
                 End If

@@ -90,7 +90,7 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
         ByRef dZenit As Double _
         ) As Boolean
 
-        Dim tmp_Hrz As Integer
+        Dim StreckeStart As Integer
         Dim Erfolg As Boolean = True
         '' Prüfungen
         '' ----------------------------------------------------------------
@@ -192,7 +192,7 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
         '' falls ok, die Werte analysieren/auslesen
         '' ------------------------------------------------
         If Erfolg Then
-            Dim RichtungLength, ZenitLength, Pruef As Integer
+            Dim RichtungStart, ZenitStart, Feldlänge As Integer
             Dim devisor As Integer
 
             '' Ausgabe : 1. Buchstabe = Beobachtungszustand
@@ -204,14 +204,14 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
             If Left(Meldung, 1) = "*" Then
                 '' Winkel und Distanz okay, kein Dreh- und Redressierfehler
                 If Messmodus < Messmodus.Winkel_W Then
-                    ZenitLength = 32
-                    RichtungLength = 8
-                    tmp_Hrz = 56
+                    ZenitStart = 32
+                    RichtungStart = 8
+                    StreckeStart = 56
                     devisor = 7
                 Else
-                    ZenitLength = 32
-                    RichtungLength = 8
-                    tmp_Hrz = 0
+                    ZenitStart = 32
+                    RichtungStart = 8
+                    StreckeStart = 0
                     devisor = 0
                 End If
                 ''HZ ->  ## = Vorlauf
@@ -219,32 +219,32 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
                 '' 1 + HZ (16 DIG)
                 '' 1 + ZPA (16 DIG)
                 '' 1 + ll  (03 DIG) + [CR/LF]
-                Pruef = 17
+                Feldlänge = 17
             Else
                 If Messmodus < Messmodus.Winkel_W Then
-                    RichtungLength = 7
-                    ZenitLength = 23
-                    tmp_Hrz = 23 + 16
+                    RichtungStart = 7
+                    ZenitStart = 23
+                    StreckeStart = 23 + 16
                     devisor = 7
                 Else
-                    RichtungLength = 7
-                    ZenitLength = 23
-                    tmp_Hrz = 0
+                    RichtungStart = 7
+                    ZenitStart = 23
+                    StreckeStart = 0
                     devisor = 0
                 End If
                 ''wenn NOK
-                Pruef = 9
+                Feldlänge = 9
             End If
 
 
             '' Strecken- und Winkelmessung
             '' ----------------------------------
-            If tmp_Hrz > 0 Then
+            If StreckeStart > 0 Then
                 Dim RDNFaktor As Double
                 ' The character just before the distance is its unit digit. "6" means the value is
                 ' divided by 10000, for example "00123456" gives 12.3456, and anything else means
                 ' mm divided by 1000.
-                If Mid(Meldung, tmp_Hrz - 1, 1) = "6" Then
+                If Mid(Meldung, StreckeStart - 1, 1) = "6" Then
                     '' bei "Strecken in 10erMM" allgemein in einer Zeile zusammengefasst
                     RDNFaktor = 10000.0
                 Else
@@ -253,7 +253,7 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
 
                 ''Strecke einfügen
                 '' -----------------
-                dStrecke = Val(Mid(Meldung, tmp_Hrz, Pruef)) / RDNFaktor
+                dStrecke = Val(Mid(Meldung, StreckeStart, Feldlänge)) / RDNFaktor
 
                 If dStrecke <= 0 Then
                     Beep()
@@ -268,8 +268,8 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
 
             ' Winkeleinbauen
             '---------------
-            dRichtung = Val(Mid(Meldung, RichtungLength, Pruef)) / 100000
-            dZenit = Val(Mid(Meldung, ZenitLength, Pruef)) / 100000
+            dRichtung = Val(Mid(Meldung, RichtungStart, Feldlänge)) / 100000
+            dZenit = Val(Mid(Meldung, ZenitStart, Feldlänge)) / 100000
 
         Else
             Return False
@@ -290,19 +290,19 @@ Public MustInherit Class Alrinor_TPS_1100_kompatibel
             Erfolg = SchnittstellenManager_empfange_Daten(Meldung, 10, _Timeout_ms)
         End If
         If Erfolg Then
-            Dim ary() As String = Meldung.Split(",")
+            Dim Felder() As String = Meldung.Split(",")
             ''%R1P,0,0:del_Index,def_Index,abr_Index,sen_Index,raw_Count,cal_Count,
             '' bat_1_Charge,bat_2_Charge,cliStat,cliMode,cliRng,liaH,liaV,lilLevel,bliLevel,
             '' klinoActive,klinoSinH,klinoSinV,klinoCosH,klinoCosV,klinoSinL,klinoCosL,
             '' klinoSinB,klinoCosB,temp_Sensor,mess_Offs,comp_Index
-            If ary.Length > 8 Then
+            If Felder.Length > 8 Then
                 ' Field 2 must be "0:0", which is a zero return code. Fields 7 and 8 are the cross
                 ' and length inclination, converted by Bogenmaß_zu_Gradmaß.
-                If ary(2) <> "0:0" Then
+                If Felder(2) <> "0:0" Then
                     Return False
                 End If
-                CrossIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(7), System.Globalization.CultureInfo.InvariantCulture))
-                LengthIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(ary(8), System.Globalization.CultureInfo.InvariantCulture))
+                CrossIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(Felder(7), System.Globalization.CultureInfo.InvariantCulture))
+                LengthIncline = Bogenmaß_zu_Gradmaß(Convert.ToDouble(Felder(8), System.Globalization.CultureInfo.InvariantCulture))
             Else
                 Return False
             End If

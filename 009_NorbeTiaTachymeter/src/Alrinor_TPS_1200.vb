@@ -47,8 +47,8 @@ Public Class Alrinor_TPS_1200
             If OK Then
                 iRC = Alrinor.RC_bilden(sRC)
                 If iRC = 0 Then
-                    Dim arr_temp() As String = sRC.Split(CChar(","))
-                    dZenitWinkel = Val(arr_temp(arr_temp.Length - 1))
+                    Dim Felder() As String = sRC.Split(CChar(","))
+                    dZenitWinkel = Val(Felder(Felder.Length - 1))
                 End If
             End If
         Else
@@ -70,7 +70,7 @@ Public Class Alrinor_TPS_1200
         Dim sRC As String = ""
         Dim iRC As Integer
         Dim sIRTR_Messmodus As String = "2" '2: IR (8 Sekunden)
-        Dim zw As String
+        Dim Fehlertext As String
 
         If Not SchnittstellenManager_Öffnen(True) Then Return False
 
@@ -178,9 +178,9 @@ Public Class Alrinor_TPS_1200
 
                     OK = True
                 Else
-                    zw = Alrinor.Text_zu_Fehlercode(iRC)
+                    Fehlertext = Alrinor.Text_zu_Fehlercode(iRC)
                     NorbeTia.Basis.Funktionen.Messagebox_mit_Standardbuttons_anzeigen( _
-                     If(zw = "", "GEOCOM-Fehler!", zw) & _
+                     If(Fehlertext = "", "GEOCOM-Fehler!", Fehlertext) & _
                      Environment.NewLine & Environment.NewLine & "MW Übernahme: " & iRC, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxDefaultButton.Button1, System.Windows.Forms.MessageBoxIcon.Information, System.Windows.Forms.MessageBoxDefaultButton.Button3)
                 End If
             Else
@@ -331,14 +331,14 @@ Public Class Alrinor_TPS_1200
         If OK Then OK = SchnittstellenManager_empfange_Daten(sRC, 10, _Timeout_ms)
 
         If OK Then
-            ' arr(2) is "0:0" only when both reply codes are 0. Fields 7 and 8 hold cross and
+            ' Felder(2) is "0:0" only when both reply codes are 0. Fields 7 and 8 hold cross and
             ' length incline in radians, so at least nine fields are required.
-            Dim arr() As String = sRC.Split(CChar(","))
+            Dim Felder() As String = sRC.Split(CChar(","))
 
-            If arr.Length > 8 Then
-                If arr(2) = "0:0" Then
-                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(7), System.Globalization.CultureInfo.InvariantCulture))
-                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(arr(8), System.Globalization.CultureInfo.InvariantCulture))
+            If Felder.Length > 8 Then
+                If Felder(2) = "0:0" Then
+                    CrossIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(Felder(7), System.Globalization.CultureInfo.InvariantCulture))
+                    LengthIncline = NorbeTia.Basis.Funktionen.Bogenmaß_zu_Gradmaß(Convert.ToDouble(Felder(8), System.Globalization.CultureInfo.InvariantCulture))
                 Else
                     Return False
                 End If

@@ -99,26 +99,26 @@ Public Class Geodimeter
 
       If Statt_Ok Then 'eingeben stimmt
         Dim hZ, hS As Integer
-        Dim hArray As Integer = 0
+        Dim hZeile As Integer = 0
         hS = 1
         ' Reset for each reply, so fields missing from a short reply stay 0.
         dStrecke = 0.0 : dRichtung = 0.0 : dZenit = 0.0
         Do
           hZ = InStr(hS, hText, vbCrLf)
           If hZ > 0 Then 'eingeben stimmt
-            hArray = hArray + 1
+            hZeile = hZeile + 1
             Dim hMid As String = Mid(hText, hS, hZ - hS)
             hS = hZ + 2
             ' A status other than "0" ends parsing of this reply after the pause. Distance stays
             ' 0, so RGD is sent again.
-            If hArray = 1 AndAlso hMid <> "0" AndAlso hStreckenmessung <> False Then
+            If hZeile = 1 AndAlso hMid <> "0" AndAlso hStreckenmessung <> False Then
               Call TastInk(ink_anz)
               Fertig = True 'neue Vormessung (nur bei Strecke!)
-            ElseIf hArray = 2 Then 'Richtungen
+            ElseIf hZeile = 2 Then 'Richtungen
               dRichtung = Val(hMid)
-            ElseIf hArray = 3 Then 'Zenit 
+            ElseIf hZeile = 3 Then 'Zenit 
               dZenit = Val(hMid)
-            ElseIf hArray = 4 Then 'Strecke
+            ElseIf hZeile = 4 Then 'Strecke
               If hStreckenmessung Then
                 dStrecke = Val(hMid)
               End If

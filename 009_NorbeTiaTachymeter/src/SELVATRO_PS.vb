@@ -66,24 +66,24 @@ Public Class SELVATRO_PS
         bErfolg = iLogin = 0
         If bErfolg = True Then
 
-            Dim dXhilf, dYhilf, dZhilf As Double
-            ' Messen fills its ByRef arguments as direction, distance, zenith, so dXhilf holds the
-            ' current direction and dZhilf the current zenith.
-            bErfolg = Messen(Parameter.Messmodus.Winkel_W, dXhilf, dYhilf, dZhilf)
+            Dim dRichtung_aktuell, dStrecke_aktuell, dZenit_aktuell As Double
+            ' Messen fills its ByRef arguments as direction, distance, zenith, so dRichtung_aktuell
+            ' holds the current direction and dZenit_aktuell the current zenith.
+            bErfolg = Messen(Parameter.Messmodus.Winkel_W, dRichtung_aktuell, dStrecke_aktuell, dZenit_aktuell)
 
             If bErfolg = True Then
 
                 ' Taking the current zenith as target makes z_d zero, so only the horizontal
                 ' direction is turned.
                 If Parameter.Sollwertabsteckung_Interpretiert = Parameter.eSollwertabsteckung.Hz_anfahren Then
-                    dZenit = dZhilf
+                    dZenit = dZenit_aktuell
                 End If
 
                 Dim r_d, z_d As Double
                 ' The two differences have opposite sense: target minus current for direction,
                 ' current minus target for zenith.
-                r_d = dRichtung - dXhilf
-                z_d = dZhilf - dZenit
+                r_d = dRichtung - dRichtung_aktuell
+                z_d = dZenit_aktuell - dZenit
 
                 '...Datenstream nach TOTAL (1Gon = 10000 Digits)
                 Dim sR, sV As String
@@ -133,7 +133,7 @@ Public Class SELVATRO_PS
 
     Public Overrides Function Messen(ByVal Messmodus As Parameter.Messmodus, ByRef dRichtung As Double, ByRef dStrecke As Double, ByRef dZenit As Double) As Boolean
 
-        Dim Time_out As Integer = 0
+        Dim Messstatus As Integer = 0
         Dim MesswertOK As Boolean = False
 
         '...Definitionen Schnittstellendaten
@@ -195,10 +195,10 @@ Public Class SELVATRO_PS
 
                     'nach IR-Messmodus - Prisma einloggen
                     If automatisch_Einloggen = True Then
-                        Time_out = auf_Prisma_einloggen()
-                        If Time_out = 0 Then Time_out = 2 Else Time_out = 0
+                        Messstatus = auf_Prisma_einloggen()
+                        If Messstatus = 0 Then Messstatus = 2 Else Messstatus = 0
                     Else
-                        Time_out = 2
+                        Messstatus = 2
                     End If
 
                 Else
@@ -209,13 +209,13 @@ Public Class SELVATRO_PS
 
                     Globale_Objekte.Tachymeter_letzte_Messung_Prismenkonstante = 0
 
-                    Time_out = 2
+                    Messstatus = 2
 
                 End If
 
-                ' Time_out 2 means ready to measure, 1 means a valid result was decoded, 0 means
+                ' Messstatus 2 means ready to measure, 1 means a valid result was decoded, 0 means
                 ' none. The measuring loop runs only for 2.
-                If Time_out = 2 Then
+                If Messstatus = 2 Then
 
                     Dim sw As New System.Diagnostics.Stopwatch
                     sw.Start()
@@ -259,7 +259,7 @@ Public Class SELVATRO_PS
                     dStrecke = 0
                     dRichtung = 0
                     dZenit = 0
-                    Time_out = 0
+                    Messstatus = 0
 
                     ' Measurement reply layout: "Q", ten distance digits at 2 to 11, "m" at 12,
                     ' eight zenith digits at 13 to 20, nine direction digits at 21 to 29, "g" at
@@ -270,7 +270,7 @@ Public Class SELVATRO_PS
                             dStrecke = Val(Mid(r, 2, 10)) / 10000
                             dZenit = Val(Mid(r, 13, 8)) / 100000
                             dRichtung = Val(Mid(r, 21, 9)) / 100000
-                            Time_out = 1
+                            Messstatus = 1
                         End If
                     End If
 
@@ -294,7 +294,7 @@ Public Class SELVATRO_PS
                 dStrecke = 0
                 dRichtung = 0
                 dZenit = 0
-                Time_out = 0
+                Messstatus = 0
 
                 ' Angle-only reply: eight zenith digits at 2 to 9, nine direction digits at 10 to
                 ' 18, and "g" at 25.
@@ -302,13 +302,13 @@ Public Class SELVATRO_PS
                     If bErfolg = True AndAlso Mid(r, 25, 1) = "g" Then
                         dZenit = Val(Mid(r, 2, 8)) / 100000
                         dRichtung = Val(Mid(r, 10, 9)) / 100000
-                        Time_out = 1
+                        Messstatus = 1
                     End If
                 End If
 
         End Select
 
-        Messen = Time_out > 0
+        Messen = Messstatus > 0
 
         Exit Function
 

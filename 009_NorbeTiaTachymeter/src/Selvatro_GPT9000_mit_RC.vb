@@ -364,7 +364,7 @@ Public Class Selvatro_GPT9000_mit_RC
                 ' The offset is the three characters after "Q".
                 If Left(hEndung, 1) = "Q" Then hPara = Mid(hEndung, 2, 3) : Ergebnis = -1 Else Ergebnis = 0
             ElseIf OptionMod = 91 Then 'Prism-Offset schreiben
-                Dim hPrism_Offset, hTelegrammlänge As Double, hTelegramm As String
+                Dim hPrism_Offset, hPrüfsumme As Double, hTelegramm As String
 
                 hPrism_Offset = Val(hPara)
                 hTelegramm = LTrim(Str(Math.Abs(hPrism_Offset)))
@@ -372,12 +372,12 @@ Public Class Selvatro_GPT9000_mit_RC
                 ' "ZP1-30", "5" gives "ZP1+05" and "130" gives "ZP1+30".
                 If hTelegramm.Length > 2 Then hTelegramm = Right(hTelegramm, 2) Else If hTelegramm.Length < 2 Then hTelegramm = "0" & hTelegramm
                 If hPrism_Offset < 0 Then hTelegramm = "ZP1-" & hTelegramm Else hTelegramm = "ZP1+" & hTelegramm
-                hTelegrammlänge = 0
+                hPrüfsumme = 0
                 For hi = 1 To hTelegramm.Length
-                    hTelegrammlänge = Asc(Mid(hTelegramm, hi, 1)) Xor hTelegrammlänge
+                    hPrüfsumme = Asc(Mid(hTelegramm, hi, 1)) Xor hPrüfsumme
                 Next
                 ' Uses the same XOR checksum and three-digit suffix as the turn telegram.
-                hTelegramm = hTelegramm & Right(Str(1000 + hTelegrammlänge), 3)
+                hTelegramm = hTelegramm & Right(Str(1000 + hPrüfsumme), 3)
                 ok = SchnittstellenManager_sende_Daten(hTelegramm & Meldung_end, _Timeout_ms)
                 If ok Then Ergebnis = 1 Else Ergebnis = -2
                 TastInk(0.1)

@@ -504,10 +504,10 @@ Public Class Sokkia_DX
                 If SchnittstellenManager_empfange_Daten(Antwort, 10, 2500) Then
                     'Beispiel
                     '>*004.01026,0145651.56,-003436.51,+00127.38,+00.0377,-00.2011!
-                    Dim ws = Antwort.Split(","c)
-                    If ws.Length >= 8 Then
-                        CrossIncline = Convert.ToDouble(ws(7), System.Globalization.CultureInfo.InvariantCulture)
-                        LengthIncline = Convert.ToDouble(ws(6), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim Werte = Antwort.Split(","c)
+                    If Werte.Length >= 8 Then
+                        CrossIncline = Convert.ToDouble(Werte(7), System.Globalization.CultureInfo.InvariantCulture)
+                        LengthIncline = Convert.ToDouble(Werte(6), System.Globalization.CultureInfo.InvariantCulture)
 
                         'Sokkia invertiert scheinbar die vorzeichen bei auf-/abwärts hängen.
                         CrossIncline = -CrossIncline

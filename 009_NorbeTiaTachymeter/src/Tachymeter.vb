@@ -650,7 +650,7 @@ Public Class Zeiss_CS : Inherits Tachymeter_Basis
         Hinweis_mit_Timeout_schließen()
 
         If Erfolg Then
-            Dim Fehlercounter As Integer = 0
+            Dim Felder_gefunden As Integer = 0
 
             ' Fixed record layout, 1-based. Marker "D" sits at column 37 with the distance in
             ' columns 39 to 50. "Hz" sits at 52 with 13 characters from 54. "V" sits at 68
@@ -660,23 +660,23 @@ Public Class Zeiss_CS : Inherits Tachymeter_Basis
                 ' the decimal separator whatever the current culture. A field that is not a
                 ' number throws here, outside the Try, and reaches the caller.
                 dStrecke = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 39, 12), System.Globalization.CultureInfo.InvariantCulture))
-                Fehlercounter += 1
+                Felder_gefunden += 1
             End If
 
             If Mid(Ausgabe, 52, 2) = "Hz" Then
                 dRichtung = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 54, 13), System.Globalization.CultureInfo.InvariantCulture))
-                Fehlercounter += 2
+                Felder_gefunden += 2
             End If
 
             If Mid(Ausgabe, 68, 1) = "V" Then
                 dZenit = Convert.ToDouble(Convert.ToDecimal(Mid(Ausgabe, 70, 9), System.Globalization.CultureInfo.InvariantCulture))
-                Fehlercounter += 4
+                Felder_gefunden += 4
             End If
 
             ' Each field found adds one bit: 1 for distance, 2 for direction, 4 for zenith. 6
             ' is an angle-only record and 7 a full one. Any record missing direction or zenith
             ' is rejected and shown to the user.
-            If Fehlercounter = 6 OrElse Fehlercounter = 7 Then
+            If Felder_gefunden = 6 OrElse Felder_gefunden = 7 Then
                 Return True
             Else
                 Messagebox_mit_Standardbuttons_anzeigen("Datensatz fehlerhaft!" & Environment.NewLine & Environment.NewLine & Ausgabe, MessageBoxButtons.OK, MessageBoxDefaultButton.Button1, MessageBoxIcon.None, MessageBoxDefaultButton.Button3)
