@@ -46,9 +46,7 @@ Public NotInheritable Class Alrinor
   ''' 1285. Returns -1 without the "%R1P" prefix or a colon; a non-numeric field gives 0.
   ''' </summary>
   Public Shared Function RC_bilden(ByVal hStatus As String) As Integer
-    Dim hRC As Integer
     Dim hIndex, hIndex2 As Integer
-    Dim hStr As String
 
     If hStatus.StartsWith("%R1P") = True Then
       hIndex = hStatus.IndexOf(":")
@@ -58,9 +56,7 @@ Public NotInheritable Class Alrinor
         hIndex2 = hStatus.IndexOf(",", hIndex)
         If hIndex2 > 0 Then
           hIndex = hIndex + 1
-          hStr = hStatus.Substring(hIndex, hIndex2 - hIndex)
-          hRC = CInt(Val(hStr))
-          Return hRC
+          Return CInt(Val(hStatus.Substring(hIndex, hIndex2 - hIndex)))
         End If
       End If
 

@@ -78,7 +78,6 @@ Public NotInheritable Class Funktionen_Trimble_TPSDK
         ' A missing power interface fails inside the Try on GetPowerSources and returns -1.
         Dim power As ISsiPower = Sensor.GetInterface(Of ISsiPower)
         Try
-            Dim r As Double
             Dim charge As Integer = 0
             Dim count As Integer = 0
             For Each battery As IInternalBattery In power.GetPowerSources(Of IInternalBattery)
@@ -88,8 +87,7 @@ Public NotInheritable Class Funktionen_Trimble_TPSDK
             ' Averages the battery levels and scales them to 0..1, e.g. levels 80 and 60 give 140
             ' / 2 / 100 = 0.7. With no internal battery, count stays 0 and the result is -1.
             If count = 0 Then Return -1
-            r = charge / count / 100
-            Return r
+            Return charge / count / 100
         Catch ex As Exception
             letzter_Fehler = ex
             Return -1

@@ -49,7 +49,7 @@ Public Class Geodimeter
     Dim Statt_Ok As Boolean
     Dim hText As String = ""
     Dim hStreckenmessung As Boolean
-    Dim wert, ink_anz As Double
+    Dim ink_anz As Double
 
     Messen = False
     If Not SchnittstellenManager_Öffnen(True) Then 'eingeben stimmt nicht
@@ -84,8 +84,8 @@ Public Class Geodimeter
         hText = Space(80)
         If Statt_Ok Then Statt_Ok = SchnittstellenManager_empfange_Daten(hText, 62, _Timeout_ms)
         ' ink_anz is the pause used before requesting again when the status line is not "0".
-        wert = 4.0 : ink_anz = 1.0
-        Call TastInk(wert)
+        ink_anz = 1.0
+        Call TastInk(4.0)
 
     End Select
 

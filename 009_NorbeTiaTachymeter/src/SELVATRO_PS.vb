@@ -57,13 +57,10 @@ Public Class SELVATRO_PS
         Statusmeldung(eStatusmeldung.Punkt_anfahren)
 
         'Einloggen ohne anfliegen
-        Dim iLogin As Integer
+        Dim bErfolg As Boolean
         ' Turning only goes ahead when the prism is locked, which auf_Prisma_einloggen reports as
         ' 0.
-        iLogin = auf_Prisma_einloggen()
-
-        Dim bErfolg As Boolean
-        bErfolg = iLogin = 0
+        bErfolg = auf_Prisma_einloggen() = 0
         If bErfolg = True Then
 
             Dim dRichtung_aktuell, dStrecke_aktuell, dZenit_aktuell As Double

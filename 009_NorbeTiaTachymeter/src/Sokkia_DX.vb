@@ -231,8 +231,7 @@ Public Class Sokkia_DX
                         ' Example: "=1*PG0,34.40,51.10!" becomes "PG0", "34.40" and "51.10!", so
                         ' the mode returned is "0". Any failure returns an empty string, which
                         ' Infrarotmessung_Prisma_einstellen treats like mode "2".
-                        Dim Rechner = Antwort.Substring(Antwort.IndexOf("PG"))
-                        Dim Werte = Rechner.Split(","c)
+                        Dim Werte = Antwort.Substring(Antwort.IndexOf("PG")).Split(","c)
                         If Werte.Length >= 3 Then
                             Prismenkonstante = Werte(1).Trim
                             Prismenblende = Werte(2).Trim
@@ -870,13 +869,11 @@ Public Class Sokkia_DX
                     Antwort = Antwort.Replace("ST1", "").Replace("*", "").Trim
                     Dim Werte() As String = Split(Antwort, ",")
                     If Werte.Length > 2 Then
-                        Dim FirstChar As String = Werte(0)
-
                         'Statusumschlüsselung:
                         '0:kein Signal
                         '4:IR-Messung im Modulationsalgorithmus IR-PSM
                         '5:IR lock
-                        Ist_eingeloggt = FirstChar = "5"
+                        Ist_eingeloggt = Werte(0) = "5"
                     End If
                 End If
 

@@ -1187,8 +1187,7 @@ Public Class Tachymeter_Trimble_TPSDK
     Public Function unterstützte_Prismen() As System.Collections.Generic.List(Of String)
 
         Dim tmpResult As New List(Of String)
-        Dim tmpList1 As System.Collections.Generic.IEnumerable(Of Trimble.Ssi.Interfaces.TotalStation.Targets.TargetType) = Me.SensorInterface_Target.ListSupportedTargetTypes()
-        For Each tmpItem As Trimble.Ssi.Interfaces.TotalStation.Targets.TargetType In tmpList1
+        For Each tmpItem As Trimble.Ssi.Interfaces.TotalStation.Targets.TargetType In Me.SensorInterface_Target.ListSupportedTargetTypes()
             tmpResult.Add(tmpItem.ToString)
         Next tmpItem
 
