@@ -75,14 +75,14 @@ Public Class frmMain
 
             ' button detect code goes here 
             Select Case keyData.KeyCode
-                Case 118
+                Case Keys.F7
                     If Me.Visible = False Then
                         ' Hotkeys are ignored while the settings form is shown.
                         If Me.TopMost Then Exit Sub
                         RaiseEvent StartDisto()
                     End If
 
-                Case 119
+                Case Keys.F8
                     If Me.Visible = False Then
                         If Me.TopMost Then Exit Sub
                         RaiseEvent StartEinstellungen()
@@ -266,20 +266,20 @@ Ende_Disto_Sub:
 
         Dim s As String = String.Empty
         Select Case Fehlercode
-            Case 288 : s = "APD can't be adjusted to reference signal"
-            Case 286 : s = "APD reaches break"
-            Case 257 : s = "Too much background light"
-            Case 220 : s = "Serial communication failed"
-            Case 289 : s = "Flash configuration error"
-            Case 203 : s = "Bad command or no permission"
-            Case 284 : s = "Laser error"
-            Case 270 : s = "Oscillator ASIC doesn't work"
-            Case 260 : s = "The coarse phases 3,4,5,6 don't match"
-            Case 256 : s = "Signal too high"
-            Case 255 : s = "Signal too low or distance not in range"
-            Case 290 : s = "Reference signal out of range"
-            Case 252 : s = "Temperature too high"
-            Case 253 : s = "Temperature too low"
+            Case AlrinorCS20Disto.eFehlercode.Error_APD_Adjust : s = "APD can't be adjusted to reference signal"
+            Case AlrinorCS20Disto.eFehlercode.Error_APD_Break : s = "APD reaches break"
+            Case AlrinorCS20Disto.eFehlercode.Error_BGND_Light : s = "Too much background light"
+            Case AlrinorCS20Disto.eFehlercode.Error_COMM_Fail : s = "Serial communication failed"
+            Case AlrinorCS20Disto.eFehlercode.Error_FLASH_Config : s = "Flash configuration error"
+            Case AlrinorCS20Disto.eFehlercode.Error_Invalid : s = "Bad command or no permission"
+            Case AlrinorCS20Disto.eFehlercode.Error_Laser : s = "Laser error"
+            Case AlrinorCS20Disto.eFehlercode.Error_Oscillator : s = "Oscillator ASIC doesn't work"
+            Case AlrinorCS20Disto.eFehlercode.Error_PHASE_Mismatch : s = "The coarse phases 3,4,5,6 don't match"
+            Case AlrinorCS20Disto.eFehlercode.Error_SIGNAL_High : s = "Signal too high"
+            Case AlrinorCS20Disto.eFehlercode.Error_SIGNAL_Low : s = "Signal too low or distance not in range"
+            Case AlrinorCS20Disto.eFehlercode.Error_SIGNAL_Ref : s = "Reference signal out of range"
+            Case AlrinorCS20Disto.eFehlercode.Error_TEMP_High : s = "Temperature too high"
+            Case AlrinorCS20Disto.eFehlercode.Error_TEMP_Low : s = "Temperature too low"
             Case Else : s = "Unbekannter Fehler."
         End Select
 
