@@ -59,7 +59,7 @@ Public Class frmMain
         AddHandler Me.StartEinstellungen, AddressOf Einstellungen_anzeigen
     End Sub
 
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         If Me._FirstActivation Then
             ' Application.Run shows the form, so it is hidden on first activation and the tool
             ' waits in the background for hotkeys.
@@ -175,11 +175,11 @@ Public Class frmMain
                 End While
 
                 Dim SlopeDistance As Double
-                Dim DifferenzeHoehe As Double
+                Dim Neigung As Double
                 Dim messReturnCode As Integer
 
                 SlopeDistance = Me._DistoThreadSlopeDistance
-                DifferenzeHoehe = Me._DistoThreadInclination
+                Neigung = Me._DistoThreadInclination
                 messReturnCode = Me._DistoThreadReturnCode
 
                 ' Rethrows the worker's exception on the UI thread so the outer Catch logs it. No
