@@ -86,14 +86,11 @@ Public Class Einstellungen
     'Defaultwert mit Leerstring initilisieren
     Private Shared Function RegRead_LocalMachine(ByVal Feldname As String, Optional ByVal DefaultWert As String = "") As String
         Dim _RegistryPfad As String = GetRegPfad_GEOINT(_RegistryPfad_GEOINT)
-        Dim result As String = ""
 
         Dim RegWinSetup As Microsoft.Win32.RegistryKey
         ' CreateSubKey opens the key or creates it, so even a read leaves the key in place.
         RegWinSetup = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(_RegistryPfad)
-        result = CStr(RegWinSetup.GetValue(Feldname, DefaultWert))
-
-        Return result
+        Return CStr(RegWinSetup.GetValue(Feldname, DefaultWert))
     End Function
 
     Private Shared Sub RegWrite_LocalMachine(ByVal Feldname As String, ByVal Wert As Object)
