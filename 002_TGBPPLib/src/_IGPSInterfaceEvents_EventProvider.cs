@@ -39,7 +39,7 @@ namespace TGBPPLib
             // Identifier of the outgoing event interface, passed to FindConnectionPoint. It must
             // match the identifier the COM source exposes for these events, or no connection point
             // is found.
-            Guid tmp = new System.Guid(new byte[] {
+            Guid eventInterfaceId = new System.Guid(new byte[] {
                     213,
                     84,
                     16,
@@ -58,7 +58,7 @@ namespace TGBPPLib
                     188});
             // If the source has no connection point for this identifier, m_ConnectionPoint stays
             // null and the add cannot complete. The next add then calls Init again.
-            m_ConnectionPointContainer.FindConnectionPoint(ref tmp, out pCP);
+            m_ConnectionPointContainer.FindConnectionPoint(ref eventInterfaceId, out pCP);
             m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCP));
             m_aEventSinkHelpers = new ArrayList();
         }
