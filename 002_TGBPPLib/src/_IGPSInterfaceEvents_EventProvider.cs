@@ -59,7 +59,7 @@ namespace TGBPPLib
             // If the source has no connection point for this identifier, m_ConnectionPoint stays
             // null and the add cannot complete. The next add then calls Init again.
             m_ConnectionPointContainer.FindConnectionPoint(ref eventInterfaceId, out pCP);
-            m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCP));
+            m_ConnectionPoint = pCP;
             m_aEventSinkHelpers = new ArrayList();
         }
         
