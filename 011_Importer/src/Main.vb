@@ -28,7 +28,7 @@ Module Main
         ' Backup name is the target with "_tmp" before ".db" (for example Hof.db becomes
         ' Hof_tmp.db). If it exists, the project is open or a backup remains, so the import is
         ' refused and nothing is deleted.
-        CheckTempfile = neuesProjekt.Substring(0, FileIndex) + "_tmp" + ".db"
+        CheckTempfile = neuesProjekt.Substring(0, FileIndex) + Globale_Objekte.TempDateiendung
 
         If IO.File.Exists(CheckTempfile) Then
             Messagebox_mit_Standardbuttons_anzeigen( _
