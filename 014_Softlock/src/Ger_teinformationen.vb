@@ -319,7 +319,7 @@ Public Class Geräteinformationen
                             Funktionen.RegWrite_CurrentUser("ControlPanel\Backlight", "DCbrightness", tmp)
                         End If
 
-                        'TSK10_42: Änderungen müssen mit einem Event signalisiert werden.
+                        'Änderungen müssen mit einem Event signalisiert werden.
                         Trimble_Ranger3.BackLightChangeEvent()
 
                     Catch ex As System.Exception
