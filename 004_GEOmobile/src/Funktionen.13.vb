@@ -545,10 +545,10 @@ Partial Public NotInheritable Class Funktionen
                 PNR_Vorwahl = String.Empty
             End If
             Dim Punkte As List(Of frmPunktmatrix.Gewählter_Punkt) = Punkte_aus_Grafik_wählen(1, {Vorwahl}, False, False, PNR_Vorwahl)
-            If Punkte.Count = 1 AndAlso Not Punkte(0) Is Nothing AndAlso Not Punkte(0).bn Is Nothing Then
+            If Punkte.Count = 1 AndAlso Not Punkte(0) Is Nothing AndAlso Not Punkte(0).Punkt Is Nothing Then
                 ' The result is the code followed by the chosen point number, such as "ANP105". If
                 ' no point is chosen, the remark is cleared.
-                Bemerkung = Vorwahl & Punkte(0).bn.Punktnummer
+                Bemerkung = Vorwahl & Punkte(0).Punkt.Punktnummer
             Else
                 Bemerkung = String.Empty
             End If

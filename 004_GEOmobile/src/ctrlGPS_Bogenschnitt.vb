@@ -1709,7 +1709,7 @@ Public Class ctrlGPS_Bogenschnitt
         ' Only a single selected point is taken; none or several leave the field unchanged. Tag
         ' records whether the point is an old point.
         If geklickte_Punkte.Count = 1 Then
-            Me.txtReferenzPNR.Value = geklickte_Punkte(0).bn.Punktnummer
+            Me.txtReferenzPNR.Value = geklickte_Punkte(0).Punkt.Punktnummer
             Me.txtReferenzPNR.Tag = geklickte_Punkte(0).ist_Altpunkt
             Me.DetailView_MideVo1.Focus()
             Me.DetailView_MideVo1.SelectedItem = Me.txtReferenzPNR

@@ -105,7 +105,7 @@ Partial Public Class frmBogenberechnung
             ' points, txtPNR_1 and txtPNR_2 are filled, txtPNR_3 gets the selection, and nothing
             ' is calculated.
             If gewählte_Punkte.Count >= 1 Then
-                txtPNR_1.Value = gewählte_Punkte(0).bn.Punktnummer
+                txtPNR_1.Value = gewählte_Punkte(0).Punkt.Punktnummer
                 ' Tag holds whether the point is an existing point. It is passed to
                 ' Ermittle_Ähnliche_PNR during completion.
                 txtPNR_1.Tag = gewählte_Punkte(0).ist_Altpunkt
@@ -115,14 +115,14 @@ Partial Public Class frmBogenberechnung
                 DetailView1.SelectedItem = txtPNR_2
             End If
             If gewählte_Punkte.Count >= 2 Then
-                txtPNR_2.Value = gewählte_Punkte(1).bn.Punktnummer
+                txtPNR_2.Value = gewählte_Punkte(1).Punkt.Punktnummer
                 txtPNR_2.Tag = gewählte_Punkte(1).ist_Altpunkt
                 txtPNR_2.OnLostFocus(txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs)
                 DetailView1.Focus()
                 DetailView1.SelectedItem = txtPNR_3
             End If
             If gewählte_Punkte.Count >= 3 Then
-                txtPNR_3.Value = gewählte_Punkte(2).bn.Punktnummer
+                txtPNR_3.Value = gewählte_Punkte(2).Punkt.Punktnummer
                 txtPNR_3.Tag = gewählte_Punkte(2).ist_Altpunkt
                 txtPNR_3.OnLostFocus(txtPNR_3, New Resco.Controls.DetailView.ItemEventArgs)
                 DetailView1.Focus()
@@ -226,7 +226,7 @@ Partial Public Class frmBogenberechnung
 
         If gewählte_Punkte.Count > index_in_liste Then
             ' The entry at the slot's index is taken, not the first entry of the list.
-            gewähltes_control.Value = gewählte_Punkte(index_in_liste).bn.Punktnummer
+            gewähltes_control.Value = gewählte_Punkte(index_in_liste).Punkt.Punktnummer
             gewähltes_control.Tag = gewählte_Punkte(index_in_liste).ist_Altpunkt
             gewähltes_control.OnLostFocus(gewähltes_control, New Resco.Controls.DetailView.ItemEventArgs)
             DetailView1.Focus()

@@ -119,7 +119,7 @@ Label_Weiter:
     ' Only a single selected point is taken over. Otherwise the field keeps its value but is still
     ' selected.
     If gewählte_Punkte.Count = 1 Then
-      txtPNR_N.Value = gewählte_Punkte(0).bn.Punktnummer
+      txtPNR_N.Value = gewählte_Punkte(0).Punkt.Punktnummer
       txtPNR_N.Tag = gewählte_Punkte(0).ist_Altpunkt
     End If
     DetailView1.SelectedItem = txtPNR_N

@@ -127,7 +127,7 @@ Partial Public Class frmBogenschnitt
             Me.DetailView1.SelectedItem = Me.txtPNR_1
         Else
             If gewählte_punkte.Count >= 1 Then
-                Me.txtPNR_1.Value = gewählte_punkte.Item(0).bn.Punktnummer
+                Me.txtPNR_1.Value = gewählte_punkte.Item(0).Punkt.Punktnummer
                 Me.txtPNR_1.Tag = gewählte_punkte.Item(0).ist_Altpunkt
                 ' Lost-focus handling is raised by hand so it also runs for a value set in code.
                 Me.txtPNR_1.OnLostFocus(Me.txtPNR_1, New Resco.Controls.DetailView.ItemEventArgs)
@@ -137,7 +137,7 @@ Partial Public Class frmBogenschnitt
             ' Only with two points picked does the calculation start directly. With one point,
             ' focus stays on the second field.
             If gewählte_punkte.Count >= 2 Then
-                Me.txtPNR_2.Value = gewählte_punkte.Item(1).bn.Punktnummer
+                Me.txtPNR_2.Value = gewählte_punkte.Item(1).Punkt.Punktnummer
                 Me.txtPNR_2.Tag = gewählte_punkte.Item(1).ist_Altpunkt
                 Me.txtPNR_2.OnLostFocus(Me.txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs)
                 Me.DetailView1.Focus()
@@ -177,7 +177,7 @@ Partial Public Class frmBogenschnitt
         gewählte_punkte = myfrmPunktmatrix.Punktwahl_Gewählte_Punkte
         ' Only the second picked point is taken over. The first field keeps its value.
         If gewählte_punkte.Count > 1 Then
-            Me.txtPNR_2.Value = gewählte_punkte.Item(1).bn.Punktnummer
+            Me.txtPNR_2.Value = gewählte_punkte.Item(1).Punkt.Punktnummer
             Me.txtPNR_2.Tag = gewählte_punkte.Item(1).ist_Altpunkt
             Me.txtPNR_2.OnLostFocus(Me.txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs)
         End If

@@ -557,7 +557,7 @@ Langtext_anpassen:
         ' Only a single picked point is taken. None or several leave PNR_N unchanged, but it is
         ' selected either way.
         If Punktwahl_Gewählte_Punkte.Count = 1 Then
-            txtPNR_N.Value = Punktwahl_Gewählte_Punkte(0).bn.Punktnummer
+            txtPNR_N.Value = Punktwahl_Gewählte_Punkte(0).Punkt.Punktnummer
             ' Tag holds whether the point is an existing one, the same flag the nearby search sets
             ' from the "A" prefix.
             txtPNR_N.Tag = Punktwahl_Gewählte_Punkte(0).ist_Altpunkt

@@ -156,7 +156,7 @@ Public Class frmFlächenberechnung
 
     Private Sub cmdGrafik_Clicked(ByVal sender As Object, ByVal e As Resco.Controls.DetailView.ItemEventArgs) Handles cmdGrafik.Clicked
         For Each G As frmPunktmatrix.Gewählter_Punkt In Funktionen.Punkte_aus_Grafik_wählen(100, New String() {"Eckpunkt"}, True, True)
-            If G IsNot Nothing AndAlso G.bn IsNot Nothing Then _Eckpunkte.Add(G.bn)
+            If G IsNot Nothing AndAlso G.Punkt IsNot Nothing Then _Eckpunkte.Add(G.Punkt)
         Next
         Liste_anzeigen()
     End Sub

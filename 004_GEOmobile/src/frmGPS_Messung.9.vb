@@ -217,7 +217,7 @@ Partial Public Class frmGPS_Messung
         If sender IsNot cmdSG_Punkt_A Then
             If sender Is cmdPNR_N Then
                 If Gewählte_Punkte.Count = 1 Then
-                    txtPNR_N.Value = Gewählte_Punkte.Item(0).bn.Punktnummer
+                    txtPNR_N.Value = Gewählte_Punkte.Item(0).Punkt.Punktnummer
                     txtPNR_N.Tag = Gewählte_Punkte.Item(0).ist_Altpunkt
                     ' The handlers do not read their event argument, so Nothing is passed.
                     txtPNR_N_LostFocus(txtPNR_N, Nothing)
@@ -226,7 +226,7 @@ Partial Public Class frmGPS_Messung
                 DetailView1.SelectedItem = txtPNR_N : txtPNR_N.SetFocus()
             ElseIf sender Is cmdSG_Punkt_E Then
                 If Gewählte_Punkte.Count = 1 Then
-                    txtSG_Punkt_E.Value = Gewählte_Punkte.Item(0).bn.Punktnummer
+                    txtSG_Punkt_E.Value = Gewählte_Punkte.Item(0).Punkt.Punktnummer
                     txtSG_Punkt_E.Tag = Gewählte_Punkte.Item(0).ist_Altpunkt
                     txtPNR_LostFocus(txtSG_Punkt_E, Nothing)
                     cmdMessung_StartStop_SG.Focus()
@@ -236,14 +236,14 @@ Partial Public Class frmGPS_Messung
                 End If
             ElseIf sender Is cmdSG_Punkt_N Then
                 If Gewählte_Punkte.Count = 1 Then
-                    txtSG_Punkt_N.Value = Gewählte_Punkte.Item(0).bn.Punktnummer
+                    txtSG_Punkt_N.Value = Gewählte_Punkte.Item(0).Punkt.Punktnummer
                     txtSG_Punkt_N.Tag = Gewählte_Punkte.Item(0).ist_Altpunkt
                 End If
                 DetailView1.Focus()
                 DetailView1.SelectedItem = txtSG_Punkt_N : txtSG_Punkt_N.SetFocus()
             ElseIf sender Is cmdPNR_Absteckung Then
                 If Gewählte_Punkte.Count = 1 Then
-                    txtPNR_Absteckung.Value = Gewählte_Punkte.Item(0).bn.Punktnummer
+                    txtPNR_Absteckung.Value = Gewählte_Punkte.Item(0).Punkt.Punktnummer
                     txtPNR_Absteckung.Tag = Gewählte_Punkte.Item(0).ist_Altpunkt
                     txtPNR_Absteckung_LostFocus(txtPNR_Absteckung, Nothing)
                     cmdMessung_StartStop_Absteckung.Focus()
@@ -257,9 +257,9 @@ Partial Public Class frmGPS_Messung
             ' and second as end; any other count leaves them unchanged and returns focus to the
             ' start field.
             If Gewählte_Punkte.Count = 2 Then
-                txtSG_Punkt_A.Value = Gewählte_Punkte.Item(0).bn.Punktnummer
+                txtSG_Punkt_A.Value = Gewählte_Punkte.Item(0).Punkt.Punktnummer
                 txtSG_Punkt_A.Tag = Gewählte_Punkte.Item(0).ist_Altpunkt
-                txtSG_Punkt_E.Value = Gewählte_Punkte.Item(1).bn.Punktnummer
+                txtSG_Punkt_E.Value = Gewählte_Punkte.Item(1).Punkt.Punktnummer
                 txtSG_Punkt_E.Tag = Gewählte_Punkte.Item(1).ist_Altpunkt
                 txtPNR_LostFocus(txtSG_Punkt_A, Nothing)
                 txtPNR_LostFocus(txtSG_Punkt_E, Nothing)

@@ -193,7 +193,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
 
             With myPunktliste
                 If .Count >= 1 Then
-                    txtPNR_1.Value = .Item(0).bn.Punktnummer
+                    txtPNR_1.Value = .Item(0).Punkt.Punktnummer
                     txtPNR_1.Tag = .Item(0).ist_Altpunkt
                     ' This runs the field's lost-focus handling as if the user had typed the
                     ' number. The fields are handled in order 1 to 4.
@@ -203,7 +203,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                     Me.DetailView1.SelectedItem = txtPNR_2
                 End If
                 If .Count >= 2 Then
-                    txtPNR_2.Value = .Item(1).bn.Punktnummer
+                    txtPNR_2.Value = .Item(1).Punkt.Punktnummer
                     txtPNR_2.Tag = .Item(1).ist_Altpunkt
                     txtPNR_2.OnLostFocus(txtPNR_2, New ItemEventArgs)
 
@@ -211,7 +211,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                     Me.DetailView1.SelectedItem = txtPNR_3
                 End If
                 If .Count >= 3 Then
-                    txtPNR_3.Value = .Item(2).bn.Punktnummer
+                    txtPNR_3.Value = .Item(2).Punkt.Punktnummer
                     txtPNR_3.Tag = .Item(2).ist_Altpunkt
                     txtPNR_3.OnLostFocus(txtPNR_3, New ItemEventArgs)
 
@@ -219,7 +219,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
                     Me.DetailView1.SelectedItem = txtPNR_4
                 End If
                 If .Count >= 4 Then
-                    txtPNR_4.Value = .Item(3).bn.Punktnummer
+                    txtPNR_4.Value = .Item(3).Punkt.Punktnummer
                     txtPNR_4.Tag = .Item(3).ist_Altpunkt
 
                     txtPNR_4.OnLostFocus(txtPNR_4, New ItemEventArgs)
@@ -317,7 +317,7 @@ Partial Public Class frmGeraden_Parallelen_Schnitt
         If myPunktliste.Count > myPNR_Matrix Then
             ' The dialog was seeded with the earlier points in order 1 to 4, so the point for this
             ' button is read at index myPNR_Matrix (1 to 3), not at index 0.
-            mytextbox.Value = myPunktliste.Item(myPNR_Matrix).bn.Punktnummer
+            mytextbox.Value = myPunktliste.Item(myPNR_Matrix).Punkt.Punktnummer
             mytextbox.Tag = myPunktliste.Item(myPNR_Matrix).ist_Altpunkt
             mytextbox.OnLostFocus(mytextbox, New ItemEventArgs)
 

@@ -282,7 +282,7 @@ keine_Änderung:
         ' and is later passed to the number lookup.
         If Punktliste.Count = 1 Then
             With txtPNR_N
-                .Value = Punktliste.Item(0).bn.Punktnummer
+                .Value = Punktliste.Item(0).Punkt.Punktnummer
                 .Tag = Punktliste.Item(0).ist_Altpunkt
             End With
         End If

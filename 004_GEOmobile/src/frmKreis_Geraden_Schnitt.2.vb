@@ -119,21 +119,21 @@ Partial Public Class frmKreis_Geraden_Schnitt
             ' Each selected point fills the next field in order. The calculation starts only once
             ' all three are set.
             If gewählte_Punkte.Count >= 1 Then
-                txtPNR_1.Value = gewählte_Punkte(0).bn.Punktnummer
+                txtPNR_1.Value = gewählte_Punkte(0).Punkt.Punktnummer
                 txtPNR_1.Tag = gewählte_Punkte(0).ist_Altpunkt
                 txtPNR_1.OnLostFocus(txtPNR_1, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
                 Me.DetailView1.Focus()
                 DetailView1.SelectedItem = txtPNR_2
             End If
             If gewählte_Punkte.Count >= 2 Then
-                txtPNR_2.Value = gewählte_Punkte(1).bn.Punktnummer
+                txtPNR_2.Value = gewählte_Punkte(1).Punkt.Punktnummer
                 txtPNR_2.Tag = gewählte_Punkte(1).ist_Altpunkt
                 txtPNR_2.OnLostFocus(txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
                 Me.DetailView1.Focus()
                 DetailView1.SelectedItem = txtPNR_3
             End If
             If gewählte_Punkte.Count >= 3 Then
-                txtPNR_3.Value = gewählte_Punkte(2).bn.Punktnummer
+                txtPNR_3.Value = gewählte_Punkte(2).Punkt.Punktnummer
                 txtPNR_3.Tag = gewählte_Punkte(2).ist_Altpunkt
                 txtPNR_3.OnLostFocus(txtPNR_3, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:
                 Me.DetailView1.Focus()
@@ -197,7 +197,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
             ' Index punktposition matches this field only because the earlier fields were
             ' preloaded into the picker in order. The order check above guarantees those fields
             ' are set.
-            sender_txtPNR_x.Value = gewählte_Punkte(punktposition).bn.Punktnummer
+            sender_txtPNR_x.Value = gewählte_Punkte(punktposition).Punkt.Punktnummer
             sender_txtPNR_x.Tag = gewählte_Punkte(punktposition).ist_Altpunkt
             sender_txtPNR_x.OnLostFocus(sender_txtPNR_x, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
             Me.DetailView1.Focus()
@@ -235,7 +235,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         ' Only a single selection is taken over. Otherwise txtPNR_N keeps its value but still gets
         ' the focus.
         If gewählte_Punkte.Count = 1 Then
-            txtPNR_N.Value = gewählte_Punkte(0).bn.Punktnummer
+            txtPNR_N.Value = gewählte_Punkte(0).Punkt.Punktnummer
             txtPNR_N.Tag = gewählte_Punkte(0).ist_Altpunkt
         End If
         DetailView1.SelectedItem = txtPNR_N

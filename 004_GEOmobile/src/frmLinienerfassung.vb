@@ -647,7 +647,7 @@ Public Class frmLinienerfassung
         ' The value is used only when exactly one point was picked. Otherwise the field keeps its
         ' content.
         If Punktauswahl.Count = 1 Then
-            txtPNRAnschluss.Value = Punktauswahl.Item(0).bn.Punktnummer
+            txtPNRAnschluss.Value = Punktauswahl.Item(0).Punkt.Punktnummer
         End If
         ' Focus goes back to the point number field so the user can keep typing there.
         Me.DetailView_MideVo1.Focus()
@@ -665,7 +665,7 @@ Public Class frmLinienerfassung
         myfrmPunktmatrix.ShowDialog()
         Dim Punktauswahl As List(Of frmPunktmatrix.Gewählter_Punkt) = myfrmPunktmatrix.Punktwahl_Gewählte_Punkte
         If Punktauswahl.Count = 1 Then
-            txtPNRAbschluss.Value = Punktauswahl.Item(0).bn.Punktnummer
+            txtPNRAbschluss.Value = Punktauswahl.Item(0).Punkt.Punktnummer
         End If
         Me.DetailView_MideVo1.Focus()
         DetailView_MideVo1.SelectedItem = txtPNRAbschluss

@@ -362,7 +362,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
             DetailView1.SelectedItem = txtPNR_A
         Else
             If gewählte_Punkte.Count >= 1 Then
-                txtPNR_A.Text = gewählte_Punkte.Item(0).bn.Punktnummer
+                txtPNR_A.Text = gewählte_Punkte.Item(0).Punkt.Punktnummer
                 txtPNR_A.Tag = gewählte_Punkte.Item(0).ist_Altpunkt
                 txtPNR_LostFocus(txtPNR_A, Nothing)
                 DetailView1.Focus()
@@ -370,7 +370,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
             End If
             ' A second choice fills the end point, and focus moves on to the first measure.
             If gewählte_Punkte.Count >= 2 Then
-                txtPNR_E.Text = gewählte_Punkte.Item(1).bn.Punktnummer
+                txtPNR_E.Text = gewählte_Punkte.Item(1).Punkt.Punktnummer
                 txtPNR_E.Tag = gewählte_Punkte.Item(1).ist_Altpunkt
                 txtPNR_LostFocus(txtPNR_E, Nothing)
                 DetailView1.Focus()
@@ -401,11 +401,11 @@ Partial Public Class frmOrthogonale_Kleinpunkte
 
         Dim gewählte_Punkte As List(Of frmPunktmatrix.Gewählter_Punkt) = Globale_Objekte.myfrmPunktmatrix.Punktwahl_Gewählte_Punkte()
         If gewählte_Punkte.Count > 0 Then
-            txtPNR_A.Text = gewählte_Punkte.Item(0).bn.Punktnummer
+            txtPNR_A.Text = gewählte_Punkte.Item(0).Punkt.Punktnummer
             txtPNR_A.Tag = gewählte_Punkte.Item(0).ist_Altpunkt
             txtPNR_LostFocus(txtPNR_A, Nothing)
             If gewählte_Punkte.Count > 1 Then
-                txtPNR_E.Text = gewählte_Punkte.Item(1).bn.Punktnummer
+                txtPNR_E.Text = gewählte_Punkte.Item(1).Punkt.Punktnummer
                 txtPNR_E.Tag = gewählte_Punkte.Item(1).ist_Altpunkt
                 txtPNR_LostFocus(txtPNR_E, Nothing)
                 DetailView1.Focus()
@@ -431,7 +431,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         _Verarbeite_Tastendruck = False
         Dim gewählte_Punkte As List(Of frmPunktmatrix.Gewählter_Punkt) = Globale_Objekte.myfrmPunktmatrix.Punktwahl_Gewählte_Punkte()
         If gewählte_Punkte.Count > 0 Then
-            txtPNR_Absteckung.Text = gewählte_Punkte.Item(0).bn.Punktnummer
+            txtPNR_Absteckung.Text = gewählte_Punkte.Item(0).Punkt.Punktnummer
             txtPNR_Absteckung.Tag = gewählte_Punkte.Item(0).ist_Altpunkt
             txtPNR_LostFocus(txtPNR_Absteckung, Nothing)
             DetailView1.Focus()

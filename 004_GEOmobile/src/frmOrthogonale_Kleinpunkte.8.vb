@@ -248,7 +248,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         ' Only a single selection is taken over. With none or several, the point number stays
         ' unchanged. Tag records whether the chosen point is an existing point.
         If PunktAusgewaehlt_Liste.Count = 1 Then
-            txtPNR_N.Text = PunktAusgewaehlt_Liste(0).bn.Punktnummer
+            txtPNR_N.Text = PunktAusgewaehlt_Liste(0).Punkt.Punktnummer
             txtPNR_N.Tag = PunktAusgewaehlt_Liste(0).ist_Altpunkt
         End If
 

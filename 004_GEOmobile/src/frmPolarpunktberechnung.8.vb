@@ -360,7 +360,7 @@ Partial Public Class frmPolarpunktberechnung
                     If sender Is cmdPNR_1 Then
                         ' The Tag carries ist_Altpunkt and is passed on to the lookups in
                         ' PNR_Vervollständigen, so it is set together with the value.
-                        txtPNR_1.Value = Ausgewählte_Punkte(0).bn.Punktnummer
+                        txtPNR_1.Value = Ausgewählte_Punkte(0).Punkt.Punktnummer
                         txtPNR_1.Tag = Ausgewählte_Punkte(0).ist_Altpunkt
                         txtPNR_1_LostFocus(txtPNR_1, Nothing)
                         DetailView1.Focus()
@@ -368,7 +368,7 @@ Partial Public Class frmPolarpunktberechnung
                         Nächstes_Control()
                         Exit Sub
                     ElseIf sender Is cmdSG_Punkt_E Then
-                        txtSG_Punkt_E.Value = Ausgewählte_Punkte(0).bn.Punktnummer
+                        txtSG_Punkt_E.Value = Ausgewählte_Punkte(0).Punkt.Punktnummer
                         txtSG_Punkt_E.Tag = Ausgewählte_Punkte(0).ist_Altpunkt
                         txtPNR_LostFocus(txtSG_Punkt_E, Nothing)
                         DetailView1.Focus()
@@ -376,7 +376,7 @@ Partial Public Class frmPolarpunktberechnung
                         Nächstes_Control()
                         Exit Sub
                     ElseIf sender Is cmdPNR_N Then
-                        txtPNR_N.Value = Ausgewählte_Punkte(0).bn.Punktnummer
+                        txtPNR_N.Value = Ausgewählte_Punkte(0).Punkt.Punktnummer
                         txtPNR_N.Tag = Ausgewählte_Punkte(0).ist_Altpunkt
                         ' For the new point number Nächstes_Control is not called, so the field
                         ' stays selected.
@@ -386,7 +386,7 @@ Partial Public Class frmPolarpunktberechnung
                         Exit Sub
                     ElseIf sender Is cmdPNR_Absteckung Then
                         If Ausgewählte_Punkte.Count = 1 Then
-                            txtPNR_Absteckung.Value = Ausgewählte_Punkte(0).bn.Punktnummer
+                            txtPNR_Absteckung.Value = Ausgewählte_Punkte(0).Punkt.Punktnummer
                             txtPNR_Absteckung.Tag = Ausgewählte_Punkte(0).ist_Altpunkt
                             ' The flag is set around the LostFocus handler, as in
                             ' PNR_Vervollständigen, so the handler sees a programmatic change.
@@ -422,9 +422,9 @@ Partial Public Class frmPolarpunktberechnung
                 ' second the end. Any other count leaves both fields unchanged and selects the end
                 ' field.
                 If Ausgewählte_Punkte.Count = 2 Then
-                    txtSG_Punkt_A.Value = Ausgewählte_Punkte(0).bn.Punktnummer
+                    txtSG_Punkt_A.Value = Ausgewählte_Punkte(0).Punkt.Punktnummer
                     txtSG_Punkt_A.Tag = Ausgewählte_Punkte(0).ist_Altpunkt
-                    txtSG_Punkt_E.Value = Ausgewählte_Punkte(1).bn.Punktnummer
+                    txtSG_Punkt_E.Value = Ausgewählte_Punkte(1).Punkt.Punktnummer
                     txtSG_Punkt_E.Tag = Ausgewählte_Punkte(1).ist_Altpunkt
                     txtPNR_LostFocus(txtSG_Punkt_A, Nothing)
                     txtPNR_LostFocus(txtSG_Punkt_E, Nothing)

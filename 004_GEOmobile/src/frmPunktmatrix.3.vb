@@ -203,7 +203,7 @@ Partial Public Class frmPunktmatrix
                     ' Cleared first, then replaced by the position Springe_zu_PNR returns for the
                     ' current chosen point.
                     picGrafik.CtrlPunktmatrix1.Scrolling_Wiederherstellen_Position = Point.Empty
-                    picGrafik.CtrlPunktmatrix1.Scrolling_Wiederherstellen_Position = picGrafik.CtrlPunktmatrix1.Springe_zu_PNR(Punktwahl_Gewählte_Punkte.Item(_Punktwahl_Aktuelle_Position - 1).bn.Punktnummer, True, False)
+                    picGrafik.CtrlPunktmatrix1.Scrolling_Wiederherstellen_Position = picGrafik.CtrlPunktmatrix1.Springe_zu_PNR(Punktwahl_Gewählte_Punkte.Item(_Punktwahl_Aktuelle_Position - 1).Punkt.Punktnummer, True, False)
                     picGrafik.CtrlPunktmatrix1.Punktwahl_neu_zeichnen(_Punktwahl_Aktuelle_Position)
                 End If
             End If
@@ -228,7 +228,7 @@ Partial Public Class frmPunktmatrix
                     Dim l_punkte As New List(Of String)
 
                     For i As Integer = 0 To _Punktwahl_Gewählte_Punkte.Count - 1
-                        l_punkte.Add(_Punktwahl_Gewählte_Punkte.Item(i).bn.Punktnummer)
+                        l_punkte.Add(_Punktwahl_Gewählte_Punkte.Item(i).Punkt.Punktnummer)
                     Next
 
 
@@ -239,7 +239,7 @@ Partial Public Class frmPunktmatrix
                     picGrafik.CtrlPunktmatrix1.Berechnungszoom_durchführen()
                     picGrafik.CtrlPunktmatrix1.Berechnungszoom_zu_berücksichtigende_Punkte.Clear()
                 Else
-                    picGrafik.CtrlPunktmatrix1.Springe_zu_PNR(_Punktwahl_Gewählte_Punkte.Item(0).bn.Punktnummer, False, True)
+                    picGrafik.CtrlPunktmatrix1.Springe_zu_PNR(_Punktwahl_Gewählte_Punkte.Item(0).Punkt.Punktnummer, False, True)
                 End If
 
 

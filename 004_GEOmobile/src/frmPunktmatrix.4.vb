@@ -178,7 +178,7 @@ Partial Public Class frmPunktmatrix
             ' Punkt speichern, nachsehen ob der Button "Hinzu" aktuell sein muss
 
             Dim Pkt As New Gewählter_Punkt
-            Pkt.bn = P.GeoInt_Punkt
+            Pkt.Punkt = P.GeoInt_Punkt
             Pkt.ist_Altpunkt = P.ist_ALT_Punkt
 
             ' Positions are 1-based and the list index is position minus 1. The current slot is
@@ -405,7 +405,7 @@ Partial Public Class frmPunktmatrix
         ElseIf Spezialmodus_Flächenberechnung_mehrere_Punkte Then
             If _Punktwahl_Gewählte_Punkte.Count > 1 Then
                 ' gibt es eine Punktnummer /Fangcodenummer) zweimal, so speichert die Rückmeldung nur eine der beiden Lagen ab
-                If Punktwahl_Gewählte_Punkte(0).bn.Punktnummer_Decimal = Punktwahl_Gewählte_Punkte(Punktwahl_Gewählte_Punkte.Count - 1).bn.Punktnummer_Decimal Then
+                If Punktwahl_Gewählte_Punkte(0).Punkt.Punktnummer_Decimal = Punktwahl_Gewählte_Punkte(Punktwahl_Gewählte_Punkte.Count - 1).Punkt.Punktnummer_Decimal Then
                     ' sind erster und letzter Punkt der selbe Punkt, dann darf an diesem Punkt die Flächenberechnung beendet werden
                     Me.Close()
                 End If

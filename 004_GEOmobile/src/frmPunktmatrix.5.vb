@@ -13,7 +13,7 @@ Partial Public Class frmPunktmatrix
     ''' are marked as not newly chosen.
     ''' </summary>
     Public Class Gewählter_Punkt
-        Public bn As New Punkt
+        Public Punkt As New Punkt
         Public neu_gewählt As Boolean = True
         Public ist_Altpunkt As Boolean
     End Class
@@ -171,13 +171,13 @@ Partial Public Class frmPunktmatrix
     ''' graphic. Returns False, adding nothing, when no point exists for PNR.
     ''' </summary>
     Public Function Punktwahl_Gewählten_Punkt_hinzufügen(PNR As String) As Boolean
-        Dim bn As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(PNR, -1)
-        If Not bn Is Nothing Then
+        Dim Gefundener_Punkt As Punkt = Funktionen.Ermittle_Punkt_zu_PNR(PNR, -1)
+        If Not Gefundener_Punkt Is Nothing Then
             Dim Gewählter_Punkt As New Gewählter_Punkt
-            Gewählter_Punkt.bn = bn
+            Gewählter_Punkt.Punkt = Gefundener_Punkt
             Gewählter_Punkt.neu_gewählt = False
             _Punktwahl_Gewählte_Punkte.Add(Gewählter_Punkt)
-            picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(bn.ID)
+            picGrafik.CtrlPunktmatrix1.Punktwahl_bisher_selektiert_IDs.Add(Gefundener_Punkt.ID)
             Return True
         End If
 

@@ -708,13 +708,13 @@ Public Class frmStreckenberechnung
         If punktArray.Count >= 1 Then
             ' The first pick is the start point A, the second the end point E. OnLostFocus is
             ' called explicitly to resolve coordinates.
-            txtPNR_1.Value = punktArray(0).bn.Punktnummer : txtPNR_1.Tag = punktArray(0).ist_Altpunkt
+            txtPNR_1.Value = punktArray(0).Punkt.Punktnummer : txtPNR_1.Tag = punktArray(0).ist_Altpunkt
             Me.txtPNR_1.OnLostFocus(Me.txtPNR_1, New Resco.Controls.DetailView.ItemEventArgs)
             Me.DetailView1.SelectedItem = txtPNR_2
         End If
 
         If punktArray.Count >= 2 Then
-            txtPNR_2.Value = punktArray(1).bn.Punktnummer : txtPNR_2.Tag = punktArray(1).ist_Altpunkt
+            txtPNR_2.Value = punktArray(1).Punkt.Punktnummer : txtPNR_2.Tag = punktArray(1).ist_Altpunkt
             Me.txtPNR_2.OnLostFocus(Me.txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs)
             Me.DetailView1.SelectedItem = txtStreckeGemessen
             Call Berechnen()
@@ -742,13 +742,13 @@ Public Class frmStreckenberechnung
         Dim punktArray As List(Of frmPunktmatrix.Gewählter_Punkt) = myfrmPunktmatrix.Punktwahl_Gewählte_Punkte
         If punktArray.Count = 0 Then Me.DetailView1.SelectedItem = txtPNR_1 : Exit Sub
         If punktArray.Count >= 1 Then
-            Me.txtPNR_1.Value = punktArray(0).bn.Punktnummer : Me.txtPNR_1.Tag = punktArray(0).ist_Altpunkt
+            Me.txtPNR_1.Value = punktArray(0).Punkt.Punktnummer : Me.txtPNR_1.Tag = punktArray(0).ist_Altpunkt
             Me.txtPNR_1.OnLostFocus(Me.txtPNR_1, New Resco.Controls.DetailView.ItemEventArgs)
             Me.DetailView1.SelectedItem = Me.txtPNR_2
         End If
 
         If punktArray.Count >= 2 Then
-            Me.txtPNR_2.Value = punktArray(1).bn.Punktnummer : Me.txtPNR_2.Tag = punktArray(1).ist_Altpunkt
+            Me.txtPNR_2.Value = punktArray(1).Punkt.Punktnummer : Me.txtPNR_2.Tag = punktArray(1).ist_Altpunkt
             Me.txtPNR_2.OnLostFocus(Me.txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs)
             Me.DetailView1.SelectedItem = txtStreckeGemessen
             Call Berechnen()

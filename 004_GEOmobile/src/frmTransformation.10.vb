@@ -38,7 +38,7 @@ Partial Public Class frmTransformation
 		If sender Is cmdPNR_alt Then new_Control = txtPNR_alt Else new_Control = txtPNR_neu
 		' Exactly one chosen point fills the box. Zero or several only return focus to it.
 		If Gewählte_Punkte.Count = 1 Then
-			new_Control.Value = Gewählte_Punkte(0).bn.Punktnummer
+			new_Control.Value = Gewählte_Punkte(0).Punkt.Punktnummer
 			' Tag carries the old-point flag of the chosen point.
 			new_Control.Tag = Gewählte_Punkte(0).ist_Altpunkt
 			' The value was set by code, so the lost-focus handling is run explicitly, as after

@@ -100,14 +100,14 @@ Partial Public Class frmTransformation
                     ' The Altpunkt flag is set before validating, because validation reads it to
                     ' choose old or current coordinates.
                     _ist_Altpunkt_Ziel(Cell.RowIndex) = gewählte_Punkte(0).ist_Altpunkt
-                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(2) = gewählte_Punkte(0).bn.Punktnummer
+                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(2) = gewählte_Punkte(0).Punkt.Punktnummer
                     Grid_Paßpunkte.ActivateCell(Cell.RowIndex, 2)
                     ' Validation works on the active cell, so ActivateCell must come first. The
                     ' target column is filled first so the source cell ends up active.
                     Grid_Paßpunkte_SelectionChanging(Grid_Paßpunkte, New System.EventArgs)
 
                     _ist_Altpunkt_Ursprung(Cell.RowIndex) = gewählte_Punkte(0).ist_Altpunkt
-                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(1) = gewählte_Punkte(0).bn.Punktnummer
+                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(1) = gewählte_Punkte(0).Punkt.Punktnummer
                     Grid_Paßpunkte.ActivateCell(Cell.RowIndex, 1)
                     Grid_Paßpunkte_SelectionChanging(Grid_Paßpunkte, New System.EventArgs)
                     klickAktionAusgeführt = True
@@ -122,12 +122,12 @@ Partial Public Class frmTransformation
                 Dim gewählte_Punkte = myfrmPunktmatrix.Punktwahl_Gewählte_Punkte
                 If gewählte_Punkte.Count >= 2 Then 'Punkt für beide eingeben
                     _ist_Altpunkt_Ursprung(Cell.RowIndex) = gewählte_Punkte(0).ist_Altpunkt
-                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(1) = gewählte_Punkte(0).bn.Punktnummer
+                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(1) = gewählte_Punkte(0).Punkt.Punktnummer
                     Grid_Paßpunkte.ActivateCell(Cell.RowIndex, 1)
                     Grid_Paßpunkte_SelectionChanging(Grid_Paßpunkte, New System.EventArgs)
 
                     _ist_Altpunkt_Ziel(Cell.RowIndex) = gewählte_Punkte(1).ist_Altpunkt
-                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(2) = gewählte_Punkte(1).bn.Punktnummer
+                    Grid_Paßpunkte.Rows(Cell.RowIndex).StringData(2) = gewählte_Punkte(1).Punkt.Punktnummer
                     ' Suppresses validation while column 2 is activated. Validation is then run
                     ' explicitly by the call below.
                     _Validierung_läuft = True
