@@ -291,14 +291,14 @@ Eigenschaftsfelder_vorbelegen:
                 ' Leeren clears A and E. Their numbers and Tag flags are kept here and written
                 ' back afterwards.
                 Dim PNR_A As String = txtPNR_A.Text
-                Dim PNR_A_erstellt_mit_vorheriger_OA As Boolean = CBool(txtPNR_A.Tag)
+                Dim PNR_A_ist_Altpunkt As Boolean = CBool(txtPNR_A.Tag)
                 Dim PNR_E As String = txtPNR_E.Text
-                Dim PNR_E_erstellt_mit_vorheriger_OA As Boolean = CBool(txtPNR_E.Tag)
+                Dim PNR_E_ist_Altpunkt As Boolean = CBool(txtPNR_E.Tag)
                 Leeren(True, 0)
                 txtPNR_A.Text = PNR_A
-                txtPNR_A.Tag = PNR_A_erstellt_mit_vorheriger_OA
+                txtPNR_A.Tag = PNR_A_ist_Altpunkt
                 txtPNR_E.Text = PNR_E
-                txtPNR_E.Tag = PNR_E_erstellt_mit_vorheriger_OA
+                txtPNR_E.Tag = PNR_E_ist_Altpunkt
                 Aktualisiere_Detailview_Werte()
                 ' Cleared so that the two direct calls below do not start with the flag already
                 ' set.
