@@ -340,8 +340,8 @@ Partial Public NotInheritable Class Funktionen
 
         ' A wait cursor would stay visible over the box. It is switched to the default cursor for
         ' the question and restored afterwards.
-        Dim BU As Boolean = (Cursor.Current Is Cursors.WaitCursor)
-        If BU = True Then Cursor_Default()
+        Dim war_WaitCursor As Boolean = (Cursor.Current Is Cursors.WaitCursor)
+        If war_WaitCursor = True Then Cursor_Default()
 
         ReDim rm(Items.Length - 1)
         For a As Integer = 0 To Items.Length - 1
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class Funktionen
         Resco.Controls.MessageBox.MessageBoxEx.Settings.TopMost = True
         Dim ret As Integer = Resco.Controls.MessageBox.MessageBoxEx.Show(Of Integer)(System.Windows.Forms.MessageBoxIcon.Question, True,
                                                                                      text, DefaultItem, CancelItem, rm)
-        If BU = True Then Cursor_Waitcursor()
+        If war_WaitCursor = True Then Cursor_Waitcursor()
         _Messagebox_wird_angezeigt = False
         Return ret
     End Function
@@ -388,7 +388,7 @@ Partial Public NotInheritable Class Funktionen
                         ' Focus moves to the parent during the restyle and is then given back, so
                         ' a focused button stays focused.
                         Dim fo As Boolean = .Focused
-                        If fo = True Then CType(.Parent, Control).Focus()
+                        If fo = True Then .Parent.Focus()
                         .BorderStyle = Resco.Controls.RescoBorderStyle.FixedSingle
                         .BorderCornerSize = 0
                         ' The border width follows the X scaling factor, for example 2 pixels at a

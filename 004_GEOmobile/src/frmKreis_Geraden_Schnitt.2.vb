@@ -119,21 +119,21 @@ Partial Public Class frmKreis_Geraden_Schnitt
             ' Each selected point fills the next field in order. The calculation starts only once
             ' all three are set.
             If gewählte_Punkte.Count >= 1 Then
-                txtPNR_1.Value = gewählte_Punkte(0).bn.Punktnummer
+                txtPNR_1.Value = gewählte_Punkte(0).Punkt.Punktnummer
                 txtPNR_1.Tag = gewählte_Punkte(0).ist_Altpunkt
                 txtPNR_1.OnLostFocus(txtPNR_1, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
                 Me.DetailView1.Focus()
                 DetailView1.SelectedItem = txtPNR_2
             End If
             If gewählte_Punkte.Count >= 2 Then
-                txtPNR_2.Value = gewählte_Punkte(1).bn.Punktnummer
+                txtPNR_2.Value = gewählte_Punkte(1).Punkt.Punktnummer
                 txtPNR_2.Tag = gewählte_Punkte(1).ist_Altpunkt
                 txtPNR_2.OnLostFocus(txtPNR_2, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
                 Me.DetailView1.Focus()
                 DetailView1.SelectedItem = txtPNR_3
             End If
             If gewählte_Punkte.Count >= 3 Then
-                txtPNR_3.Value = gewählte_Punkte(2).bn.Punktnummer
+                txtPNR_3.Value = gewählte_Punkte(2).Punkt.Punktnummer
                 txtPNR_3.Tag = gewählte_Punkte(2).ist_Altpunkt
                 txtPNR_3.OnLostFocus(txtPNR_3, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:
                 Me.DetailView1.Focus()
@@ -153,11 +153,11 @@ Partial Public Class frmKreis_Geraden_Schnitt
         Dim Punktnummer2 As String = txtPNR_2.Value
         Dim Punktnummer3 As String = txtPNR_3.Value
         ' A field counts as set only when its value is not Nothing, not empty and not "0".
-        Dim besten_punktpositions_Punktnummer1 As Boolean = Punktnummer1 IsNot Nothing AndAlso Punktnummer1 <> "0" AndAlso Punktnummer1 <> String.Empty
+        Dim Punktnummer1_vorhanden As Boolean = Punktnummer1 IsNot Nothing AndAlso Punktnummer1 <> "0" AndAlso Punktnummer1 <> String.Empty
 
-        Dim besten_punktpositions_Punktnummer2 As Boolean = Punktnummer2 IsNot Nothing AndAlso Punktnummer2 <> "0" AndAlso Punktnummer2 <> String.Empty
+        Dim Punktnummer2_vorhanden As Boolean = Punktnummer2 IsNot Nothing AndAlso Punktnummer2 <> "0" AndAlso Punktnummer2 <> String.Empty
 
-        Dim besten_punktpositions_Punktnummer3 As Boolean = Punktnummer3 IsNot Nothing AndAlso Punktnummer3 <> "0" AndAlso Punktnummer3 <> String.Empty
+        Dim Punktnummer3_vorhanden As Boolean = Punktnummer3 IsNot Nothing AndAlso Punktnummer3 <> "0" AndAlso Punktnummer3 <> String.Empty
 
 
         ' Points must be chosen in order: field 2 needs field 1, and field 3 needs fields 1 and 2.
@@ -166,10 +166,10 @@ Partial Public Class frmKreis_Geraden_Schnitt
 
         If sender Is cmdPNR_2 Then
             punktposition = 1
-            If besten_punktpositions_Punktnummer1 = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
+            If Punktnummer1_vorhanden = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
         ElseIf sender Is cmdPNR_3 Then
             punktposition = 2
-            If besten_punktpositions_Punktnummer1 = False OrElse besten_punktpositions_Punktnummer2 = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
+            If Punktnummer1_vorhanden = False OrElse Punktnummer2_vorhanden = False Then Falsche_Reihenfolge_Punktnummern_festgelegt = True
         End If
 
         If Falsche_Reihenfolge_Punktnummern_festgelegt Then
@@ -182,9 +182,9 @@ Partial Public Class frmKreis_Geraden_Schnitt
         myfrmPunktmatrix.ReInit(Punkte, 1, True, False, False, New String() {"A", "E", "KM"}, punktposition, Berechnung.Typdefinitionen.Dateibeginn)
         ' Preloading the numbers already chosen keeps the picker's selection list in field order,
         ' so the edited point lands at index punktposition.
-        If besten_punktpositions_Punktnummer1 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer1)
-        If besten_punktpositions_Punktnummer2 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer2)
-        If besten_punktpositions_Punktnummer3 Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer3)
+        If Punktnummer1_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer1)
+        If Punktnummer2_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer2)
+        If Punktnummer3_vorhanden Then myfrmPunktmatrix.Punktwahl_Gewählten_Punkt_hinzufügen(Punktnummer3)
         myfrmPunktmatrix.ShowDialog()
 
         _Verarbeite_Tastendruck = False
@@ -197,7 +197,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
             ' Index punktposition matches this field only because the earlier fields were
             ' preloaded into the picker in order. The order check above guarantees those fields
             ' are set.
-            sender_txtPNR_x.Value = gewählte_Punkte(punktposition).bn.Punktnummer
+            sender_txtPNR_x.Value = gewählte_Punkte(punktposition).Punkt.Punktnummer
             sender_txtPNR_x.Tag = gewählte_Punkte(punktposition).ist_Altpunkt
             sender_txtPNR_x.OnLostFocus(sender_txtPNR_x, New Resco.Controls.DetailView.ItemEventArgs) ' jedesmal Update damit bearbeiten sonst Bug:           
             Me.DetailView1.Focus()
@@ -235,7 +235,7 @@ Partial Public Class frmKreis_Geraden_Schnitt
         ' Only a single selection is taken over. Otherwise txtPNR_N keeps its value but still gets
         ' the focus.
         If gewählte_Punkte.Count = 1 Then
-            txtPNR_N.Value = gewählte_Punkte(0).bn.Punktnummer
+            txtPNR_N.Value = gewählte_Punkte(0).Punkt.Punktnummer
             txtPNR_N.Tag = gewählte_Punkte(0).ist_Altpunkt
         End If
         DetailView1.SelectedItem = txtPNR_N

@@ -271,7 +271,6 @@ Partial Public Class frmMain
         ' Auflistung der Auftragsnummern = Projektdateien in der Combobox
         ' Pfad wird aus dem Konfigurationseintrag ermittelt
 
-        Dim neueListe As System.IO.DirectoryInfo
         Dim Auftragsnr_erw As String, Auftragsnr_ungültig As String, Auftragsnr_params As String
         Dim i As Integer
         Dim Dateiname_temporär As String
@@ -321,11 +320,10 @@ Partial Public Class frmMain
 
         End If
 
-        neueListe = New System.IO.DirectoryInfo(DatenPfad)
         ' The "*.db" pattern also returns the "_tmp.db" working copies. They stay in
         ' _Vorhandene_Dateien, which Prüfen_ob_Arbeitsdatei_vorhanden and Projekt_ausgewählt
         ' search, but the loop below keeps them out of the combo box and the grid.
-        _Vorhandene_Dateien = neueListe.GetFiles("*.db")
+        _Vorhandene_Dateien = New System.IO.DirectoryInfo(DatenPfad).GetFiles("*.db")
 
         If _Vorhandene_Dateien.Length > 0 Then
 
@@ -416,7 +414,7 @@ Partial Public Class frmMain
         Dim i As Integer
         Dim Dateiname_temporär As String
         Dim Result As MsgBoxResult
-        Dim Datenbankverbindung As SQL_Datenbank, tmpString As String
+        Dim Datenbankverbindung As SQL_Datenbank, gemerkter_Projektname As String
         Dim Berechnungsdateien As List(Of String)
 
         ' Guards against the handler running again while a project is being opened. The Finally
@@ -528,13 +526,13 @@ Partial Public Class frmMain
 
                             ElseIf Result = Microsoft.VisualBasic.MsgBoxResult.No Then
                                 ' Arbeitsdatei löschen
-                                tmpString = Projektname ' Logdatei sichern
+                                gemerkter_Projektname = Projektname ' Logdatei sichern
                                 ' Projektname is switched for a moment so the log entry goes to
                                 ' the log of the discarded working copy's project. It is restored
                                 ' right after.
                                 Projektname = System.IO.Path.GetFileName(Dateiname_temporär).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
-                                Projektname = tmpString
+                                Projektname = gemerkter_Projektname
                                 System.IO.File.Delete(Dateiname_temporär)
 
                             ElseIf Result = Microsoft.VisualBasic.MsgBoxResult.Cancel Then
@@ -681,11 +679,10 @@ Partial Public Class frmMain
                     myfrmParameter = New frmParameter(True)
                 End If
                 myfrmParameter.ReInit(True)
-                Dim tmpRes As System.Windows.Forms.DialogResult = myfrmParameter.ShowDialog()
                 ' Cancelling the parameters returns to the forced project manager. Clearing
                 ' Projektname and raising the changed event keeps the measurement-program
                 ' selection from being called again.
-                If tmpRes = System.Windows.Forms.DialogResult.Cancel Then
+                If myfrmParameter.ShowDialog() = System.Windows.Forms.DialogResult.Cancel Then
                     Cursor_Waitcursor()
 
                     Projektverwaltung_anzeigen(True)
@@ -772,7 +769,7 @@ Partial Public Class frmMain
         '   - falls Arbeitsdateimodus, dann die Arbeitsdatei verwerfen,
         '   - ansonsten wird das Projektfenster verborgen und auf den Zustand vor Aufruf des Dialogs gesetzt
 
-        Dim Result As MsgBoxResult, tmpString As String
+        Dim Result As MsgBoxResult, gemerkter_Projektname As String
 
         ' Kontrollen, ob die Projektwahl nicht noch als Arbeitsdatei im Hintergrund existiert bzw. durch unterbrochenes Programmverhalten
         ' (Absturz oder gewaltsames Beenden des Programmes) 
@@ -811,10 +808,10 @@ Partial Public Class frmMain
             ' The default button is No. Yes logs the discard for that project, deletes the working
             ' copy and shows the forced dialog again.
             If Result = Microsoft.VisualBasic.MsgBoxResult.Yes Then
-                tmpString = Projektname ' Logdatei sichern
+                gemerkter_Projektname = Projektname ' Logdatei sichern
                 Projektname = System.IO.Path.GetFileName(_Arbeitsdateiname).Replace(Globale_Objekte.TempDateiendung, String.Empty)
                 Projekt_Logdatei_Eintrag("Arbeitsdatei wurde vom Benutzer verworfen!")
-                Projektname = tmpString
+                Projektname = gemerkter_Projektname
 
                 System.IO.File.Delete(_Arbeitsdateiname)
                 Auftragsnummern_Dialog(True)

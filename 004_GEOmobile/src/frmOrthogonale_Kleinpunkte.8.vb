@@ -248,7 +248,7 @@ Partial Public Class frmOrthogonale_Kleinpunkte
         ' Only a single selection is taken over. With none or several, the point number stays
         ' unchanged. Tag records whether the chosen point is an existing point.
         If PunktAusgewaehlt_Liste.Count = 1 Then
-            txtPNR_N.Text = PunktAusgewaehlt_Liste(0).bn.Punktnummer
+            txtPNR_N.Text = PunktAusgewaehlt_Liste(0).Punkt.Punktnummer
             txtPNR_N.Tag = PunktAusgewaehlt_Liste(0).ist_Altpunkt
         End If
 
@@ -502,8 +502,8 @@ Partial Public Class frmOrthogonale_Kleinpunkte
             e.Handled = True
             ' Alt plus a key switches tabs by the lower-case character of the key value, and the
             ' key is marked handled so the button does not act on it.
-            Dim c As String = ChrW(e.KeyValue).ToString.ToLower
-            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, c)
+            Dim Taste As String = ChrW(e.KeyValue).ToString.ToLower
+            Detailview_Reiter_per_Tastendruck_wechseln(DetailView1, Taste)
         End If
     End Sub
 

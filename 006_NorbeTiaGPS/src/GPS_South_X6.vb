@@ -594,25 +594,13 @@ Public Class GPS_South_X6
         ' Disposition 3 is OPEN_EXISTING; the sensor device must already exist.
         _LibelleHandle = CType(CreateFile(dev, 0, 0, 0, 3, 0, 0), IntPtr)
 
-        Dim tmpint As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3006, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer() As Byte = Nothing
-        Dim tmpInSize As Integer = Nothing
-        Dim tmpOutbuffer() As Integer = Nothing
-        Dim tmpOutSize As Integer = Nothing
         Dim tmpInt2 As Integer = Nothing
         ' Codes 3006 and then 3016 are sent with no buffers, in that order, before the first
         ' reading.
-        Call DeviceIoControl(tmpint, tmpControlCode, tmpBuffer, tmpInSize, tmpOutbuffer, tmpOutSize, tmpInt2, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3006, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, Nothing, 0, tmpInt2, 0)
 
-        Dim tmpint2b As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode2 As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3016, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer2() As Byte = Nothing
-        Dim tmpInSize2 As Integer = Nothing
-        Dim tmpOutbuffer2() As Integer = Nothing
-        Dim tmpOutSize2 As Integer = Nothing
         Dim tmpInt22 As Integer = Nothing
-        Call DeviceIoControl(tmpint2b, tmpControlCode2, tmpBuffer2, tmpInSize2, tmpOutbuffer2, tmpOutSize2, tmpInt22, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3016, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, Nothing, 0, tmpInt22, 0)
 
         _LibelleOffen = True
     End Sub
@@ -646,14 +634,8 @@ Public Class GPS_South_X6
         ' Ten values are reserved; only the first three are evaluated.
         Dim data(9) As Integer
 
-        Dim tmpint3 As Integer = CInt(_LibelleHandle)
-        Dim tmpControlCode3 As Integer = CInt(CTL_CODE(FILE_DEVICE_HAL, 3002, METHOD_BUFFERED, FILE_ANY_ACCESS))
-        Dim tmpBuffer3() As Byte = Nothing
-        Dim tmpInSize3 As Integer = Nothing
-        Dim tmpOutbuffer3() As Integer = data
-        Dim tmpOutSize3 As Integer = Nothing
         Dim tmpInt23 As Integer = Nothing
-        Call DeviceIoControl(tmpint3, tmpControlCode3, tmpBuffer3, tmpInSize3, tmpOutbuffer3, tmpOutSize3, tmpInt23, 0)
+        Call DeviceIoControl(CInt(_LibelleHandle), CInt(CTL_CODE(FILE_DEVICE_HAL, 3002, METHOD_BUFFERED, FILE_ANY_ACCESS)), Nothing, 0, data, 0, tmpInt23, 0)
 
         Call Libellenwerte_Auswerten(data, buffer, 0)
         ' Example: data 0, 500, 866 gives buffer 30 and 0, so X = 30 * 0.8 = 24 and Y = (0 *
@@ -669,15 +651,15 @@ Public Class GPS_South_X6
     Private Shared Function Libellenwerte_Auswerten(ByVal data() As Integer, ByRef buffer() As Double, ByVal flag As Byte) As Integer
         Dim result As Double
         ' All three values zero gives 0 / 0, so both angles come out NaN.
-        Dim num As Double = Math.Sqrt(CType(data(0) * data(0) + data(1) * data(1) + data(2) * data(2), Double))
-        Dim num2 As Double = Math.Asin(CType(data(1), Double) / num)
-        Dim num3 As Double = Math.Asin(CType(data(0), Double) / num)
+        Dim Vektorlaenge As Double = Math.Sqrt(data(0) * data(0) + data(1) * data(1) + data(2) * data(2))
+        Dim Winkel_Y As Double = Math.Asin(data(1) / Vektorlaenge)
+        Dim Winkel_X As Double = Math.Asin(data(0) / Vektorlaenge)
         ' The swap makes buffer(0) come from data(1) and buffer(1) from data(0).
-        Dim num4 As Double = num2
-        num2 = num3
-        num3 = num4
-        buffer(0) = num3 * 180 / Math.PI
-        buffer(1) = num2 * 180 / Math.PI
+        Dim Tausch As Double = Winkel_Y
+        Winkel_Y = Winkel_X
+        Winkel_X = Tausch
+        buffer(0) = Winkel_X * 180 / Math.PI
+        buffer(1) = Winkel_Y * 180 / Math.PI
         ' buffer(2) is only the sign of the third value: -1 for zero or less, otherwise 1.
         If data(2) <= 0 Then
             buffer(2) = -1

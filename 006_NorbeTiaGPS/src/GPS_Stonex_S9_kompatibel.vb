@@ -380,13 +380,13 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
             ' Six progress steps always run, plus one for each flag whose extra step runs. This
             ' keeps the bar total equal to the number of PerformStep calls.
-            Dim nÖ As Integer = 6
+            Dim Anzahl_Schritte As Integer = 6
 
-            If Connect Then nÖ += 1
+            If Connect Then Anzahl_Schritte += 1
 
-            If Disconnect Then nÖ += 1
+            If Disconnect Then Anzahl_Schritte += 1
 
-            If Konfigurieren Then nÖ += 1
+            If Konfigurieren Then Anzahl_Schritte += 1
 
             ' Only the first set flag picks the dialog text and log section. Connect wins over
             ' Disconnect, and Disconnect wins over Konfigurieren.
@@ -395,17 +395,17 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
                 Log_Verbindung.Verbindung_Internet_Start()
                 Log_Verbindung.Verbindung_RTK_Start()
                 If Einstellungen.Verbindungsart = RTK_Profil.mögliche_Profilarten.Internet Then
-                    WarteDialogAnzeigen(ParentForm, nÖ, "verbinde NTRIP", "Bitte warten...", False, False)
+                    WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "verbinde NTRIP", "Bitte warten...", False, False)
                 Else
-                    WarteDialogAnzeigen(ParentForm, nÖ, "wähle '" + Einstellungen.NtripBenutzername + "'", "Bitte warten...", False, False)
+                    WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "wähle '" + Einstellungen.NtripBenutzername + "'", "Bitte warten...", False, False)
                 End If
             ElseIf Disconnect Then
                 Log_Verbindung.Verbindung_RTK_trennen_Start()
                 Log_Verbindung.Verbindung_Internet_trennen_Start()
-                WarteDialogAnzeigen(ParentForm, nÖ, "trenne NTRIP", "Bitte warten...", False, False)
+                WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "trenne NTRIP", "Bitte warten...", False, False)
             ElseIf Konfigurieren Then
                 Log_Verbindung.Konfigurieren_Start()
-                WarteDialogAnzeigen(ParentForm, nÖ, "konfiguriere Antenne", "Bitte warten...", False, False)
+                WarteDialogAnzeigen(ParentForm, Anzahl_Schritte, "konfiguriere Antenne", "Bitte warten...", False, False)
             End If
 
             WarteDialogPerformStep(1)
@@ -549,14 +549,14 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
     Private Shared Function getString_sonstige_Einstellungen(ByVal Antennenhöhe As Double, ByVal NMEA_Intervall As Integer, ByVal Elevationswinkel As Double, ByVal max_PDOP As Double) As String
 
-        Dim s As String
+        Dim Antennenhöhe_hex As String
 
         'Hex-Werte können negativ sein, 4 Stellen belegen
-        s = Hex(Antennenhöhe * 1000).PadLeft(4, "0")
+        Antennenhöhe_hex = Hex(Antennenhöhe * 1000).PadLeft(4, "0")
 
         ' Swaps the two bytes so the low byte comes first, e.g. height 1.5 → 1500 → "05DC" →
         ' "DC05". The caller passes 0, which gives "0000".
-        s = s.Substring(2) + s.Substring(0, 2) 'Stonex will das so
+        Antennenhöhe_hex = Antennenhöhe_hex.Substring(2) + Antennenhöhe_hex.Substring(0, 2) 'Stonex will das so
 
         Dim NMEA_Intervall_hex As String = Hex(NMEA_Intervall).PadLeft(2, "0")
 
@@ -576,7 +576,7 @@ Public MustInherit Class GPS_Stonex_S9_kompatibel
 
         getSonstigeEinstellungen_String &= "61626364"
 
-        getSonstigeEinstellungen_String &= s '[Antennenhöhe]
+        getSonstigeEinstellungen_String &= Antennenhöhe_hex '[Antennenhöhe]
 
         getSonstigeEinstellungen_String &= NMEA_Intervall_hex '[NMEA_Intervall] = 01...14 (0,01...20 seconds)
 

@@ -49,7 +49,7 @@ Public Class Geodimeter
     Dim Statt_Ok As Boolean
     Dim hText As String = ""
     Dim hStreckenmessung As Boolean
-    Dim wert, ink_anz As Double
+    Dim ink_anz As Double
 
     Messen = False
     If Not SchnittstellenManager_Öffnen(True) Then 'eingeben stimmt nicht
@@ -84,8 +84,8 @@ Public Class Geodimeter
         hText = Space(80)
         If Statt_Ok Then Statt_Ok = SchnittstellenManager_empfange_Daten(hText, 62, _Timeout_ms)
         ' ink_anz is the pause used before requesting again when the status line is not "0".
-        wert = 4.0 : ink_anz = 1.0
-        Call TastInk(wert)
+        ink_anz = 1.0
+        Call TastInk(4.0)
 
     End Select
 
@@ -99,26 +99,26 @@ Public Class Geodimeter
 
       If Statt_Ok Then 'eingeben stimmt
         Dim hZ, hS As Integer
-        Dim hArray As Integer = 0
+        Dim hZeile As Integer = 0
         hS = 1
         ' Reset for each reply, so fields missing from a short reply stay 0.
         dStrecke = 0.0 : dRichtung = 0.0 : dZenit = 0.0
         Do
           hZ = InStr(hS, hText, vbCrLf)
           If hZ > 0 Then 'eingeben stimmt
-            hArray = hArray + 1
+            hZeile = hZeile + 1
             Dim hMid As String = Mid(hText, hS, hZ - hS)
             hS = hZ + 2
             ' A status other than "0" ends parsing of this reply after the pause. Distance stays
             ' 0, so RGD is sent again.
-            If hArray = 1 AndAlso hMid <> "0" AndAlso hStreckenmessung <> False Then
+            If hZeile = 1 AndAlso hMid <> "0" AndAlso hStreckenmessung <> False Then
               Call TastInk(ink_anz)
               Fertig = True 'neue Vormessung (nur bei Strecke!)
-            ElseIf hArray = 2 Then 'Richtungen
+            ElseIf hZeile = 2 Then 'Richtungen
               dRichtung = Val(hMid)
-            ElseIf hArray = 3 Then 'Zenit 
+            ElseIf hZeile = 3 Then 'Zenit 
               dZenit = Val(hMid)
-            ElseIf hArray = 4 Then 'Strecke
+            ElseIf hZeile = 4 Then 'Strecke
               If hStreckenmessung Then
                 dStrecke = Val(hMid)
               End If

@@ -109,8 +109,7 @@ Partial Public Class frmMain
                 opf.DefaultExt = ".db"
                 opf.Multiselect = False
                 opf.Filter = "Geoidundulationstabelle|*.db"
-                Dim res As DialogResult = opf.ShowDialog
-                If res = DialogResult.OK Then
+                If opf.ShowDialog = DialogResult.OK Then
                     txtGeoidundulationsdatei.Text = opf.FileName
                 End If
             End Using
@@ -123,7 +122,7 @@ Partial Public Class frmMain
 
     Private Sub cmdGeoidtabelle_Übertragen_Click(sender As Object, e As EventArgs) Handles cmdGeoidtabelle_Übertragen.Click
         Dim th As Thread = Nothing
-        Dim s As String
+        Dim Installationspfad As String
         Dim Position As String
 
         Try
@@ -157,13 +156,13 @@ Partial Public Class frmMain
                     Form_Enabled = False
 
                     Device.Connect()
-                    s = cmbGEOINTInstallation_Einrichtung.SelectedValue
+                    Installationspfad = cmbGEOINTInstallation_Einrichtung.SelectedValue
 
                     Dim DI As FileInfo = New FileInfo(txtGeoidundulationsdatei.Text)
 
                     ' SelectedValue is the installation root on the device. For example, root
                     ' "\NorbeTia" and file "x.db" give "\NorbeTia\Parameter\x.db".
-                    Position = Path.Combine(s, "Parameter\" & DI.Name)
+                    Position = Path.Combine(Installationspfad, "Parameter\" & DI.Name)
                     Device.CopyFileToDevice(txtGeoidundulationsdatei.Text, Position, True)
                     ' The device file's LastAccessTime is set to the local file's CreationTime,
                     ' not to the copy time.
@@ -366,9 +365,8 @@ Partial Public Class frmMain
             End If
         End If
 
-        Dim res As DialogResult = GsMessageBox.Show("Sie haben die automatische Sicherung von Projekten aktiviert." & vbNewLine & vbNewLine &
-                                                    "Möchten Sie nun bereits vorab eine Sicherungskopie aller vorhandenen Projekte erzeugen?" & If(Tablet_Version, String.Empty, vbNewLine & vbNewLine & "Dies kann je nach Datenspeicher und Projektanzahl bis zu mehreren Minuten dauern."), Programmname, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
-        If res = DialogResult.Yes Then
+        If GsMessageBox.Show("Sie haben die automatische Sicherung von Projekten aktiviert." & vbNewLine & vbNewLine &
+                                                    "Möchten Sie nun bereits vorab eine Sicherungskopie aller vorhandenen Projekte erzeugen?" & If(Tablet_Version, String.Empty, vbNewLine & vbNewLine & "Dies kann je nach Datenspeicher und Projektanzahl bis zu mehreren Minuten dauern."), Programmname, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
 
             Try
                 Device.Connect()

@@ -1,24 +1,54 @@
+using System;
+using System.Runtime.InteropServices;
+
+using ALRINOR.Zeno.GNSS.Realtime;
+using ALRINOR.Zeno.Ports;
+
 namespace ALRINOR.Zeno.Devices
 {
     /// <summary>
-    /// Unknown has no member here, so the default value 0 reads as Analog.
+    /// Representes the interface used to configure internet communication of a mobile phone.
     /// </summary>
-    enum DialUpProtocol
+    interface IMobilePhone
     {
-        Analog = 0,
-        ISDN110 = 1,
-        ISDN120 = 2,
-        Isdn110 = ISDN110,
-        Isdn120 = ISDN120
-    }
+        /// <summary>
+        /// Gets the globally unique id of the phone.
+        /// </summary>
+        Guid ID { get; }
 
-    /// <summary>
-    /// The default value 0 reads as DialUp.
-    /// </summary>
-    enum InternetConnectionType
-    {
-        DialUp = 0,
-        AccessPointName = 1,
-        Active = 2
-    }
+        /// <summary>
+        /// Gets/sets flag, if mobile phone can be deleted by user.
+        /// </summary>
+        bool CanDelete{ get; set; }
+
+        /// <summary>
+        /// Gets/sets flag, if mobile phone can be edited by user.
+        /// </summary>
+        bool IsReadOnly{ get; set; }
+
+        /// <summary>
+        /// Gets/sets the AT commands for the modem to interact with mobile phone.
+        /// </summary>
+        ATCommands Commands { get; set; }
+
+        /// <summary>
+        /// Gets/sets the communication settings.
+        /// </summary>
+        Ports.ComPortConnection CommunicationSettings { get; set; }
+
+        /// <summary>
+        /// Gets/sets the device type used for RTK communication.
+        /// </summary>
+        RealtimeDeviceType DeviceType { get; set; }
+
+        /// <summary>
+        /// Gets/sets the PIN of the mobile phone.
+        /// </summary>
+        String PIN { get; set; }
+
+        /// <summary>
+        /// Gets/sets the PUK of the mobile phone.
+        /// </summary>
+        String PUK { get; set; }
+    };
 }
