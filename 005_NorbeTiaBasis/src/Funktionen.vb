@@ -816,13 +816,13 @@ Public Class Funktionen
 
             Dim test As Long
             ' Scaling by 10^(digits+1) makes the deciding digit the last integer digit. Example
-            ' for 2.345 with digits 2: the scaled value is 2345, test is 5, the floor of 234.5 is
-            ' 234, adding 1 gives 235, and dividing by 100 gives 2.35. Decimal.Round would give
-            ' 2.34 here.
+            ' for 2.345 with digits 2: the scaled value is 2345, test is 5, the integer part of
+            ' 234.5 is 234, adding 1 gives 235, and dividing by 100 gives 2.35. Decimal.Round would
+            ' give 2.34 here. A negative value carries its sign in test: -2.345 gives -2.35.
             startValue = startValue * Convert.ToDecimal(Math.Pow(10, digits + 1))
-            test = Math.Floor(startValue) - (Math.Floor(startValue / 10) * 10)
-            startValue = Math.Floor(startValue / 10)
-            If test >= 5 Then startValue = startValue + 1
+            test = Math.Truncate(startValue) - (Math.Truncate(startValue / 10) * 10)
+            startValue = Math.Truncate(startValue / 10)
+            If Math.Abs(test) >= 5 Then startValue = startValue + Math.Sign(test)
             startValue = startValue / Convert.ToDecimal(Math.Pow(10, digits))
             Return startValue
 
