@@ -849,8 +849,8 @@ Public Class Funktionen
     ''' way in which many decimal fractions are represented at the bit level as binary values."</remarks>
     Public Shared Function RoundAwayFromZero(ByVal startValue As Double, Optional ByVal digits As Integer = 0) As Double
 
-        ' Infinity cannot be converted to Decimal, so it is returned unchanged.
-        If Double.IsInfinity(startValue) Then Return startValue
+        ' NaN and Infinity cannot be converted to Decimal, so they are returned unchanged.
+        If Double.IsNaN(startValue) OrElse Double.IsInfinity(startValue) Then Return startValue
 
         ' Ist der Typ Double außerhalb des Bereiches von Decimal angekommen, wird bereits hier
         ' abgebrochen, um keine unnötige Prozessrechenzeit zu verschwenden.

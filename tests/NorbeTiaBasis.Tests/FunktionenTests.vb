@@ -71,6 +71,7 @@ Public Class VermessungsmathematikTests
         Assert.Equal(3.0, Funktionen.RoundAwayFromZero(2.5))
         Assert.Equal(2.35, Funktionen.RoundAwayFromZero(2.345, 2))
         Assert.Equal(-2.35, Funktionen.RoundAwayFromZero(-2.345, 2))
+        Assert.True(Double.IsNaN(Funktionen.RoundAwayFromZero(Double.NaN, 2)))
         Assert.True(Double.IsNaN(Funktionen.Runden(Double.NaN, 2)))
     End Sub
 
