@@ -49,6 +49,24 @@ namespace ALRINORZeno.Tests
             Assert.Contains("CRC", ex.Message);
         }
 
+        // SiRF message 4 sends azimuth as degrees * 2/3 and elevation as degrees * 2.
+        [Fact]
+        public void SirfTrackerDataGivesAzimuthAndElevationInDegrees()
+        {
+            byte[] frame = new byte[188 + SirfMessage.MSG_MIN_LEN];
+            frame[0] = 0xA0; frame[1] = 0xA2; frame[3] = 188;
+            frame[4] = 4; frame[11] = 1;
+            frame[12] = 17; frame[13] = 180; frame[14] = 90;
+            short sum = SirfMessage.ComputeChecksum(frame, 4, 188);
+            frame[192] = (byte)(sum >> 8); frame[193] = (byte)sum; frame[194] = 0xB0; frame[195] = 0xB3;
+
+            SirfMsg_MeasuredTrackerData msg = new SirfMsg_MeasuredTrackerData();
+            msg.Load(frame, 0);
+            Assert.Equal(17, msg.SatelliteInfo[0].bySatID);
+            Assert.Equal(270, msg.SatelliteInfo[0].nAzimuth);
+            Assert.Equal(45, msg.SatelliteInfo[0].nElevation);
+        }
+
         private static string Checksum(string body)
         {
             int cs = 0;

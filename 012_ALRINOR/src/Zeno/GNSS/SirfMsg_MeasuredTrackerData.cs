@@ -17,14 +17,14 @@ namespace ALRINOR.Zeno.GNSS
             /// Constructor.
             /// </summary>
             /// <param name="byId">SV PRN number</param>
-            /// <param name="byAzi">Azimuth to SV, 0..359 degrees</param>
-            /// <param name="byElev">Elevation to SV, -90..90 degrees</param>
+            /// <param name="nAzi">Azimuth to SV, 0..359 degrees</param>
+            /// <param name="nElev">Elevation to SV, -90..90 degrees</param>
             /// <param name="nFlag">Receiver channel state</param>
-            public SatInfo(byte byId, byte byAzi, byte byElev, Int16 nFlag)
+            public SatInfo(byte byId, int nAzi, int nElev, Int16 nFlag)
             {
                 bySatID = byId;
-                byAzimuth = byAzi;
-                byElevation = byElev;
+                nAzimuth = nAzi;
+                nElevation = nElev;
                 nState = nFlag;
             }
 
@@ -36,12 +36,12 @@ namespace ALRINOR.Zeno.GNSS
             /// <summary>
             /// Azimuth in degrees, values from 0 to 359.
             /// </summary>
-            public byte byAzimuth;
+            public int nAzimuth;
 
             /// <summary>
             /// Elevation in degrees, values from -90 to 90.
             /// </summary>
-            public byte byElevation;
+            public int nElevation;
 
             /// <summary>
             /// Receiver channel state, contains several state flags (e.g. tracking, acquisition, unhealthy, ...)
@@ -135,10 +135,10 @@ namespace ALRINOR.Zeno.GNSS
                 m_lstSatInfo = new List<SatInfo>();
                 for (int i = 0; i < uchNumSatellites; i++)
                 {
-                    // Record i starts at byte 8 + 15*i: ID, azimuth, elevation, a 2-byte state,
-                    // then 10 C/No bytes. For channel 2 that is byte 38.
+                    // Record i starts at byte 8 + 15*i: ID, azimuth (degrees * 2/3), elevation
+                    // (degrees * 2), a 2-byte state, then 10 C/No bytes. For channel 2 that is byte 38.
                     int nOffset = nIndex + 8 + i * 15;
-                    SatInfo satInfo = new SatInfo(arrMsg[nOffset], arrMsg[nOffset + 1], arrMsg[nOffset + 2], 0);
+                    SatInfo satInfo = new SatInfo(arrMsg[nOffset], arrMsg[nOffset + 1] * 3 / 2, arrMsg[nOffset + 2] / 2, 0);
                     // The state bytes are copied into the shared buffer with the reverse flag set,
                     // then read as a native short; the read depends on that copy step.
                     CopyBytes(arrMsg, nOffset + 3, s_arrBuffer, 0, 2, true);
