@@ -30,13 +30,14 @@ Public Class FormelnTests
         Assert.Equal(Geradenschnitt.InitCodes.KeinSchnittmöglich, parallel.InitStatus)
     End Sub
 
-    ' Circles of radius 5 about (0,0) and (0,8) meet at X 4, Y ±3; radii 3 and 3 do not reach.
+    ' Circles of radius 5 about (0,0) and (0,8) meet at X 4, Y ±3 (no height from the radius); radii 3 and 3 do not reach.
     <Fact>
     Public Sub Bogenschnitt_zweier_Kreise()
         Dim b As New KreisBogenschnitt With {.MP1 = P(0, 0), .MP2 = P(0, 8), .R1 = 5, .R2 = 5, .WO = WinkelOptionen.Rechts}
         b.Init() : b.Rechnen()
         Assert.Equal(4.0, b.Werte.X, 6)
         Assert.Equal(3.0, b.Werte.Y, 6)
+        Assert.Equal(0.0, b.Werte.Z)
         b.WO = WinkelOptionen.Links : b.Rechnen()
         Assert.Equal(-3.0, b.Werte.Y, 6)
 
