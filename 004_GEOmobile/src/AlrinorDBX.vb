@@ -275,7 +275,7 @@ Public NotInheritable Class AlrinorDBX
                 If Felder(16) <> String.Empty Then
                     If IsNumeric(Felder(16)) Then punkt.Epochen_in_ms = CULng(Felder(16).Replace(".", ","))
                 End If
-                punkt.ETRSKoordinate.H += punkt.Antennenhöhe
+                If punkt.ETRSKoordinate IsNot Nothing Then punkt.ETRSKoordinate.H += punkt.Antennenhöhe
             End If
             Return punkt
         End Function

@@ -286,6 +286,16 @@ Public Class AustauschTests
         Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
     End Sub
 
+    ' DBX import of measured points: a row of the native export in a local datum (grid) is read with
+    ' its measurement data but without a coordinate, which leseGEOIntPunkte then drops.
+    <Fact>
+    Public Sub DBX_Zeile_lokales_Datum()
+        Dim p = AlrinorDBX.Punkte.Von_CSV_Zeile("1,7,1,3,5600000.0,32400000.0,100.0,1.2,0.8,1.5,12,8,0.010,0.020,123456789,2100,4000", True)
+        Assert.Null(p.ETRSKoordinate)
+        Assert.Equal("7", p.Punktnummer)
+        Assert.Equal(1.5, p.Antennenhöhe)
+    End Sub
+
     ' GEO8 at the other end of the serial line: a socat pty pair whose program end is "COMn" in the
     ' working folder (the form lists COM1..COM32 with COM_alle_Ports_auflisten; Mono opens a port
     ' name as a path). Reads the CR-ended fields the program sends, or sends fields once the
