@@ -979,7 +979,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
 
     Public Function Punkt_wählen_mit_Umkreissuche(ByVal PNR As String) As Boolean
         Dim i As Integer = Punktindex(PNR.Replace(".", ","))
-        If i = -1 Then Return False
+        If i < 0 Then Return False
 
         _Punkte(i).Markiert = True
 
