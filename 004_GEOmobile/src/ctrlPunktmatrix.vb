@@ -2344,8 +2344,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         For w = 0 To bmp_Neu.Width - 1
             For h = 0 To bmp_Neu.Height - 1
                 Dim cPixel As Color = bmp_Neu.GetPixel(w, h)
-                If cPixel = Color.White Then
-                ElseIf cPixel = Color.Transparent Then
+                If cPixel.ToArgb = Color.White.ToArgb Then
+                ElseIf cPixel.ToArgb = Color.Transparent.ToArgb Then
                 Else
                     'Alle anderen Farben einfärben
                     bmp_Neu.SetPixel(w, h, Farbe)
