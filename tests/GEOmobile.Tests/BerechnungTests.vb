@@ -296,6 +296,27 @@ Public Class BerechnungTests
         Assert.Equal("170,711 270,711", Gespeichert("20"))
     End Sub
 
+    ' Point 5 has no position in the current LST: it is refused ("0"), and saving the arc then fails.
+    ' The error is shown, nothing is kept, and the screen is usable again with no transaction open.
+    <Fact>
+    Public Sub Kreisbogenberechnung_Speichern_fehlgeschlagen()
+        Dim zustand As String = Nothing
+        Dim speichern As Action(Of Form) = Sub(f)
+                                               Try
+                                                   Knopf("cmdOK")(f)
+                                               Finally
+                                                   zustand = f.Enabled & " " & f.Visible & " " & Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
+                                                   ' a disabled screen takes no Close: ended so the run goes on
+                                                   If Not f.Enabled Then f.DialogResult = DialogResult.Abort
+                                               End Try
+                                           End Sub
+        Rechnen("Ber20f", 8, Schritte(Ein("txtPNR_1", "2"), Ein("txtPNR_2", "1"), Ein("txtPNR_3", "5"), Fokus("cmdSeiteWechseln"),
+                                      Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "20"), Fokus("txtSY"), speichern))
+        Assert.Equal("True True False", zustand)
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Fehler beim Speichern der Bogenpunkte!"))
+        Assert.Equal("", Gespeichert("20"))
+    End Sub
+
     ' Control points 1-3 from LST -01 to -00 (shift 10/20): scale 1, no rotation, no residuals;
     ' point 5 transformed as 15 to 150/250; a set needs two control points (one: not saved).
     <Fact>
