@@ -349,6 +349,8 @@ Partial Public Class frmParameter
 
         Catch ex As Exception
             Funktionen.Fehlerdialog(ex, "Fehler beim Speichern der Parameter!")
+            ' Nothing of a failed save is kept; the commit below then has nothing to commit.
+            Globale_Objekte.SQL_Datenbankzugriff.Transaction_Rollback()
         End Try
 
         ' With a debugger attached, a failing commit breaks into the debugger instead of throwing.

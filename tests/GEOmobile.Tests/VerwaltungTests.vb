@@ -425,6 +425,28 @@ Public Class VerwaltungTests
         Assert.Equal("SN4711", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'gps_seriennummer_antenne'"))
     End Sub
 
+    ' A save of the settings that fails part way (the mean terrain height emptied): the error is
+    ' shown and nothing of it is kept, not even the GNSS serial number written before the failure.
+    <Fact>
+    Public Sub Einstellungen_speichern_fehlgeschlagen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Par45")
+            Dim f As frmMain = Projekt_öffnen("Par45")
+            Dialoge.Gesteuert.Add(Globale_Objekte.myfrmParameter)
+            Wieder_gezeigt(Globale_Objekte.myfrmParameter, BerechnungTests.Schritte(BerechnungTests.Ein("txtGNSS_Seriennummer", "SN4711"),
+                                                                                    BerechnungTests.Ein("txtmittlGelHöhe", ""), Tippen("cmdOK")))
+            Menü(f, 3)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Fehler beim Speichern der Parameter!"))
+        Assert.NotEqual("SN4711", Wert(Daten("Par45.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'gps_seriennummer_antenne'"))
+    End Sub
+
     ' A control the program shows in its own overlay window (no modal form): acted on once it is there.
     Private Shared Sub Sobald(Of T As Control)(aktion As Action(Of T))
         Dim uhr As New Timer With {.Interval = 150}
