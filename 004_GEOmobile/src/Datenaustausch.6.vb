@@ -182,17 +182,18 @@ Partial Public NotInheritable Class Datenaustausch
                 End If
 
                 Funktionen.GC_Release(100, 25)
-                ' The result of serialization is not checked here.
-                funk.SerialisiereObjekt_XML(Ausgabefile, Dateiname, Nothing)
+                ' A failed serialization returns "", as the other exports do.
+                If funk.SerialisiereObjekt_XML(Ausgabefile, Dateiname, Nothing) = False Then Dateiname = ""
 
                 If Not ctrlProgress Is Nothing Then ctrlProgress.PerformStep(1)
 
             Catch ex As Exception
                 Funktionen.Fehlerdialog(ex, "Fehler beim Exportieren des Projekts!")
+                Dateiname = ""
             End Try
 
-            ' Unlike the other exports, this always returns the file name, even after an error was
-            ' shown.
+            ' Like the other exports, this returns "" after an error, so the caller does not take an
+            ' older file of the same name for this export.
             Return Dateiname
         End Function
 

@@ -252,6 +252,27 @@ Public Class AustauschTests
         Assert.True(IO.File.Exists(Pfad(ordner, "Ord29_PELVOMEX.xml")))
     End Sub
 
+    ' The full GEO8 export into a folder where its point file cannot be written (a folder of that
+    ' name is in the way) reports failure (""), although an older export file of its name is there.
+    <Fact>
+    Public Sub Export_GEO8_vollständig_fehlgeschlagen()
+        Dim ordner As String = Pfad(Globale_Objekte.ExportPfad, "Fehl45")
+        If IO.Directory.Exists(ordner) Then IO.Directory.Delete(ordner, True)
+        IO.Directory.CreateDirectory(Pfad(ordner, "Exf45_PRJ.xml"))
+        IO.File.WriteAllText(Pfad(ordner, "Exf45_PELVOMEX.xml"), "älterer Export")
+        Dim datei As String = Nothing
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Projekt("Exf45")
+            datei = Datenaustausch.Geo8.Export_aktuelles_Projekt_vollständig_über_XML(Globale_Objekte.Projektname, ordner)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("", datei)
+    End Sub
+
     ' Point numbers of a closed project, with Y:X for the imported ones (2xxx).
     Private Shared Function Punkte(projekt As String) As List(Of String)
         Dim l As New List(Of String)
