@@ -9,6 +9,8 @@ Public Class frmTaschenrechner
     Private Operation As String
     Private EraseNext As Boolean
     Private doOperation As Boolean = True
+    ' True from an operator key until a number is entered; another operator then only replaces it.
+    Private OperatorPressed As Boolean
 
 #End Region
 
@@ -53,6 +55,7 @@ Public Class frmTaschenrechner
             displayLabel.Text = String.Empty
             EraseNext = False
         End If
+        OperatorPressed = False
         ' The button Text itself is appended, so each digit button's Text must be its digit.
         displayLabel.Text &= Button.Text
 
@@ -63,6 +66,7 @@ Public Class frmTaschenrechner
 
         displayLabel.Text = "0"
         EraseNext = False
+        OperatorPressed = False
 
     End Sub
 
@@ -103,6 +107,7 @@ Public Class frmTaschenrechner
             displayLabel.Text = "0"
 
         End If
+        OperatorPressed = False
 
     End Sub
 
@@ -111,8 +116,8 @@ Public Class frmTaschenrechner
 
         ' A pending operation is evaluated before the new one is stored, so 2 + 3 * gives 5 before
         ' the multiply. After = it is false, so an operator pressed right after a result does not
-        ' run the old operation again.
-        If Operation <> String.Empty And doOperation = True Then
+        ' run the old operation again; nor does one pressed right after an operator (2 + * 3 = 6).
+        If Operation <> String.Empty And doOperation = True And Not OperatorPressed Then
 
             equalsButton_Click(Nothing, Nothing)
 
@@ -137,6 +142,7 @@ Public Class frmTaschenrechner
         EraseNext = True
 
         doOperation = True
+        OperatorPressed = True
 
     End Sub
 
@@ -211,6 +217,7 @@ Public Class frmTaschenrechner
             End If
 
         End If
+        OperatorPressed = False
 
     End Sub
 
@@ -222,6 +229,7 @@ Public Class frmTaschenrechner
         End If
 
         If Not IsDecimal Then displayLabel.Text &= ","
+        OperatorPressed = False
 
     End Sub
 
@@ -233,6 +241,7 @@ Public Class frmTaschenrechner
             displayLabel.Text = Math.Sqrt(CDbl(Num2)).ToString
         End If
         EraseNext = True
+        OperatorPressed = False
 
     End Sub
 
@@ -245,6 +254,7 @@ Public Class frmTaschenrechner
             displayLabel.Text = (1 / Num2).ToString
         End If
         EraseNext = True
+        OperatorPressed = False
 
     End Sub
 
@@ -265,6 +275,7 @@ Public Class frmTaschenrechner
 
         displayLabel.Text = Memory.ToString
         EraseNext = True
+        OperatorPressed = False
 
     End Sub
 

@@ -364,17 +364,18 @@ Public Class BerechnungTests
         Assert.Equal("Aus diesen Seiten lässt sich kein Dreieck bilden!", Dialoge.Texte.Last)
     End Sub
 
-    ' (12 + 3) * 4 = 60; 5 / 0 gives 0.
+    ' (12 + 3) * 4 = 60; 5 / 0 gives 0; 2 + changed to * before the 3 gives 6.
     <Fact>
     Public Sub Taschenrechner()
         Dim anzeige As New List(Of String)
         Dim tasten As New List(Of Action(Of Form))
-        For Each k In {"one", "two", "plus", "three", "multiplication", "four", "equals", "*", "clear", "five", "division", "zero", "equals", "*"}
+        For Each k In {"one", "two", "plus", "three", "multiplication", "four", "equals", "*", "clear", "five", "division", "zero", "equals", "*",
+                       "clear", "two", "plus", "multiplication", "three", "equals", "*"}
             Dim n = k
             tasten.Add(If(n = "*", Sub(f) anzeige.Add(It(f, "displayLabel").Text), Knopf(n & "Button")))
         Next
         Rechnen("Ber24", 12, Schritte(tasten.ToArray))
-        Assert.Equal({"60", "0"}, anzeige)
+        Assert.Equal({"60", "0", "6"}, anzeige)
     End Sub
 
     ' After 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root
