@@ -432,7 +432,7 @@ Public Class GPS_South_Galaxy_G1_Plus
                             Dim Rückgabestrings() As String = Rückgabe_Zeilen(i).Split(CType(",", Char))
                             If Rückgabestrings.Length >= 5 Then
 
-                                Dim Wert_Konnekt_Typ As String = Rückgabestrings(5).Trim.ToUpper
+                                Dim Wert_Konnekt_Typ As String = Rückgabestrings(Rückgabestrings.Length - 1).Trim.ToUpper
                                 If Wert_Konnekt_Typ.Contains("*") Then Wert_Konnekt_Typ = Wert_Konnekt_Typ.Substring(0, Wert_Konnekt_Typ.IndexOf("*")).Trim
 
                                 ' 4G is tested first, so a type naming several generations is

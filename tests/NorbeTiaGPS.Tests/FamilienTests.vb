@@ -157,6 +157,31 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
+    ' Galaxy G1 Plus with the receiver's own modem, whose network replies read "@SIC,0,GET,NAME,value*hh":
+    ' the connect type in the last of five fields gives the network type.
+    <Fact>
+    Public Sub Galaxy_G1_Plus_Netztyp_im_letzten_Feld()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_South_Galaxy_G1_Plus
+            Using r As Receiver = Über_Pty(a, New SicNetzantwort(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.Equal("4G", a.Verbindungsart_2G_3G_4G)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+    Private Class SicNetzantwort
+        Inherits SicDialect
+        Public Overrides Function Answer(ByVal line As String) As String
+            If line.Contains("get,network.cellular_net.csq") Then Return Reply("@SIC,0,GET,NETWORK.CELLULAR_NET.CSQ,21,21,21,99,99,0,0")
+            If line.Contains("get,network.cellular_net.connect_type") Then Return Reply("@SIC,0,GET,NETWORK.CELLULAR_NET.CONNECT_TYPE,LTE")
+            Return MyBase.Answer(line)
+        End Function
+    End Class
+
     ' South S82 (2013) over a serial line; its mount point list comes from the caster it was connected to.
     <Fact>
     Public Sub S82_2013_seriell()
