@@ -976,17 +976,17 @@ Public Class GPS_Altus_APS_NR2
             If Verbindungsart = mögliche_Verbindungsarten.serielle_Schnittstelle Then
                 Dim count As Integer = serial.BytesToRead
                 If count > 0 Then ' Daten empfangen
-                    ' ReDim without Preserve means each pass replaces the array rather than
-                    ' appending to it. Only the latest read is returned, and if nothing arrived
-                    ' the result is a single zero byte.
-                    ReDim rückgabe(count)
-                    serial.Read(rückgabe, 0, count)
+                    ' Each pass appends to the bytes of the earlier passes, so a reply that
+                    ' arrives in pieces is returned whole; if nothing arrived the result is a
+                    ' single zero byte.
+                    ReDim Preserve rückgabe(rückgabe.Length - 1 + count)
+                    serial.Read(rückgabe, rückgabe.Length - 1 - count, count)
                 End If
             ElseIf Verbindungsart = mögliche_Verbindungsarten.Bluetooth Then
                 Dim count As Integer = Me.Schnittstelle_Bluetooth.BluetoothClient.Client.Available
                 If count > 0 Then ' Daten empfangen
-                    ReDim rückgabe(count)
-                    Me.Schnittstelle_Bluetooth.getBasisStream.Read(rückgabe, 0, count)
+                    ReDim Preserve rückgabe(rückgabe.Length - 1 + count)
+                    Me.Schnittstelle_Bluetooth.getBasisStream.Read(rückgabe, rückgabe.Length - 1 - count, count)
                 End If
             End If
 

@@ -336,6 +336,35 @@ Public Class AltusFamilieTests
         c.Stop()
     End Sub
 
+    ' APS-NR2: the battery block (two batteries of 8 bytes from offset 20, 80 % and 60 %) reaches the
+    ' controller in two pieces; both charges are read.
+    <Fact>
+    Public Sub APS_NR2_Akkublock_in_zwei_Teilen()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_Altus_APS_NR2
+        Using r As Receiver = Über_Bluetooth(a, New AltusAkkublockGeteilt() With {.Prompt = "BT01>"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.Equal(0.8F, a.AkkuStatus1)
+            Assert.Equal(0.6F, a.AkkuStatus2)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    Private Class AltusAkkublockGeteilt
+        Inherits AltusDialect
+        Public Overrides Function Answer(ByVal line As String) As String
+            If Not line.Contains("BatteryStatus") Then Return MyBase.Answer(line)
+            Dim Block(31) As Byte
+            Block(0) = &H24 : Block(1) = &H40 : Block(14) = 2 : Block(15) = 8 : Block(20) = 80 : Block(21) = 5 : Block(28) = 60 : Block(29) = 5
+            Me.Receiver.SendBytes(Block.Take(16).ToArray())
+            Threading.Thread.Sleep(300)
+            Me.Receiver.SendBytes(Block.Skip(16).ToArray())
+            Return Nothing
+        End Function
+    End Class
+
     ' Altus APS3 V2 over a serial line: its G24 modem (AT commands) makes the data call to the caster
     ' of the profile and gets its corrections, then the receiver streams NMEA again.
     <Fact>
