@@ -162,7 +162,7 @@ Public NotInheritable Class Schnittstelle_TCP_IP
             Dim _Daten(255) As Byte 'Bei Alrinor TPS1200 wird der Wert auf 252 gesetzt, also nehme ich mal für die Sicherheit 256
             ReDim Preserve _Daten(_Schnittstelle.GetStream.Read(_Daten, 0, 256) - 1)
             _Thread_Daten = Funktionen.ByteArrayToString(_Daten)
-            _Thread_erfolgreich_beendet = True
+            _Thread_erfolgreich_beendet = _Daten.Length > 0 'Kein Byte gelesen: die Gegenstelle hat die Verbindung beendet
         Catch ex As Exception
             If TypeOf ex Is Threading.ThreadAbortException Then
             Else

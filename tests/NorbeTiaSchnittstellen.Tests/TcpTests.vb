@@ -38,4 +38,19 @@ Public Class TcpTests
         Assert.True(Meldungen.Gemeldet("Fehler beim Öffnen der Schnittstelle (TCP/IP)!"))
     End Sub
 
+    ' The peer closes the link: the read ends with no byte, which is no reply received.
+    <Fact>
+    Public Sub Empfangen_nach_Ende_der_Verbindung()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim tcp As New Schnittstelle_TCP_IP
+        Assert.True(tcp.Öffnen("127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port))
+        listener.AcceptTcpClient().Close()
+        Dim Daten As String = ""
+        Assert.False(tcp.Empfange_Daten(Daten, 13, 5000))
+        Assert.Equal("", Daten)
+        tcp.Schließen()
+        listener.Stop()
+    End Sub
+
 End Class
