@@ -154,8 +154,8 @@ Public Class RAPI_Wrapper
     Private _Device_IP_Infos As New List(Of Device_IP_Info)
     Private _IP_verbundenes_Gerät As Device_IP_Info = Nothing
     ''' <summary>
-    ''' Shared across all instances. Once a probe finds no IP device, it is set to False and later
-    ''' reads skip the network probe entirely, because nothing shown sets it back to True.
+    ''' Shared across all instances. A probe that finds no IP device leaves it True, so the next
+    ''' read probes again and finds a device attached since.
     ''' </summary>
     Private Shared _IP_prüfen As Boolean = True
     Private _Verbindungsart As eVerbindungsart = eVerbindungsart.keine
@@ -238,7 +238,6 @@ Public Class RAPI_Wrapper
                         Return True
                     End If
                 End If
-                _IP_prüfen = False
                 Return False
             End If
         End Get

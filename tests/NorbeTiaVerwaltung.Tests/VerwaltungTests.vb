@@ -265,6 +265,24 @@ Public Class VerwaltungTests
         Assert.Equal(0, Ctl(Of ListView)("lvInstallationen").Items.Count)
     End Sub
 
+    ' A device on the network (App.config: 127.0.0.1, its share "\\127.0.0.1\SD card") that comes
+    ' after a poll found none is found by a later poll.
+    <Fact>
+    Public Sub Geraet_im_Netz_nach_Abfrage_ohne_Geraet()
+        Directory.Delete(Path.Combine(_Ordner, "geraet"), True)
+        Ctl(Of Timer)("Timer1").Enabled = True
+        Warte_auf(Function() Ctl(Of Label)("lbVerbindungsstatus").Text = "Kein Gerät verbunden")
+        ' Under MONO_IOMAP the share is the folder /127.0.0.1/SD card.
+        Dim Freigabe As DirectoryInfo = Directory.CreateDirectory("\\127.0.0.1\SD card")
+        Try
+            Warte_auf(Function() Ctl(Of Label)("lbVerbindungsstatus").Text.StartsWith("Verbunden"))
+            Assert.Equal(RAPI_Wrapper.eVerbindungsart.IP, Ctl(Of RAPI_Wrapper)("Device").Verbindungsart)
+        Finally
+            Freigabe.Delete()
+            If Freigabe.Parent.Name = "127.0.0.1" Then Freigabe.Parent.Delete()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ohne_Installationsdateien_wird_nichts_installiert()
         Reiter("Tab_Installation")
