@@ -125,6 +125,7 @@ Public NotInheritable Class Schnittstelle_TCP_IP
         Try
             If _Schnittstelle Is Nothing OrElse _Schnittstelle.Client Is Nothing OrElse _Schnittstelle.Client.Connected = False Then Return False
             Call FlushBuffer()
+            _Schnittstelle.ReceiveTimeout = Math.Max(Timeout, 0) 'Abort beendet kein blockiertes Lesen, der Lesevorgang endet daher selbst mit dem Timeout
             Dim _thread As New System.Threading.Thread(AddressOf Me.Thread_Empfange_Daten)
             _thread.IsBackground = True
             _thread.Start()
