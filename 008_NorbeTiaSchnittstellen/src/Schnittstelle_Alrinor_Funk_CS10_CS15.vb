@@ -24,37 +24,38 @@ Public NotInheritable Class Schnittstelle_Alrinor_Funk_CS10_CS15
             WithoutHandshakingCS
         End Enum
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SwitchOnRadio2450@@YA?AW4Radio2450ResultT@@I@Z")> _
+        ' Die C++-Namen der Exporte (...@@YA...) weisen sie als __cdecl aus.
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SwitchOnRadio2450@@YA?AW4Radio2450ResultT@@I@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function SwitchOnRadio2450(Optional ByVal uiTimeOut As UInteger = 1000) As Radio2450ResultT
         End Function
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SwitchOffRadio2450@@YA?AW4Radio2450ResultT@@XZ")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SwitchOffRadio2450@@YA?AW4Radio2450ResultT@@XZ", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function SwitchOffRadio2450() As Radio2450ResultT
         End Function
 
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?GetChannelRadio2450@@YA?AW4Radio2450ResultT@@PAI@Z")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?GetChannelRadio2450@@YA?AW4Radio2450ResultT@@PAI@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function GetChannelRadio2450(ByRef puiChannelNum As UInteger) As Radio2450ResultT
         End Function
 
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetChannelRadio2450@@YA?AW4Radio2450ResultT@@I@Z")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetChannelRadio2450@@YA?AW4Radio2450ResultT@@I@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function SetChannelRadio2450(ByVal puiChannelNum As UInteger) As Radio2450ResultT
         End Function
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?GetRadioMode@@YA?AW4Radio2450ResultT@@PAW4RadioTransceiverModeT@@@Z")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?GetRadioMode@@YA?AW4Radio2450ResultT@@PAW4RadioTransceiverModeT@@@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function GetRadioMode(ByRef peRadioMode As RadioTransceiverModeT) As Radio2450ResultT
         End Function
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetRadioMode@@YA?AW4Radio2450ResultT@@W4RadioTransceiverModeT@@@Z")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetRadioMode@@YA?AW4Radio2450ResultT@@W4RadioTransceiverModeT@@@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function SetRadioMode(ByVal eRadioMode As RadioTransceiverModeT) As Radio2450ResultT
         End Function
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SaveRadio2450Settings@@YA?AW4Radio2450ResultT@@XZ")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SaveRadio2450Settings@@YA?AW4Radio2450ResultT@@XZ", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Function SaveRadio2450Settings() As Radio2450ResultT
         End Function
 
-        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetTimeOutForResponse@@YAXH@Z")> _
+        <Runtime.InteropServices.DllImport("Wit2450Driver.dll", EntryPoint:="?SetTimeOutForResponse@@YAXH@Z", CallingConvention:=Runtime.InteropServices.CallingConvention.Cdecl)> _
         Friend Shared Sub SetTimeOutForResponse(ByVal uiTimeOutForRsponse As Integer)
         End Sub
     End Class
