@@ -134,7 +134,7 @@ Public Class Selvatro_CTS_GTS
         Next
 
         'BCC-Prüfzeichen
-        strAnfahr &= Format(Str(strBCC), "###")
+        strAnfahr &= Format(strBCC, "000")
         'CR -Abfrage
         bErfolg = SchnittstellenManager_sende_Daten("LS3044" + Trennzeichen, 5000)
         ' Each step runs only if the previous send or receive returned True. The first failure

@@ -68,4 +68,17 @@ Public Class SelvatroTests
         End Using
     End Sub
 
+    ' GTS stake-out: the distance frame carries its XOR check value with three digits ("002").
+    <Fact>
+    Public Sub GTS_Anfahren_Prüfzeichen_dreistellig()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.Selvatro)
+            Gerät.StartTcp()
+            Dim Treiber As New SELVATRO_GTS
+            Treiber.Anfahren(100, 0, 1.5)
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal({"LS3044", "LS3+415000mh002", "Z41095"}, Gerät.Anfragen)
+        End Using
+    End Sub
+
 End Class
