@@ -208,14 +208,14 @@ Public Class Selvatro_CTS_GTS
                     End If
 
                     'Messdaten abholen
-                    bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
+                    If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
                     ' Every fixed command carries its own three-digit XOR check value. The ACK
                     ' character Chr(6) alone XORs to 6, giving "006". "C067" works the same
                     ' way: "C" is 67. "Z34093" follows the same rule: 90 Xor 51 Xor 52 = 93.
-                    bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
+                    If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
 
                     If Tachymeternummer = Parameter.eTachymeterNummern.Num_SELVATRO_GTS_3B Then
-                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
                     End If
 
                     ' Outputs are zeroed first, so a record that starts with neither "?" nor
@@ -223,8 +223,7 @@ Public Class Selvatro_CTS_GTS
                     dStrecke = 0.0
                     dRichtung = 0.0
                     dZenit = 0.0
-                    ' bErfolg holds only the result of the ACK send at this point, because each
-                    ' earlier receive result was overwritten.
+                    ' bErfolg is False when the record was not received or the ACK not sent.
                     If bErfolg = True Then
 
                         ' A "?" record carries distance in characters 2-10 (divided by 1000),

@@ -55,7 +55,7 @@ Public Class SelvatroTests
         End Using
     End Sub
 
-    ' The link drops while the record is fetched: the ACK cannot be sent and Messen fails.
+    ' The link drops while the record is fetched: nothing is received, no ACK is sent, Messen fails.
     <Fact>
     Public Sub Verbindung_bricht_ab()
         Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
@@ -78,6 +78,20 @@ Public Class SelvatroTests
             Treiber.Anfahren(100, 0, 1.5)
             Treiber.SchnittstellenManager_schließen()
             Assert.Equal({"LS3044", "LS3+415000mh002", "Z41095"}, Gerät.Anfragen)
+        End Using
+    End Sub
+
+    ' The instrument acknowledges C but sends no record: after the receive timeout Messen fails
+    ' and acknowledges nothing.
+    <Fact>
+    Public Sub GTS_Messwert_bleibt_aus()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.Selvatro) With {.Fehlerantwort = ""}
+            Gerät.StartTcp()
+            Dim Treiber As New SELVATRO_GTS
+            Assert.False(Treiber.Messen(Parameter.Messmodus.aktueller_Modus, 0, 0, 0))
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal({"C067"}, Gerät.Anfragen)
         End Using
     End Sub
 
