@@ -398,9 +398,9 @@ Public Class SELVATRO_GPT9000
                         dZenit = Val(Mid$(strEmpfSave, 2, 7)) / 10000.0
                         Messstatus = 1
                     End If
-                    ' Returns True in every case that reaches here, regardless of bErfolg. An
-                    ' empty or unrecognised record leaves all three values at 0.
-                    Return True
+                    ' Returns False when a send or receive failed. A received but unrecognised
+                    ' record returns True and leaves all three values at 0.
+                    Return bErfolg
 
                 Case Parameter.Messmodus.IR_Standard_F
                     'Infrarot Standmessung mit Neigungsmessung

@@ -68,19 +68,6 @@ Public Class SelvatroTests
         End Using
     End Sub
 
-    ' GTS stake-out: the distance frame carries its XOR check value with three digits ("002").
-    <Fact>
-    Public Sub GTS_Anfahren_Prüfzeichen_dreistellig()
-        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
-        Using Gerät As New Tachymeter(Protokoll.Selvatro)
-            Gerät.StartTcp()
-            Dim Treiber As New SELVATRO_GTS
-            Treiber.Anfahren(100, 0, 1.5)
-            Treiber.SchnittstellenManager_schließen()
-            Assert.Equal({"LS3044", "LS3+415000mh002", "Z41095"}, Gerät.Anfragen)
-        End Using
-    End Sub
-
     ' The instrument acknowledges C but sends no record: after the receive timeout Messen fails
     ' and acknowledges nothing.
     <Fact>
@@ -92,6 +79,31 @@ Public Class SelvatroTests
             Assert.False(Treiber.Messen(Parameter.Messmodus.aktueller_Modus, 0, 0, 0))
             Treiber.SchnittstellenManager_schließen()
             Assert.Equal({"C067"}, Gerät.Anfragen)
+        End Using
+    End Sub
+
+    ' GPT9000: the link drops while the record is fetched, so Messen fails.
+    <Fact>
+    Public Sub GPT9000_Verbindung_bricht_ab()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.Selvatro) With {.Verbindung_abbrechen = True}
+            Gerät.StartTcp()
+            Dim Treiber As New SELVATRO_GPT9000
+            Assert.False(Treiber.Messen(Parameter.Messmodus.aktueller_Modus, 0, 0, 0))
+            Treiber.SchnittstellenManager_schließen()
+        End Using
+    End Sub
+
+    ' GTS stake-out: the distance frame carries its XOR check value with three digits ("002").
+    <Fact>
+    Public Sub GTS_Anfahren_Prüfzeichen_dreistellig()
+        Einrichten(Parameter.Verbindung.eVerbindungsart.TCP_IP)
+        Using Gerät As New Tachymeter(Protokoll.Selvatro)
+            Gerät.StartTcp()
+            Dim Treiber As New SELVATRO_GTS
+            Treiber.Anfahren(100, 0, 1.5)
+            Treiber.SchnittstellenManager_schließen()
+            Assert.Equal({"LS3044", "LS3+415000mh002", "Z41095"}, Gerät.Anfragen)
         End Using
     End Sub
 
