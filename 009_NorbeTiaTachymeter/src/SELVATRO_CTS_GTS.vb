@@ -134,7 +134,7 @@ Public Class Selvatro_CTS_GTS
         Next
 
         'BCC-Prüfzeichen
-        strAnfahr &= Format(Str(strBCC), "###")
+        strAnfahr &= Format(strBCC, "000")
         'CR -Abfrage
         bErfolg = SchnittstellenManager_sende_Daten("LS3044" + Trennzeichen, 5000)
         ' Each step runs only if the previous send or receive returned True. The first failure
@@ -208,14 +208,14 @@ Public Class Selvatro_CTS_GTS
                     End If
 
                     'Messdaten abholen
-                    bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
+                    If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfSave, iCR, _Timeout_ms)
                     ' Every fixed command carries its own three-digit XOR check value. The ACK
                     ' character Chr(6) alone XORs to 6, giving "006". "C067" works the same
                     ' way: "C" is 67. "Z34093" follows the same rule: 90 Xor 51 Xor 52 = 93.
-                    bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
+                    If bErfolg Then bErfolg = SchnittstellenManager_sende_Daten(Chr(6) & "006" & sTrennzeichen, 5000)
 
                     If Tachymeternummer = Parameter.eTachymeterNummern.Num_SELVATRO_GTS_3B Then
-                        bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
+                        If bErfolg Then bErfolg = SchnittstellenManager_empfange_Daten(strEmpfang, iCR, _Timeout_ms)
                     End If
 
                     ' Outputs are zeroed first, so a record that starts with neither "?" nor
@@ -223,8 +223,7 @@ Public Class Selvatro_CTS_GTS
                     dStrecke = 0.0
                     dRichtung = 0.0
                     dZenit = 0.0
-                    ' bErfolg holds only the result of the ACK send at this point, because each
-                    ' earlier receive result was overwritten.
+                    ' bErfolg is False when the record was not received or the ACK not sent.
                     If bErfolg = True Then
 
                         ' A "?" record carries distance in characters 2-10 (divided by 1000),
@@ -399,9 +398,9 @@ Public Class SELVATRO_GPT9000
                         dZenit = Val(Mid$(strEmpfSave, 2, 7)) / 10000.0
                         Messstatus = 1
                     End If
-                    ' Returns True in every case that reaches here, regardless of bErfolg. An
-                    ' empty or unrecognised record leaves all three values at 0.
-                    Return True
+                    ' Returns False when a send or receive failed. A received but unrecognised
+                    ' record returns True and leaves all three values at 0.
+                    Return bErfolg
 
                 Case Parameter.Messmodus.IR_Standard_F
                     'Infrarot Standmessung mit Neigungsmessung

@@ -252,6 +252,27 @@ Public Class AustauschTests
         Assert.True(IO.File.Exists(Pfad(ordner, "Ord29_PELVOMEX.xml")))
     End Sub
 
+    ' The full GEO8 export into a folder where its point file cannot be written (a folder of that
+    ' name is in the way) reports failure (""), although an older export file of its name is there.
+    <Fact>
+    Public Sub Export_GEO8_vollständig_fehlgeschlagen()
+        Dim ordner As String = Pfad(Globale_Objekte.ExportPfad, "Fehl45")
+        If IO.Directory.Exists(ordner) Then IO.Directory.Delete(ordner, True)
+        IO.Directory.CreateDirectory(Pfad(ordner, "Exf45_PRJ.xml"))
+        IO.File.WriteAllText(Pfad(ordner, "Exf45_PELVOMEX.xml"), "älterer Export")
+        Dim datei As String = Nothing
+        Dialoge.Starten()
+        Try
+            Dim f As frmMain = Projekt("Exf45")
+            datei = Datenaustausch.Geo8.Export_aktuelles_Projekt_vollständig_über_XML(Globale_Objekte.Projektname, ordner)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("", datei)
+    End Sub
+
     ' Point numbers of a closed project, with Y:X for the imported ones (2xxx).
     Private Shared Function Punkte(projekt As String) As List(Of String)
         Dim l As New List(Of String)
@@ -284,6 +305,16 @@ Public Class AustauschTests
         End Try
         If meldung <> "" Then Assert.Contains(meldung, Dialoge.Texte)
         Assert.Equal(erwartet.Split("|"c), Punkte("Imp13"))
+    End Sub
+
+    ' DBX import of measured points: a row of the native export in a local datum (grid) is read with
+    ' its measurement data but without a coordinate, which leseGEOIntPunkte then drops.
+    <Fact>
+    Public Sub DBX_Zeile_lokales_Datum()
+        Dim p = AlrinorDBX.Punkte.Von_CSV_Zeile("1,7,1,3,5600000.0,32400000.0,100.0,1.2,0.8,1.5,12,8,0.010,0.020,123456789,2100,4000", True)
+        Assert.Null(p.ETRSKoordinate)
+        Assert.Equal("7", p.Punktnummer)
+        Assert.Equal(1.5, p.Antennenhöhe)
     End Sub
 
     ' GEO8 at the other end of the serial line: a socat pty pair whose program end is "COMn" in the

@@ -296,6 +296,27 @@ Public Class BerechnungTests
         Assert.Equal("170,711 270,711", Gespeichert("20"))
     End Sub
 
+    ' Point 5 has no position in the current LST: it is refused ("0"), and saving the arc then fails.
+    ' The error is shown, nothing is kept, and the screen is usable again with no transaction open.
+    <Fact>
+    Public Sub Kreisbogenberechnung_Speichern_fehlgeschlagen()
+        Dim zustand As String = Nothing
+        Dim speichern As Action(Of Form) = Sub(f)
+                                               Try
+                                                   Knopf("cmdOK")(f)
+                                               Finally
+                                                   zustand = f.Enabled & " " & f.Visible & " " & Globale_Objekte.SQL_Datenbankzugriff.Transaction_Aktiv
+                                                   ' a disabled screen takes no Close: ended so the run goes on
+                                                   If Not f.Enabled Then f.DialogResult = DialogResult.Abort
+                                               End Try
+                                           End Sub
+        Rechnen("Ber20f", 8, Schritte(Ein("txtPNR_1", "2"), Ein("txtPNR_2", "1"), Ein("txtPNR_3", "5"), Fokus("cmdSeiteWechseln"),
+                                      Klick("cmdSeiteWechseln"), Ein("txtPNR_N", "20"), Fokus("txtSY"), speichern))
+        Assert.Equal("True True False", zustand)
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Fehler beim Speichern der Bogenpunkte!"))
+        Assert.Equal("", Gespeichert("20"))
+    End Sub
+
     ' Control points 1-3 from LST -01 to -00 (shift 10/20): scale 1, no rotation, no residuals;
     ' point 5 transformed as 15 to 150/250; a set needs two control points (one: not saved).
     <Fact>
@@ -343,17 +364,18 @@ Public Class BerechnungTests
         Assert.Equal("Aus diesen Seiten lässt sich kein Dreieck bilden!", Dialoge.Texte.Last)
     End Sub
 
-    ' (12 + 3) * 4 = 60; 5 / 0 gives 0.
+    ' (12 + 3) * 4 = 60; 5 / 0 gives 0; 2 + changed to * before the 3 gives 6.
     <Fact>
     Public Sub Taschenrechner()
         Dim anzeige As New List(Of String)
         Dim tasten As New List(Of Action(Of Form))
-        For Each k In {"one", "two", "plus", "three", "multiplication", "four", "equals", "*", "clear", "five", "division", "zero", "equals", "*"}
+        For Each k In {"one", "two", "plus", "three", "multiplication", "four", "equals", "*", "clear", "five", "division", "zero", "equals", "*",
+                       "clear", "two", "plus", "multiplication", "three", "equals", "*"}
             Dim n = k
             tasten.Add(If(n = "*", Sub(f) anzeige.Add(It(f, "displayLabel").Text), Knopf(n & "Button")))
         Next
         Rechnen("Ber24", 12, Schritte(tasten.ToArray))
-        Assert.Equal({"60", "0"}, anzeige)
+        Assert.Equal({"60", "0", "6"}, anzeige)
     End Sub
 
     ' After 2 + 3 = a typed 7 = gives 10, + ,5 = gives 10,5; -5 shortened to "-" and -4's root

@@ -425,6 +425,28 @@ Public Class VerwaltungTests
         Assert.Equal("SN4711", Wert(Daten("Par7.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'gps_seriennummer_antenne'"))
     End Sub
 
+    ' A save of the settings that fails part way (the mean terrain height emptied): the error is
+    ' shown and nothing of it is kept, not even the GNSS serial number written before the failure.
+    <Fact>
+    Public Sub Einstellungen_speichern_fehlgeschlagen()
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Par45")
+            Dim f As frmMain = Projekt_öffnen("Par45")
+            Dialoge.Gesteuert.Add(Globale_Objekte.myfrmParameter)
+            Wieder_gezeigt(Globale_Objekte.myfrmParameter, BerechnungTests.Schritte(BerechnungTests.Ein("txtGNSS_Seriennummer", "SN4711"),
+                                                                                    BerechnungTests.Ein("txtmittlGelHöhe", ""), Tippen("cmdOK")))
+            Menü(f, 3)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Contains(Dialoge.Texte, Function(t) t.StartsWith("Fehler beim Speichern der Parameter!"))
+        Assert.NotEqual("SN4711", Wert(Daten("Par45.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'gps_seriennummer_antenne'"))
+    End Sub
+
     ' A control the program shows in its own overlay window (no modal form): acted on once it is there.
     Private Shared Sub Sobald(Of T As Control)(aktion As Action(Of T))
         Dim uhr As New Timer With {.Interval = 150}
@@ -516,6 +538,40 @@ Public Class VerwaltungTests
         End Try
         Assert.Equal({True, True, True, True, False}, gezeichnet)
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
+    End Sub
+
+    ' Map view (menu "Grafik") with the points 1, 2 and 3: a point number the map does not hold
+    ' (2.5 sorts between 2 and 3) selects nothing.
+    <Fact>
+    Public Sub Grafik_Punktwahl_fehlende_Nummer()
+        Dim gewählt As String = "nicht gelaufen"
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Karte3")
+            Dim f As frmMain = Projekt_öffnen("Karte3")
+            For Each p In {"1 1000 2000", "2 1060 2000", "3 1030 2080"}.Select(Function(z) z.Split(" "c))
+                Dim pk As New Punkt With {.Punktnummer = p(0)}
+                pk.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST : pk.Lagen(0).Y = CDbl(p(1)) : pk.Lagen(0).X = CDbl(p(2))
+                Assert.True(pk.Speichern())
+            Next
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Dialoge.Antworten(Gezeigt(Sub(k)
+                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
+                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
+                                          Try
+                                              gewählt = m.Punkt_wählen_mit_Umkreissuche("2.5").ToString()
+                                          Catch ex As Exception
+                                              gewählt = ex.GetType().Name
+                                          End Try
+                                          k.Close()
+                                      End Sub))
+            Menü(f, 7)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Equal("False", gewählt)
     End Sub
 
     ' Automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the

@@ -157,6 +157,31 @@ Public Class SicFamilieTests
         c.Stop()
     End Sub
 
+    ' Galaxy G1 Plus with the receiver's own modem, whose network replies read "@SIC,0,GET,NAME,value*hh":
+    ' the connect type in the last of five fields gives the network type.
+    <Fact>
+    Public Sub Galaxy_G1_Plus_Netztyp_im_letzten_Feld()
+        Dim c As NtripCaster.Caster = Caster_starten()
+        Using pty As New PtyPaar()
+            Dim a As New GPS_South_Galaxy_G1_Plus
+            Using r As Receiver = Über_Pty(a, New SicNetzantwort(), pty)
+                Assert.True(a.Antenne_verbinden())
+                Assert.Equal("4G", a.Verbindungsart_2G_3G_4G)
+                a.Antenne_trennen()
+            End Using
+        End Using
+        c.Stop()
+    End Sub
+
+    Private Class SicNetzantwort
+        Inherits SicDialect
+        Public Overrides Function Answer(ByVal line As String) As String
+            If line.Contains("get,network.cellular_net.csq") Then Return Reply("@SIC,0,GET,NETWORK.CELLULAR_NET.CSQ,21,21,21,99,99,0,0")
+            If line.Contains("get,network.cellular_net.connect_type") Then Return Reply("@SIC,0,GET,NETWORK.CELLULAR_NET.CONNECT_TYPE,LTE")
+            Return MyBase.Answer(line)
+        End Function
+    End Class
+
     ' South S82 (2013) over a serial line; its mount point list comes from the caster it was connected to.
     <Fact>
     Public Sub S82_2013_seriell()
@@ -310,6 +335,35 @@ Public Class AltusFamilieTests
         End Using
         c.Stop()
     End Sub
+
+    ' APS-NR2: the battery block (two batteries of 8 bytes from offset 20, 80 % and 60 %) reaches the
+    ' controller in two pieces; both charges are read.
+    <Fact>
+    Public Sub APS_NR2_Akkublock_in_zwei_Teilen()
+        Dim c As NtripCaster.Caster = Caster_starten(True)
+        Korrekturen_senden(c)
+        Dim a As New GPS_Altus_APS_NR2
+        Using r As Receiver = Über_Bluetooth(a, New AltusAkkublockGeteilt() With {.Prompt = "BT01>"})
+            Assert.True(a.Antenne_verbinden())
+            Assert.Equal(0.8F, a.AkkuStatus1)
+            Assert.Equal(0.6F, a.AkkuStatus2)
+            a.Antenne_trennen()
+        End Using
+        c.Stop()
+    End Sub
+
+    Private Class AltusAkkublockGeteilt
+        Inherits AltusDialect
+        Public Overrides Function Answer(ByVal line As String) As String
+            If Not line.Contains("BatteryStatus") Then Return MyBase.Answer(line)
+            Dim Block(31) As Byte
+            Block(0) = &H24 : Block(1) = &H40 : Block(14) = 2 : Block(15) = 8 : Block(20) = 80 : Block(21) = 5 : Block(28) = 60 : Block(29) = 5
+            Me.Receiver.SendBytes(Block.Take(16).ToArray())
+            Threading.Thread.Sleep(300)
+            Me.Receiver.SendBytes(Block.Skip(16).ToArray())
+            Return Nothing
+        End Function
+    End Class
 
     ' Altus APS3 V2 over a serial line: its G24 modem (AT commands) makes the data call to the caster
     ' of the profile and gets its corrections, then the receiver streams NMEA again.
