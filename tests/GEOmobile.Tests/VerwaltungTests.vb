@@ -496,10 +496,12 @@ Public Class VerwaltungTests
     End Sub
 
     ' Map view (menu "Grafik"): the project's three points and the line 1-2 are drawn in the
-    ' window; the key "l" switches the lines off; the display setting is kept in the project.
+    ' window; a number it does not hold (2.5 sorts between 2 and 3) selects nothing; the key "l"
+    ' switches the lines off; the display setting is kept in the project.
     <Fact>
     Public Sub Grafik_Einstellung_gespeichert()
         Dim gezeichnet As New List(Of Boolean)
+        Dim gewählt As Boolean = True
         Dialoge.Starten()
         Try
             Projekt_anlegen("Karte9")
@@ -527,6 +529,10 @@ Public Class VerwaltungTests
                                               gezeichnet.Add(farbig((m.Punkte(0).X + m.Punkte(1).X) / 2, (m.Punkte(0).Y + m.Punkte(1).Y) / 2))
                                               gezeichnet.Add(farbig(m.Punkte(2).X, (m.Punkte(0).Y + m.Punkte(2).Y) / 2))
                                           End If
+                                          Try ' caught so that the window still closes; gewählt then stays True
+                                              gewählt = m.Punkt_wählen_mit_Umkreissuche("2.5")
+                                          Catch ex As ArgumentOutOfRangeException
+                                          End Try
                                           k.GetType().GetMethod("frmPunktmatrix_KeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {k, New KeyPressEventArgs("l"c)})
                                           k.Close()
                                       End Sub))
@@ -537,41 +543,8 @@ Public Class VerwaltungTests
             Programmstart.frmMain_schließen()
         End Try
         Assert.Equal({True, True, True, True, False}, gezeichnet)
+        Assert.False(gewählt)
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
-    End Sub
-
-    ' Map view (menu "Grafik") with the points 1, 2 and 3: a point number the map does not hold
-    ' (2.5 sorts between 2 and 3) selects nothing.
-    <Fact>
-    Public Sub Grafik_Punktwahl_fehlende_Nummer()
-        Dim gewählt As String = "nicht gelaufen"
-        Dialoge.Starten()
-        Try
-            Projekt_anlegen("Karte3")
-            Dim f As frmMain = Projekt_öffnen("Karte3")
-            For Each p In {"1 1000 2000", "2 1060 2000", "3 1030 2080"}.Select(Function(z) z.Split(" "c))
-                Dim pk As New Punkt With {.Punktnummer = p(0)}
-                pk.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST : pk.Lagen(0).Y = CDbl(p(1)) : pk.Lagen(0).X = CDbl(p(2))
-                Assert.True(pk.Speichern())
-            Next
-            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
-            Dialoge.Antworten(Gezeigt(Sub(k)
-                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
-                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
-                                          Try
-                                              gewählt = m.Punkt_wählen_mit_Umkreissuche("2.5").ToString()
-                                          Catch ex As Exception
-                                              gewählt = ex.GetType().Name
-                                          End Try
-                                          k.Close()
-                                      End Sub))
-            Menü(f, 7)
-            Beenden(f)
-        Finally
-            Dialoge.Beenden()
-            Programmstart.frmMain_schließen()
-        End Try
-        Assert.Equal("False", gewählt)
     End Sub
 
     ' Automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the
