@@ -153,11 +153,6 @@ Public Class RAPI_Wrapper
     Private WithEvents _Device As New OpenNETCF.Desktop.Communication.RAPI
     Private _Device_IP_Infos As New List(Of Device_IP_Info)
     Private _IP_verbundenes_Gerät As Device_IP_Info = Nothing
-    ''' <summary>
-    ''' Shared across all instances. A probe that finds no IP device leaves it True, so the next
-    ''' read probes again and finds a device attached since.
-    ''' </summary>
-    Private Shared _IP_prüfen As Boolean = True
     Private _Verbindungsart As eVerbindungsart = eVerbindungsart.keine
     Public ReadOnly Property Verbindungsart As eVerbindungsart
         Get
@@ -203,40 +198,38 @@ Public Class RAPI_Wrapper
                 Return True
             Else
                 ' Es ist kein Gerät per Activesync angeschlossen
-                If _IP_prüfen Then
-                    ' Beim letzten Zugriff (Anforderung verbunden zu sein) war eine Verbindung per IP aktiv und wenn prüfen ergab, dass die Verbindung immernoch besteht, keinen Funktionsaufrufe realisieren.
-                    If Not letztes_IP_Gerät Is Nothing Then
-                        ' The last IP device is tried alone first. If it still answers, the other
-                        ' devices are never pinged.
-                        If PrüfeIP(letztes_IP_Gerät) Then
-                            _Verbindungsart = eVerbindungsart.IP
-                            _IP_verbundenes_Gerät = letztes_IP_Gerät
-                            Return True
-                        End If
-                    End If
-
-                    Dim gefunden As Boolean = False
-                    ' The probes run in parallel, so a full miss costs about one 2000 ms ping
-                    ' timeout instead of 2000 ms per device.
-                    Parallel.ForEach(
-                        _Device_IP_Infos,
-                        Sub(Gerät As Device_IP_Info)
-                            If Not gefunden Then
-                                ' The last device was already tested above and failed, so it is
-                                ' not tested again.
-                                If Gerät IsNot letztes_IP_Gerät Then
-                                    If PrüfeIP(Gerät) Then
-                                        _Verbindungsart = eVerbindungsart.IP
-                                        _IP_verbundenes_Gerät = Gerät
-                                        gefunden = True
-                                    End If
-                                End If
-                            End If
-                        End Sub
-                    )
-                    If gefunden Then
+                ' Beim letzten Zugriff (Anforderung verbunden zu sein) war eine Verbindung per IP aktiv und wenn prüfen ergab, dass die Verbindung immernoch besteht, keinen Funktionsaufrufe realisieren.
+                If Not letztes_IP_Gerät Is Nothing Then
+                    ' The last IP device is tried alone first. If it still answers, the other
+                    ' devices are never pinged.
+                    If PrüfeIP(letztes_IP_Gerät) Then
+                        _Verbindungsart = eVerbindungsart.IP
+                        _IP_verbundenes_Gerät = letztes_IP_Gerät
                         Return True
                     End If
+                End If
+
+                Dim gefunden As Boolean = False
+                ' The probes run in parallel, so a full miss costs about one 2000 ms ping
+                ' timeout instead of 2000 ms per device.
+                Parallel.ForEach(
+                    _Device_IP_Infos,
+                    Sub(Gerät As Device_IP_Info)
+                        If Not gefunden Then
+                            ' The last device was already tested above and failed, so it is
+                            ' not tested again.
+                            If Gerät IsNot letztes_IP_Gerät Then
+                                If PrüfeIP(Gerät) Then
+                                    _Verbindungsart = eVerbindungsart.IP
+                                    _IP_verbundenes_Gerät = Gerät
+                                    gefunden = True
+                                End If
+                            End If
+                        End If
+                    End Sub
+                )
+                If gefunden Then
+                    Return True
                 End If
                 Return False
             End If
