@@ -309,6 +309,7 @@ Partial Public Class frmMain
                                             End Try
                                         End If
                                     End Sub)
+            If Fehler_kopieren Then Throw New IO.IOException("Die Datei '" & Datei.Name & "' konnte nicht auf das Gerät kopiert werden.")
 
             ' This only launches the CAB installer on the device. The installation may still be
             ' running or waiting for input on the device when this method reports success.

@@ -349,10 +349,17 @@ Public Class VerwaltungTests
     End Sub
 
     <Fact>
-    Public Sub Compact_Framework_ohne_Installationsdateien_melden()
+    Public Sub Compact_Framework_ohne_Installationsdateien_und_Kopierfehler_melden()
         Reiter("Tab_Installation")
         Klick("cmdCompactFrameworkInstallieren")
         Assert.Contains("mit den benötigten Installationsdateien wurde nicht gefunden!", LetzteMeldung())
+        ' Folders in the CAB's place on the device (Mono copies into a folder, so two): the copy fails, no installer is started.
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(_CF).FullName, "NETCFv35.wce.armv4.CAB"), "cab")
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "Windows")).FullName, "wceload.exe"), "")
+        Directory.CreateDirectory(Path.Combine(_Ordner, "geraet", "NETCFv35.wce.armv4.CAB", "NETCFv35.wce.armv4.CAB"))
+        Klick("cmdCompactFrameworkInstallieren")
+        Assert.StartsWith("Fehler bei der Installation des .NET - Compact Frameworks!", LetzteMeldung())
+        Assert.False(File.Exists(Path.Combine(_Ordner, "geraet", "Windows", "prozesse.log")))
     End Sub
 
     <Fact>
