@@ -17,10 +17,10 @@ Partial Public Class frmMain
 
     Private Sub Exportiere_Datei(ByVal Exportdatei As String)
         Try
-            ' Matching is case-sensitive on the last four characters. A name shorter than four
+            ' Matching ignores case on the last four characters. A name shorter than four
             ' characters throws and is reported through Fehlermeldung.
             Dim Dateiendung As String = Exportdatei.Substring(Exportdatei.Length - 4)
-            Select Case Dateiendung
+            Select Case Dateiendung.ToLower
                 Case ".txt", ".csv"
                     ' FileMode.Create overwrites an existing file.
                     Using Dateistream As New FileStream(Exportdatei, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
