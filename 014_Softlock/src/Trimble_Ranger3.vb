@@ -113,7 +113,7 @@ Public Class Trimble_Ranger3
         Dim RB(8) As Byte
         '#define   IOCTL_CMP_GET_HEADING      CTL_CODE(FILE_DEVICE_UNKNOWN, 0x980, METHOD_OUT_DIRECT, FILE_ANY_ACCESS)
 
-        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2432, 0, 0), Nothing, 0, RB, 8, BytesReturned, 0)
+        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2432, 2, 0), Nothing, 0, RB, 8, BytesReturned, 0)
         If bReturn Then
             ' Trims the buffer to the number of bytes the driver actually returned.
             ReDim Preserve RB(BytesReturned - 1)
@@ -137,7 +137,7 @@ Public Class Trimble_Ranger3
         Dim Buffer(4) As Byte
 
         '#define   IOCTL_CMP_GET_POLLING      CTL_CODE(FILE_DEVICE_UNKNOWN, 0x982, METHOD_OUT_DIRECT, FILE_ANY_ACCESS)
-        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2434, 0, 0), Nothing, 0, Buffer, 4, 0, 0)
+        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2434, 2, 0), Nothing, 0, Buffer, 4, 0, 0)
 
         If bReturn Then
             ' Only the low byte is read, so the interval comes back in the range 0..255.
@@ -160,7 +160,7 @@ Public Class Trimble_Ranger3
         Buffer = BitConverter.GetBytes(Intervall_in_Sekunden)
 
         '#define   IOCTL_CMP_SET_POLLING      CTL_CODE(FILE_DEVICE_UNKNOWN, 0x983, METHOD_IN_DIRECT, FILE_ANY_ACCESS)
-        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2435, 0, 0), Buffer, Buffer.Length, Nothing, 0, 0, 0)
+        bReturn = DeviceIoControl(_compasshandle, CTL_CODE(34, 2435, 1, 0), Buffer, Buffer.Length, Nothing, 0, 0, 0)
 
         Return bReturn
     End Function
