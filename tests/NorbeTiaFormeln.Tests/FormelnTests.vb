@@ -44,6 +44,9 @@ Public Class FormelnTests
         Dim keiner As New KreisBogenschnitt With {.MP1 = P(0, 0), .MP2 = P(0, 8), .R1 = 3, .R2 = 3}
         keiner.Init() : keiner.Rechnen()
         Assert.Equal(KreisBogenschnitt.InitCodes.KeinSchnittMöglich, keiner.Status)
+        ' The same object with radii that reach reports OK again.
+        keiner.R1 = 5 : keiner.R2 = 5 : keiner.Rechnen()
+        Assert.Equal(KreisBogenschnitt.InitCodes.OK, keiner.Status)
     End Sub
 
     ' The X axis cuts the circle of radius 5 about the origin at X -5 (nearer PA) and X 5.

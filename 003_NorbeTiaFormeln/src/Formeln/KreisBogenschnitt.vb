@@ -45,8 +45,9 @@ Public NotInheritable Class KreisBogenschnitt
 #Region "Rechnen"
    Public Sub Rechnen()
       Dim U, V, PLN As Double, P As New Polar
-      ' Any runtime error jumps to the end and leaves Werte unchanged. Status is not set on a
-      ' normal result, so it keeps its earlier value.
+      ' Any runtime error jumps to the end and leaves Werte unchanged. Status starts at OK, so a
+      ' normal result reports OK after an earlier failed call.
+      Status = InitCodes.OK
       On Error GoTo hinweis
       Dim Winkmod As Double = 63.661977236758140790329425571832
 
