@@ -2202,9 +2202,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
     Private _Beschriftungsarten As Dictionary(Of String, Beschriftungsart)
     Private Text_Minimalgröße As Integer = 9
     ''' <summary>
-    ''' Symbol caches keyed by SY, by SY for tinted new-point symbols, and by SY &amp; "_" &amp; GST
-    ''' for tinted symbols. Missing symbols are cached as Nothing so the files are not searched
-    ''' again.
+    ''' Symbol caches keyed by SY, by SY for tinted new-point symbols, and by SY &amp; "_" &amp; ARGB
+    ''' of the group or DES colour for tinted symbols. Missing symbols are cached as Nothing so the
+    ''' files are not searched again.
     ''' </summary>
     Private _Symbol_Cache As New Dictionary(Of String, Bitmap)
     Private _Symbol_Cache_Neupunkte As New Dictionary(Of String, Bitmap)
@@ -2293,9 +2293,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                     ElseIf Not GST_bzw_DES_Farbe.IsEmpty Then
                         Dim bmp_Neu As Bitmap = Nothing
 
-                        If Not _Symbol_Cache_GST.TryGetValue(SY & "_" & GST, bmp_Neu) Then
+                        If Not _Symbol_Cache_GST.TryGetValue(SY & "_" & GST_bzw_DES_Farbe.ToArgb, bmp_Neu) Then
                             bmp_Neu = SY_einfärben(bmp, GST_bzw_DES_Farbe)
-                            _Symbol_Cache_GST.Add(SY & "_" & GST, bmp_Neu)
+                            _Symbol_Cache_GST.Add(SY & "_" & GST_bzw_DES_Farbe.ToArgb, bmp_Neu)
                         End If
 
                         bmp = bmp_Neu
