@@ -3098,7 +3098,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         Dim Linienart As String = Nothing
 
         ' In topography mode the object's line type becomes the line type. Otherwise it becomes
-        ' the layer, and the line type stays as passed.
+        ' the layer, and the line type stays as passed. Rectangles, circles and trees take the
+        ' line type set for them in the INI.
         If istTopographiemodus = True Then
             Linienart = LO.Linienart
         Else
@@ -3121,7 +3122,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(1), Ebene, "", LO.PNR(2), LO.PNR(3), 0, 0, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Rechteck
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
 
                 ' The sign of the length selects the side. A positive length swaps the two points,
                 ' a negative one keeps their order and passes the length as positive. A length of
@@ -3133,13 +3134,13 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(1), Ebene, "", "", "", LO.Strecke_bzw_Radius * -1, 0, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Kreis
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
                 ' Circles and trees use the same point as both ends, with the radius as the only
                 ' geometry.
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(0), Ebene, "", "", "", 0, LO.Strecke_bzw_Radius, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Baum
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume).ToLower.Trim
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(0), Ebene, "", "", "", 0, LO.Strecke_bzw_Radius, Nothing, Linienart, PNRBinarySearch)
 
             Case Else

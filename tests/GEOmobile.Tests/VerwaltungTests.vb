@@ -547,6 +547,47 @@ Public Class VerwaltungTests
         Assert.Equal("0", Wert(Daten("Karte9.db"), "SELECT WERT FROM PARAMETER WHERE BEZ = 'linien_anzeigen'"))
     End Sub
 
+    ' Map view of a circle and a tree measured with their AUTOgraf symbol codes (32 "r=", 6 "kr="):
+    ' each is drawn in the line type set for AUTOgraf areas or trees in geoint.ini.
+    <Fact>
+    Public Sub Grafik_AUTOgraf_Kreis_und_Baum_in_Linienart()
+        Dim arten As New List(Of String)
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen, "Gebäude")
+        GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume, "Baumkrone")
+        Dialoge.Starten()
+        Try
+            Projekt_anlegen("Karte32")
+            Dim f As frmMain = Projekt_öffnen("Karte32")
+            Dim b As New Berechnung("1", Berechnung.Typdefinitionen.Ziele_erfassen)
+            Assert.True(b.Speichern())
+            For Each p In {"1 1000 32 nl Haus r=2", "2 1060 6 nl Linde kr=4"}.Select(Function(z) z.Split({" "c}, 4))
+                Dim pk As New Punkt With {.Punktnummer = p(0), .Symbolcode = p(2)}
+                pk.Lagen(0).Lagestatus = Globale_Objekte.Parameter.LST : pk.Lagen(0).Y = CDbl(p(1)) : pk.Lagen(0).X = 2000
+                Assert.True(pk.Speichern())
+                Dim z As New Berechnungsschritt(b.ID, Berechnungsschritt.Typdefinitionen_BS.Ziele_erfassen)
+                z.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.PNR1, p(0))
+                z.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.SY_Symbolcode, p(2))
+                z.setze_Wert(Berechnungsschritt.mögliche_Eigenschaften.Bemerkung, p(3))
+                z.Speichern()
+            Next
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Dialoge.Antworten(Gezeigt(Sub(k)
+                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
+                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
+                                          arten.AddRange(m.Linien.Select(Function(l) l.Punkt_1_Nummer & " " & l.Art))
+                                          k.Close()
+                                      End Sub))
+            Menü(f, 7)
+            Beenden(f)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+            GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen, "")
+            GEOINT_INI.INI_Wert_schreiben(GEOINT_INI.INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume, "")
+        End Try
+        Assert.Equal({"1 gebäude", "2 baumkrone"}, arten.OrderBy(Function(a) a))
+    End Sub
+
     ' Automatic GEO8 exchange: the timer finds Import\<name>.s beside <name>.pkt and imports the
     ' point file into a new project <name>.db; the request file is removed.
     <Fact>
