@@ -2202,9 +2202,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
     Private _Beschriftungsarten As Dictionary(Of String, Beschriftungsart)
     Private Text_Minimalgröße As Integer = 9
     ''' <summary>
-    ''' Symbol caches keyed by SY, by SY for tinted new-point symbols, and by SY &amp; "_" &amp; GST
-    ''' for tinted symbols. Missing symbols are cached as Nothing so the files are not searched
-    ''' again.
+    ''' Symbol caches keyed by SY, by SY for tinted new-point symbols, and by SY &amp; "_" &amp; ARGB
+    ''' of the group or DES colour for tinted symbols. Missing symbols are cached as Nothing so the
+    ''' files are not searched again.
     ''' </summary>
     Private _Symbol_Cache As New Dictionary(Of String, Bitmap)
     Private _Symbol_Cache_Neupunkte As New Dictionary(Of String, Bitmap)
@@ -2293,9 +2293,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                     ElseIf Not GST_bzw_DES_Farbe.IsEmpty Then
                         Dim bmp_Neu As Bitmap = Nothing
 
-                        If Not _Symbol_Cache_GST.TryGetValue(SY & "_" & GST, bmp_Neu) Then
+                        If Not _Symbol_Cache_GST.TryGetValue(SY & "_" & GST_bzw_DES_Farbe.ToArgb, bmp_Neu) Then
                             bmp_Neu = SY_einfärben(bmp, GST_bzw_DES_Farbe)
-                            _Symbol_Cache_GST.Add(SY & "_" & GST, bmp_Neu)
+                            _Symbol_Cache_GST.Add(SY & "_" & GST_bzw_DES_Farbe.ToArgb, bmp_Neu)
                         End If
 
                         bmp = bmp_Neu
@@ -3098,7 +3098,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         Dim Linienart As String = Nothing
 
         ' In topography mode the object's line type becomes the line type. Otherwise it becomes
-        ' the layer, and the line type stays as passed.
+        ' the layer, and the line type stays as passed. Rectangles, circles and trees take the
+        ' line type set for them in the INI.
         If istTopographiemodus = True Then
             Linienart = LO.Linienart
         Else
@@ -3121,7 +3122,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(1), Ebene, "", LO.PNR(2), LO.PNR(3), 0, 0, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Rechteck
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
 
                 ' The sign of the length selects the side. A positive length swaps the two points,
                 ' a negative one keeps their order and passes the length as positive. A length of
@@ -3133,13 +3134,13 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(1), Ebene, "", "", "", LO.Strecke_bzw_Radius * -1, 0, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Kreis
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Flächen).ToLower.Trim
                 ' Circles and trees use the same point as both ends, with the radius as the only
                 ' geometry.
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(0), Ebene, "", "", "", 0, LO.Strecke_bzw_Radius, Nothing, Linienart, PNRBinarySearch)
 
             Case Linienerfassung_Basis.eObjektTyp.Baum
-                LO.Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume).ToLower.Trim
+                Linienart = INI_Wert_lesen(INIWert.Linienarten_ZeichenArt_G8L_AUTOGRAF_Bäume).ToLower.Trim
                 Return Linie_aus_Autograf_Generieren(LO.PNR(0), LO.PNR(0), Ebene, "", "", "", 0, LO.Strecke_bzw_Radius, Nothing, Linienart, PNRBinarySearch)
 
             Case Else
