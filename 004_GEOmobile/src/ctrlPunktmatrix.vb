@@ -1653,11 +1653,11 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                                         sgs.PA = New Ortho(_Punkte(.Punkt_1_Index).Y_Koordinate_LST, _Punkte(.Punkt_1_Index).X_Koordinate_LST, 0)
                                         sgs.PE = New Ortho(_Punkte(.Punkt_2_Index).Y_Koordinate_LST, _Punkte(.Punkt_2_Index).X_Koordinate_LST, 0)
                                         For n = 0 To _Punkte.Count - 1
-                                            ' Because Berechnungszoom_initialisiere_Punkte sorts
-                                            ' the list, index 2 is the third-smallest point
-                                            ' number, not the third number passed in. The list
-                                            ' must hold at least three entries here.
-                                            If _Punkte(n).Punktnummer_Decimal = Berechnungszoom_zu_berücksichtigende_Punkte(2) Then
+                                            ' The centre is the third number passed in, taken
+                                            ' from the list in the order passed (the list of
+                                            ' points to consider is sorted). The list must hold
+                                            ' at least three entries here.
+                                            If _Punkte(n).Punktnummer_Decimal = _Berechnungszoom_Punkte_wie_übergeben(2) Then
                                                 sgs.PM = New Ortho(_Punkte(n).Y_Koordinate_LST, _Punkte(n).X_Koordinate_LST, 0)
                                                 Exit For
                                             End If
@@ -2540,6 +2540,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
     End Sub
 
     Public Berechnungszoom_zu_berücksichtigende_Punkte As New List(Of Decimal)
+    Private _Berechnungszoom_Punkte_wie_übergeben As New List(Of Decimal)
     Public Berechnungszoom_Linien As New List(Of Punktmatrix.Linie)
     Private _Berechnungszoom_Berechnungsart As Berechnung.Typdefinitionen = Berechnung.Typdefinitionen.Dateibeginn
     Private _Berechnungszoom_Daten As List(Of Object)
@@ -2557,7 +2558,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         End If
 
         ' This ascending order is required by the BinarySearch calls in Punkte_zeichnen. Duplicate
-        ' numbers are kept.
+        ' numbers are kept. The order passed is kept aside for the circle centre.
+        _Berechnungszoom_Punkte_wie_übergeben = New List(Of Decimal)(Berechnungszoom_zu_berücksichtigende_Punkte)
         Berechnungszoom_zu_berücksichtigende_Punkte.Sort(Function(p1, p2) p1.CompareTo(p2))
     End Sub
 

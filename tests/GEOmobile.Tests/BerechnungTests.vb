@@ -275,6 +275,44 @@ Public Class BerechnungTests
         Assert.Contains(Dialoge.Texte, Function(t) t.Contains("99"))
     End Sub
 
+    ' The map the screen opens, activated as the window system would (it lays out the points).
+    Private Shared Function Karte(k As Form) As ctrlPunktmatrix
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
+        Return Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
+    End Function
+    Private Shared Function Berechnungszoom(an As Boolean) As Action(Of Form)
+        Return Sub(k) Programmstart.Element(Of Resco.Controls.OutlookControls.ImageButton)(k, "cmdBerechnungszoom").Checked = an
+    End Function
+
+    ' Line 4-3 and the circle of 125 m about 1 (passed third, not the third smallest number): the
+    ' map's calculation zoom marks 200 / 275 (3/4 of the way from 4 to 3; about 4 it would be 325).
+    <Fact>
+    Public Sub Gerade_Kreis_Schnitt_Grafik()
+        Dim markiert As New List(Of Boolean)
+        Dim prüfen As Action(Of Form) = Sub(k)
+                                            Dim m = Karte(k)
+                                            m.Refresh()
+                                            Dim b = Programmstart.Element(Of Drawing.Bitmap)(m, "bmp"), s = Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik").Panel1.AutoScrollPosition
+                                            Dim p4 = m.Punkte.Find(Function(p) p.Punktnummer = "4"), p3 = m.Punkte.Find(Function(p) p.Punktnummer = "3")
+                                            ' violet beside the line 4-3 near the point t of the way from 4 to 3: the marker's cross
+                                            Dim kreuz = Function(t As Double)
+                                                            Dim x = CInt(p4.X + t * (p3.X - p4.X)) - s.X, y = CInt(p4.Y + t * (p3.Y - p4.Y)) - s.Y
+                                                            For dx = -8 To 8
+                                                                For dy = -8 To 8
+                                                                    If Math.Abs(dx) >= 3 AndAlso New Drawing.Rectangle(0, 0, b.Width, b.Height).Contains(x + dx, y + dy) AndAlso
+                                                                       b.GetPixel(x + dx, y + dy).ToArgb = Drawing.Color.DarkViolet.ToArgb Then Return True
+                                                                Next
+                                                            Next
+                                                            Return False
+                                                        End Function
+                                            markiert.AddRange({kreuz(0.75), kreuz(0.5)})
+                                        End Sub
+        Rechnen("Ber18g", 6, Schritte(Ein("txtPNR_1", "4"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "1"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
+                                      Ein("txtRadius", "125"), Klick("cmdPNR_N")),
+                Schritte(Sub(k) Karte(k), Berechnungszoom(True), prüfen))
+        Assert.Equal({True, False}, markiert)
+    End Sub
+
     ' Arcs of 100 m about 1 and 2 (100 m apart): 100 + 100·sin 60° = 186.603 / 250; no height taken.
     <Fact>
     Public Sub Bogenschnitt()
