@@ -2504,8 +2504,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
             Next
         Next
 
-        ' Calculation lines are added to _Linien as temporary lines. Linien_Zeichnen draws them in
-        ' its second pass only.
+        ' Calculation lines are added to _Linien as temporary lines, in place of those an earlier
+        ' zoom added. Linien_Zeichnen draws them in its second pass only.
+        _Linien.RemoveAll(Function(l) l.ist_temporäre_Linie_aus_Berechnung)
         If Berechnungszoom_Linien.Count > 0 Then
             For Index = 0 To Berechnungszoom_Linien.Count - 1
                 With Berechnungszoom_Linien(Index)

@@ -286,9 +286,10 @@ Public Class BerechnungTests
 
     ' Line 4-3 and the circle of 125 m about 1 (passed third, not the third smallest number): the
     ' map's calculation zoom marks 200 / 275 (3/4 of the way from 4 to 3; about 4 it would be 325).
+    ' Zoomed, hidden and zoomed again, the map holds the calculation's one line once.
     <Fact>
     Public Sub Gerade_Kreis_Schnitt_Grafik()
-        Dim markiert As New List(Of Boolean)
+        Dim markiert As New List(Of Boolean), linien As Integer = -1
         Dim prüfen As Action(Of Form) = Sub(k)
                                             Dim m = Karte(k)
                                             m.Refresh()
@@ -306,11 +307,13 @@ Public Class BerechnungTests
                                                             Return False
                                                         End Function
                                             markiert.AddRange({kreuz(0.75), kreuz(0.5)})
+                                            linien = m.Linien.Where(Function(l) l.ist_temporäre_Linie_aus_Berechnung).Count
                                         End Sub
         Rechnen("Ber18g", 6, Schritte(Ein("txtPNR_1", "4"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "1"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
                                       Ein("txtRadius", "125"), Klick("cmdPNR_N")),
-                Schritte(Sub(k) Karte(k), Berechnungszoom(True), prüfen))
+                Schritte(Sub(k) Karte(k), Berechnungszoom(True), Berechnungszoom(False), Berechnungszoom(True), prüfen))
         Assert.Equal({True, False}, markiert)
+        Assert.Equal(1, linien)
     End Sub
 
     ' Arcs of 100 m about 1 and 2 (100 m apart): 100 + 100·sin 60° = 186.603 / 250; no height taken.
