@@ -2886,14 +2886,19 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         If _Punkte.Count = 0 Then Exit Sub
 
         ' Only derived lines are removed: AUTOGRAF, database and saved manual ones. Unsaved manual
-        ' lines and calculation lines remain, and their point indices still refer to the same
-        ' sorted _Punkte.
+        ' lines and calculation lines remain. Their point indices are found anew from their point
+        ' numbers, as the reloaded _Punkte may hold other points; a line whose point is gone is
+        ' dropped, as Linie_Hinzufügen drops it.
         If _Linien.Count > 0 Then
             For i = _Linien.Count - 1 To 0 Step -1
                 Select Case _Linien(i).Herkunft
                     Case Punktmatrix.Linie.mögliche_Herkunft.AUTOGRAF, Punktmatrix.Linie.mögliche_Herkunft.Datenbank,
                              Punktmatrix.Linie.mögliche_Herkunft.Datenbank_manuell_angelegt
                         _Linien.RemoveAt(i)
+                    Case Else
+                        _Linien(i).Punkt_1_Index = Punktindex(_Linien(i).Punkt_1_Nummer)
+                        _Linien(i).Punkt_2_Index = Punktindex(_Linien(i).Punkt_2_Nummer)
+                        If _Linien(i).Punkt_1_Index < 0 OrElse _Linien(i).Punkt_2_Index < 0 Then _Linien.RemoveAt(i)
                 End Select
             Next
 

@@ -275,11 +275,13 @@ Public Class BerechnungTests
         Assert.Contains(Dialoge.Texte, Function(t) t.Contains("99"))
     End Sub
 
-    ' The map the screen opens, activated as the window system would (it lays out the points).
+    ' The map the screen opens; activated as the window system would (it lays out the points).
     Private Shared Function Karte(k As Form) As ctrlPunktmatrix
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
         Return Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
     End Function
+    Private Shared Sub Aktivieren(k As Form)
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
+    End Sub
     Private Shared Function Berechnungszoom(an As Boolean) As Action(Of Form)
         Return Sub(k) Programmstart.Element(Of Resco.Controls.OutlookControls.ImageButton)(k, "cmdBerechnungszoom").Checked = an
     End Function
@@ -311,9 +313,40 @@ Public Class BerechnungTests
                                         End Sub
         Rechnen("Ber18g", 6, Schritte(Ein("txtPNR_1", "4"), Ein("txtPNR_2", "3"), Ein("txtPNR_3", "1"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
                                       Ein("txtRadius", "125"), Klick("cmdPNR_N")),
-                Schritte(Sub(k) Karte(k), Berechnungszoom(True), Berechnungszoom(False), Berechnungszoom(True), prüfen))
+                Schritte(AddressOf Aktivieren, Berechnungszoom(True), Berechnungszoom(False), Berechnungszoom(True), prüfen))
         Assert.Equal({True, False}, markiert)
         Assert.Equal(1, linien)
+    End Sub
+
+    ' With 6 (200 / 400) added and -01 as optional LST, line 4-6 about 1: reloaded with the
+    ' alternative LSTs switched off (5, only in LST -01, drops out before 6), the map's calculation
+    ' line still joins 4 and 6.
+    <Fact>
+    Public Sub Gerade_Kreis_Schnitt_Grafik_neu_geladen()
+        Dim linien As New List(Of String)
+        Dim einstellen As Action(Of Form) = Sub(k)
+                                                Knopf("cmdEinstellungen")(k)
+                                                CType(It(k, "chkAlternative_LSTs"), ItemCheckBox).Checked = False
+                                                Knopf("cmdEinstellungen_OK")(k)
+                                            End Sub
+        Dim lesen As Action(Of Form) = Sub(k)
+                                           Dim m = Karte(k), pnr = Function(i As Integer) If(i >= 0 AndAlso i < m.Punkte.Count, m.Punkte(i).Punktnummer, "?")
+                                           linien.AddRange(m.Linien.Where(Function(l) l.ist_temporäre_Linie_aus_Berechnung).Select(Function(l) pnr(l.Punkt_1_Index) & "-" & pnr(l.Punkt_2_Index)))
+                                       End Sub
+        Dialoge.Starten(Schritte(Ein("txtPNR_1", "4"), Ein("txtPNR_2", "6"), Ein("txtPNR_3", "1"), Fokus("cmdSeiteWechseln"), Klick("cmdSeiteWechseln"),
+                                 Ein("txtRadius", "125"), Klick("cmdPNR_N")))
+        Dialoge.Antworten(Schritte(AddressOf Aktivieren, Berechnungszoom(True), einstellen, lesen))
+        Try
+            Dim f = Projekt_öffnen("Ber18n")
+            Punkt("6", "-00", 200, 400) : Globale_Objekte.Parameter.optionale_LSTs = "-01"
+            Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
+            Menü(f, 6)
+        Finally
+            Dialoge.Beenden()
+            Programmstart.frmMain_schließen()
+        End Try
+        Assert.Empty(Dialoge.Ausnahmen)
+        Assert.Equal({"4-6"}, linien)
     End Sub
 
     ' Arcs of 100 m about 1 and 2 (100 m apart): 100 + 100·sin 60° = 186.603 / 250; no height taken.
