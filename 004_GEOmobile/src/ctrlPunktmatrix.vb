@@ -1653,11 +1653,11 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
                                         sgs.PA = New Ortho(_Punkte(.Punkt_1_Index).Y_Koordinate_LST, _Punkte(.Punkt_1_Index).X_Koordinate_LST, 0)
                                         sgs.PE = New Ortho(_Punkte(.Punkt_2_Index).Y_Koordinate_LST, _Punkte(.Punkt_2_Index).X_Koordinate_LST, 0)
                                         For n = 0 To _Punkte.Count - 1
-                                            ' Because Berechnungszoom_initialisiere_Punkte sorts
-                                            ' the list, index 2 is the third-smallest point
-                                            ' number, not the third number passed in. The list
-                                            ' must hold at least three entries here.
-                                            If _Punkte(n).Punktnummer_Decimal = Berechnungszoom_zu_berücksichtigende_Punkte(2) Then
+                                            ' The centre is the third number passed in, taken
+                                            ' from the list in the order passed (the list of
+                                            ' points to consider is sorted). The list must hold
+                                            ' at least three entries here.
+                                            If _Punkte(n).Punktnummer_Decimal = _Berechnungszoom_Punkte_wie_übergeben(2) Then
                                                 sgs.PM = New Ortho(_Punkte(n).Y_Koordinate_LST, _Punkte(n).X_Koordinate_LST, 0)
                                                 Exit For
                                             End If
@@ -2504,8 +2504,9 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
             Next
         Next
 
-        ' Calculation lines are added to _Linien as temporary lines. Linien_Zeichnen draws them in
-        ' its second pass only.
+        ' Calculation lines are added to _Linien as temporary lines, in place of those an earlier
+        ' zoom added. Linien_Zeichnen draws them in its second pass only.
+        _Linien.RemoveAll(Function(l) l.ist_temporäre_Linie_aus_Berechnung)
         If Berechnungszoom_Linien.Count > 0 Then
             For Index = 0 To Berechnungszoom_Linien.Count - 1
                 With Berechnungszoom_Linien(Index)
@@ -2540,6 +2541,7 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
     End Sub
 
     Public Berechnungszoom_zu_berücksichtigende_Punkte As New List(Of Decimal)
+    Private _Berechnungszoom_Punkte_wie_übergeben As New List(Of Decimal)
     Public Berechnungszoom_Linien As New List(Of Punktmatrix.Linie)
     Private _Berechnungszoom_Berechnungsart As Berechnung.Typdefinitionen = Berechnung.Typdefinitionen.Dateibeginn
     Private _Berechnungszoom_Daten As List(Of Object)
@@ -2557,7 +2559,8 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         End If
 
         ' This ascending order is required by the BinarySearch calls in Punkte_zeichnen. Duplicate
-        ' numbers are kept.
+        ' numbers are kept. The order passed is kept aside for the circle centre.
+        _Berechnungszoom_Punkte_wie_übergeben = New List(Of Decimal)(Berechnungszoom_zu_berücksichtigende_Punkte)
         Berechnungszoom_zu_berücksichtigende_Punkte.Sort(Function(p1, p2) p1.CompareTo(p2))
     End Sub
 
@@ -2883,14 +2886,19 @@ Partial Public Class ctrlPunktmatrix : Inherits Control
         If _Punkte.Count = 0 Then Exit Sub
 
         ' Only derived lines are removed: AUTOGRAF, database and saved manual ones. Unsaved manual
-        ' lines and calculation lines remain, and their point indices still refer to the same
-        ' sorted _Punkte.
+        ' lines and calculation lines remain. Their point indices are found anew from their point
+        ' numbers, as the reloaded _Punkte may hold other points; a line whose point is gone is
+        ' dropped, as Linie_Hinzufügen drops it.
         If _Linien.Count > 0 Then
             For i = _Linien.Count - 1 To 0 Step -1
                 Select Case _Linien(i).Herkunft
                     Case Punktmatrix.Linie.mögliche_Herkunft.AUTOGRAF, Punktmatrix.Linie.mögliche_Herkunft.Datenbank,
                              Punktmatrix.Linie.mögliche_Herkunft.Datenbank_manuell_angelegt
                         _Linien.RemoveAt(i)
+                    Case Else
+                        _Linien(i).Punkt_1_Index = Punktindex(_Linien(i).Punkt_1_Nummer)
+                        _Linien(i).Punkt_2_Index = Punktindex(_Linien(i).Punkt_2_Nummer)
+                        If _Linien(i).Punkt_1_Index < 0 OrElse _Linien(i).Punkt_2_Index < 0 Then _Linien.RemoveAt(i)
                 End Select
             Next
 
