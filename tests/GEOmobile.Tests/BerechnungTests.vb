@@ -275,13 +275,6 @@ Public Class BerechnungTests
         Assert.Contains(Dialoge.Texte, Function(t) t.Contains("99"))
     End Sub
 
-    ' The map the screen opens; activated as the window system would (it lays out the points).
-    Private Shared Function Karte(k As Form) As ctrlPunktmatrix
-        Return Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
-    End Function
-    Private Shared Sub Aktivieren(k As Form)
-        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
-    End Sub
     Private Shared Function Berechnungszoom(an As Boolean) As Action(Of Form)
         Return Sub(k) Programmstart.Element(Of Resco.Controls.OutlookControls.ImageButton)(k, "cmdBerechnungszoom").Checked = an
     End Function

@@ -84,6 +84,15 @@ Public Module Programmstart
         Throw New MissingMemberException(objekt.GetType().Name, name)
     End Function
 
+    ''' <summary>The map of a map window (the menu's or a calculation screen's).</summary>
+    Public Function Karte(fenster As Form) As ctrlPunktmatrix
+        Return Element(Of ctrlPunktmatrix)(Element(Of ctrlPunktmatrix_mit_Scrolling)(fenster, "picGrafik"), "CtrlPunktmatrix1")
+    End Function
+    ''' <summary>No window manager here: Activated, which lays out the map's points, raised as the window system would.</summary>
+    Public Sub Aktivieren(fenster As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fenster, {EventArgs.Empty})
+    End Sub
+
     Private Sub Ereignisse_verbinden()
         AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerdialog, AddressOf Funktionen.Fehlerdialog
         AddHandler Global.NorbeTia.Basis.Funktionen.EventFehlerlogDateiSchreiben, AddressOf Funktionen.Fehler_Log_Datei_schreiben

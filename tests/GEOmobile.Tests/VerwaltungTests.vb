@@ -515,10 +515,8 @@ Public Class VerwaltungTests
             Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
             Globale_Objekte.Linien_aus_DB = Globale_Objekte.SQL_Datenbankzugriff.getLinien(Nothing, False)
             Dialoge.Antworten(Gezeigt(Sub(k)
-                                          ' No window manager here: Activated, which lays out the points, raised as the window system would.
-                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
-                                          Dim bild = Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik")
-                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(bild, "CtrlPunktmatrix1")
+                                          Aktivieren(k)
+                                          Dim bild = Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), m = Karte(k)
                                           m.Refresh()
                                           ' The picture the matrix shows: drawn at each point and halfway along the line, white inside the triangle.
                                           Dim b = Programmstart.Element(Of Drawing.Bitmap)(m, "bmp"), s = bild.Panel1.AutoScrollPosition
@@ -572,9 +570,8 @@ Public Class VerwaltungTests
             Next
             Globale_Objekte.Punkte = Globale_Objekte.SQL_Datenbankzugriff.getPunkte(Nothing, Nothing)
             Dialoge.Antworten(Gezeigt(Sub(k)
-                                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(k, {EventArgs.Empty})
-                                          Dim m = Programmstart.Element(Of ctrlPunktmatrix)(Programmstart.Element(Of ctrlPunktmatrix_mit_Scrolling)(k, "picGrafik"), "CtrlPunktmatrix1")
-                                          arten.AddRange(m.Linien.Select(Function(l) l.Punkt_1_Nummer & " " & l.Art))
+                                          Aktivieren(k)
+                                          arten.AddRange(Karte(k).Linien.Select(Function(l) l.Punkt_1_Nummer & " " & l.Art))
                                           k.Close()
                                       End Sub))
             Menü(f, 7)
